@@ -1,0 +1,22 @@
+using System.Windows.Forms;
+using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.SpatialReferences;
+using ESRI.ArcGIS.Mobile.SystemFramework;
+
+
+namespace ESRI.ArcGIS.Mobile.MapActions
+{
+	#region RockerZoomType
+
+	/// <summary>
+	/// None is the default value zero, meaning no rocker zoom.
+	/// </summary>
+	public enum RockerZoomType
+	{
+		None,
+		ZoomIn,
+		ZoomOut,
+	}
+
+	#endregion
+}

@@ -1,0 +1,85 @@
+using System;
+using System.ComponentModel;
+using ESRI.ArcGIS.Mobile;
+using ESRI.ArcGIS.Mobile.Analysis;
+using ESRI.ArcGIS.Mobile.Data;
+using ESRI.ArcGIS.Mobile.Extensions;
+using ESRI.ArcGIS.Mobile.Mxd;
+using ESRI.ArcGIS.Mobile.Privileged;
+using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Renderers;
+using ESRI.ArcGIS.Mobile.Symbols;
+using ESRI.ArcGIS.Mobile.MobileServices.Resources;
+
+namespace ESRI.ArcGIS.Mobile.MobileServices
+{
+  /// <summary>
+  /// Creates a new version in the workspace of a mobile <see cref="MobileService"/> connection.
+  /// </summary>
+  [EditorBrowsable(EditorBrowsableState.Never), Obsolete]
+  public class CreateVersionRequest : Request
+  {
+    private Workspace m_workspace;
+    private string m_versionName;
+
+    internal CreateVersionRequest(MobileService mobileService, Workspace workspace, string versionName, object userState)
+      : base(mobileService, mobileService.RequestManager, userState)
+    {
+      // The workspace is copied so later changes by the caller do not affect this request.
+      m_workspace = new Workspace(workspace);
+      m_versionName = versionName;
+    }
+
+    internal override void ExecuteAsync()
+    {
+      this.Statistics.StartTimer();
+
+      // Cancellation is checked both before and after progress is reported, so a request canceled
+      // in between never reaches the server.
+      if (Canceled)
+      {
+        return;
+      }
+
+      OnRequestProgressChanged(RequestProgressStep.StartProcessing, null);
+
+      try
+      {
+        if (Canceled)
+        {
+          return;
+        }
+
+        this.ServerConnection.CreateNewVersion(m_workspace, m_versionName);
+
+        OnRequestCompleted();
+      }
+      catch (Exception ex)
+      {
+        OnRequestCompleted(ex);
+      }
+    }
+
+    internal override void OnCancel()
+    {
+      // Cancelling aborts the server connection, so CreateNewVersion can throw and end with
+      // OnRequestCompleted(ex).
+      this.ServerConnection.Abort();
+    }
+
+    /// <summary>
+    /// Gets the version name of this request.
+    /// </summary>
+    public string VersionName
+    {
+      get { return m_versionName; }
+    }
+    /// <summary>
+    /// Gets the Workspace of this request.
+    /// </summary>
+    public Workspace Workspace
+    {
+      get { return m_workspace; }
+    }
+  }
+}

@@ -1,0 +1,704 @@
+using System;
+using System.Collections.Generic;
+namespace ESRI.ArcGIS.PE
+{
+	/// <summary>
+	/// Caches records of an external database per object type, kept sorted so lookups can binary
+	/// search; anything not cached is passed through to the inner database.
+	/// </summary>
+	internal class PeDBextern
+	{
+		/// <summary>
+		/// Cached state for one object type: record counts as reported by the database and sorted
+		/// lists for data, code changes, deprecations and synonyms. A list stays null when its
+		/// count was zero.
+		/// </summary>
+		private class PeDBexternData
+		{
+			internal int objtype;
+			internal int num_data;
+			internal int num_chgs;
+			internal int num_deps;
+			internal int num_syns;
+			internal List<PeFactoryObj> vec_data;
+			internal List<PeFactoryObjCodechange> vec_chgs;
+			internal List<PeFactoryObjDeprecated> vec_deps;
+			internal List<PeFactoryObjSynonym> vec_syns;
+			internal PeDBexternData(int type)
+			{
+				this.objtype = type;
+				this.num_data = 0;
+				this.num_chgs = 0;
+				this.num_deps = 0;
+				this.num_syns = 0;
+				this.vec_data = null;
+				this.vec_chgs = null;
+				this.vec_deps = null;
+				this.vec_syns = null;
+			}
+		}
+		/// <summary>
+		/// Orders records by code using subtraction, so codes must stay far enough apart not to
+		/// overflow an int.
+		/// </summary>
+		private class PeDBexternCompareCode : IComparer<PeFactoryObj>
+		{
+			public int Compare(PeFactoryObj p1, PeFactoryObj p2)
+			{
+				return p1.mHdr.getCode() - p2.mHdr.getCode();
+			}
+		}
+		/// <summary>
+		/// Despite its name this compares codes, not names, so a name key in Search is matched
+		/// against a list sorted by code.
+		/// </summary>
+		private class PeDBexternCompareName : IComparer<PeFactoryObj>
+		{
+			public int Compare(PeFactoryObj p1, PeFactoryObj p2)
+			{
+				return p1.mHdr.getCode().CompareTo(p2.mHdr.getCode());
+			}
+		}
+		/// <summary>
+		/// Orders metadata records by type, then by code. Both arguments must be
+		/// PeFactoryObjMetadata or the cast throws.
+		/// </summary>
+		private class PeDBexternCompareTypeCode : IComparer<PeFactoryObj>
+		{
+			public int Compare(PeFactoryObj v1, PeFactoryObj v2)
+			{
+				PeFactoryObjMetadata peFactoryObjMetadata = (PeFactoryObjMetadata)v1;
+				PeFactoryObjMetadata peFactoryObjMetadata2 = (PeFactoryObjMetadata)v2;
+				int num = peFactoryObjMetadata.mType - peFactoryObjMetadata2.mType;
+				if (num != 0)
+				{
+					return num;
+				}
+				return peFactoryObjMetadata.mHdr.getCode() - peFactoryObjMetadata2.mHdr.getCode();
+			}
+		}
+		private class PeDBexternCompareCodechange : IComparer<PeFactoryObjCodechange>
+		{
+			public int Compare(PeFactoryObjCodechange p1, PeFactoryObjCodechange p2)
+			{
+				return p1.old_code - p2.old_code;
+			}
+		}
+		private class PeDBexternCompareDeprecated : IComparer<PeFactoryObjDeprecated>
+		{
+			public int Compare(PeFactoryObjDeprecated p1, PeFactoryObjDeprecated p2)
+			{
+				return p1.code - p2.code;
+			}
+		}
+		/// <summary>
+		/// Uses culture-sensitive string comparison; Search must use this same comparer, since the
+		/// list is sorted with it.
+		/// </summary>
+		private class PeDBexternCompareSynonym : IComparer<PeFactoryObjSynonym>
+		{
+			public int Compare(PeFactoryObjSynonym p1, PeFactoryObjSynonym p2)
+			{
+				return string.Compare(p1.syn_name, p2.syn_name);
+			}
+		}
+		/// <summary>
+		/// Reads record type 1 for one object type, skips null entries and sorts the list. The list
+		/// may then hold fewer than num items, and Index reloads whenever the two differ.
+		/// </summary>
+		private static void loadData(PeDatabaseInfo ext, List<PeFactoryObj> list, int num, int objtype)
+		{
+			for (int i = 0; i < num; i++)
+			{
+				PeFactoryObj peFactoryObj = ext.Index(objtype, 1, i);
+				if (peFactoryObj != null)
+				{
+					list.Add(peFactoryObj);
+				}
+			}
+			// This object type is keyed by type and code, so it needs its own sort order to match
+			// key type 3 in Search.
+			if (objtype == 16777216)
+			{
+				list.Sort(new PeDBextern.PeDBexternCompareTypeCode());
+				return;
+			}
+			list.Sort(new PeDBextern.PeDBexternCompareCode());
+		}
+		private static void loadChgs(PeDatabaseInfo ext, List<PeFactoryObjCodechange> list, int num, int objtype)
+		{
+			for (int i = 0; i < num; i++)
+			{
+				PeFactoryObjCodechange peFactoryObjCodechange = (PeFactoryObjCodechange)ext.Index(objtype, 2, i);
+				if (peFactoryObjCodechange != null)
+				{
+					list.Add(peFactoryObjCodechange);
+				}
+			}
+			list.Sort(new PeDBextern.PeDBexternCompareCodechange());
+		}
+		private static void loadDeps(PeDatabaseInfo ext, List<PeFactoryObjDeprecated> list, int num, int objtype)
+		{
+			for (int i = 0; i < num; i++)
+			{
+				PeFactoryObjDeprecated peFactoryObjDeprecated = (PeFactoryObjDeprecated)ext.Index(objtype, 3, i);
+				if (peFactoryObjDeprecated != null)
+				{
+					list.Add(peFactoryObjDeprecated);
+				}
+			}
+			list.Sort(new PeDBextern.PeDBexternCompareDeprecated());
+		}
+		private static void loadSyns(PeDatabaseInfo ext, List<PeFactoryObjSynonym> list, int num, int objtype)
+		{
+			for (int i = 0; i < num; i++)
+			{
+				PeFactoryObjSynonym peFactoryObjSynonym = (PeFactoryObjSynonym)ext.Index(objtype, 4, i);
+				if (peFactoryObjSynonym != null)
+				{
+					list.Add(peFactoryObjSynonym);
+				}
+			}
+			list.Sort(new PeDBextern.PeDBexternCompareSynonym());
+		}
+		/// <summary>
+		/// Builds the cache entry for one object type. With doLoad false the lists are only
+		/// allocated empty and fill lazily through Index or Search.
+		/// </summary>
+		private static void Load(PeDatabaseInfo db, int objtype, bool doLoad)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			List<PeDBextern.PeDBexternData> list = (List<PeDBextern.PeDBexternData>)db.dbReservedObj;
+			int num = peDatabaseInfo.Count(objtype, 1);
+			int num2 = peDatabaseInfo.Count(objtype, 2);
+			int num3 = peDatabaseInfo.Count(objtype, 3);
+			int num4 = peDatabaseInfo.Count(objtype, 4);
+			// An object type with no records of any kind gets no entry, so findData returns null
+			// for it and every call goes to the database.
+			if (num != 0 || num2 != 0 || num3 != 0 || num4 != 0)
+			{
+				PeDBextern.PeDBexternData peDBexternData = new PeDBextern.PeDBexternData(objtype);
+				list.Add(peDBexternData);
+				peDBexternData.num_data = num;
+				peDBexternData.num_chgs = num2;
+				peDBexternData.num_deps = num3;
+				peDBexternData.num_syns = num4;
+				if (num != 0)
+				{
+					peDBexternData.vec_data = new List<PeFactoryObj>(num);
+					if (doLoad)
+					{
+						PeDBextern.loadData(peDatabaseInfo, peDBexternData.vec_data, num, objtype);
+					}
+				}
+				if (num2 != 0)
+				{
+					peDBexternData.vec_chgs = new List<PeFactoryObjCodechange>(num2);
+					if (doLoad)
+					{
+						PeDBextern.loadChgs(peDatabaseInfo, peDBexternData.vec_chgs, num2, objtype);
+					}
+				}
+				if (num3 != 0)
+				{
+					peDBexternData.vec_deps = new List<PeFactoryObjDeprecated>(num3);
+					if (doLoad)
+					{
+						PeDBextern.loadDeps(peDatabaseInfo, peDBexternData.vec_deps, num3, objtype);
+					}
+				}
+				if (num4 != 0)
+				{
+					peDBexternData.vec_syns = new List<PeFactoryObjSynonym>(num4);
+					if (doLoad)
+					{
+						PeDBextern.loadSyns(peDatabaseInfo, peDBexternData.vec_syns, num4, objtype);
+					}
+				}
+			}
+		}
+		private static PeDBextern.PeDBexternData findData(PeDatabaseInfo db, int objtype)
+		{
+			List<PeDBextern.PeDBexternData> list = (List<PeDBextern.PeDBexternData>)db.dbReservedObj;
+			if (list != null)
+			{
+				for (int i = 0; i < list.Count; i++)
+				{
+					if (list[i].objtype == objtype)
+					{
+						return list[i];
+					}
+				}
+			}
+			return null;
+		}
+		/// <summary>
+		/// Lock and Unlock have empty bodies, so checkLock and checkUnlock currently have no
+		/// effect.
+		/// </summary>
+		private static void Lock(PeDatabaseInfo db)
+		{
+		}
+		private static void checkLock(PeDatabaseInfo db)
+		{
+			if ((db.dbMode & 2) != 0)
+			{
+				PeDBextern.Lock(db);
+			}
+		}
+		private static void Unlock(PeDatabaseInfo db)
+		{
+		}
+		private static void checkUnlock(PeDatabaseInfo db)
+		{
+			if ((db.dbMode & 2) != 0)
+			{
+				PeDBextern.Unlock(db);
+			}
+		}
+		/// <summary>
+		/// Opens the inner database through the routine vector of the module and copies its mode,
+		/// mask and version. Returns -1 when there is no vector or the open fails.
+		/// </summary>
+		internal static int Open(PeDatabaseInfo db)
+		{
+			PeDatabaseRoutineVector peDatabaseRoutineVector = PeDatabaseRoutineVector.getVector(db.dbModule);
+			if (peDatabaseRoutineVector == null)
+			{
+				return -1;
+			}
+			PeDatabaseInfo peDatabaseInfo = new PeDatabaseInfo(db);
+			peDatabaseInfo.dbVector = peDatabaseRoutineVector;
+			db.dbData = peDatabaseInfo;
+			int num = peDatabaseInfo.Open();
+			if (num != 0)
+			{
+				db.dbReservedObj = null;
+				return -1;
+			}
+			db.dbMode = peDatabaseInfo.dbMode;
+			db.dbMask = peDatabaseInfo.dbMask;
+			db.dbVerMajor = peDatabaseInfo.dbVerMajor;
+			db.dbVerMinor = peDatabaseInfo.dbVerMinor;
+			db.dbVerRelease = peDatabaseInfo.dbVerRelease;
+			// In writable mode (bit 1) both caching bits (16 and 32) are cleared and bit 2 is set,
+			// so a writable database is never cached.
+			if ((db.dbMode & 1) != 0)
+			{
+				db.dbMode &= -33;
+				db.dbMode &= -17;
+				db.dbMode |= 2;
+			}
+			// Bit 16 loads all records now; bit 32 only creates the entries and fills them on
+			// demand. In both cases the object type bits are read from the same dbMode word.
+			if ((db.dbMode & 32) != 0 || (db.dbMode & 16) != 0)
+			{
+				bool doLoad = (db.dbMode & 16) != 0;
+				List<PeDBextern.PeDBexternData> value = new List<PeDBextern.PeDBexternData>();
+				db.dbReservedObj = value;
+				// Stops at bit 30 so that 1 << i stays a positive int; each set bit names one
+				// object type to cache.
+				for (int i = 0; i < 31; i++)
+				{
+					int num2 = 1 << i;
+					if ((num2 & db.dbMode) != 0)
+					{
+						PeDBextern.Load(db, num2, doLoad);
+					}
+				}
+			}
+			return 0;
+		}
+		internal static void Close(PeDatabaseInfo db)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if (peDatabaseInfo != null)
+			{
+				peDatabaseInfo.Close();
+				db.dbData = null;
+				db.dbReservedObj = null;
+			}
+		}
+		internal static int Mask(PeDatabaseInfo db)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if (peDatabaseInfo == null)
+			{
+				return 0;
+			}
+			return peDatabaseInfo.dbMask;
+		}
+		/// <summary>
+		/// Create, Delete, Flush, Addrec, Updrec and Delrec all need writable mode and an open
+		/// database, otherwise they return -1. On success they copy the new mask back.
+		/// </summary>
+		internal static int Create(PeDatabaseInfo db, int objtype, int rectype)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Create(objtype, rectype);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		internal static int Delete(PeDatabaseInfo db, int objtype, int rectype)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Delete(objtype, rectype);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		internal static int Flush(PeDatabaseInfo db, int objtype, int rectype)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Flush(objtype, rectype);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		internal static int Addrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Addrec(objtype, rectype, obj);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		internal static int Updrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Updrec(objtype, rectype, obj);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		internal static int Delrec(PeDatabaseInfo db, int objtype, int rectype, PeDatabaseKey key)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			{
+				return -1;
+			}
+			PeDBextern.checkLock(db);
+			int num = peDatabaseInfo.Delrec(objtype, rectype, key);
+			if (num == 0)
+			{
+				db.dbMask = peDatabaseInfo.dbMask;
+			}
+			PeDBextern.checkUnlock(db);
+			return num;
+		}
+		/// <summary>
+		/// Cached counts come from Open time and are not refreshed by writes; any other rectype
+		/// falls through to the database.
+		/// </summary>
+		internal static int Count(PeDatabaseInfo db, int objtype, int rectype)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			PeDBextern.PeDBexternData peDBexternData = PeDBextern.findData(db, objtype);
+			if (peDatabaseInfo == null)
+			{
+				return 0;
+			}
+			if (peDBexternData != null)
+			{
+				switch (rectype)
+				{
+				case 1:
+					return peDBexternData.num_data;
+				case 2:
+					return peDBexternData.num_chgs;
+				case 3:
+					return peDBexternData.num_deps;
+				case 4:
+					return peDBexternData.num_syns;
+				}
+			}
+			PeDBextern.checkLock(db);
+			int result = peDatabaseInfo.Count(objtype, rectype);
+			PeDBextern.checkUnlock(db);
+			return result;
+		}
+		internal static PeFactoryObj Index(PeDatabaseInfo db, int objtype, int rectype, int index)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			PeDBextern.PeDBexternData peDBexternData = PeDBextern.findData(db, objtype);
+			PeFactoryObj peFactoryObj = null;
+			if (peDatabaseInfo == null)
+			{
+				return null;
+			}
+			if (peDBexternData != null)
+			{
+				PeDBextern.Lock(db);
+				switch (rectype)
+				{
+				case 1:
+					// A count that differs from the list size means the list was lazily allocated
+					// or only partly filled, so it is rebuilt in full before indexing.
+					if (peDBexternData.num_data != peDBexternData.vec_data.Count)
+					{
+						peDBexternData.vec_data.Clear();
+						PeDBextern.loadData(peDatabaseInfo, peDBexternData.vec_data, peDBexternData.num_data, objtype);
+					}
+					// The bound check uses the cached count, but the list can be shorter when
+					// Index returned null entries, so indexing can still go past its end.
+					if (index >= 0 && index < peDBexternData.num_data)
+					{
+						peFactoryObj = peDBexternData.vec_data[index];
+					}
+					break;
+				case 2:
+					if (peDBexternData.num_chgs != peDBexternData.vec_chgs.Count)
+					{
+						peDBexternData.vec_chgs.Clear();
+						PeDBextern.loadChgs(peDatabaseInfo, peDBexternData.vec_chgs, peDBexternData.num_chgs, objtype);
+					}
+					if (index >= 0 && index < peDBexternData.num_chgs)
+					{
+						peFactoryObj = peDBexternData.vec_chgs[index];
+					}
+					break;
+				case 3:
+					if (peDBexternData.num_deps != peDBexternData.vec_deps.Count)
+					{
+						peDBexternData.vec_deps.Clear();
+						PeDBextern.loadDeps(peDatabaseInfo, peDBexternData.vec_deps, peDBexternData.num_deps, objtype);
+					}
+					if (index >= 0 && index < peDBexternData.num_deps)
+					{
+						peFactoryObj = peDBexternData.vec_deps[index];
+					}
+					break;
+				case 4:
+					if (peDBexternData.num_syns != peDBexternData.vec_syns.Count)
+					{
+						peDBexternData.vec_syns.Clear();
+						PeDBextern.loadSyns(peDatabaseInfo, peDBexternData.vec_syns, peDBexternData.num_syns, objtype);
+					}
+					if (index >= 0 && index < peDBexternData.num_syns)
+					{
+						peFactoryObj = peDBexternData.vec_syns[index];
+					}
+					break;
+				}
+				PeDBextern.Unlock(db);
+			}
+			else
+			{
+				PeDBextern.checkLock(db);
+				peFactoryObj = peDatabaseInfo.Index(objtype, rectype, index);
+				PeDBextern.checkUnlock(db);
+			}
+			return peFactoryObj;
+		}
+		/// <summary>
+		/// Searches the cache first. A miss is final only when every record is cached; otherwise
+		/// the database is asked and, under bit 32, the result is added to the cache.
+		/// </summary>
+		internal static PeFactoryObj Search(PeDatabaseInfo db, int objtype, int rectype, PeDatabaseKey key, int keytype)
+		{
+			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
+			PeDBextern.PeDBexternData peDBexternData = PeDBextern.findData(db, objtype);
+			PeFactoryObj peFactoryObj = null;
+			if (peDatabaseInfo == null)
+			{
+				return null;
+			}
+			if (peDBexternData != null)
+			{
+				int num = 0;
+				int num2 = 0;
+				int num3 = -1;
+				PeDBextern.Lock(db);
+				switch (rectype)
+				{
+				case 1:
+					num = peDBexternData.num_data;
+					num2 = peDBexternData.vec_data.Count;
+					if (num2 > 0)
+					{
+						switch (keytype)
+						{
+						case 1:
+						{
+							PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
+							PeFactoryObj peFactoryObj2 = new PeFactoryObj(objtype);
+							peFactoryObj2.mHdr.setCode(peDatabaseKeyCode.code, null, null);
+							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObj2, new PeDBextern.PeDBexternCompareCode());
+							break;
+						}
+						case 2:
+						{
+							PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
+							PeFactoryObj peFactoryObj3 = new PeFactoryObj(objtype);
+							peFactoryObj3.mHdr.setName(peDatabaseKeyName.name);
+							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObj3, new PeDBextern.PeDBexternCompareName());
+							break;
+						}
+						case 3:
+						{
+							PeDatabaseKeyTypeCode peDatabaseKeyTypeCode = (PeDatabaseKeyTypeCode)key;
+							PeFactoryObjMetadata peFactoryObjMetadata = new PeFactoryObjMetadata();
+							peFactoryObjMetadata.mHdr.setCode(peDatabaseKeyTypeCode.code, null, null);
+							peFactoryObjMetadata.mType = peDatabaseKeyTypeCode.type;
+							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObjMetadata, new PeDBextern.PeDBexternCompareTypeCode());
+							break;
+						}
+						}
+						if (num3 >= 0)
+						{
+							peFactoryObj = peDBexternData.vec_data[num3];
+						}
+					}
+					break;
+				case 2:
+				{
+					num = peDBexternData.num_chgs;
+					num2 = peDBexternData.vec_chgs.Count;
+					if (num2 > 0)
+					{
+						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
+						for (int i = 0; i < num2; i++)
+						{
+							// Code changes are sorted by old code only, but a key may match either
+							// the old or the new code, so this is a linear scan.
+							if (peDBexternData.vec_chgs[i].old_code == peDatabaseKeyCode.code || peDBexternData.vec_chgs[i].new_code == peDatabaseKeyCode.code)
+							{
+								num3 = i;
+								break;
+							}
+						}
+						if (num3 >= 0)
+						{
+							peFactoryObj = peDBexternData.vec_chgs[num3];
+						}
+					}
+					break;
+				}
+				case 3:
+				{
+					num = peDBexternData.num_deps;
+					num2 = peDBexternData.vec_deps.Count;
+					if (num2 > 0)
+					{
+						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
+						PeFactoryObjDeprecated peFactoryObjDeprecated = new PeFactoryObjDeprecated(objtype, peDatabaseKeyCode.code, 0);
+						num3 = peDBexternData.vec_deps.BinarySearch(peFactoryObjDeprecated, new PeDBextern.PeDBexternCompareDeprecated());
+						if (num3 >= 0)
+						{
+							peFactoryObj = peDBexternData.vec_deps[num3];
+						}
+					}
+					break;
+				}
+				case 4:
+				{
+					num = peDBexternData.num_syns;
+					num2 = peDBexternData.vec_syns.Count;
+					if (num2 > 0)
+					{
+						PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
+						PeFactoryObjSynonym peFactoryObjSynonym = new PeFactoryObjSynonym(objtype, peDatabaseKeyName.name, null, null, false);
+						num3 = peDBexternData.vec_syns.BinarySearch(peFactoryObjSynonym, new PeDBextern.PeDBexternCompareSynonym());
+						if (num3 >= 0)
+						{
+							peFactoryObj = peDBexternData.vec_syns[num3];
+						}
+					}
+					break;
+				}
+				}
+				PeDBextern.Unlock(db);
+				if (peFactoryObj != null)
+				{
+					return peFactoryObj;
+				}
+				// Every record is already cached, so the database cannot hold a match.
+				if (num2 == num)
+				{
+					return null;
+				}
+			}
+			PeDBextern.checkLock(db);
+			peFactoryObj = peDatabaseInfo.Search(objtype, rectype, key, keytype);
+			PeDBextern.checkUnlock(db);
+			// Caches a hit by appending and resorting the whole list. A record found again after a
+			// partial load can appear twice.
+			if (peFactoryObj != null && peDBexternData != null && (db.dbMode & 32) != 0)
+			{
+				PeDBextern.Lock(db);
+				switch (rectype)
+				{
+				case 1:
+					peDBexternData.vec_data.Add(peFactoryObj);
+					// The sort order is chosen from keytype, so it must agree with the order
+					// loadData used for this object type.
+					if (keytype == 3)
+					{
+						peDBexternData.vec_data.Sort(new PeDBextern.PeDBexternCompareTypeCode());
+					}
+					else
+					{
+						peDBexternData.vec_data.Sort(new PeDBextern.PeDBexternCompareCode());
+					}
+					break;
+				case 2:
+					peDBexternData.vec_chgs.Add((PeFactoryObjCodechange)peFactoryObj);
+					peDBexternData.vec_chgs.Sort(new PeDBextern.PeDBexternCompareCodechange());
+					break;
+				case 3:
+					peDBexternData.vec_deps.Add((PeFactoryObjDeprecated)peFactoryObj);
+					peDBexternData.vec_deps.Sort(new PeDBextern.PeDBexternCompareDeprecated());
+					break;
+				case 4:
+					peDBexternData.vec_syns.Add((PeFactoryObjSynonym)peFactoryObj);
+					peDBexternData.vec_syns.Sort(new PeDBextern.PeDBexternCompareSynonym());
+					break;
+				}
+				PeDBextern.Unlock(db);
+			}
+			return peFactoryObj;
+		}
+	}
+}

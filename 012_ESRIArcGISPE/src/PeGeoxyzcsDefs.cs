@@ -1,0 +1,9 @@
+namespace ESRI.ArcGIS.PE
+{
+    /// <summary>
+    /// Holds no members.
+    /// </summary>
+    public class PeGeoxyzcsDefs
+    {
+    }
+}

@@ -1,0 +1,289 @@
+using System;
+namespace ESRI.ArcGIS.PE
+{
+	/// <summary>
+	/// Horizon definition for Azimuthal Equidistant: nearly the whole world is valid, up to the
+	/// antipode of the centre.
+	/// </summary>
+	internal class PeHznAzimuthalEquidistant
+	{
+		static internal PeHorizon[] horizonGCS(double[] sph, double[] parm)
+		{
+			PeHorizon[] hrzn = null;
+			double a = sph[0];
+			double f = sph[1];
+			double pi = PeMath.PE_TWO_PI;
+			double d2r = PeMath.PE_DEG_TO_RAD;
+			double lamc = parm[PeConvert.PROJECTIONPARM_CM];
+			double phic = parm[6];
+			// The centre is within 2e-7 rad of a pole, so the valid region becomes a lat/lon box
+			// that stops short of the opposite pole.
+			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			{
+				double xlim0 = -pi - 2.0e-7;
+				double xlim1 = +pi + 2.0e-7;
+				double ylim;
+				double ylim1;
+				if(phic > 0.0)
+				{
+					ylim = -PeMath.PE_HALF_PI + 2.0e-7;
+					ylim1 = PeMath.PE_HALF_PI;
+				}
+				else
+				{
+					ylim = -PeMath.PE_HALF_PI;
+					ylim1 = PeMath.PE_HALF_PI - 2.0e-7;
+				}
+				hrzn = new PeHorizon[1];
+				if(hrzn != null)
+				{
+					hrzn[0] = new PeHorizon();
+					hrzn[0].nump = 1;
+					hrzn[0].kind = PeHorizon.HORIZON_OUTER;
+					hrzn[0].inclusive = PeHorizon.HORIZON_OPEN;
+					hrzn[0].replicate = PeHorizon.HORIZON_NO_REPLICATION;
+					hrzn[0].size = 2;
+					hrzn[0].coord = new double[hrzn[0].size, 2];
+					if(hrzn[0].coord != null)
+					{
+						hrzn[0].coord[0,0] = xlim0;
+						hrzn[0].coord[0,1] = ylim;
+						hrzn[0].coord[1,0] = xlim1;
+						hrzn[0].coord[1,1] = ylim1;
+					}
+					else
+					{
+						hrzn = null;
+					}
+				}
+			}
+			else
+			{
+				double es = 1.0 - Math.Sqrt(1.0 - f);
+				// The radius is PI reduced by a flattening-dependent term and by 0.25°, which
+				// keeps the antipode out of the region.
+				double r = (PeMath.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
+				hrzn = PeHorizonGCSrtns.circleSetup(a, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
+			}
+			return hrzn;
+		}
+		static internal PeHorizon[] horizonPCS(double[] sph, double[] parm)
+		{
+			PeHorizon[] hrzn = null;
+			double a = sph[0];
+			double f = sph[1];
+			double lamc = parm[PeConvert.PROJECTIONPARM_CM];
+			double phic = parm[6];
+			double step = PeMath.PE_QUARTER;
+			double d2r = PeMath.PE_DEG_TO_RAD;
+			double x,xstep;
+			double y;
+			int k,n;
+			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			{
+				// This is the opposite pole's latitude, pulled in by 2e-7 rad. It is sampled every
+				// 0.25° in longitude, giving 1440 points plus a repeated closing point.
+				y = -1.5707961267948964*PeMacros.PE_SGN(1.0, phic);
+				n = (int)(360.0/step + 0.5);
+				hrzn = new PeHorizon[1];
+				if(hrzn != null)
+				{
+					hrzn[0] = new PeHorizon();
+					hrzn[0].nump = 1;
+					hrzn[0].kind = PeHorizon.HORIZON_CENTERLINE;
+					hrzn[0].inclusive = PeHorizon.HORIZON_OPEN;
+					hrzn[0].replicate = PeHorizon.HORIZON_NO_REPLICATION;
+					hrzn[0].size = n+1;
+					hrzn[0].coord = new double[hrzn[0].size , 2];
+					if(hrzn[0].coord != null)
+					{
+						x = PeMacros.PE_SGN(PeMath.PE_PI, phic);
+						xstep = d2r * (-PeMacros.PE_SGN(step, phic));
+						for(k=0; k < n; k++)
+						{
+							hrzn[0].coord[k,0] = x;
+							hrzn[0].coord[k,1] = y;
+							x += xstep;
+						}
+						// The ring is closed by copying the first point to the end.
+						hrzn[0].coord[k,0] = hrzn[0].coord[0,0];
+						hrzn[0].coord[k,1] = hrzn[0].coord[0,1];
+					}
+					else
+					{
+						hrzn = null;
+					}
+				}
+			}
+			else
+			{
+				double es = 1.0 - Math.Sqrt(1.0 - f);
+				double r = (PeMath.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
+				hrzn = PeHorizonPCSrtns.circleSetup(a, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
+			}
+			if(hrzn != null)
+			{
+				n = PePrjAzimuthalEquidistant.forward(sph, parm, hrzn[0].size, hrzn[0].coord, null, null);
+			}
+			return hrzn;
+		}
+		static internal int defaults(PeParameter[] parms)
+		{
+			parms[PeConvert.PROJECTIONPARM_FE] = PeParmList.getParameter(PeConvert.PARM_STD_FE);
+			parms[PeConvert.PROJECTIONPARM_FN] = PeParmList.getParameter(PeConvert.PARM_STD_FN);
+			parms[PeConvert.PROJECTIONPARM_CM] = PeParmList.getParameter(PeConvert.PARM_STD_CMLNG);
+			parms[6] = PeParmList.getParameter(100021);
+			return 4;
+		}
+		static internal int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double []sph, double ang, double []parm)
+		{
+			double phic = parm[6];
+			pcsinfo.is_horizon_convex_hull = true;
+			double angular_validity_boundary;		// angle from the focal point to the horizon
+			// The pole-status rules below use this angle. A pole is inside when its distance from
+			// the centre, PI/2 ∓ phic, is less than the boundary.
+			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			{
+				angular_validity_boundary = (PeMath.PE_PI - 2.0e-7) - PeMacros.PE_ABS(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic));
+				pcsinfo.is_entire_world = true;
+			}
+			else
+			{
+				double f = sph[1];
+				double es = 1.0 - Math.Sqrt(1.0 - f);
+
+				angular_validity_boundary = PeMath.PE_PI*(1.0 - es * Math.Cos(phic)) - PeMacros.PE_DEG_TO_RAD(0.25);
+
+				es = PeMacros.PE_DEG_TO_RAD(179.0);
+				// Coverage counts as the entire world once the boundary passes 179°.
+				pcsinfo.is_entire_world = (angular_validity_boundary > es);
+			}
+			if(angular_validity_boundary > PeMath.PE_HALF_PI)
+			{
+				angular_validity_boundary -= PeMath.PE_HALF_PI;
+				if(PeMacros.PE_ABS(phic) < angular_validity_boundary)
+				{
+					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+				}
+				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), angular_validity_boundary))
+				{
+					if(phic > 0.0)
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					}
+					else
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					}
+				}
+				else
+				{
+					if(phic > 0.0)
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					}
+					else
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					}
+				}
+			}
+			else if(PeMacros.PE_EQ(angular_validity_boundary, PeMath.PE_HALF_PI))
+			{
+				if(PeMacros.PE_ZERO(phic))
+				{
+					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+				}
+				else if(phic > 0.0)
+				{
+					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+				}
+				else
+				{
+					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+				}
+			}
+			else  // angular_validity_boundary < PeMath.PE_HALF_PI
+			{
+				angular_validity_boundary = PeMath.PE_HALF_PI - angular_validity_boundary;
+				if(PeMacros.PE_ABS(phic) < angular_validity_boundary)
+				{
+					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+				}
+				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), angular_validity_boundary))
+				{
+					if(phic > 0.0)
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					}
+					else
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					}
+				}
+				else
+				{
+					if(phic > 0.0)
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					}
+					else
+					{
+						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
+						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
+						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					}
+				}
+			}
+			pcsinfo.is_central_meridian_vertical = true;
+			pcsinfo.central_meridian = parm[PeConvert.PROJECTIONPARM_CM]/ang;
+			return 0;
+		}
+		static internal PeHorzListEntry vector = new PeHorzListEntry(
+			PeCoordSysDecoder.PE_CALC_HORZ_NEW_AZEQUIDIST,
+			horizonGCS,
+			horizonPCS,
+			null,
+			null,
+			defaults,
+			pcsinfo
+		);
+	}
+}

@@ -1,0 +1,93 @@
+using System.Security;
+namespace ESRI.ArcGIS.PE
+{
+	class PeProjListTable
+	{
+		/// <summary>
+		/// One entry per supported projection. The auxiliary-sphere variants come at the end, after
+		/// the blank line.
+		/// </summary>
+		internal static PeProjListEntry[] mList =
+		{
+			PePrjPlateCarree.vector,
+			PePrjEquidistantCylindrical.vector,
+			PePrjMillerCylindrical.vector,
+			PePrjMercator.vector,
+			PePrjGaussKruger.vector,
+			PePrjTransverseMercator.vector,
+			PePrjAlbers.vector,
+			PePrjSinusoidal.vector,
+			PePrjMollweide.vector,
+			PePrjEckertVI.vector,
+			PePrjEckertV.vector,
+			PePrjEckertIV.vector,
+			PePrjEckertIII.vector,
+			PePrjEckertII.vector,
+			PePrjEckertI.vector,
+			PePrjGallStereographic.vector,
+			PePrjBehrmann.vector,
+			PePrjWinkelI.vector,
+			PePrjWinkelII.vector,
+			PePrjLambertConformalConic.vector,
+			PePrjPolyconic.vector,
+			PePrjQuarticAuthalic.vector,
+			PePrjLoximuthal.vector,
+			PePrjBonne.vector,
+			PePrjHotineObliqueMercatorTwoPointNaturalOrigin.vector,
+			PePrjStereographic.vector,
+			PePrjEquidistantConic.vector,
+			PePrjCassini.vector,
+			PePrjVanderGrintenI.vector,
+			PePrjRobinson.vector,
+			PePrjTwoPointEquidistant.vector,
+			PePrjAzimuthalEquidistant.vector,
+			PePrjLambertAzimuthalEqualArea.vector,
+			PePrjCylindricalEqualArea.vector,
+			PePrjHotineObliqueMercatorTwoPointCenter.vector,
+			PePrjHotineObliqueMercatorAzimuthNaturalOrigin.vector,
+			PePrjHotineObliqueMercatorAzimuthCenter.vector,
+			PePrjDoubleStereographic.vector,
+			PePrjKrovak.vector,
+			PePrjNewZealandMapGrid.vector,
+			PePrjOrthographic.vector,
+			PePrjWinkelTripel.vector,
+			PePrjAitoff.vector,
+			PePrjHammerAitoff.vector,
+			PePrjFlatPolarQuartic.vector,
+			PePrjCrasterParabolic.vector,
+			PePrjGnomonic.vector,
+			PePrjTimes.vector,
+			PePrjVerticalNearSidePerspective.vector,
+			PePrjStereographicNorthPole.vector,
+			PePrjStereographicSouthPole.vector,
+			PePrjFuller.vector,
+			PePrjRectifiedSkewOrthomorphicNaturalOrigin.vector,
+			PePrjRectifiedSkewOrthomorphicCenter.vector,
+			PePrjCube.vector,
+			PePrjTransverseMercatorComplex.vector,
+			PePrjRobinsonARCINFO.vector,
+			PePrjLocal.vector,
+			PePrjGoodeHomolosine.vector,
+			PePrjBerghausStar.vector,
+			PePrjEquidistantCylindricalEllipsoidal.vector,
+			PePrjNeyModifiedConic.vector,
+			PePrjLabordeObliqueMercator.vector,
+			PePrjIGACPlanoCartesiano.vector,
+
+			PePrjEquidistantCylindricalAuxiliarySphere.vector,
+			PePrjMillerCylindricalAuxiliarySphere.vector,
+			PePrjMercatorAuxiliarySphere.vector,
+			PePrjMollweideAuxiliarySphere.vector,
+			PePrjEckertVIAuxiliarySphere.vector,
+			PePrjEckertIVAuxiliarySphere.vector,
+			PePrjStereographicAuxiliarySphere.vector,
+			PePrjVanderGrintenIAuxiliarySphere.vector,
+			PePrjAzimuthalEquidistantAuxiliarySphere.vector,
+			PePrjLambertAzimuthalEqualAreaAuxiliarySphere.vector,
+			PePrjOrthographicAuxiliarySphere.vector,
+			PePrjGnomonicAuxiliarySphere.vector,
+
+		};
+
+	}
+}

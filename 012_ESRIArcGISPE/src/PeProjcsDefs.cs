@@ -1,0 +1,7 @@
+namespace ESRI.ArcGIS.PE
+{
+    public partial class PeProjcsDefs
+    {
+
+    }
+}

@@ -1,0 +1,11 @@
+using ESRI.ArcGIS.Client;
+
+namespace SELVEREN.Aspect.Desktop.ArcGIS
+{
+    /// <summary>
+    /// Holds no members.
+    /// </summary>
+    public class PartLayerManager
+    {
+    }
+}

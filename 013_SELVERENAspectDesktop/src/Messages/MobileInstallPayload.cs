@@ -1,0 +1,17 @@
+using System;
+
+using LayerTemplate = SELVEREN.Aspect.Desktop.ArcGIS.LayerTemplate;
+
+using SELVEREN.MobileBridge;
+
+namespace SELVEREN.Aspect.Desktop.Messages
+{
+    /// <summary>
+    /// Message asking to run an install action for a mobile application.
+    /// </summary>
+    public class MobileInstallPayload
+    {
+        public DeployableApplication ApplicationToDeply { get; set; }
+        public MobileInstallAction Action { get; set; }
+    }
+}

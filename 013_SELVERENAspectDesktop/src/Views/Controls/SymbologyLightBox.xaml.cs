@@ -1,0 +1,26 @@
+using System.Windows;
+using System.Windows.Controls;
+
+using ESRI.ArcGIS.Client.Symbols;
+using DevExpress.XtraEditors.DXErrorProvider;
+
+using SELVEREN.Aspect.Symbology;
+using SELVEREN.Aspect.Desktop.Symbology;
+using SELVEREN.Aspect.Desktop.Converters;
+
+namespace SELVEREN.Aspect.Desktop.Views.Controls
+{
+    /// <summary>
+    /// Interaction logic for SymbologyLightBox.xaml
+    /// </summary>
+    public partial class SymbologyLightBox : UserControl
+    {
+        /// <summary>
+        /// Code-behind only loads the XAML; the panel is defined in markup.
+        /// </summary>
+        public SymbologyLightBox()
+        {
+            InitializeComponent();
+        }
+    }
+}

@@ -1,0 +1,14 @@
+namespace SELVEREN.Aspect.Desktop.Views
+{
+    public partial class MobileInstallPage
+    {
+        /// <summary>
+        /// Builds the page content declared in the matching XAML; the page has no code-behind logic
+        /// of its own.
+        /// </summary>
+        public MobileInstallPage()
+        {
+            this.InitializeComponent();
+        }
+    }
+}

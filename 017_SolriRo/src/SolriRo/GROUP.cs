@@ -1,0 +1,11 @@
+namespace SolriRo {
+	/// <summary>
+	/// Index range with its bounding box.
+	/// </summary>
+	internal struct GROUP
+	{
+		public int ifirst;
+		public int ilast;
+		public ENVELOPE win;
+	}
+}

@@ -1,0 +1,9 @@
+namespace SolriRo {
+	/// <summary>
+	/// Holds one double vector value.
+	/// </summary>
+	internal struct PSEUDOVECTOR
+	{
+		public double vect;
+	}
+}

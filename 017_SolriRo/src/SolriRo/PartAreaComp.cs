@@ -1,0 +1,17 @@
+namespace SolriRo {
+	using System.Collections.Generic;
+
+	/// <summary>
+	/// Orders shells by part number, then signed area descending, like ShellNumberComp.
+	/// </summary>
+	internal class PartAreaComp : IComparer<SHELL>
+	{
+		public virtual int Compare(SHELL a, SHELL b)
+		{
+			 if (a.partno != b.partno)
+					return (a.partno <= b.partno ? -1 : 1);
+
+			   return (a.area > b.area ? -1 : (a.area < b.area ? 1 : 0));
+		}
+	}
+}

@@ -1,0 +1,10 @@
+namespace SolriRo {
+	/// <summary>
+	/// Line entry with its vector value.
+	/// </summary>
+	internal struct SDEVECT
+	{
+		public SDELDEX ldex;
+		public double vector;
+	}
+}

@@ -1,0 +1,101 @@
+Imports System.Runtime.InteropServices
+Imports System
+Imports System.IO
+Imports System.Collections.ObjectModel
+Imports System.Windows
+Imports ArcGIS.Core.Data
+Imports ArcGIS.Desktop.Catalog
+Imports System.Windows.Media
+Imports ArcGIS.Desktop.Framework
+Imports ArcGIS.Desktop.Framework.Contracts
+Imports ArcGIS.Desktop.Framework.DragDrop
+
+Public Class CustomFileDropHandler
+    Inherits DropHandlerBase
+
+    ''' <summary>
+    ''' Every drag effect is accepted, so any drag shows as droppable. The file checks happen
+    ''' only in OnDrop.
+    ''' </summary>
+    Public Overrides Sub OnDragOver(dropInfo As DropInfo)      'Now we can define what happens on DragOver
+        dropInfo.Effects = DragDropEffects.All
+    End Sub
+
+    Public Overrides Sub OnDrop(dropInfo As DropInfo)
+        Dim strPath As String
+        Dim strPaths As New List(Of ArcGIS.Desktop.Core.ClipboardItem)
+        Dim blah As New ObservableCollection(Of String)
+        Dim win As Window
+
+        ' Catalog drags arrive as a list of ClipboardItem. For any other drop, each item's
+        ' Data is read as a path string.
+        If TypeOf dropInfo.Data Is List(Of ArcGIS.Desktop.Core.ClipboardItem) Then
+            strPaths = TryCast(dropInfo.Data, List(Of ArcGIS.Desktop.Core.ClipboardItem))
+            ' An empty list passes this All check and reaches the window as an empty path
+            ' list.
+            If strPaths.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".img") Then
+                For Each p In strPaths
+                    Dim strFileType As String
+                    strFileType = p.ItemInfoValue.typeID
+                    ' Only items typed raster_file_general are collected. Other .img items are
+                    ' skipped.
+                    Select Case strFileType
+                        Case "raster_file_general"
+                            strPath = p.CatalogPath
+                            blah.Add(strPath)
+                        Case Else
+                            dropInfo.Handled = False
+                    End Select
+                Next
+
+            Else
+                If strPaths.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".geogsf") Then
+                    ' Only one .geogsf file may be dropped at a time. More than one shows a
+                    ' message and stops before the window is called.
+                    If strPaths.Count = 1 Then
+                        strPath = strPaths.FirstOrDefault.CatalogPath
+                        blah.Add(strPath)
+                    Else
+                        MessageBox.Show("Vous ne pouvez ajouter qu'un seul fichier geogsf.")
+                        Exit Sub
+                    End If
+                Else
+                    MessageBox.Show("Mauvaise extension de fichier. Vérifier votre fichier.")
+                    Exit Sub
+                End If
+            End If
+        Else
+            ' Mixed drops are refused. The items must all be .geogsf or all be .img.
+            If dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".geogsf") OrElse dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".img") Then
+                ' Several .img files are allowed, but several .geogsf files are not.
+                If dropInfo.Items.Count <> 1 AndAlso dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".geogsf") Then
+                    MessageBox.Show("Vous ne pouvez ajouter qu'un seul fichier geogsf.")
+                    Exit Sub
+                Else
+                    For Each it In dropInfo.Items
+                        Dim fileInfo As FileInfo
+                        strPath = it.Data.ToString()
+                        fileInfo = New FileInfo(strPath)
+                        blah.Add(strPath)
+                    Next
+                End If
+            Else
+                dropInfo.Handled = False
+                MessageBox.Show("Mauvaise extension de fichier. Vérifier votre fichier.")
+                Exit Sub
+            End If
+        End If
+
+        ' Paths reach only a hosting window that implements IDragDropHandler. Otherwise they
+        ' are dropped, and the drop is still marked handled.
+        win = GetParentWindow(dropInfo.VisualTarget)
+
+        Dim winDropHandler = TryCast(win, IDragDropHandler)
+        If winDropHandler IsNot Nothing Then
+            winDropHandler.OnPathDrop(blah.ToList())
+        End If
+
+        dropInfo.Handled = True
+
+    End Sub
+End Class

@@ -1,0 +1,15 @@
+namespace SELVEREN.Aspect.ArcGIS.Geodatabase {
+    using System.Xml.Serialization;
+    
+    
+    /// <remarks/>
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1")]
+    [System.SerializableAttribute()]
+    [System.Diagnostics.DebuggerStepThroughAttribute()]
+    [System.ComponentModel.DesignerCategoryAttribute("code")]
+    [System.Xml.Serialization.XmlIncludeAttribute(typeof(MultiPatchB))]
+    [System.Xml.Serialization.XmlIncludeAttribute(typeof(MultiPatchN))]
+    [System.Xml.Serialization.XmlTypeAttribute(Namespace="http://www.esri.com/schemas/ArcGIS/10.1")]
+    public abstract partial class MultiPatch : Geometry {
+    }
+}

@@ -1,0 +1,25 @@
+using System;
+using SELVEREN.Aspect.Features.Attributes;
+using SELVEREN.Aspect.Projects;
+
+namespace SELVEREN.Aspect.DataStorage
+{
+  /// <summary>
+  /// Carries which layer and attribute changed and the kind of change, all fixed at construction.
+  /// </summary>
+  public class DataTagChangedEventArgs : EventArgs
+  {
+    public DataTagChangedEventArgs(LayerKey layerKey, FeatureAttribute attribute, DataChangeType dataChangeType)
+    {
+      LayerKey = layerKey;
+      FeatureAttribute = attribute;
+      DataChangeType = dataChangeType;
+    }
+
+    public DataChangeType DataChangeType { get; private set; }
+
+    public FeatureAttribute FeatureAttribute { get; private set; }
+
+    public LayerKey LayerKey { get; private set; }
+  }
+}

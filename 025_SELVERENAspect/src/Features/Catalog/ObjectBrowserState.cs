@@ -1,0 +1,14 @@
+namespace SELVEREN.Aspect.Features.Catalog
+{
+    /// <summary>
+    /// The browsing level the object browser is currently showing.
+    /// </summary>
+    public enum ObjectBrowserState
+    {
+        ObjectTypeMode,
+        CategoryMode,
+        CategoryValueMode,
+        ObjectMode,
+        DatabaseSelectionMode
+    }
+}

@@ -1,0 +1,13 @@
+namespace SELVEREN.Aspect
+{
+    /// <summary>
+    /// Image formats that can be stored.
+    /// </summary>
+    public enum StorableImageFormat
+    {
+        Bmp,
+        Gif,
+        Jpeg,
+        Png
+    }
+}

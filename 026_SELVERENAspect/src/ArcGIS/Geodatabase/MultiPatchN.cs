@@ -1,0 +1,78 @@
+using System;
+using System.CodeDom.Compiler;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.Xml.Serialization;
+
+namespace SELVEREN.Aspect.ArcGIS.Geodatabase {
+    
+    
+    [GeneratedCodeAttribute("xsd", "4.0.30319.1")]
+    [DebuggerStepThroughAttribute()]
+    [DesignerCategoryAttribute("code")]
+    [XmlTypeAttribute(Namespace="http://www.esri.com/schemas/ArcGIS/10.1")]
+    [Serializable()]
+    public class MultiPatchN : MultiPatch {
+        
+        private Envelope extentField;
+        
+        private bool hasIDField;
+        
+        private bool hasMField;
+        
+        private bool hasZField;
+        
+        private Geometry[] surfacePatchArrayField;
+        
+        [XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified, Order=3)]
+        public Envelope Extent {
+            get {
+                return this.extentField;
+            }
+            set {
+                this.extentField = value;
+            }
+        }
+        
+        [XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified, Order=0)]
+        public bool HasID {
+            get {
+                return this.hasIDField;
+            }
+            set {
+                this.hasIDField = value;
+            }
+        }
+        
+        [XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified, Order=2)]
+        public bool HasM {
+            get {
+                return this.hasMField;
+            }
+            set {
+                this.hasMField = value;
+            }
+        }
+        
+        [XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified, Order=1)]
+        public bool HasZ {
+            get {
+                return this.hasZField;
+            }
+            set {
+                this.hasZField = value;
+            }
+        }
+        
+        [XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified, Order=4)]
+        [XmlArrayItemAttribute("SurfacePatch", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
+        public Geometry[] SurfacePatchArray {
+            get {
+                return this.surfacePatchArrayField;
+            }
+            set {
+                this.surfacePatchArrayField = value;
+            }
+        }
+    }
+}

@@ -1,0 +1,25 @@
+namespace SELVEREN.Aspect.ArcGIS.Geodatabase {
+    using System.Xml.Serialization;
+
+    /// <remarks/>
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1")]
+    [System.SerializableAttribute()]
+    [System.Xml.Serialization.XmlTypeAttribute(Namespace="http://www.esri.com/schemas/ArcGIS/10.1")]
+    public enum esriGeometryType {
+        
+        /// <remarks/>
+        esriGeometryPoint,
+        
+        /// <remarks/>
+        esriGeometryMultipoint,
+        
+        /// <remarks/>
+        esriGeometryPolyline,
+        
+        /// <remarks/>
+        esriGeometryPolygon,
+        
+        /// <remarks/>
+        esriGeometryMultiPatch,
+    }
+}

@@ -1,0 +1,7 @@
+namespace SELVEREN.Aspect.Features.Attributes {
+	/// <summary>
+	/// Indicates how an attribute should be compared with a value using an AttributeStringFilter.
+	/// </summary>
+	public enum StringFilterComparison { IsExactly, Contains, DoesNotContain, IsNotNullOrEmpty, IsNullOrEmpty, IsNot }
+
+}

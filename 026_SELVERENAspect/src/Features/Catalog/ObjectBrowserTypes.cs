@@ -1,0 +1,12 @@
+namespace SELVEREN.Aspect.Features.Catalog {
+	/// <summary>
+	/// Represents what type of box is visible in the parts browser (e.g. objects, categories, or category values)
+	/// </summary>
+	public enum ObjectBrowserState { ObjectTypeMode, CategoryMode, CategoryValueMode, ObjectMode, DatabaseSelectionMode };
+
+	/// <summary>
+	/// Represents the navigation state of the object browser (forward & back buttons)
+	/// </summary>
+	public enum ObjectBrowserNavigationState { None, Back };
+
+}

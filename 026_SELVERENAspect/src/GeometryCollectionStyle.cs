@@ -1,0 +1,7 @@
+namespace SELVEREN.Aspect {
+	/// <summary>
+	/// Represents the ways geometry vertices can be collected (by time, by distance or manually).
+	/// </summary>
+	public enum GeometryCollectionStyle { Time, Distance, Manual }
+
+}

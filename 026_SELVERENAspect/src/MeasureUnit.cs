@@ -1,0 +1,7 @@
+namespace SELVEREN.Aspect {
+	/// <summary>
+	/// Represents the units of measure.
+	/// </summary>
+	public enum MeasureUnit { Feet, Meters }
+
+}

@@ -1,0 +1,7 @@
+namespace SELVEREN.Aspect {
+	/// <summary>
+	/// Represents the image formats that can be stored.
+	/// </summary>
+	public enum StorableImageFormat { Bmp, Gif, Jpeg, Png }
+
+}
