@@ -11,7 +11,9 @@ namespace aldeVio
 		{
 			Projected = 2,
 			Geographic = 1,
-			Local = 0
+			Local = 0,
+			Invalid = -1,
+			Unknown = Invalid
 		}
 
 		public SpatialReference()

@@ -115,6 +115,12 @@ internal class Module {
         throw new GeometryException(GeometryException.Reason.sg_error, res);
     }
 
+    internal static void EsriError(int code) {
+        if (GeometryException.m_assertOnException)
+            System.Diagnostics.Debug.Assert(false);
+        throw new GeometryException(GeometryException.Reason.sg_error, code);
+    }
+
     internal static int GetOne() {
         return 1;
     }

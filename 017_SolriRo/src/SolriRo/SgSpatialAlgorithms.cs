@@ -25,6 +25,7 @@ namespace SolriRo
 		public double y;
 	};
 
+#if SG_FACADE // left out of the build: every Module function it forwards to is missing
 	/// <summary>
 	/// Static facade over Module: each method forwards its arguments unchanged and returns Module's
 	/// integer status code as is.
@@ -336,6 +337,7 @@ namespace SolriRo
 			return nRet;
 		}
 	}
+#endif
 
 	/// <summary>
 	/// Integer point with z and m; converting to SgSimpleIntPoint keeps only x and y.
