@@ -300,7 +300,8 @@ namespace aldeVio
         }
 
         /// <summary>
-        /// Reads the next token; NONE at the end of the text.
+        /// Reads the next token; NONE at the end of the text. The text ending inside an object or
+        /// array is an error.
         /// </summary>
         public JSONToken NextToken()
         {
@@ -308,6 +309,8 @@ namespace aldeVio
             m_text = null;
             if (m_pos >= m_json.Length)
             {
+                if (m_inObject.Count > 0)
+                    throw Invalid();
                 m_token = JSONToken.NONE;
                 return m_token;
             }
