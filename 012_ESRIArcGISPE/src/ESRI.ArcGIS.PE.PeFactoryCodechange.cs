@@ -54,20 +54,20 @@ namespace ESRI.ArcGIS.PE
 
             switch ( type )
             {
-                case ( int ) esriPEOverrideType.esriPE_All: // 3
-                    return lookup( ( int ) esriPEOverrideType.esriPE_Geogcs, code, keytype,
+                case ( int ) PeDefs.PE_TYPE_COORDSYS: // 3
+                    return lookup( ( int ) PeDefs.PE_TYPE_GEOGCS, code, keytype,
                                    oldCode, newCode, rtype ) ||
-                           lookup( ( int ) esriPEOverrideType.esriPE_Projcs, code, keytype,
+                           lookup( ( int ) PeDefs.PE_TYPE_PROJCS, code, keytype,
                                    oldCode, newCode, rtype );
-                case ( int ) esriPEOverrideType.esriPE_TransformsAll: // 96
-                    return lookup( ( int ) esriPEOverrideType.esriPE_Datum, code, keytype,
+                case ( int ) PeDefs.PE_TYPE_HVDATUM: // 96
+                    return lookup( ( int ) PeDefs.PE_TYPE_DATUM, code, keytype,
                                    oldCode, newCode, rtype ) ||
-                           lookup( ( int ) esriPEOverrideType.esriPE_Vdatum, code, keytype,
+                           lookup( ( int ) PeDefs.PE_TYPE_VDATUM, code, keytype,
                                    oldCode, newCode, rtype );
-                case ( int ) esriPEOverrideType.esriPE_UnitsAll: // 768
-                    return lookup( ( int ) esriPEOverrideType.esriPE_Angunit, code, keytype,
+                case ( int ) PeDefs.PE_TYPE_UNIT: // 768
+                    return lookup( ( int ) PeDefs.PE_TYPE_ANGUNIT, code, keytype,
                                    oldCode, newCode, rtype ) ||
-                           lookup( ( int ) esriPEOverrideType.esriPE_Linunit, code, keytype,
+                           lookup( ( int ) PeDefs.PE_TYPE_LINUNIT, code, keytype,
                                    oldCode, newCode, rtype );
                 default:
                     // rtype is set before the search, so on failure it holds the last type that
@@ -77,23 +77,23 @@ namespace ESRI.ArcGIS.PE
                     PeFactoryObj obj = null;
                     switch ( keytype )
                     {
-                        case ( int ) esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_NEW: // 6
-                        case ( int ) esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_OLD: // 7
+                        case ( int ) PeDatabase.DB_KEY_CODE_NEW: // 6
+                        case ( int ) PeDatabase.DB_KEY_CODE_OLD: // 7
                             obj = PeDatabase.Search( 0, null, rtype.val, 
-                                ( int )esriPEDBSearchType.esriPEDB_ST_CODE, 
+                                ( int )PeDatabase.DB_REC_CHG, 
                                 key, keytype );
                             break;
                         // A plain code is first looked up as a new code, then as an old one, so a
                         // code present on both sides resolves to the record where it is new.
-                        case ( int ) esriPEDBKeyType.esriPEDB_KT_CODE: // 1
+                        case ( int ) PeDatabase.DB_KEY_CODE: // 1
                             obj = PeDatabase.Search( 0, null, rtype.val, 
-                                ( int )esriPEDBSearchType.esriPEDB_ST_CODE, key,
-                                ( int )esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_NEW );
+                                ( int )PeDatabase.DB_REC_CHG, key,
+                                ( int )PeDatabase.DB_KEY_CODE_NEW );
                             if ( obj == null )
                             {
                                 obj = PeDatabase.Search( 0, null, rtype.val, 
-                                    ( int )esriPEDBSearchType.esriPEDB_ST_CODE, key,
-                                    ( int )esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_OLD );
+                                    ( int )PeDatabase.DB_REC_CHG, key,
+                                    ( int )PeDatabase.DB_KEY_CODE_OLD );
                             } 
                             break;
                     } // switch
@@ -132,7 +132,7 @@ namespace ESRI.ArcGIS.PE
 										 PeFactoryCodechange newCode )
 		{
 			PeInteger rtype = new PeInteger();
-			int keytype = ( int ) esriPEDBKeyType.esriPEDB_KT_CODE; // 1
+			int keytype = ( int ) PeDatabase.DB_KEY_CODE; // 1
 			if (!lookup(type, code, keytype, oldCode, newCode, rtype))
 			{
 				return -1;
@@ -147,7 +147,7 @@ namespace ESRI.ArcGIS.PE
                                       PeFactoryCodechange oldCode, PeFactoryCodechange newCode )
         {
             PeInteger rtype = new PeInteger();
-            int keytype = ( int )esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_OLD; // 7
+            int keytype = ( int )PeDatabase.DB_KEY_CODE_OLD; // 7
             if ( !lookup( type, code, keytype, oldCode, newCode, rtype ) )
             {
                 return -1;
@@ -162,7 +162,7 @@ namespace ESRI.ArcGIS.PE
                                       PeFactoryCodechange oldCode, PeFactoryCodechange newCode )
         {
             PeInteger rtype = new PeInteger();
-            int keytype = ( int )esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_NEW; // 6
+            int keytype = ( int )PeDatabase.DB_KEY_CODE_NEW; // 6
             if ( !lookup( type, code, keytype, oldCode, newCode, rtype ) )
             {
                 return -1;
@@ -191,7 +191,7 @@ namespace ESRI.ArcGIS.PE
             dbUopt = ( uopt == null ) ? "" : uopt;
             dbLang = ( lang == null ) ? "" : lang;
             // A mask of 0 means "all defstring tables".
-            dbMask = ( mask == 0 ) ? ( int ) esriPEOverrideType.esriPE_DefstringAll : mask;
+            dbMask = ( mask == 0 ) ? ( int ) PeDefs.PE_TYPE_DEFSTRING : mask;
             dbMode = mode;
             dbStatus = status;
             dbAuthName = authname;
@@ -255,7 +255,7 @@ namespace ESRI.ArcGIS.PE
                 string s = scratch.ToString();
                 if ( PeString.equals( s, "all" ) )
                 {
-                    mask = ( int ) esriPEOverrideType.esriPE_DefstringAll;
+                    mask = ( int ) PeDefs.PE_TYPE_DEFSTRING;
                 }
                 else
                 {
@@ -287,7 +287,7 @@ namespace ESRI.ArcGIS.PE
             string cls = null;
             string authname = null;
             string authver = null;
-            int status = ( int ) esriPEStatus.esriPE_New; // 8
+            int status = ( int ) PeDefs.PE_STATUS_NEW; // 8
 
             if ( str == null )	
             {

@@ -34,16 +34,16 @@ namespace ESRI.ArcGIS.PE
 				if ( commonMacro > 0 && rtype != null )
 				{
 					rtype.val = PeFactoryCodeRanges.getMask( ( int )
-							esriPEOverrideType.esriPE_DefstringAll,
+							PeDefs.PE_TYPE_DEFSTRING,
 							commonMacro );
 				}
 				return commonMacro;
 			}
 			// Handle string macros
 			PeDatabaseKeyName key = new PeDatabaseKeyName( macro );
-			PeFactoryObj obj = Hdr.Search( 0, null, ( int )esriPEOverrideType.esriPE_Defstring ,
-							  ( int )esriPEDBSearchType.esriPEDB_ST_NAME, key,
-							  ( int )esriPEDBKeyType.esriPEDB_KT_NAME );
+			PeFactoryObj obj = Hdr.Search( 0, null, ( int )PeDefs.PE_TYPE_DEFSTRING ,
+							  ( int )PeDatabase.DB_REC_OBJ, key,
+							  ( int )PeDatabase.DB_KEY_NAME );
 			if ( obj == null )
 			{
 				return 0;
@@ -73,9 +73,9 @@ namespace ESRI.ArcGIS.PE
 
 			// Handle string macros
 			PeDatabaseKeyTypeCode key = new PeDatabaseKeyTypeCode( type, code );
-			PeFactoryObj obj = Hdr.Search( 0, null, ( int )esriPEOverrideType.esriPE_Defstring,
-										  ( int )esriPEDBSearchType.esriPEDB_ST_NAME, key,
-										  ( int )esriPEDBKeyType.esriPEDB_KT_CODE_TYPE );
+			PeFactoryObj obj = Hdr.Search( 0, null, ( int )PeDefs.PE_TYPE_DEFSTRING,
+										  ( int )PeDatabase.DB_REC_OBJ, key,
+										  ( int )PeDatabase.DB_KEY_TYPECODE );
 			if ( obj == null )
 			{
 				return null;

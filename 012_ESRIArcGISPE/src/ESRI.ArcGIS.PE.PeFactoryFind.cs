@@ -24,33 +24,33 @@ namespace ESRI.ArcGIS.PE
 
 			switch ( objtype )
 			{
-				case (int)esriPEOverrideType.esriPE_All:// 3
-					obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Geogcs, code );
+				case (int)PeDefs.PE_TYPE_COORDSYS:// 3
+					obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_GEOGCS, code );
 					if ( obj == null )
 					{
-						obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Projcs, code );
+						obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_PROJCS, code );
 					}			
 					break;
-				case (int)esriPEOverrideType.esriPE_TransformsAll:// 96
-					obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Datum, code );
+				case (int)PeDefs.PE_TYPE_HVDATUM:// 96
+					obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_DATUM, code );
 					if ( obj == null )
 					{
-						obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Vdatum, code );
+						obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_VDATUM, code );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_UnitsAll: // 768
-					obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Angunit, code );
+				case (int)PeDefs.PE_TYPE_UNIT: // 768
+					obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_ANGUNIT, code );
 					if ( obj == null )
 					{
-						obj = lookupCodechange( dbid, (int)esriPEOverrideType.esriPE_Linunit, code );
+						obj = lookupCodechange( dbid, (int)PeDefs.PE_TYPE_LINUNIT, code );
 					}
 					break;
 				default:
 					PeDatabaseKeyCode key = new PeDatabaseKeyCode( code );
 					// Searches the new-code side of the code-change table; a hit means the code
 					// was renumbered.
-					obj = PeDatabase.Search( dbid, null, objtype, ( int )esriPEDBSearchType.esriPEDB_ST_CODE,
-						key, ( int )esriPEDBKeyType.esriPEDB_KT_CODE_CODECH_NEW );
+					obj = PeDatabase.Search( dbid, null, objtype, ( int )PeDatabase.DB_REC_CHG,
+						key, ( int )PeDatabase.DB_KEY_CODE_NEW );
                     break;
             } //switch
 			return ( PeFactoryObjCodechange ) obj;			
@@ -70,33 +70,33 @@ namespace ESRI.ArcGIS.PE
 
 			switch ( objtype )
 			{
-				case (int)esriPEOverrideType.esriPE_All:// 3
-					obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Geogcs, name );
+				case (int)PeDefs.PE_TYPE_COORDSYS:// 3
+					obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_GEOGCS, name );
 					if ( obj == null )
 					{
-						obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Projcs, name );
+						obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_PROJCS, name );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_TransformsAll:// 96
-					obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Datum, name );
+				case (int)PeDefs.PE_TYPE_HVDATUM:// 96
+					obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_DATUM, name );
 					if ( obj == null )
 					{
-						obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Vdatum, name );
+						obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_VDATUM, name );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_UnitsAll://768
-					obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Angunit, name );
+				case (int)PeDefs.PE_TYPE_UNIT://768
+					obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_ANGUNIT, name );
 					if ( obj == null )
 					{
-						obj = lookupSynonym( dbid, (int)esriPEOverrideType.esriPE_Linunit, name );
+						obj = lookupSynonym( dbid, (int)PeDefs.PE_TYPE_LINUNIT, name );
 					}
 					break;
 				default:
 					 // Synonym keys are built with a null authority.
 					 PeDatabaseKeySynonym key = new PeDatabaseKeySynonym( name, null );
 					 obj = PeDatabase.Search( dbid, null, objtype, 
-											 (int)esriPEDBSearchType.esriPEDB_ST_SYNONYM,
-											key, ( int )esriPEDBKeyType.esriPEDB_KT_SYNONYM );
+											 (int)PeDatabase.DB_REC_SYN,
+											key, ( int )PeDatabase.DB_KEY_SYNONYM_S );
                     break;
 			} //switch
 			return ( PeFactoryObjSynonym ) obj;
@@ -126,28 +126,28 @@ namespace ESRI.ArcGIS.PE
 
 			switch ( objtype )
 			{
-				case (int)esriPEOverrideType.esriPE_All: // 3
-					obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Geogcs, key );
+				case (int)PeDefs.PE_TYPE_COORDSYS: // 3
+					obj = findByCode( dbid, (int)PeDefs.PE_TYPE_GEOGCS, key );
 					if ( obj == null )
 					{
-						obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Projcs, key );
+						obj = findByCode( dbid, (int)PeDefs.PE_TYPE_PROJCS, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_TransformsAll: //96
-					obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Datum, key );
+				case (int)PeDefs.PE_TYPE_HVDATUM: //96
+					obj = findByCode( dbid, (int)PeDefs.PE_TYPE_DATUM, key );
 					if ( obj == null )
 					{
-						obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Vdatum, key );
+						obj = findByCode( dbid, (int)PeDefs.PE_TYPE_VDATUM, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_UnitsAll: //768
-					obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Angunit, key );
+				case (int)PeDefs.PE_TYPE_UNIT: //768
+					obj = findByCode( dbid, (int)PeDefs.PE_TYPE_ANGUNIT, key );
 					if ( obj == null )
 					{
-						obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Linunit, key );
+						obj = findByCode( dbid, (int)PeDefs.PE_TYPE_LINUNIT, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Method://4096
+				case (int)PeDefs.PE_TYPE_METHOD://4096
 					// Method, projection and parameter codes come from the built-in lists rather
 					// than the database, and results are marked as not canonical.
 					me = PeMethList.getEntry( code.code );
@@ -156,47 +156,47 @@ namespace ESRI.ArcGIS.PE
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( me.getName() );
 						obj.mHdr.setCode( me.getCode(), me.getAuthName(), me.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName ) ;
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE ) ;
 					} 
 					break;
-				case (int)esriPEOverrideType.esriPE_Hortransmethod://8192
+				case (int)PeDefs.PE_TYPE_HTMETHOD://8192
 					hme = PeHTMethList.getEntry( code.code );
 					if ( hme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( hme.getName() );
 						obj.mHdr.setCode( hme.getCode(), hme.getAuthName(),  hme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName ) ;
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE ) ;
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_VertTransmethod://1048576
+				case (int)PeDefs.PE_TYPE_VTMETHOD://1048576
 					vme = PeVTMethList.getEntry( code.code );
 					if ( vme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( vme.getName() );
 						obj.mHdr.setCode( vme.getCode(), vme.getAuthName(), vme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName ) ;
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE ) ;
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Projection://16384
+				case (int)PeDefs.PE_TYPE_PROJECTION://16384
 					ple = PeProjList.getEntry( code.code );
 					if ( ple != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( ple.getName() );
 						obj.mHdr.setCode( ple.getCode(), ple.getAuthName(), ple.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Parameter://32768
+				case (int)PeDefs.PE_TYPE_PARAMETER://32768
 					pme = PeParmList.getEntry( code.code );
 					if ( pme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( pme.getName() );
 						obj.mHdr.setCode( pme.getCode(), pme.getAuthName(), pme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName ) ;
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE ) ;
 					}
 					break;
 				default:
@@ -209,11 +209,11 @@ namespace ESRI.ArcGIS.PE
 					{
 						dbid = cch.mHdr.getID();
 						code.code = cch.new_code;
-						status = ( int )esriPEStatus.esriPE_ResultIsDeprecated;
+						status = ( int )PeDefs.PE_STATUS_CODECHANGE;
 					}
 					obj = PeDatabase.Search( dbid, null, objtype,
-											 ( int )esriPEDBSearchType.esriPEDB_ST_NAME,
-											 code, ( int )esriPEDBKeyType.esriPEDB_KT_CODE );
+											 ( int )PeDatabase.DB_REC_OBJ,
+											 code, ( int )PeDatabase.DB_KEY_CODE );
 					if ( obj != null && status != 0 )
 					{
 						obj.mHdr.setStatus( status );
@@ -243,9 +243,9 @@ namespace ESRI.ArcGIS.PE
 			PeFactoryObjSynonym syn;
 			switch( objtype )
 			{
-				case (int)esriPEOverrideType.esriPE_All: //3
+				case (int)PeDefs.PE_TYPE_COORDSYS: //3
 					//Lookup by name
-					obj = findByName( dbid, (int)esriPEOverrideType.esriPE_Geogcs, key );
+					obj = findByName( dbid, (int)PeDefs.PE_TYPE_GEOGCS, key );
 
 					//Lookup by code as name
 					if ( obj == null )
@@ -253,77 +253,77 @@ namespace ESRI.ArcGIS.PE
 						// The second member is searched with findByCode using a name key;
 						// findByCode casts the key to a code key, so this branch throws
 						// InvalidCastException.
-						obj = findByCode( dbid, (int)esriPEOverrideType.esriPE_Projcs, key );
+						obj = findByCode( dbid, (int)PeDefs.PE_TYPE_PROJCS, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_TransformsAll: //96
+				case (int)PeDefs.PE_TYPE_HVDATUM: //96
 					//Lookup by name
-					obj = findByName( dbid, (int)esriPEOverrideType.esriPE_Datum, key );
+					obj = findByName( dbid, (int)PeDefs.PE_TYPE_DATUM, key );
 
 					//Lookup by code as name
 					if ( obj == null )
 					{
-						obj = findByCode ( dbid, (int)esriPEOverrideType.esriPE_Vdatum, key );
+						obj = findByCode ( dbid, (int)PeDefs.PE_TYPE_VDATUM, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_UnitsAll://768
+				case (int)PeDefs.PE_TYPE_UNIT://768
 					//Lookup by name
-					obj = findByName ( dbid, (int)esriPEOverrideType.esriPE_Angunit, key );
+					obj = findByName ( dbid, (int)PeDefs.PE_TYPE_ANGUNIT, key );
 
 					//Lookup by code as name
 					if ( obj == null )
 					{
-						obj = findByCode ( dbid, (int)esriPEOverrideType.esriPE_Linunit, key );
+						obj = findByCode ( dbid, (int)PeDefs.PE_TYPE_LINUNIT, key );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Method://4096
+				case (int)PeDefs.PE_TYPE_METHOD://4096
 					me = PeMethList.getEntry( nameKey.name );
 					if ( me != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( me.getName() );
 						obj.mHdr.setCode( me.getCode(), me.getAuthName(), me.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Hortransmethod://8192
+				case (int)PeDefs.PE_TYPE_HTMETHOD://8192
 					hme = PeHTMethList.getEntry( nameKey.name );
 					if ( hme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( hme.getName() );
 						obj.mHdr.setCode( hme.getCode(), hme.getAuthName(), hme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_VertTransmethod://1048576
+				case (int)PeDefs.PE_TYPE_VTMETHOD://1048576
 					vme = PeVTMethList.getEntry( nameKey.name );
 					if ( vme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( vme.getName() );
 						obj.mHdr.setCode( vme.getCode(), vme.getAuthName(), vme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Projection://16384
+				case (int)PeDefs.PE_TYPE_PROJECTION://16384
 					pe = PeProjList.getEntry( nameKey.name );
 					if ( pe != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( pe.getName() );
 						obj.mHdr.setCode( pe.getCode(), pe.getAuthName(), pe.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
-				case (int)esriPEOverrideType.esriPE_Parameter://32768
+				case (int)PeDefs.PE_TYPE_PARAMETER://32768
 					pme = PeParmList.getEntry( nameKey.name );
 					if ( pme != null )
 					{
 						obj = new PeFactoryObj( objtype );
 						obj.mHdr.setName( pme.getName() );
 						obj.mHdr.setCode( pme.getCode(), pme.getAuthName(), pme.getAuthVersion() );
-						obj.mHdr.setStatus( ( int )esriPEStatus.esriPE_ResultIsNotCanonicalName );
+						obj.mHdr.setStatus( ( int )PeDefs.PE_STATUS_CODE );
 					}
 					break;
 				default:
@@ -338,8 +338,8 @@ namespace ESRI.ArcGIS.PE
 					}
 
 					obj = PeDatabase.Search( dbid, null, objtype,
-											 ( int )esriPEDBSearchType.esriPEDB_ST_NAME,
-											 nameKey, ( int )esriPEDBKeyType.esriPEDB_KT_NAME );
+											 ( int )PeDatabase.DB_REC_OBJ,
+											 nameKey, ( int )PeDatabase.DB_KEY_NAME );
 					break;
 			}//switch
 			return obj;
@@ -366,11 +366,11 @@ namespace ESRI.ArcGIS.PE
 			{
 				dbid = ch.mHdr.getID();
 				typeKey.code = ch.new_code;
-				status = ( int )esriPEStatus.esriPE_ResultIsDeprecated;
+				status = ( int )PeDefs.PE_STATUS_CODECHANGE;
 			}
 			PeFactoryObj obj = Hdr.Search( dbid, null, objtype,
-											   ( int )esriPEDBSearchType.esriPEDB_ST_NAME,
-											   typeKey, ( int )esriPEDBKeyType.esriPEDB_KT_CODE_TYPE );
+											   ( int )PeDatabase.DB_REC_OBJ,
+											   typeKey, ( int )PeDatabase.DB_KEY_TYPECODE );
 			if ( obj != null && status != 0 )
 			{
 				obj.mHdr.setStatus( status );
@@ -394,11 +394,11 @@ namespace ESRI.ArcGIS.PE
 
 			switch ( keytype )
 			{
-				case ( int )esriPEDBKeyType.esriPEDB_KT_CODE:
+				case ( int )PeDatabase.DB_KEY_CODE:
 					return findByCode( dbid, objtype, key );
-				case ( int )esriPEDBKeyType.esriPEDB_KT_NAME:
+				case ( int )PeDatabase.DB_KEY_NAME:
 					return findByName( dbid, objtype, key );
-				case ( int )esriPEDBKeyType.esriPEDB_KT_CODE_TYPE:
+				case ( int )PeDatabase.DB_KEY_TYPECODE:
 					return findByTypeCode( dbid, objtype, key );
 			}//switch
 			return null;		

@@ -296,50 +296,50 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         internal static PeParmListEntry[] mList =
     {
-	new PeParmListEntry (PeParmId.pcsFalseEasting, "ESRI", "10.1.0", "False_Easting", 0.00, 0, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsFalseNorthing, "ESRI", "10.1.0", "False_Northing", 0.00, 1,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsScaleFactor, "ESRI", "10.1.0", "Scale_Factor", 1.00, 5, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsAzimuth, "ESRI", "10.1.0", "Azimuth", 45.00, 7, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsHeight, "ESRI", "10.1.0", "Height", 0.00, 15,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsVerticalShift, "ESRI", "10.1.0", "Vertical_Shift", 0.00, 0,(int)PeParmUsage.pcsParfZ),
-	new PeParmListEntry (PeParmId.pcsDirection, "ESRI", "10.1.0", "Direction", 1.00, 1,(int)PeParmUsage.pcsParfZ),
-	new PeParmListEntry (PeParmId.pcsLongCenter, "ESRI", "10.1.0", "Central_Meridian", 0.0, 2, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLongOrigin, "ESRI", "10.1.0", "Longitude_Of_Origin", 0.0, 2, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLongCtr, "ESRI", "10.1.0", "Longitude_Of_Center", -75.0, 10, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLongP1, "ESRI", "10.1.0", "Longitude_Of_1st_Point", 0.0, 8, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLongP2, "ESRI", "10.1.0", "Longitude_Of_2nd_Point", 60.0, 9, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLatCenter, "ESRI", "10.1.0", "Central_Parallel", 0.0, 6, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLatOrigin, "ESRI", "10.1.0", "Latitude_Of_Origin", 0.0, 6, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLatCtr, "ESRI", "10.1.0", "Latitude_Of_Center", 40.0, 11, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLatP1, "ESRI", "10.1.0", "Latitude_Of_1st_Point", 0.0, 3, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsLatP2, "ESRI", "10.1.0", "Latitude_Of_2nd_Point", 60.0, 4, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsStnd1, "ESRI", "10.1.0", "Standard_Parallel_1", 60.0, 3, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsStnd2, "ESRI", "10.1.0", "Standard_Parallel_2", 60.0, 4, (int)PeParmUsage.pcsParfXY),
-    new PeParmListEntry (PeParmId.pcsPseudoStnd1, "ESRI", "10.1.0", "Pseudo_Standard_Parallel_1", 60.0, 3, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsAuxSphereType, "ESRI", "10.1.0", "Auxiliary_Sphere_Type", 0.0, 12,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsOption, "ESRI", "10.1.0", "Option", 0.0, 15, (int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsXScale, "ESRI", "10.1.0", "X_Scale", 1.0, 12,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsYScale, "ESRI", "10.1.0", "Y_Scale", 1.0, 13,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsRotationAngle, "ESRI", "10.1.0", "XY_Plane_Rotation", 0.0, 14,(int)PeParmUsage.pcsParfXY),
-	new PeParmListEntry (PeParmId.pcsTfmTX, "ESRI", "10.1.0", "X_Axis_Translation", 0.0, 0,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmTY, "ESRI", "10.1.0", "Y_Axis_Translation", 0.0, 1,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmTZ, "ESRI", "10.1.0", "Z_Axis_Translation", 0.0, 2,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmRX, "ESRI", "10.1.0", "X_Axis_Rotation", 0.0, 3,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmRY, "ESRI", "10.1.0", "Y_Axis_Rotation", 0.0, 4,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmRZ, "ESRI", "10.1.0", "Z_Axis_Rotation", 0.0, 5,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmDS, "ESRI", "10.1.0", "Scale_Difference", 0.0, 6,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmDataset, "ESRI", "10.1.0", "Dataset_", 0.0, 15, (int)PeParmUsage.pcsParfGeog | (int)PeParmUsage.pcsParfNoZone),
-	new PeParmListEntry (PeParmId.pcsTfmXOrigin, "ESRI", "10.1.0", "X_Coordinate_of_Rotation_Origin", 0.0, 7,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmYOrigin, "ESRI", "10.1.0", "Y_Coordinate_of_Rotation_Origin", 0.0, 8,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmZOrigin, "ESRI", "10.1.0", "Z_Coordinate_of_Rotation_Origin", 0.0, 9,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmLonOff, "ESRI", "10.1.0", "Longitude_Offset", 0.0, 10,(int)PeParmUsage.pcsParfGeog),
-	new PeParmListEntry (PeParmId.pcsTfmLatOff, "ESRI", "10.1.0", "Latitude_Offset", 0.0, 11,(int)PeParmUsage.pcsParfGeog),
-    new PeParmListEntry (PeParmId.pcsTfmVertOff, "ESRI", "10.1.0", "Vertical_Offset", 0.0, 0, (int)PeParmUsage.pcsParfVGrid),
-	new PeParmListEntry (PeParmId.pcsTfmLatOfEval, "ESRI", "10.1.0", "Latitude_Of_Evaluation", 0.0, 6, (int)PeParmUsage.pcsParfVGrid),
-	new PeParmListEntry (PeParmId.pcsTfmLonOfEval, "ESRI", "10.1.0", "Longitude_Of_Evaluation", 0.0, 2, (int)PeParmUsage.pcsParfVGrid),
-	new PeParmListEntry (PeParmId.pcsTfmInclNorth, "ESRI", "10.1.0", "Inclination_North", 0.0, 13, (int)PeParmUsage.pcsParfVGrid),
-	new PeParmListEntry (PeParmId.pcsTfmInclEast, "ESRI", "10.1.0", "Inclination_East", 0.0, 14, (int)PeParmUsage.pcsParfVGrid),
-    new PeParmListEntry (PeParmId.pcsTfmInterpType, "ESRI", "10.1.0", "Interpolation_Type", 0.0, 12, (int)PeParmUsage.pcsParfVGrid),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_FALSE_EASTING, "ESRI", "10.1.0", "False_Easting", 0.00, 0, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_FALSE_NORTHING, "ESRI", "10.1.0", "False_Northing", 0.00, 1,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_SCALE_FACTOR, "ESRI", "10.1.0", "Scale_Factor", 1.00, 5, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_AZIMUTH, "ESRI", "10.1.0", "Azimuth", 45.00, 7, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_HEIGHT, "ESRI", "10.1.0", "Height", 0.00, 15,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_VERTICAL_SHIFT, "ESRI", "10.1.0", "Vertical_Shift", 0.00, 0,(int)PeDefs.PE_TYPE_VERTCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_DIRECTION, "ESRI", "10.1.0", "Direction", 1.00, 1,(int)PeDefs.PE_TYPE_VERTCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN, "ESRI", "10.1.0", "Central_Meridian", 0.0, 2, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OF_ORIGIN, "ESRI", "10.1.0", "Longitude_Of_Origin", 0.0, 2, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OF_CENTER, "ESRI", "10.1.0", "Longitude_Of_Center", -75.0, 10, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OF_1ST, "ESRI", "10.1.0", "Longitude_Of_1st_Point", 0.0, 8, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OF_2ND, "ESRI", "10.1.0", "Longitude_Of_2nd_Point", 60.0, 9, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_CENTRAL_PARALLEL, "ESRI", "10.1.0", "Central_Parallel", 0.0, 6, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN, "ESRI", "10.1.0", "Latitude_Of_Origin", 0.0, 6, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OF_CENTER, "ESRI", "10.1.0", "Latitude_Of_Center", 40.0, 11, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OF_1ST, "ESRI", "10.1.0", "Latitude_Of_1st_Point", 0.0, 3, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OF_2ND, "ESRI", "10.1.0", "Latitude_Of_2nd_Point", 60.0, 4, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_STANDARD_PARALLEL_1, "ESRI", "10.1.0", "Standard_Parallel_1", 60.0, 3, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_STANDARD_PARALLEL_2, "ESRI", "10.1.0", "Standard_Parallel_2", 60.0, 4, (int)PeDefs.PE_TYPE_PROJCS),
+    new PeParmListEntry (PeParameterDefs.PE_PAR_PSEUDO_STANDARD_PARALLEL_1, "ESRI", "10.1.0", "Pseudo_Standard_Parallel_1", 60.0, 3, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_AUXILIARY_SPHERE_TYPE, "ESRI", "10.1.0", "Auxiliary_Sphere_Type", 0.0, 12,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_OPTION, "ESRI", "10.1.0", "Option", 0.0, 15, (int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_X_SCALE, "ESRI", "10.1.0", "X_Scale", 1.0, 12,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Y_SCALE, "ESRI", "10.1.0", "Y_Scale", 1.0, 13,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_XY_PLANE_ROTATION, "ESRI", "10.1.0", "XY_Plane_Rotation", 0.0, 14,(int)PeDefs.PE_TYPE_PROJCS),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_X_AXIS_TRANSLATION, "ESRI", "10.1.0", "X_Axis_Translation", 0.0, 0,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Y_AXIS_TRANSLATION, "ESRI", "10.1.0", "Y_Axis_Translation", 0.0, 1,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Z_AXIS_TRANSLATION, "ESRI", "10.1.0", "Z_Axis_Translation", 0.0, 2,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_X_AXIS_ROTATION, "ESRI", "10.1.0", "X_Axis_Rotation", 0.0, 3,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Y_AXIS_ROTATION, "ESRI", "10.1.0", "Y_Axis_Rotation", 0.0, 4,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Z_AXIS_ROTATION, "ESRI", "10.1.0", "Z_Axis_Rotation", 0.0, 5,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_SCALE_DIFFERENCE, "ESRI", "10.1.0", "Scale_Difference", 0.0, 6,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_NAME_DATASET, "ESRI", "10.1.0", "Dataset_", 0.0, 15, (int)PeDefs.PE_TYPE_GEOGTRAN | (int)PeDefs.PE_TYPE_VERTTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_X_COORD_OF_ROTATION_ORIGIN, "ESRI", "10.1.0", "X_Coordinate_of_Rotation_Origin", 0.0, 7,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Y_COORD_OF_ROTATION_ORIGIN, "ESRI", "10.1.0", "Y_Coordinate_of_Rotation_Origin", 0.0, 8,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_Z_COORD_OF_ROTATION_ORIGIN, "ESRI", "10.1.0", "Z_Coordinate_of_Rotation_Origin", 0.0, 9,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OFFSET, "ESRI", "10.1.0", "Longitude_Offset", 0.0, 10,(int)PeDefs.PE_TYPE_GEOGTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OFFSET, "ESRI", "10.1.0", "Latitude_Offset", 0.0, 11,(int)PeDefs.PE_TYPE_GEOGTRAN),
+    new PeParmListEntry (PeParameterDefs.PE_PAR_VERTICAL_OFFSET, "ESRI", "10.1.0", "Vertical_Offset", 0.0, 0, (int)PeDefs.PE_TYPE_VERTTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LATITUDE_OF_EVALUATION, "ESRI", "10.1.0", "Latitude_Of_Evaluation", 0.0, 6, (int)PeDefs.PE_TYPE_VERTTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_LONGITUDE_OF_EVALUATION, "ESRI", "10.1.0", "Longitude_Of_Evaluation", 0.0, 2, (int)PeDefs.PE_TYPE_VERTTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_INCLINATION_NORTH, "ESRI", "10.1.0", "Inclination_North", 0.0, 13, (int)PeDefs.PE_TYPE_VERTTRAN),
+	new PeParmListEntry (PeParameterDefs.PE_PAR_INCLINATION_EAST, "ESRI", "10.1.0", "Inclination_East", 0.0, 14, (int)PeDefs.PE_TYPE_VERTTRAN),
+    new PeParmListEntry (PeParameterDefs.PE_PAR_INTERPOLATION_TYPE, "ESRI", "10.1.0", "Interpolation_Type", 0.0, 12, (int)PeDefs.PE_TYPE_VERTTRAN),
 
 };
     }
@@ -454,7 +454,7 @@ namespace ESRI.ArcGIS.PE
 
                 // Clamp latitude to [-pi/2, pi/2] so that rounding in cart_to_curv cannot push a
                 // pole point slightly past the pole.
-                lat2out = (lat2 > PeConstants.PI / 2) ? PeConstants.PI / 2 : (lat2 < -(PeConstants.PI / 2)) ? -(PeConstants.PI / 2) : lat2;
+                lat2out = (lat2 > PeDefs.PE_PI / 2) ? PeDefs.PE_PI / 2 : (lat2 < -(PeDefs.PE_PI / 2)) ? -(PeDefs.PE_PI / 2) : lat2;
                 // Bring longitude back into the range used by PeMath.delta.
                 lon2out = PeMath.delta(lon2);
                 h2out = hgt2;
@@ -604,7 +604,7 @@ namespace ESRI.ArcGIS.PE
                 lon1 = doutlon.val;
                 hgt1 = douth.val;
 
-                lat1out = (lat1 > PeConstants.PI / 2) ? PeConstants.PI / 2 : (lat1 < -(PeConstants.PI / 2)) ? -(PeConstants.PI / 2) : lat1;
+                lat1out = (lat1 > PeDefs.PE_PI / 2) ? PeDefs.PE_PI / 2 : (lat1 < -(PeDefs.PE_PI / 2)) ? -(PeDefs.PE_PI / 2) : lat1;
                 lon1out = PeMath.delta(lon1);
                 h1out = hgt1;
 
@@ -626,16 +626,16 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         internal static int defaults(PeParameter[] parms)
         {
-            parms[0] = PeParmList.getParameter((int)PeParmId.pcsTfmTX);
-            parms[1] = PeParmList.getParameter((int)PeParmId.pcsTfmTY);
-            parms[2] = PeParmList.getParameter((int)PeParmId.pcsTfmTZ);
-            parms[3] = PeParmList.getParameter((int)PeParmId.pcsTfmRX);
-            parms[4] = PeParmList.getParameter((int)PeParmId.pcsTfmRY);
-            parms[5] = PeParmList.getParameter((int)PeParmId.pcsTfmRZ);
-            parms[7] = PeParmList.getParameter((int)PeParmId.pcsTfmXOrigin);
-            parms[8] = PeParmList.getParameter((int)PeParmId.pcsTfmYOrigin);
-            parms[9] = PeParmList.getParameter((int)PeParmId.pcsTfmZOrigin);
-            parms[6] = PeParmList.getParameter((int)PeParmId.pcsTfmDS);
+            parms[0] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_X_AXIS_TRANSLATION);
+            parms[1] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Y_AXIS_TRANSLATION);
+            parms[2] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Z_AXIS_TRANSLATION);
+            parms[3] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_X_AXIS_ROTATION);
+            parms[4] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Y_AXIS_ROTATION);
+            parms[5] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Z_AXIS_ROTATION);
+            parms[7] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_X_COORD_OF_ROTATION_ORIGIN);
+            parms[8] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Y_COORD_OF_ROTATION_ORIGIN);
+            parms[9] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_Z_COORD_OF_ROTATION_ORIGIN);
+            parms[6] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_SCALE_DIFFERENCE);
 
             return (10);
         }
@@ -723,7 +723,7 @@ namespace ESRI.ArcGIS.PE
             PeHorizon[] hzn;
             double major = sph[0];
             double ecc = sph[1];
-            double f1 = PeConstants.DEG_TO_RAD * 1.0; /* One degree in radians */
+            double f1 = PeDefs.PE_PI180 * 1.0; /* One degree in radians */
             double clon = parm[2];
             double lcenter = parm[6];
             double radius = parm[5];
@@ -741,8 +741,8 @@ namespace ESRI.ArcGIS.PE
             // Sets the horizon ring's angular radius from parm[5] scaled by pi/4. It is then
             // clamped to [1 deg, 180 deg - 1 deg] so the circle never shrinks to a point and never
             // wraps onto the antipode.
-            ring = PeConstants.PI - (((double)0.7853981633974483) * radius);
-            ref1 = PeConstants.PI - f1;
+            ring = PeDefs.PE_PI - (((double)0.7853981633974483) * radius);
+            ref1 = PeDefs.PE_PI - f1;
 
             ring = (ring > ref1) ? ref1 : ring;
             ring = (ring < f1) ? f1 : ring;
@@ -804,13 +804,13 @@ namespace ESRI.ArcGIS.PE
             double clon = parm[2];
             double lcenter = parm[6];
             double epsilon = (double).25;
-            double f1 = PeConstants.DEG_TO_RAD * 1.0; /* One degree in radians */
+            double f1 = PeDefs.PE_PI180 * 1.0; /* One degree in radians */
             double ring, ref1;
             int auxSphereType;
             bool transformLats = false;
 
-            ring = PeConstants.PI - (((double)0.7853981633974483) * radius);
-            ref1 = PeConstants.PI - f1;
+            ring = PeDefs.PE_PI - (((double)0.7853981633974483) * radius);
+            ref1 = PeDefs.PE_PI - f1;
 
             ring = (ring > ref1) ? ref1 : ring;
             ring = (ring < f1) ? f1 : ring;
@@ -842,8 +842,8 @@ namespace ESRI.ArcGIS.PE
                     // latitude and the type is reset to 0, so the projection below treats the
                     // point as already on the auxiliary sphere and does not convert latitudes
                     // again. After this call the caller sees the changed values.
-                    parm[(int)PeParameterOffset.P_LCENTER] = beta;
-                    parm[(int)PeParameterOffset.P_AUX_SPHERE_TYPE] = 0.0;
+                    parm[(int)PeDefs.PE_PARM_LAMC] = beta;
+                    parm[(int)PeDefs.PE_PARM_AUXS] = 0.0;
                     // Type 0 uses the radius in tmp_sph directly, so the authalic radius is passed
                     // here to match type 3.
                     tmp_sph[0] = PeMath.auth_r(major, ecc);
@@ -873,12 +873,12 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         internal static int defaults(PeParameter[] parms)
         {
-            parms[(int)PeParameterOffset.P_FE] = PeParmList.getParameter((int)PeParmId.pcsFalseEasting);
-            parms[(int)PeParameterOffset.P_FN] = PeParmList.getParameter((int)PeParmId.pcsFalseNorthing);
-            parms[(int)PeParameterOffset.P_KO] = PeParmList.getParameter((int)PeParmId.pcsScaleFactor);
-            parms[(int)PeParameterOffset.P_LON] = PeParmList.getParameter((int)PeParmId.pcsLongCenter);
-            parms[(int)PeParameterOffset.P_LCENTER] = PeParmList.getParameter((int)PeParmId.pcsLatOrigin);
-            parms[(int)PeParameterOffset.P_AUX_SPHERE_TYPE] = PeParmList.getParameter((int)PeParmId.pcsAuxSphereType);
+            parms[(int)PeDefs.PE_PARM_X0] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_FALSE_EASTING);
+            parms[(int)PeDefs.PE_PARM_Y0] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_FALSE_NORTHING);
+            parms[(int)PeDefs.PE_PARM_K0] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_SCALE_FACTOR);
+            parms[(int)PeDefs.PE_PARM_LAM0] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+            parms[(int)PeDefs.PE_PARM_LAMC] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
+            parms[(int)PeDefs.PE_PARM_AUXS] = PeParmList.getParameter((int)PeParameterDefs.PE_PAR_AUXILIARY_SPHERE_TYPE);
             return 6;
         }
 

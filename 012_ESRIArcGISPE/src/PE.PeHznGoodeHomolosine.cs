@@ -58,11 +58,11 @@ namespace ESRI.ArcGIS.PE
 
             if ( topology_style == 1 )
             {
-                shift[0] = PeMath.delta( origin_phi + 180d * PeMacros.DEG2RAD );
-                shift[1] = PeMath.delta( origin_phi - 40d * PeMacros.DEG2RAD );
-                shift[2] = PeMath.delta( origin_phi - 100d * PeMacros.DEG2RAD );
-                shift[3] = PeMath.delta( origin_phi - 20d * PeMacros.DEG2RAD );
-                shift[4] = PeMath.delta( origin_phi + 80d * PeMacros.DEG2RAD );
+                shift[0] = PeMath.delta( origin_phi + 180d * PeDefs.PE_PI180 );
+                shift[1] = PeMath.delta( origin_phi - 40d * PeDefs.PE_PI180 );
+                shift[2] = PeMath.delta( origin_phi - 100d * PeDefs.PE_PI180 );
+                shift[3] = PeMath.delta( origin_phi - 20d * PeDefs.PE_PI180 );
+                shift[4] = PeMath.delta( origin_phi + 80d * PeDefs.PE_PI180 );
 
                 // multi 0 is a cut from pole to pole; 1 is a cut from the equator to the north
                 // pole; -1 is a cut from the equator to the south pole.
@@ -71,12 +71,12 @@ namespace ESRI.ArcGIS.PE
             }
             else if ( topology_style == 2 )
             {
-                shift[0] = PeMath.delta( origin_phi + 180d * PeMacros.DEG2RAD );
+                shift[0] = PeMath.delta( origin_phi + 180d * PeDefs.PE_PI180 );
 
-                shift[1] = PeMath.delta( origin_phi - 100d * PeMacros.DEG2RAD );
-                shift[2] = PeMath.delta( origin_phi + 60d * PeMacros.DEG2RAD );
-                shift[3] = PeMath.delta( origin_phi - 60d * PeMacros.DEG2RAD );
-                shift[4] = PeMath.delta( origin_phi + 100d * PeMacros.DEG2RAD );
+                shift[1] = PeMath.delta( origin_phi - 100d * PeDefs.PE_PI180 );
+                shift[2] = PeMath.delta( origin_phi + 60d * PeDefs.PE_PI180 );
+                shift[3] = PeMath.delta( origin_phi - 60d * PeDefs.PE_PI180 );
+                shift[4] = PeMath.delta( origin_phi + 100d * PeDefs.PE_PI180 );
 
                 multi[0] = 0;
                 multi[1] = multi[2] = 1; multi[3] = multi[4] = -1;
@@ -100,7 +100,7 @@ namespace ESRI.ArcGIS.PE
                 }
             }
 
-            d2r = PeMacros.DEG2RAD;
+            d2r = PeDefs.PE_PI180;
 
             cptr2 = new PeHorizon[5];
 
@@ -113,7 +113,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     cptr[x1] = new PeHorizon();
                     cptr[x1].nump = 5;
-                    cptr[x1].kind = PeHorizonKIND.CURVE;
+                    cptr[x1].kind = PeDefs.PE_HORIZON_LINE;
                     // Each cut is a thin non-inclusive sliver that straddles the cut longitude by
                     // plus and minus 2e-7.
                     cptr[x1].inclusive = 0;
@@ -143,23 +143,23 @@ namespace ESRI.ArcGIS.PE
                                 for ( half = 0; half < halfcycles; half++, point++ )
                                 {
                                     cptr[x1].coord[point,0] = longs_arr;
-                                    cptr[x1].coord[point,1] = -PeMacros.HALFPI + half * r;
+                                    cptr[x1].coord[point,1] = -PeDefs.PE_PI2 + half * r;
                                 }
                                 cptr[x1].coord[point,0] = longs_arr;
-                                cptr[x1].coord[point,1] = PeMacros.HALFPI;
+                                cptr[x1].coord[point,1] = PeDefs.PE_PI2;
                                 point++;
                                 longs_arr = shift[x1] + 2e-7;
                                 for ( half = 0; half < halfcycles; half++, point++ )
                                 {
                                     cptr[x1].coord[point,0] = longs_arr;
-                                    cptr[x1].coord[point,1] = PeMacros.HALFPI - half * r;
+                                    cptr[x1].coord[point,1] = PeDefs.PE_PI2 - half * r;
                                 }
                                 cptr[x1].coord[point,0] = longs_arr;
-                                cptr[x1].coord[point,1] = -PeMacros.HALFPI;
+                                cptr[x1].coord[point,1] = -PeDefs.PE_PI2;
                                 point++;
                                 longs_arr = shift[x1] - 2e-7;
                                 cptr[x1].coord[point,0] = longs_arr;
-                                cptr[x1].coord[point,1] = -PeMacros.HALFPI;
+                                cptr[x1].coord[point,1] = -PeDefs.PE_PI2;
                                 break;
                             case 1:
                                 halfcycles = (int)( 90d / GOODE_MAP_HORIZON_SAMPLING_ANGLE + 0.5 );
@@ -174,13 +174,13 @@ namespace ESRI.ArcGIS.PE
                                     cptr[x1].coord[point,1] = half * r;
                                 }
                                 cptr[x1].coord[point,0] = longs_arr;
-                                cptr[x1].coord[point,1] = PeMacros.HALFPI;
+                                cptr[x1].coord[point,1] = PeDefs.PE_PI2;
                                 point++;
                                 longs_arr = shift[x1] + 2e-7;
                                 for ( half = 0; half < halfcycles; half++, point++ )
                                 {
                                     cptr[x1].coord[point,0] = longs_arr;
-                                    cptr[x1].coord[point,1] = PeMacros.HALFPI - half * r;
+                                    cptr[x1].coord[point,1] = PeDefs.PE_PI2 - half * r;
                                 }
                                 cptr[x1].coord[point,0] = shift[x1];
                                 cptr[x1].coord[point,1] = 0.0;
@@ -198,13 +198,13 @@ namespace ESRI.ArcGIS.PE
                                     cptr[x1].coord[point,1] = -half * r;
                                 }
                                 cptr[x1].coord[point,0] = longs_arr;
-                                cptr[x1].coord[point,1] = -PeMacros.HALFPI;
+                                cptr[x1].coord[point,1] = -PeDefs.PE_PI2;
                                 point++;
                                 longs_arr = shift[x1] - 2e-7;
                                 for ( half = 0; half < halfcycles; half++, point++ )
                                 {
                                     cptr[x1].coord[point,0] = longs_arr;
-                                    cptr[x1].coord[point,1] = -PeMacros.HALFPI + half * r;
+                                    cptr[x1].coord[point,1] = -PeDefs.PE_PI2 + half * r;
                                 }
                                 cptr[x1].coord[point,0] = shift[x1];
                                 cptr[x1].coord[point,1] = 0.0;
@@ -277,24 +277,24 @@ namespace ESRI.ArcGIS.PE
                 // cut longitude, and offset is the cut type. ±1 runs pole to pole, +2 runs from
                 // the north pole down to the equator and back, and -2 does the same from the south
                 // pole. The sign of offset picks which pole the segment starts at.
-                phi[0] = -Math.PI; top[0] = -160d * PeMacros.DEG2RAD; offset[0] = -1;
-                phi[1] = -40d * PeMacros.DEG2RAD; top[1] = -100d * PeMacros.DEG2RAD; offset[1] = 2;
-                phi[2] = Math.PI; top[2] = 30d * PeMacros.DEG2RAD; offset[2] = 1;
-                phi[3] = 80d * PeMacros.DEG2RAD; top[3] = 140d * PeMacros.DEG2RAD; offset[3] = -2;
-                phi[4] = -20d * PeMacros.DEG2RAD; top[4] = 20d * PeMacros.DEG2RAD; offset[4] = -2;
-                phi[5] = -100d * PeMacros.DEG2RAD; top[5] = -60d * PeMacros.DEG2RAD; offset[5] = -2;
+                phi[0] = -Math.PI; top[0] = -160d * PeDefs.PE_PI180; offset[0] = -1;
+                phi[1] = -40d * PeDefs.PE_PI180; top[1] = -100d * PeDefs.PE_PI180; offset[1] = 2;
+                phi[2] = Math.PI; top[2] = 30d * PeDefs.PE_PI180; offset[2] = 1;
+                phi[3] = 80d * PeDefs.PE_PI180; top[3] = 140d * PeDefs.PE_PI180; offset[3] = -2;
+                phi[4] = -20d * PeDefs.PE_PI180; top[4] = 20d * PeDefs.PE_PI180; offset[4] = -2;
+                phi[5] = -100d * PeDefs.PE_PI180; top[5] = -60d * PeDefs.PE_PI180; offset[5] = -2;
             }
             else if ( topology_style == 2 )
             {
-                phi[0] = -Math.PI; top[0] = -110d * PeMacros.DEG2RAD; offset[0] = -1;
-                phi[1] = -100d * PeMacros.DEG2RAD; top[1] = -140d * PeMacros.DEG2RAD; offset[1] = 2;
-                phi[2] = 60d * PeMacros.DEG2RAD; top[2] = -10d * PeMacros.DEG2RAD; offset[2] = 2;
-                phi[3] = Math.PI; top[3] = 130d * PeMacros.DEG2RAD; offset[3] = 1;
-                phi[4] = 100d * PeMacros.DEG2RAD; top[4] = 140d * PeMacros.DEG2RAD; offset[4] = -2;
-                phi[5] = -60d * PeMacros.DEG2RAD; top[5] = 20d * PeMacros.DEG2RAD; offset[5] = -2;
+                phi[0] = -Math.PI; top[0] = -110d * PeDefs.PE_PI180; offset[0] = -1;
+                phi[1] = -100d * PeDefs.PE_PI180; top[1] = -140d * PeDefs.PE_PI180; offset[1] = 2;
+                phi[2] = 60d * PeDefs.PE_PI180; top[2] = -10d * PeDefs.PE_PI180; offset[2] = 2;
+                phi[3] = Math.PI; top[3] = 130d * PeDefs.PE_PI180; offset[3] = 1;
+                phi[4] = 100d * PeDefs.PE_PI180; top[4] = 140d * PeDefs.PE_PI180; offset[4] = -2;
+                phi[5] = -60d * PeDefs.PE_PI180; top[5] = 20d * PeDefs.PE_PI180; offset[5] = -2;
             }
 
-            d2r = PeMacros.DEG2RAD;
+            d2r = PeDefs.PE_PI180;
             r = GOODE_MAP_HORIZON_SAMPLING_ANGLE;
 
             six = eps;
@@ -313,7 +313,7 @@ namespace ESRI.ArcGIS.PE
             {
                 cptr[0] = new PeHorizon();
                 cptr[0].nump = 1;
-                cptr[0].kind = PeHorizonKIND.CURVE;
+                cptr[0].kind = PeDefs.PE_HORIZON_LINE;
                 cptr[0].inclusive = 1;
                 cptr[0].replicate = 0;
                 cptr[0].size = shape_sz;
@@ -327,11 +327,11 @@ namespace ESRI.ArcGIS.PE
                         // top
                         if ( offset[i] > 0 )
                         {
-                            limitb = PeMacros.HALFPI;
+                            limitb = PeDefs.PE_PI2;
                         }
                         else
                         {
-                            limitb = -PeMacros.HALFPI;
+                            limitb = -PeDefs.PE_PI2;
                         }
 
                         cptr[0].coord[count,0] = ( top[i] );
@@ -425,7 +425,7 @@ namespace ESRI.ArcGIS.PE
                     }
                     // Closes the ring at the first segment's starting pole point.
                     cptr[0].coord[count,0] = ( top[0] );
-                    cptr[0].coord[count,1] = ( offset[0] > 0 ) ? ( PeMacros.HALFPI ) : ( -PeMacros.HALFPI );
+                    cptr[0].coord[count,1] = ( offset[0] > 0 ) ? ( PeDefs.PE_PI2 ) : ( -PeDefs.PE_PI2 );
 
 
                 }
@@ -473,10 +473,10 @@ namespace ESRI.ArcGIS.PE
             int topology_style;
             double center;
 
-            pcsinfo.north_pole_location = PeHorizonPoleLocation.Edge;
-            pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-            pcsinfo.south_pole_location = PeHorizonPoleLocation.Edge;
-            pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+            pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+            pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
             topology_style = (int)( parm[15] + 0.001 );
             if ( topology_style < 0 || topology_style > 2 )

@@ -52,7 +52,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     cptr[0] = new PeHorizon();
                     cptr[0].nump = 1;
-                    cptr[0].kind = PeHorizonKIND.CONVEX_HULL;
+                    cptr[0].kind = PeDefs.PE_HORIZON_RECT;
                     cptr[0].inclusive = 1;
                     cptr[0].replicate = 0;
                     cptr[0].size = 2;
@@ -75,7 +75,7 @@ namespace ESRI.ArcGIS.PE
             }
             else
             {
-                d2r = PeMacros.DEG2RAD;
+                d2r = PeDefs.PE_PI180;
                 // For oblique and equatorial aspects, the horizon is a circle 179.75 degrees
                 // around the origin, which keeps 0.25 degrees clear of the antipode.
                 limit = 179.75 * d2r;
@@ -128,7 +128,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     cptr[0] = new PeHorizon();
                     cptr[0].nump = 1;
-                    cptr[0].kind = PeHorizonKIND.CURVE;
+                    cptr[0].kind = PeDefs.PE_HORIZON_LINE;
                     cptr[0].inclusive = 1;
                     cptr[0].replicate = 0;
                     cptr[0].size = nsteps + 1;
@@ -136,7 +136,7 @@ namespace ESRI.ArcGIS.PE
                     if ( cptr[0].coord != null )
                     {
                         x = Math.PI * PeMacros.PE_SGN( 1, obl_ang );
-                        d2r = PeMacros.DEG2RAD;
+                        d2r = PeDefs.PE_PI180;
                         // The step direction is opposite to the sign of the start longitude, so
                         // the sweep moves from plus or minus pi across to the other side.
                         delta_angle = d2r * ( -PeMacros.PE_SGN( r, obl_ang ) );
@@ -159,7 +159,7 @@ namespace ESRI.ArcGIS.PE
             }
             else
             {
-                d2r = PeMacros.DEG2RAD;
+                d2r = PeDefs.PE_PI180;
                 limit = 179.75 * d2r;
                 cptr = PeHorizonPCSrtns.circleSetup( sph[0], 0, origin_phi, obl_ang, limit, 0.25 );
             }
@@ -231,65 +231,65 @@ namespace ESRI.ArcGIS.PE
                 limit = limit - Math.PI / 2;
                 if ( Math.Abs( obl_ang ) < limit )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
                 else if ( PeMacros.PE_EQ( Math.Abs( obl_ang ), limit ) )
                 {
                     if ( obl_ang > 0.0 )
                     {
-                        pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                        pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                        pcsinfo.south_pole_location = PeHorizonPoleLocation.Edge;
-                        pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                        pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                        pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                        pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                        pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                     }
                     else
                     {
-                        pcsinfo.north_pole_location = PeHorizonPoleLocation.Edge;
-                        pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                        pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                        pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                        pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                        pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                        pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                        pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                     }
                 }
                 else if ( obl_ang > 0.0 )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
             }
             else if ( PeMacros.PE_EQ( limit, Math.PI / 2 ) )
             {
                 if ( PeMacros.PE_ZERO( obl_ang ) )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Edge;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
                 else if ( obl_ang > 0.0 )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
             }
             else
@@ -299,41 +299,41 @@ namespace ESRI.ArcGIS.PE
                 limit = Math.PI / 2 - limit;
                 if ( Math.Abs( obl_ang ) < limit )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else if ( PeMacros.PE_EQ( Math.Abs( obl_ang ), limit ) )
                 {
                     if ( obl_ang > 0.0 )
                     {
-                        pcsinfo.north_pole_location = PeHorizonPoleLocation.Edge;
-                        pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                        pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                        pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                        pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                        pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                        pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                        pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                     }
                     else
                     {
-                        pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                        pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                        pcsinfo.south_pole_location = PeHorizonPoleLocation.Edge;
-                        pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                        pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                        pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                        pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+                        pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                     }
                 }
                 else if ( obl_ang > 0.0 )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
             }
             pcsinfo.is_central_meridian_vertical = true;

@@ -37,7 +37,7 @@ namespace ESRI.ArcGIS.PE
             double tol;
 
             pi = 3.141592653589793;
-            d2r = PeMacros.DEG2RAD;
+            d2r = PeDefs.PE_PI180;
 
             // parm[3] and parm[4] are read as the two standard latitudes in radians, parm[5] as a
             // width value scaled by 45 degrees below.
@@ -84,7 +84,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     cptr[0] = new PeHorizon();
                     cptr[0].nump = 1;
-                    cptr[0].kind = PeHorizonKIND.CONVEX_HULL;
+                    cptr[0].kind = PeDefs.PE_HORIZON_RECT;
                     cptr[0].inclusive = 1;
                     cptr[0].replicate = 0;
                     cptr[0].size = 2;
@@ -159,7 +159,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     cptr[0] = new PeHorizon();
                     cptr[0].nump = 1;
-                    cptr[0].kind = PeHorizonKIND.CONVEX_HULL;
+                    cptr[0].kind = PeDefs.PE_HORIZON_RECT;
                     cptr[0].inclusive = 1;
                     // lon is always 0, so replicate is 0.
                     cptr[0].replicate = (int)lon;
@@ -209,7 +209,7 @@ namespace ESRI.ArcGIS.PE
             double d2r;
 
 
-            d2r = PeMacros.DEG2RAD;
+            d2r = PeDefs.PE_PI180;
             // Sampling step in degrees; a 0.25 degree step gives 360 / 0.25 + 1 = 1441 curve
             // points.
             sampling = 0.25;
@@ -294,7 +294,7 @@ namespace ESRI.ArcGIS.PE
 
                     cptr[0] = new PeHorizon();
                     cptr[0].nump = 1;
-                    cptr[0].kind = PeHorizonKIND.CURVE;
+                    cptr[0].kind = PeDefs.PE_HORIZON_LINE;
                     cptr[0].inclusive = 1;
                     cptr[0].replicate = (int)lon;
                     cptr[0].size = size;
@@ -391,17 +391,17 @@ namespace ESRI.ArcGIS.PE
 
                 if ( tlat > 0.0 )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
 
             }
@@ -437,17 +437,17 @@ namespace ESRI.ArcGIS.PE
 
                 if ( sign == 1 )
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Edge;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Excluded;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
                 }
                 else
                 {
-                    pcsinfo.north_pole_location = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.north_pole_geometry = PeHorizonPoleLocation.Excluded;
-                    pcsinfo.south_pole_location = PeHorizonPoleLocation.Interior;
-                    pcsinfo.south_pole_geometry = PeHorizonPoleLocation.Edge;
+                    pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+                    pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+                    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+                    pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
                 }
                 pcsinfo.is_horizon_convex_hull = true;
                 pcsinfo.is_densification_needed = true;

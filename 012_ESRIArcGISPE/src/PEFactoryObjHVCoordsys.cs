@@ -14,7 +14,7 @@ namespace ESRI.ArcGIS.PE
 		
 		public PeFactoryObjHVCoordsys()
 		{
-			mHdr = new PeHeader(PeDBtype.PE_DBTYPE_HVC);
+			mHdr = new PeHeader(PeDefs.PE_TYPE_HVCOORDSYS);
 			mMacroCoordsys = 0;
 			mMacroVertcs = 0;
 		}

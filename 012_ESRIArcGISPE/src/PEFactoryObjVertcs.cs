@@ -11,14 +11,14 @@ namespace ESRI.ArcGIS.PE
 		
 		public int		mMacroHVDatum;  /* macro for HV Datum, if any.	*/
 		public int		mMacroLinunit;  /* macro for linear units		*/
-		public PeFactoryObjParameter[] mParams = new PeFactoryObjParameter[PeConstantValues.PE_PSTD_MAX_PARM];
+		public PeFactoryObjParameter[] mParams = new PeFactoryObjParameter[PeDefs.PE_PARM_MAX];
 		
 		public PeFactoryObjVertcs()
 		{
-			mHdr = new PeHeader(PeDBtype.PE_DBTYPE_VCS);
+			mHdr = new PeHeader(PeDefs.PE_TYPE_VERTCS);
 			mMacroHVDatum = 0;
 			mMacroLinunit = 0;
-			for (int i=0; i<PeConstantValues.PE_PSTD_MAX_PARM; ++i)
+			for (int i=0; i<PeDefs.PE_PARM_MAX; ++i)
 				mParams[i] = null;
 		}
 
@@ -33,8 +33,8 @@ namespace ESRI.ArcGIS.PE
 			obj.mMacroHVDatum = mMacroHVDatum;
 			obj.mMacroLinunit = mMacroLinunit;
 			
-			obj.mParams = new PeFactoryObjParameter[PeConstantValues.PE_PSTD_MAX_PARM];
-			for (int i=0; i<PeConstantValues.PE_PSTD_MAX_PARM; i++)
+			obj.mParams = new PeFactoryObjParameter[PeDefs.PE_PARM_MAX];
+			for (int i=0; i<PeDefs.PE_PARM_MAX; i++)
 				obj.mParams[i] = (mParams[i] == null) ? null : (PeFactoryObjParameter)mParams[i].clone();
 			
 			return obj;

@@ -17,7 +17,7 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         private void init()
         {
-            this.mHdr = new PeHeader(PeSubtype.ESRI_ANGUNIT);
+            this.mHdr = new PeHeader(PeDefs.PE_TYPE_ANGUNIT);
             this.mAuthority = null;
             this.mFactor = 0.0;
             this.mRefcode = 0;
@@ -46,13 +46,13 @@ namespace ESRI.ArcGIS.PE
         public PeAngunit(string name, double factor)
         {
             string newname;
-            if (name != null && name.Length >= PeDefs.MAX_NAME_LEN)
+            if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
             {
-                throw new PeProjectionException("PeAngunit()", PeDefs.PEE_NAME_TOO_LONG, name);
+                throw new PeProjectionException("PeAngunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
             }
             if (factor <= 0.0)
             {
-                throw new PeProjectionException("PeAngunit()", PeDefs.PEE_BAD_UNITS, PeConvert.dtoa(factor));
+                throw new PeProjectionException("PeAngunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR, PeConvert.dtoa(factor));
             }
             // The synonym is resolved before validation so that the factor is checked against the
             // resolved name, which validateAngunit may use to adjust it.
@@ -70,13 +70,13 @@ namespace ESRI.ArcGIS.PE
         public PeAngunit(string name, string display, string plural, string abbr, double factor)
         {
             string newname;
-            if (name != null && name.Length >= PeDefs.MAX_NAME_LEN)
+            if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
             {
-                throw new PeProjectionException("PeAngunit()", PeDefs.PEE_NAME_TOO_LONG, name);
+                throw new PeProjectionException("PeAngunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
             }
             if (factor <= 0.0)
             {
-                throw new PeProjectionException("PeAngunit()", PeDefs.PEE_BAD_UNITS, PeConvert.dtoa(factor));
+                throw new PeProjectionException("PeAngunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR, PeConvert.dtoa(factor));
             }
             newname = fixName(name);
             factor = PeUnitValidate.validateAngunit(factor, newname);
@@ -137,10 +137,10 @@ namespace ESRI.ArcGIS.PE
             {
                 if (str == null)
                 {
-                    throw new PeProjectionException("PeAngunit.fromString()", PeDefs.PEE_MEM);
+                    throw new PeProjectionException("PeAngunit.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
                 }
                 PeTokenList tl = new PeTokenList();
-                if (tl.parse(str, "angunit") == PeDefs.PE_OK || tl.parse(str, "unit") == PeDefs.PE_OK)
+                if (tl.parse(str, "angunit") == 0 || tl.parse(str, "unit") == 0)
                 {
                     // On success the token list starts at index 0 with the keyword, which parse
                     // requires.
@@ -208,7 +208,7 @@ namespace ESRI.ArcGIS.PE
 
         public override string toString()
         {
-            return toString(PeDefs.PE_TO_STR_NORMAL);
+            return toString(PeDefs.PE_STR_OPTS_NONE);
         }
 
         public override string toString(
@@ -220,18 +220,18 @@ namespace ESRI.ArcGIS.PE
             // With PE_TO_STR_AUTH, the authority is written and the mode is passed on unchanged.
             // With only PE_TO_STR_FIX_AUTH, the authority is written but both flags are cleared in
             // the mode handed to the authority's own toString.
-            if ((new_mode & PeDefs.PE_TO_STR_AUTH) != 0)
+            if ((new_mode & PeDefs.PE_STR_AUTH_TOP) != 0)
                 auth = getAuth();
-            else if ((new_mode & PeDefs.PE_TO_STR_FIX_AUTH) != 0)
+            else if ((new_mode & PeDefs.PE_STR_AUTH_ALL) != 0)
             {
                 auth = getAuth();
-                new_mode &= ~(PeDefs.PE_TO_STR_AUTH | PeDefs.PE_TO_STR_FIX_AUTH);
+                new_mode &= ~(PeDefs.PE_STR_AUTH_TOP | PeDefs.PE_STR_AUTH_ALL);
             }
 
-            string str = (PeWktConstants.UNIT).ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
+            string str = (PeDefs.PE_NAME_UNIT).ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
             // A null display, plural or abbreviation concatenates as an empty string, so it is
             // written as "".
-            if ((mode & PeDefs.PE_TO_STR_ALL_ATTR) != 0)
+            if ((mode & PeDefs.PE_STR_AUTH_ALL) != 0)
             {
                 str += ",\"";
                 str += mDisplay;
@@ -305,7 +305,7 @@ namespace ESRI.ArcGIS.PE
             if (start >= tl.getSize())
             {
                 throw new PeProjectionException("PeAngunit.parse()",
-                                                PeDefs.PEE_LIST_SYNTAX,
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX,
                                                 PeConvert.itoa(start));
             }
 
@@ -319,10 +319,10 @@ namespace ESRI.ArcGIS.PE
             last = i;
             count = last - start;
             // count includes the keyword token itself.
-            if (count < PeWktParameter.REQ_LIST_COUNT)
+            if (count < 3)
             {
                 throw new PeProjectionException("PeAngunit.parse()",
-                                                PeDefs.PEE_BAD_PARM_COUNT);
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
             }
 
 
@@ -330,7 +330,7 @@ namespace ESRI.ArcGIS.PE
                 !(PeString.equals(tl.getString(start), "unit")))
             {
                 throw new PeProjectionException("PeAngunit.parse()",
-                                                PeDefs.PEE_BAD_PARM_STRING,
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME,
                                                 "unit");
             }
             ++start;
@@ -339,7 +339,7 @@ namespace ESRI.ArcGIS.PE
             if (tl.getLevel(start) > status + 1)
             {
                 throw new PeProjectionException("PeAngunit.parse()",
-                                                PeDefs.PEE_BAD_LIST_LEVEL);
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_LEVEL);
             }
 
             /* attribute 1, name */
@@ -366,7 +366,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     /* authority */
                     if (authority != null)
-                        throw new PeProjectionException("PeAngunit.parse()", PeDefs.PEE_BAD_AUTH);
+                        throw new PeProjectionException("PeAngunit.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
                     authority = new PeAuthority();
                     next = authority.parse(tl, i);
                 }
@@ -418,7 +418,7 @@ namespace ESRI.ArcGIS.PE
 
             mHdr.setName(name);
             // A parsed unit gets USER_OBJ_AUTHVALID, where the constructors use status 1.
-            mHdr.setStatus(PeHeader.USER_OBJ_AUTHVALID);
+            mHdr.setStatus(PeDefs.PE_STATUS_USER);
             mAuthority = authority;
             mDisplay = display;
             mPlural = plural;

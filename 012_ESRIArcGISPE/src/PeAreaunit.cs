@@ -20,7 +20,7 @@ namespace ESRI.ArcGIS.PE
 
 		private void init()
 		{
-			mHdr = new PeHeader(PeDefs.PE_BIT_AREAUNIT);
+			mHdr = new PeHeader(PeDefs.PE_TYPE_AREAUNIT);
 			mAuthority = null;
 			// A factor of 0 marks an object not yet filled by a constructor or by parse, both of
 			// which reject factors that are not positive.
@@ -73,19 +73,19 @@ namespace ESRI.ArcGIS.PE
 		{
 			// The name may be null; only its length is limited. The factor must be strictly
 			// positive.
-			if (name != null && name.Length >= PeDefs.MAX_NAME_SIZE)
+			if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
 			{
-				throw new PeProjectionException("PeAreaunit()", PeError.INIT_NAME, name);
+				throw new PeProjectionException("PeAreaunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
 			}
 			if (factor <= 0.0)
 			{
-				throw new PeProjectionException("PeAreaunit()", PeError.INIT_UNITFACTOR,
+				throw new PeProjectionException("PeAreaunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR,
 																PeConvert.dtoa(factor));
 			}
 
 			init();
 			mHdr.setName(fixName(name));
-			mHdr.setStatus(PeDefs.PE_HDR_USER);
+			mHdr.setStatus(PeDefs.PE_STATUS_USER);
 			mPlural = null;
 			mAbbr = null;
 			mAuthority = null;
@@ -128,19 +128,19 @@ namespace ESRI.ArcGIS.PE
 		/// </list></remarks>
 		public PeAreaunit(string name, string display, string plural, string abbr, double factor)
 		{
-			if (name != null && name.Length >= PeDefs.MAX_NAME_SIZE)
+			if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
 			{
-				throw new PeProjectionException("PeAreaunit()", PeError.INIT_NAME, name);
+				throw new PeProjectionException("PeAreaunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
 			}
 			if (factor <= 0.0)
 			{
-				throw new PeProjectionException("PeAreaunit()", PeError.INIT_UNITFACTOR,
+				throw new PeProjectionException("PeAreaunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR,
 																PeConvert.dtoa(factor));
 			}
 
 			init();
 			mHdr.setName(fixName(name));
-			mHdr.setStatus(PeDefs.PE_HDR_USER);
+			mHdr.setStatus(PeDefs.PE_STATUS_USER);
 			mDisplay = display;
 			mPlural = plural;
 			mAbbr = abbr;
@@ -228,10 +228,10 @@ namespace ESRI.ArcGIS.PE
 				// null.
 				if (str == null)
 				{
-					throw new PeProjectionException("PeAreaunit.fromString()", PeError.INIT_STRING);
+					throw new PeProjectionException("PeAreaunit.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
 				}
 				PeTokenList tl = new PeTokenList();
-				if (tl.parse(str, PeDefsKeyword.areaunit) == 0)
+				if (tl.parse(str, PeDefs.PE_NAME_AREAUNIT) == 0)
 				{
 					areaunit = new PeAreaunit();
 					areaunit.parse(tl, 0);
@@ -339,24 +339,24 @@ namespace ESRI.ArcGIS.PE
 
 			// The plain authority flag passes the mode on unchanged. The parameter flag also
 			// fetches the authority, but strips both authority bits from the mode handed to it.
-			if ((m & PeDefs.PE_STRING_AUTHORITY) != 0)
+			if ((m & PeDefs.PE_STR_AUTH_TOP) != 0)
 			{
 				//	FIRST_PRECEDENCE
 				authority = getAuth();
 			}
-			else if ((m & PeDefs.PE_STRING_PARM_AUTHORITY) != 0)
+			else if ((m & PeDefs.PE_STR_AUTH_ALL) != 0)
 			{
 				//	SECOND_PRECEDENCE
 				authority = getAuth();
-				m &= ~(PeDefs.PE_STRING_AUTHORITY | PeDefs.PE_STRING_PARM_AUTHORITY);
+				m &= ~(PeDefs.PE_STR_AUTH_TOP | PeDefs.PE_STR_AUTH_ALL);
 			}
 
 			// Example in full mode: name "U", display "d", plural "p" and abbr "a" give the
 			// upper-cased keyword followed by ["U",factor text,"d","p","a"]. A null field prints
 			// as empty quotes, since C# concatenation treats null as empty.
-			retStr = PeDefsKeyword.areaunit.ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
+			retStr = PeDefs.PE_NAME_AREAUNIT.ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
 
-			if ((mode & PeDefs.PE_STRING_FULL) != 0)
+			if ((mode & PeDefs.PE_STR_AUTH_ALL) != 0)
 			{
 				retStr += ",\"";
 				retStr += mDisplay;
@@ -482,7 +482,7 @@ namespace ESRI.ArcGIS.PE
 
 			if (start >= tl.getSize())
 			{
-				throw new PeProjectionException("PeAreaunit.parse()", PeError.INIT_OTHER, PeConvert.itoa(start));
+				throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
 			}
 			/*  save starting level */
 			level = tl.getLevel(start);
@@ -501,20 +501,20 @@ namespace ESRI.ArcGIS.PE
 
 			if (ntokens < 3)
 			{
-				throw new PeProjectionException("PeAreaunit.parse()", PeError.MISS_INFO);
+				throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
 			}
 
-			if (!PeString.equals(tl.getString(start), PeDefsKeyword.areaunit))
+			if (!PeString.equals(tl.getString(start), PeDefs.PE_NAME_AREAUNIT))
 			{
-				throw new PeProjectionException("PeAreaunit.parse()", PeError.NO_KEYWORD,
-												PeDefsKeyword.areaunit);
+				throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME,
+												PeDefs.PE_NAME_AREAUNIT);
 			}
 			start++;
 
 			// The name must be a direct child of the keyword; deeper nesting is rejected.
 			if (tl.getLevel(start) > level+1)
 			{
-				throw new PeProjectionException("PeAreaunit.parse()", PeError.PARSE_LEVEL);
+				throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_LEVEL);
 			}
 
 			/* name */
@@ -526,18 +526,18 @@ namespace ESRI.ArcGIS.PE
 			// The constructors' positive-factor rule applies here too, reported as a format error.
 			if (factor <= 0)
 			{
-				throw new PeProjectionException("PeAreaunit.parse()", PeError.FORMAT_UNITFACTOR, PeConvert.dtoa(factor));
+				throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_INVALID_UNIT_FACTOR, PeConvert.dtoa(factor));
 			}
 			start++;
 
 			for (index = start; index < endtok;)
 			{
-				if (PeString.equals(tl.getString(index), PeDefsKeyword.authority))
+				if (PeString.equals(tl.getString(index), PeDefs.PE_NAME_AUTHORITY))
 				{
 					// Only one nested authority is allowed; a second throws EXIST.
 					if (authority != null)
 					{
-						throw new PeProjectionException("PeAreaunit.parse()", PeError.EXIST);
+						throw new PeProjectionException("PeAreaunit.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
 					}
 					authority = new PeAuthority();
 					next = authority.parse(tl, index);
@@ -585,7 +585,7 @@ namespace ESRI.ArcGIS.PE
 
 			// The parsed name goes through the synonym list like constructor names.
 			mHdr.setName(fixName(name));
-			mHdr.setStatus(PeDefs.PE_HDR_REF);
+			mHdr.setStatus(PeDefs.PE_STATUS_NEW);
 			mAuthority = authority;
 			mDisplay = display;
 			mPlural = plural;

@@ -9,7 +9,7 @@ namespace ESRI.ArcGIS.PE
   
 		private void init ()
 		{
-			mHdr = new PeHeader (TNPOConst.peTYPE_ARRAY);
+			mHdr = new PeHeader (PeDefs.PE_TYPE_ARRAY);
 			mNumValues = 0;
 			mValues = null;
 		}
@@ -23,16 +23,16 @@ namespace ESRI.ArcGIS.PE
 		{
 			if (name == null)
 				name = "";
-			if (name != null && name.Length >= TNPOConst.peFIELDWIDTH_OBJ_NAME)
-				throw new PeProjectionException ("PeArray()", TNPOConst.pe_ERR_NAME_TOO_LONG, name);
-			if (numValues <= 0 || numValues > TNPOConst.pe_MaxArrayNumber)
-				throw new PeProjectionException ("PeArray()", TNPOConst.pe_ERR_ARRAY_BOUNDS);
+			if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
+				throw new PeProjectionException ("PeArray()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
+			if (numValues <= 0 || numValues > PeDefs.PE_PARM_MAX)
+				throw new PeProjectionException ("PeArray()", PeExceptionDefs.PE_ERR_NEW_INVALID_NUM_VALUES);
 			if (values == null)
-				throw new PeProjectionException ("PeArray()", TNPOConst.pe_ERR_ARRAY_VALUES);
+				throw new PeProjectionException ("PeArray()", PeExceptionDefs.PE_ERR_NEW_NULL_VALUES);
 
 			init ();
 			mHdr.setName (name);
-			mHdr.setStatus (TNPOConst.peSTATUS_REF);
+			mHdr.setStatus (PeDefs.PE_STATUS_NEW);
 			mNumValues = numValues;
 			mValues = new double [mNumValues];
 			Array.Copy (values, 0, mValues, 0, mNumValues);
@@ -54,9 +54,9 @@ namespace ESRI.ArcGIS.PE
 			PeArray array = null;
 			try {
 				if (str == null)
-					throw new PeProjectionException ("PeArray.fromString()", TNPOConst.pe_ERR_STR_FORMAT);
+					throw new PeProjectionException ("PeArray.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
 				PeTokenList tl = new PeTokenList ();
-				if (tl.parse (str, TNPOConst.akpe_ARRAY) == 0) {
+				if (tl.parse (str, PeDefs.PE_NAME_ARRAY) == 0) {
 					array = new PeArray ();
 					array.parse (tl, 0);
 					tl.Delete ();
@@ -114,12 +114,12 @@ namespace ESRI.ArcGIS.PE
 
 		public override string toString ()
 		{
-			return toString (TNPOConst.pe_str_fGeneric);
+			return toString (PeDefs.PE_STR_OPTS_NONE);
 		}
 
 		public override string toString (int mode)
 		{
-			string str = TNPOConst.akpe_ARRAY.ToUpper ()
+			string str = PeDefs.PE_NAME_ARRAY.ToUpper ()
 					  + "[\"" + getName () + "\""
 					  + "," + mNumValues;
 			for (int i = 0; i < mNumValues; i++) {
@@ -171,13 +171,13 @@ namespace ESRI.ArcGIS.PE
 					break;
 			int limit = end;
 			int toc = end - start;
-			if (toc < TNPOConst.pe_Array_nHeaderTokens)
-				throw new PeProjectionException ("PeArray.parse()", TNPOConst.pe_ERR_CMDSTR_TOO_SHORT);
-			if (!PeString.equals (tl.getString (start), TNPOConst.akpe_ARRAY))
-				throw new PeProjectionException ("PeArray.parse()", TNPOConst.pe_ERR_STR_NOT_FOUND, TNPOConst.akpe_ARRAY);
+			if (toc < 2)
+				throw new PeProjectionException ("PeArray.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
+			if (!PeString.equals (tl.getString (start), PeDefs.PE_NAME_ARRAY))
+				throw new PeProjectionException ("PeArray.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME, PeDefs.PE_NAME_ARRAY);
 			start++;
 			if (tl.getLevel (start) > header_level + 1)
-				throw new PeProjectionException ("PeArray.parse()", TNPOConst.pe_ERR_TOO_MANY_TOKENS_IN_SUBCMD);
+				throw new PeProjectionException ("PeArray.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_TOO_MANY_TOKENS);
 			name = tl.getString (start);
 			start++;
       
@@ -185,7 +185,7 @@ namespace ESRI.ArcGIS.PE
 				throw new PeProjectionException ("PeArray.parse()", 448);
 			numValues = PeConvert.atoi (tl.getString (start));
 			values = new double [numValues];
-			if (numValues + TNPOConst.pe_Array_nHeaderTokens != toc || numValues > TNPOConst.pe_MaxArrayNumber)
+			if (numValues + 2 != toc || numValues > PeDefs.PE_PARM_MAX)
 				throw new PeProjectionException ("PeArray.parse()", 425);
 			start++;
 			for (int i = 0; i < numValues; i++) {
@@ -195,7 +195,7 @@ namespace ESRI.ArcGIS.PE
 			}
    
 			mHdr.setName (name);
-			mHdr.setStatus (TNPOConst.peSTATUS_OBJ);
+			mHdr.setStatus (PeDefs.PE_STATUS_STRING);
 			mNumValues = numValues;
 			mValues = values;
 			return limit;

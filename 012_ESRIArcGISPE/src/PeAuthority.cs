@@ -18,7 +18,7 @@ namespace ESRI.ArcGIS.PE
 
 		private void init()
 		{
-			mHdr = new PeHeader(PeDefs.PE_BIT_AUTHORITY);
+			mHdr = new PeHeader(PeDefs.PE_TYPE_AUTHORITY);
 			mVersion = null;
 		}
 
@@ -33,7 +33,7 @@ namespace ESRI.ArcGIS.PE
 			// A header without an authority name yields a "CUSTOM" authority with user status.
 			// Only the code and version are carried over.
 			mHdr.setName(hdr.getAuthName()==null? "CUSTOM":hdr.getAuthName());
-			mHdr.setStatus(PeDefs.PE_HDR_USER);
+			mHdr.setStatus(PeDefs.PE_STATUS_USER);
 			mHdr.setCode(hdr.getCode(), null, null);
 
 			mVersion = hdr.getAuthVersion();
@@ -57,16 +57,16 @@ namespace ESRI.ArcGIS.PE
 			// null.
 			if (name == null)
 			{
-				throw new PeProjectionException("PeAuthority()", PeError.INIT_ARGS);
+				throw new PeProjectionException("PeAuthority()", PeExceptionDefs.PE_ERR_NEW_NULL_AUTHORITY_NAME);
 			}
-			if (name.Length >= PeDefs.MAX_NAME_SIZE)
+			if (name.Length >= PeDefs.PE_NAME_MAX)
 			{
-				throw new PeProjectionException("PeAuthority()", PeError.INIT_NAME,
+				throw new PeProjectionException("PeAuthority()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG,
 																name);
 			}
 			if (code == 0  ||  code < 0)
 			{
-				throw new PeProjectionException("PeAuthority()", PeError.INIT_CODE,
+				throw new PeProjectionException("PeAuthority()", PeExceptionDefs.PE_ERR_NEW_INVALID_AUTHCODE,
 															PeConvert.itoa(code));
 			}
 			// A missing or empty version is filled with a default only for the two names checked
@@ -81,7 +81,7 @@ namespace ESRI.ArcGIS.PE
 
 			init();
 			mHdr.setName(name);
-			mHdr.setStatus(PeDefs.PE_HDR_USER);
+			mHdr.setStatus(PeDefs.PE_STATUS_USER);
 			mHdr.setCode(code, null, null);
 			mVersion = version;
 		}
@@ -140,10 +140,10 @@ namespace ESRI.ArcGIS.PE
 				// null.
 				if (str == null)
 				{
-					throw new PeProjectionException("PeAuthority.fromString()", PeError.INIT_STRING);
+					throw new PeProjectionException("PeAuthority.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
 				}
 				PeTokenList tl = new PeTokenList();
-				if (tl.parse(str, PeDefsKeyword.authority) == 0)
+				if (tl.parse(str, PeDefs.PE_NAME_AUTHORITY) == 0)
 				{
 					authority = new PeAuthority();
 					authority.parse(tl, 0);
@@ -260,11 +260,11 @@ namespace ESRI.ArcGIS.PE
 
 			// The version is appended only when the mode asks for it and one is set. Example: name
 			// "N", version "2" and code 5 give the upper-cased keyword followed by ["N:2",5].
-			if ((mode & PeDefs.PE_STRING_PARM_VERSION) != 0 && mVersion != null && mVersion.Length > 0)
+			if ((mode & PeDefs.PE_STR_AUTH_VERSION) != 0 && mVersion != null && mVersion.Length > 0)
 			{
 				name = name + ":" + getVersion();
 			}
-			retStr = PeDefsKeyword.authority.ToUpper() + "[\"" + name + "\"," + getCode() + "]";
+			retStr = PeDefs.PE_NAME_AUTHORITY.ToUpper() + "[\"" + name + "\"," + getCode() + "]";
 			return retStr;
 		}
 
@@ -319,7 +319,7 @@ namespace ESRI.ArcGIS.PE
 			// start must index the authority keyword token.
 			if (start >= tl.getSize())
 			{
-				throw new PeProjectionException("PeAuthority.parse()", PeError.INIT_OTHER, PeConvert.itoa(start));
+				throw new PeProjectionException("PeAuthority.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
 			}
 
 			/*  save starting level */
@@ -342,12 +342,12 @@ namespace ESRI.ArcGIS.PE
 			// Keyword, name and code are required; further tokens before endtok are not read.
 			if (ntokens < 3)
 			{
-				throw new PeProjectionException("PeAuthority.parse()", PeError.MISS_INFO);
+				throw new PeProjectionException("PeAuthority.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
 			}
 
-			if (!PeString.equals(tl.getString(start), PeDefsKeyword.authority))
+			if (!PeString.equals(tl.getString(start), PeDefs.PE_NAME_AUTHORITY))
 			{
-				throw new PeProjectionException("PeAuthority.parse()", PeError.NO_KEYWORD, PeDefsKeyword.authority);
+				throw new PeProjectionException("PeAuthority.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME, PeDefs.PE_NAME_AUTHORITY);
 			}
 			start++;
 
@@ -368,7 +368,7 @@ namespace ESRI.ArcGIS.PE
 			}
 			mHdr.setName(authName);
 			// Parsed objects get reference status, unlike the user status set by the constructors.
-			mHdr.setStatus(PeDefs.PE_HDR_REF);
+			mHdr.setStatus(PeDefs.PE_STATUS_NEW);
 			mHdr.setCode(code, null, authVersion);
 			mVersion = authVersion;
 

@@ -78,9 +78,9 @@ namespace ESRI.ArcGIS.PE{
 			dbReservedInt=0;
 			dbReservedObj=null;
 
-			dbVerMajor=PeDefaults.PE_VER_MAJOR;
-			dbVerMinor=PeDefaults.PE_VER_MINOR;
-			dbVerRelease=PeDefaults.PE_VER_RELEASE;
+			dbVerMajor=PeDefs.PE_VERSION_MAJOR;
+			dbVerMinor=PeDefs.PE_VERSION_MINOR;
+			dbVerRelease=PeDefs.PE_VERSION_RELEASE;
 		}
 		
 ////////////////////////////////////////////////////////////////////////////
@@ -104,7 +104,7 @@ namespace ESRI.ArcGIS.PE{
 			if (dbVector==null) {
 				return -1;
 			}
-			return PeStatus.PE_OK;
+			return 0;
 		}
 
 ////////////////////////////////////////////////////////////////////////////

@@ -57,11 +57,11 @@ namespace ESRI.ArcGIS.PE
 			
 			// The code range decides whether the code is geographic or projected. A code in
 			// neither range fails with -1.
-			int mask = PeFactoryCodeRanges.getMask(ESRI.ArcGIS.PE.PeFactoryObj.GEOGCS + ESRI.ArcGIS.PE.PeFactoryObj.PROJCS, code);
+			int mask = PeFactoryCodeRanges.getMask(PeDefs.PE_TYPE_GEOGCS + PeDefs.PE_TYPE_PROJCS, code);
 			
-			if (mask == PeFactoryObj.GEOGCS)
+			if (mask == PeDefs.PE_TYPE_GEOGCS)
 				return copy_geogcs(dbinp, dbout, code, recurse);
-			else if (mask == PeFactoryObj.PROJCS)
+			else if (mask == PeDefs.PE_TYPE_PROJCS)
 				return copy_projcs(dbinp, dbout, code, recurse);
 			else
 				return - 1;
@@ -74,11 +74,11 @@ namespace ESRI.ArcGIS.PE
 			
 			// Works the same way as copy_coordsys, but sorts the code into a horizontal datum or a
 			// vertical datum.
-			int mask = PeFactoryCodeRanges.getMask(ESRI.ArcGIS.PE.PeFactoryObj.DATUM + ESRI.ArcGIS.PE.PeFactoryObj.VDATUM, code);
+			int mask = PeFactoryCodeRanges.getMask(PeDefs.PE_TYPE_DATUM + PeDefs.PE_TYPE_VDATUM, code);
 			
-			if (mask == PeFactoryObj.DATUM)
+			if (mask == PeDefs.PE_TYPE_DATUM)
 				return copy_datum(dbinp, dbout, code, recurse);
-			else if (mask == PeFactoryObj.VDATUM)
+			else if (mask == PeDefs.PE_TYPE_VDATUM)
 				return copy_vdatum(dbinp, dbout, code, recurse);
 			else
 				return - 1;
@@ -89,7 +89,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.GEOGCS);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_GEOGCS);
 			
 			// This step does not check the recurse flag, so the datum, prime meridian and angular
 			// unit are followed even when recurse is false.
@@ -101,7 +101,7 @@ namespace ESRI.ArcGIS.PE
 				rc |= copy_angunit(dbinp, dbout, gp.mMacroAngunit, recurse);
 				// Metadata is copied without recursion, so it does not send the copy back into the
 				// object that asked for it.
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.GEOGCS, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_GEOGCS, false);
 			}
 			
 			return rc;
@@ -112,7 +112,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.PROJCS);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_PROJCS);
 			
 			// When recurse is false, only the projected system record itself is copied.
 			if (recurse && rc == 0)
@@ -122,7 +122,7 @@ namespace ESRI.ArcGIS.PE
 				// and metadata.
 				rc |= copy_geogcs(dbinp, dbout, gp.mMacroGeogcs, recurse);
 				rc |= copy_linunit(dbinp, dbout, gp.mMacroLinunit, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.PROJCS, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_PROJCS, false);
 			}
 			
 			return rc;
@@ -134,7 +134,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.VERTCS);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_VERTCS);
 			
 			if (recurse && rc == 0)
 			{
@@ -143,7 +143,7 @@ namespace ESRI.ArcGIS.PE
 				// so copy_hvdatum sorts it by code range.
 				rc |= copy_hvdatum(dbinp, dbout, gp.mMacroHVDatum, recurse);
 				rc |= copy_linunit(dbinp, dbout, gp.mMacroLinunit, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.VERTCS, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_VERTCS, false);
 			}
 			
 			return rc;
@@ -155,14 +155,14 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.GEOXYZCS);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_GEOXYZCS);
 			
 			if (recurse && rc == 0)
 			{
 				PeFactoryObjGeoxyzcs gp = (PeFactoryObjGeoxyzcs) in_Renamed.obj;
 				rc |= copy_geogcs(dbinp, dbout, gp.mMacroGeogcs, recurse);
 				rc |= copy_linunit(dbinp, dbout, gp.mMacroLinunit, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.GEOXYZCS, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_GEOXYZCS, false);
 			}
 			
 			return rc;
@@ -174,7 +174,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.HVCOORDSYS);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_HVCOORDSYS);
 			
 			if (recurse && rc == 0)
 			{
@@ -183,7 +183,7 @@ namespace ESRI.ArcGIS.PE
 				// range in copy_coordsys.
 				rc |= copy_coordsys(dbinp, dbout, gp.mMacroCoordsys, recurse);
 				rc |= copy_vertcs(dbinp, dbout, gp.mMacroVertcs, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.HVCOORDSYS, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_HVCOORDSYS, false);
 			}
 			
 			return rc;
@@ -195,7 +195,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.DATUM);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_DATUM);
 			
 			if (recurse && rc == 0)
 			{
@@ -212,7 +212,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.VDATUM);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_VDATUM);
 			
 			return rc;
 		}
@@ -223,7 +223,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.GEOGTRAN);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_GEOGTRAN);
 			
 			if (recurse && rc == 0)
 			{
@@ -232,7 +232,7 @@ namespace ESRI.ArcGIS.PE
 				// one makes rc nonzero.
 				rc |= copy_geogcs(dbinp, dbout, gp.mMacroGeogcs1, recurse);
 				rc |= copy_geogcs(dbinp, dbout, gp.mMacroGeogcs2, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.GEOGTRAN, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_GEOGTRAN, false);
 			}
 			
 			return rc;
@@ -244,7 +244,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.VERTTRAN);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_VERTTRAN);
 			
 			if (recurse && rc == 0)
 			{
@@ -254,7 +254,7 @@ namespace ESRI.ArcGIS.PE
 				rc |= copy_coordsys(dbinp, dbout, gp.mMacroCoordsys, recurse);
 				rc |= copy_vertcs(dbinp, dbout, gp.mMacroVertcs1, recurse);
 				rc |= copy_vertcs(dbinp, dbout, gp.mMacroVertcs2, recurse);
-				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), ESRI.ArcGIS.PE.PeFactoryObj.VERTTRAN, false);
+				rc |= copy_metadata(dbinp, dbout, gp.mHdr.getCode(), PeDefs.PE_TYPE_VERTTRAN, false);
 			}
 			
 			return rc;
@@ -266,7 +266,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.ANGUNIT);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_ANGUNIT);
 			
 			return rc;
 		}
@@ -275,7 +275,7 @@ namespace ESRI.ArcGIS.PE
 		{
 			// This routine has no zero-code shortcut, unlike the others.
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.LINUNIT);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_LINUNIT);
 			
 			if (recurse && rc == 0)
 			{
@@ -295,7 +295,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.AREAUNIT);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_AREAUNIT);
 			
 			if (recurse && rc == 0)
 			{
@@ -313,7 +313,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.PRIMEM);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_PRIMEM);
 			
 			return rc;
 		}
@@ -324,7 +324,7 @@ namespace ESRI.ArcGIS.PE
 				return 0;
 			
 			ObjPtr in_Renamed = new ObjPtr();
-			int rc = copy_generic(in_Renamed, dbinp, dbout, code, ESRI.ArcGIS.PE.PeFactoryObj.SPHEROID);
+			int rc = copy_generic(in_Renamed, dbinp, dbout, code, PeDefs.PE_TYPE_SPHEROID);
 			
 			return rc;
 		}
@@ -340,19 +340,19 @@ namespace ESRI.ArcGIS.PE
 			
 			PeDatabaseKeyTypeCode key = new PeDatabaseKeyTypeCode(objtype, code);
 			
-			out_Renamed.obj = dbout.Search(ESRI.ArcGIS.PE.PeFactoryObj.METADATA, 1, key, 3);
+			out_Renamed.obj = dbout.Search(PeDefs.PE_TYPE_METADATA, 1, key, 3);
 			if (out_Renamed.obj != null)
 			{
 				return 0;
 			}
 			
-			out_Renamed.obj = dbinp.Search(ESRI.ArcGIS.PE.PeFactoryObj.METADATA, 1, key, 3);
+			out_Renamed.obj = dbinp.Search(PeDefs.PE_TYPE_METADATA, 1, key, 3);
 			if (out_Renamed.obj == null)
 			{
 				return - 1;
 			}
 			
-			int rc = dbout.Addrec(ESRI.ArcGIS.PE.PeFactoryObj.METADATA, 1, out_Renamed.obj);
+			int rc = dbout.Addrec(PeDefs.PE_TYPE_METADATA, 1, out_Renamed.obj);
 			// When recurse is true, the object that owns the metadata is copied too. It is copied
 			// with recurse false, so it does not follow its references and the metadata is not
 			// fetched twice.
@@ -361,31 +361,31 @@ namespace ESRI.ArcGIS.PE
 				switch (objtype)
 				{
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.GEOGCS: 
+					case PeDefs.PE_TYPE_GEOGCS: 
 						rc |= copy_geogcs(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.PROJCS: 
+					case PeDefs.PE_TYPE_PROJCS: 
 						rc |= copy_projcs(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.VERTCS: 
+					case PeDefs.PE_TYPE_VERTCS: 
 						rc |= copy_vertcs(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.GEOXYZCS: 
+					case PeDefs.PE_TYPE_GEOXYZCS: 
 						rc |= copy_geoxyzcs(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.HVCOORDSYS:
+					case PeDefs.PE_TYPE_HVCOORDSYS:
 						rc |= copy_hvcoordsys(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.GEOGTRAN: 
+					case PeDefs.PE_TYPE_GEOGTRAN: 
 						rc |= copy_geogtran(dbinp, dbout, code, false);
 						break;
 					
-					case ESRI.ArcGIS.PE.PeFactoryObj.VERTTRAN: 
+					case PeDefs.PE_TYPE_VERTTRAN: 
 						rc |= copy_verttran(dbinp, dbout, code, false);
 						break;
 				}
@@ -402,46 +402,46 @@ namespace ESRI.ArcGIS.PE
 			switch (objtype)
 			{
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.GEOGCS: 
+				case PeDefs.PE_TYPE_GEOGCS: 
 					return copy_geogcs(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.PROJCS: 
+				case PeDefs.PE_TYPE_PROJCS: 
 					return copy_projcs(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.VERTCS: 
+				case PeDefs.PE_TYPE_VERTCS: 
 					return copy_vertcs(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.GEOXYZCS: 
+				case PeDefs.PE_TYPE_GEOXYZCS: 
 					return copy_geoxyzcs(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.HVCOORDSYS:
+				case PeDefs.PE_TYPE_HVCOORDSYS:
 					return copy_hvcoordsys(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.DATUM: 
+				case PeDefs.PE_TYPE_DATUM: 
 					return copy_datum(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.VDATUM: 
+				case PeDefs.PE_TYPE_VDATUM: 
 					return copy_vdatum(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.GEOGTRAN: 
+				case PeDefs.PE_TYPE_GEOGTRAN: 
 					return copy_geogtran(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.VERTTRAN: 
+				case PeDefs.PE_TYPE_VERTTRAN: 
 					return copy_verttran(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.ANGUNIT: 
+				case PeDefs.PE_TYPE_ANGUNIT: 
 					return copy_angunit(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.LINUNIT: 
+				case PeDefs.PE_TYPE_LINUNIT: 
 					return copy_linunit(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.AREAUNIT: 
+				case PeDefs.PE_TYPE_AREAUNIT: 
 					return copy_areaunit(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.PRIMEM: 
+				case PeDefs.PE_TYPE_PRIMEM: 
 					return copy_primem(dbinp, dbout, code, recurse);
 				
-				case ESRI.ArcGIS.PE.PeFactoryObj.SPHEROID:
+				case PeDefs.PE_TYPE_SPHEROID:
 					return copy_spheroid(dbinp, dbout, code, recurse);
 				
 				default: 

@@ -20,25 +20,25 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         static PeFactoryCodeRangeTable[]  mList =  new PeFactoryCodeRangeTable[]
             {
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_GEOGCS, PeFactoryCodeRangeList.PE_CODERANGE_GEOGCS),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_PROJCS, PeFactoryCodeRangeList.PE_CODERANGE_PROJCS),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_VERTCS, PeFactoryCodeRangeList.PE_CODERANGE_VERTCS),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_GEOXYZCS, PeFactoryCodeRangeList.PE_CODERANGE_GEOXYZCS),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_HVCOORDSYS, PeFactoryCodeRangeList.PE_CODERANGE_HVCOORDSYS),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_DATUM, PeFactoryCodeRangeList.PE_CODERANGE_DATUM),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_VDATUM, PeFactoryCodeRangeList.PE_CODERANGE_VDATUM),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_GEOGTRAN, PeFactoryCodeRangeList.PE_CODERANGE_GEOGTRAN),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_VERTTRAN, PeFactoryCodeRangeList.PE_CODERANGE_VERTTRAN),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_ANGUNIT, PeFactoryCodeRangeList.PE_CODERANGE_ANGUNIT),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_LINUNIT, PeFactoryCodeRangeList.PE_CODERANGE_LINUNIT),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_AREAUNIT, PeFactoryCodeRangeList.PE_CODERANGE_AREAUNIT),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_PRIMEM, PeFactoryCodeRangeList.PE_CODERANGE_PRIMEM),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_SPHEROID, PeFactoryCodeRangeList.PE_CODERANGE_SPHEROID),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_METHOD, PeFactoryCodeRangeList.PE_CODERANGE_METHOD),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_HTMETHOD, PeFactoryCodeRangeList.PE_CODERANGE_HTMETHOD),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_VTMETHOD, PeFactoryCodeRangeList.PE_CODERANGE_VTMETHOD),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_PROJECTION, PeFactoryCodeRangeList.PE_CODERANGE_PROJECTION),
-                new PeFactoryCodeRangeTable(PeFactory.PE_FACTORY_PARAMETER, PeFactoryCodeRangeList.PE_CODERANGE_PARAMETER)
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_GEOGCS, PeFactoryCodeRangeList.PE_CODERANGE_GEOGCS),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_PROJCS, PeFactoryCodeRangeList.PE_CODERANGE_PROJCS),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_VERTCS, PeFactoryCodeRangeList.PE_CODERANGE_VERTCS),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_GEOXYZCS, PeFactoryCodeRangeList.PE_CODERANGE_GEOXYZCS),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_HVCOORDSYS, PeFactoryCodeRangeList.PE_CODERANGE_HVCOORDSYS),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_DATUM, PeFactoryCodeRangeList.PE_CODERANGE_DATUM),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_VDATUM, PeFactoryCodeRangeList.PE_CODERANGE_VDATUM),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_GEOGTRAN, PeFactoryCodeRangeList.PE_CODERANGE_GEOGTRAN),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_VERTTRAN, PeFactoryCodeRangeList.PE_CODERANGE_VERTTRAN),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_ANGUNIT, PeFactoryCodeRangeList.PE_CODERANGE_ANGUNIT),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_LINUNIT, PeFactoryCodeRangeList.PE_CODERANGE_LINUNIT),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_AREAUNIT, PeFactoryCodeRangeList.PE_CODERANGE_AREAUNIT),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_PRIMEM, PeFactoryCodeRangeList.PE_CODERANGE_PRIMEM),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_SPHEROID, PeFactoryCodeRangeList.PE_CODERANGE_SPHEROID),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_METHOD, PeFactoryCodeRangeList.PE_CODERANGE_METHOD),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_HTMETHOD, PeFactoryCodeRangeList.PE_CODERANGE_HTMETHOD),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_VTMETHOD, PeFactoryCodeRangeList.PE_CODERANGE_VTMETHOD),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_PROJECTION, PeFactoryCodeRangeList.PE_CODERANGE_PROJECTION),
+                new PeFactoryCodeRangeTable(PeDefs.PE_TYPE_PARAMETER, PeFactoryCodeRangeList.PE_CODERANGE_PARAMETER)
             };
 
         public static PeFactoryCodeRangeTable getTable(int type)
@@ -68,18 +68,18 @@ namespace ESRI.ArcGIS.PE
             {
                 // Combined type masks are answered as the union of the ranges of their parts.
                 // Other combinations fall through to getTable and match nothing.
-                case PeFactory.PE_FACTORY_GEOGCS | PeFactory.PE_FACTORY_PROJCS:
+                case PeDefs.PE_TYPE_GEOGCS | PeDefs.PE_TYPE_PROJCS:
                     // union of geogcs and projcs
-                    return checkCodeByType(PeFactory.PE_FACTORY_GEOGCS, code) ||
-                        checkCodeByType(PeFactory.PE_FACTORY_PROJCS, code);
-                case PeFactory.PE_FACTORY_DATUM | PeFactory.PE_FACTORY_VDATUM:
+                    return checkCodeByType(PeDefs.PE_TYPE_GEOGCS, code) ||
+                        checkCodeByType(PeDefs.PE_TYPE_PROJCS, code);
+                case PeDefs.PE_TYPE_DATUM | PeDefs.PE_TYPE_VDATUM:
                     // union of datum and vdatum
-                    return checkCodeByType(PeFactory.PE_FACTORY_DATUM, code) ||
-                        checkCodeByType(PeFactory.PE_FACTORY_VDATUM, code);
-                case PeFactory.PE_FACTORY_ANGUNIT | PeFactory.PE_FACTORY_LINUNIT:
+                    return checkCodeByType(PeDefs.PE_TYPE_DATUM, code) ||
+                        checkCodeByType(PeDefs.PE_TYPE_VDATUM, code);
+                case PeDefs.PE_TYPE_ANGUNIT | PeDefs.PE_TYPE_LINUNIT:
                     // union of angunit and linunit
-                    return checkCodeByType(PeFactory.PE_FACTORY_ANGUNIT, code) ||
-                        checkCodeByType(PeFactory.PE_FACTORY_LINUNIT, code);
+                    return checkCodeByType(PeDefs.PE_TYPE_ANGUNIT, code) ||
+                        checkCodeByType(PeDefs.PE_TYPE_LINUNIT, code);
                 
                 default:
                     PeFactoryCodeRangeTable range = getTable(type);

@@ -22,13 +22,13 @@ namespace ESRI.ArcGIS.PE
 
       switch (type)
       {
-        case PeType.GEOGCS:
-        case PeType.PROJCS:
-        case PeType.GEOXYZCS:
-        case PeType.VERTCS:
-        case PeType.HVCOORDSYS:
-        case PeType.GEOGTRAN:
-        case PeType.VERTTRAN:
+        case PeDefs.PE_TYPE_GEOGCS:
+        case PeDefs.PE_TYPE_PROJCS:
+        case PeDefs.PE_TYPE_GEOXYZCS:
+        case PeDefs.PE_TYPE_VERTCS:
+        case PeDefs.PE_TYPE_HVCOORDSYS:
+        case PeDefs.PE_TYPE_GEOGTRAN:
+        case PeDefs.PE_TYPE_VERTTRAN:
           break;
         default:
           if (num != null)
@@ -54,7 +54,7 @@ namespace ESRI.ArcGIS.PE
           for (int j = entry.getMinCode(); j <= entry.getMaxCode(); j++)
           {
             key.code = j;
-            PeFactoryObj obj = PeFactoryFind.find(0, PeFactory.PE_DATABASE_METADATA, key, 3);
+            PeFactoryObj obj = PeFactoryFind.find(0, PeDefs.PE_TYPE_METADATA, key, 3);
             // Objects whose low four status bits are all zero are skipped.
             if ((obj != null) && ((obj.mHdr.getStatus() & 15) != 0))
             {
@@ -69,17 +69,17 @@ namespace ESRI.ArcGIS.PE
               int ret = PeGCSExtent.gcs_extent_intersect(ext, gext, null);
               switch (ret)
               {
-                case PeGCSExtent.PE_NO_INTERSECT:
-                case PeGCSExtent.PE_CLIP_FAILED:
+                case PeDefs.PE_EXTENT_INTERSECT_NONE:
+                case PeDefs.PE_EXTENT_INTERSECT_UNKNOWN:
                   // A failed clip is treated like no overlap, and the code is left out.
                   continue;
-                case PeGCSExtent.PE_CLIP_PARTIAL:
-                case PeGCSExtent.PE_PARTIAL_OUTSIDE:
+                case PeDefs.PE_EXTENT_INTERSECT_PARTIAL2:
+                case PeDefs.PE_EXTENT_INTERSECT_PARTIAL1:
                   if ((options & PE_EXTENT_OPTS_PARTIAL) == 0)
                     continue;
                   codelist.Add(obj.mHdr.getCode());
                   break;
-                case PeGCSExtent.PE_ENTIRELY_INSIDE:
+                case PeDefs.PE_EXTENT_INTERSECT_FULL:
                   codelist.Add(obj.mHdr.getCode());
                   break;
                 default:
@@ -111,15 +111,15 @@ namespace ESRI.ArcGIS.PE
 
       switch (type)
       {
-        case PeMathConst.PE_METHOD_LIST:
+        case PeDefs.PE_TYPE_METHOD:
           return method(num);
-        case PeMathConst.PE_VTMETHOD_LIST:
+        case PeDefs.PE_TYPE_VTMETHOD:
           return vtmethod(num);
-        case PeMathConst.PE_HTMETHOD_LIST:
+        case PeDefs.PE_TYPE_HTMETHOD:
           return htmethod(num);
-        case PeMathConst.PE_PROJECTION_LIST:
+        case PeDefs.PE_TYPE_PROJECTION:
           return projection(num);
-        case PeMathConst.PE_PARAMETER_LIST:
+        case PeDefs.PE_TYPE_PARAMETER:
           return parameter(num);
         default:
           {
@@ -136,7 +136,7 @@ namespace ESRI.ArcGIS.PE
                 for (int j = entry.getMinCode(); j <= entry.getMaxCode(); j++)
                 {
                   key.code = j;
-                  PeFactoryObj obj = PeFactoryFind.find(0, type, key, PeFactory.PE_SEARCH_BY_CODE);
+                  PeFactoryObj obj = PeFactoryFind.find(0, type, key, PeDatabase.DB_KEY_CODE);
                   if ((obj != null) && ((obj.mHdr.getStatus() & 15) != 0))
                   {
                     codelist.Add(obj.mHdr.getCode());
@@ -157,72 +157,72 @@ namespace ESRI.ArcGIS.PE
 
     public static int[] geogcs(PeInteger num)
     {
-      return getList(PeType.GEOGCS, num);
+      return getList(PeDefs.PE_TYPE_GEOGCS, num);
     }
 
     public static int[] projcs(PeInteger num)
     {
-      return getList(PeType.PROJCS, num);
+      return getList(PeDefs.PE_TYPE_PROJCS, num);
     }
 
     public static int[] vertcs(PeInteger num)
     {
-      return getList(PeType.VERTCS, num);
+      return getList(PeDefs.PE_TYPE_VERTCS, num);
     }
 
     public static int[] geoxyzcs(PeInteger num)
     {
-      return getList(PeType.GEOXYZCS, num);
+      return getList(PeDefs.PE_TYPE_GEOXYZCS, num);
     }
 
     public static int[] hvcoordsys(PeInteger num)
     {
-      return getList(PeType.HVCOORDSYS, num);
+      return getList(PeDefs.PE_TYPE_HVCOORDSYS, num);
     }
 
     public static int[] datum(PeInteger num)
     {
-      return getList(PeType.DATUM, num);
+      return getList(PeDefs.PE_TYPE_DATUM, num);
     }
 
     public static int[] vdatum(PeInteger num)
     {
-      return getList(PeType.VDATUM, num);
+      return getList(PeDefs.PE_TYPE_VDATUM, num);
     }
 
     public static int[] geogtran(PeInteger num)
     {
-      return getList(PeType.GEOGTRAN, num);
+      return getList(PeDefs.PE_TYPE_GEOGTRAN, num);
     }
 
     public static int[] verttran(PeInteger num)
     {
-      return getList(PeType.VERTTRAN, num);
+      return getList(PeDefs.PE_TYPE_VERTTRAN, num);
     }
 
     public static int[] angunit(PeInteger num)
     {
-      return getList(PeType.ANGUNIT, num);
+      return getList(PeDefs.PE_TYPE_ANGUNIT, num);
     }
 
     public static int[] linunit(PeInteger num)
     {
-      return getList(PeType.LINUNIT, num);
+      return getList(PeDefs.PE_TYPE_LINUNIT, num);
     }
 
     public static int[] areaunit(PeInteger num)
     {
-      return getList(PeType.AREAUNIT, num);
+      return getList(PeDefs.PE_TYPE_AREAUNIT, num);
     }
 
     public static int[] primem(PeInteger num)
     {
-      return getList(PeType.PRIMEM, num);
+      return getList(PeDefs.PE_TYPE_PRIMEM, num);
     }
 
     public static int[] spheroid(PeInteger num)
     {
-      return getList(PeType.SPHEROID, num);
+      return getList(PeDefs.PE_TYPE_SPHEROID, num);
     }
 
     /// <summary>

@@ -6,10 +6,10 @@ namespace ESRI.ArcGIS.PE{
 		static internal PeObject create(int type,int code) {
 			PeDatabaseKeyCode key=new PeDatabaseKeyCode(code);
 			PeFactoryObj obj=PeFactoryFind.find(
-				PeFactoryRelation.PE_FACTORY_RELATION_AUTH_CODE,
+				0,
 				type,
 				key,
-				PeDatabaseKeyType.PE_KEY_TYPE_CODE
+				PeDatabase.DB_KEY_CODE
 			);
 			if (obj!=null) {
 				return PeFactoryCreateObj.create(obj);
@@ -24,10 +24,10 @@ namespace ESRI.ArcGIS.PE{
 		static internal PeMetadata createMetadata(int type,int code) {
 			PeDatabaseKeyTypeCode key=new PeDatabaseKeyTypeCode(type,code);
 			PeFactoryObj obj=PeFactoryFind.find(
-				PeFactoryRelation.PE_FACTORY_RELATION_AUTH_CODE,
+				0,
 				PeType.PE_TYPE_METADATA,
 				key,
-				PeDatabaseKeyType.PE_KEY_TYPE_TYPECODE
+				PeDatabase.DB_KEY_TYPECODE
 			);
 			if (obj!=null) {
 				return (PeMetadata) PeFactoryCreateObj.create(obj);

@@ -1,7 +1,6 @@
 namespace ESRI.ArcGIS.PE
 {    
 	using System;
-    using ESRI.ArcGIS.PE.Factory;
     
 	/// <summary>
 	/// Builds library objects from factory records, either by parsing stored well-known text or by
@@ -16,9 +15,9 @@ namespace ESRI.ArcGIS.PE
 		internal static PeGeogcs createGeogcs(PeFactoryObj obj)
 		{
 			PeFactoryObjGeogcs o = (PeFactoryObjGeogcs)obj;
-			PeDatum dat = (PeDatum)PeFactoryCreate.create(PeFactoryObj.EDATUM,o.mMacroDatum);
-			PePrimem prm = (PePrimem)PeFactoryCreate.create(PeFactoryObj.EPRIMEM,o.mMacroPrimem);
-			PeAngunit anu = (PeAngunit)PeFactoryCreate.create(PeFactoryObj.EANGUNIT,o.mMacroAngunit);
+			PeDatum dat = (PeDatum)PeFactoryCreate.create(PeDefs.PE_TYPE_DATUM,o.mMacroDatum);
+			PePrimem prm = (PePrimem)PeFactoryCreate.create(PeDefs.PE_TYPE_PRIMEM,o.mMacroPrimem);
+			PeAngunit anu = (PeAngunit)PeFactoryCreate.create(PeDefs.PE_TYPE_ANGUNIT,o.mMacroAngunit);
 
 			PeGeogcs gcs = PeGeogcs.fromArgs(o.mHdr.getName(),dat,prm,anu);
 
@@ -27,14 +26,14 @@ namespace ESRI.ArcGIS.PE
 		internal static PeProjcs createProjcs(PeFactoryObj obj)
 		{
 			PeFactoryObjProjcs o = (PeFactoryObjProjcs)obj;
-			PeGeogcs gcs = (PeGeogcs)PeFactoryCreate.create(PeFactoryObj.EGEOGCS,o.mMacroGeogcs);
-			PeProjection prj = (PeProjection)PeFactoryCreate.create(PeFactoryObj.EPROJECTION,o.mMacroProjection);
-			PeLinunit lin = (PeLinunit)PeFactoryCreate.create(PeFactoryObj.ELINUNIT,o.mMacroLinunit);
+			PeGeogcs gcs = (PeGeogcs)PeFactoryCreate.create(PeDefs.PE_TYPE_GEOGCS,o.mMacroGeogcs);
+			PeProjection prj = (PeProjection)PeFactoryCreate.create(PeDefs.PE_TYPE_PROJECTION,o.mMacroProjection);
+			PeLinunit lin = (PeLinunit)PeFactoryCreate.create(PeDefs.PE_TYPE_LINUNIT,o.mMacroLinunit);
 			// Slots left null mark parameters the projection does not use, so the array always has
 			// MAX_PARAMETERS entries.
-			PeParameter[] prs = new PeParameter[PeProjection.MAX_PARAMETERS];
+			PeParameter[] prs = new PeParameter[PeDefs.PE_PARM_MAX];
 
-			for (int i=0;i<PeProjection.MAX_PARAMETERS;i++)
+			for (int i=0;i<PeDefs.PE_PARM_MAX;i++)
 			{
 				if (o.mParams[i]!=null)
                 {
@@ -52,11 +51,11 @@ namespace ESRI.ArcGIS.PE
 		internal static PeVertcs createVertcs(PeFactoryObj obj)
 		{
 			PeFactoryObjVertcs o = (PeFactoryObjVertcs)obj;
-			PeHVDatum hvd = (PeHVDatum)PeFactoryCreate.create(PeFactoryObj.EHVDATUM,o.mMacroHVDatum);
-			PeLinunit lin = (PeLinunit)PeFactoryCreate.create(PeFactoryObj.ELINUNIT,o.mMacroLinunit);
-			PeParameter[] prs = new PeParameter[PeVertcs.MAX_PARAMETERS];
+			PeHVDatum hvd = (PeHVDatum)PeFactoryCreate.create(PeDefs.PE_TYPE_HVDATUM,o.mMacroHVDatum);
+			PeLinunit lin = (PeLinunit)PeFactoryCreate.create(PeDefs.PE_TYPE_LINUNIT,o.mMacroLinunit);
+			PeParameter[] prs = new PeParameter[PeDefs.PE_PARM_MAX];
 
-			for (int i=0;i<PeVertcs.MAX_PARAMETERS;i++)
+			for (int i=0;i<PeDefs.PE_PARM_MAX;i++)
 			{
 				if (o.mParams[i]!=null)
                 {
@@ -74,8 +73,8 @@ namespace ESRI.ArcGIS.PE
 		internal static PeHVCoordsys createHVCoordsys(PeFactoryObj obj)
 		{
 			PeFactoryObjHVCoordsys o = (PeFactoryObjHVCoordsys)obj;
-			PeCoordsys crs = (PeCoordsys)PeFactoryCreate.create(PeFactoryObj.ECOORDSYS,o.mMacroCoordsys);
-			PeVertcs vrt = (PeVertcs)PeFactoryCreate.create(PeFactoryObj.EVERTCS,o.mMacroVertcs);
+			PeCoordsys crs = (PeCoordsys)PeFactoryCreate.create(PeDefs.PE_TYPE_COORDSYS,o.mMacroCoordsys);
+			PeVertcs vrt = (PeVertcs)PeFactoryCreate.create(PeDefs.PE_TYPE_VERTCS,o.mMacroVertcs);
 
 			PeHVCoordsys hvc = PeHVCoordsys.fromArgs(o.mHdr.getName(),crs,vrt);
 
@@ -84,7 +83,7 @@ namespace ESRI.ArcGIS.PE
 		internal static PeDatum createDatum(PeFactoryObj obj)
 		{
 			PeFactoryObjDatum o = (PeFactoryObjDatum)obj;
-			PeSpheroid sph = (PeSpheroid)PeFactoryCreate.create(PeFactoryObj.ESPHEROID,o.mMacroSpheroid);
+			PeSpheroid sph = (PeSpheroid)PeFactoryCreate.create(PeDefs.PE_TYPE_SPHEROID,o.mMacroSpheroid);
 			PeDatum dat = PeDatum.fromArgs(o.mHdr.getName(),sph);
 
 			return dat;
@@ -99,12 +98,12 @@ namespace ESRI.ArcGIS.PE
 		internal static PeGeogtran createGeogtran(PeFactoryObj obj)
 		{
 			PeFactoryObjGeogtran o = (PeFactoryObjGeogtran)obj;
-			PeGeogcs gcs1 = (PeGeogcs)PeFactoryCreate.create(PeFactoryObj.EGEOGCS,o.mMacroGeogcs1);
-			PeGeogcs gcs2 = (PeGeogcs)PeFactoryCreate.create(PeFactoryObj.EGEOGCS,o.mMacroGeogcs2);
-			PeMethod mth = (PeMethod)PeFactoryCreate.create(PeFactoryObj.EMETHOD,o.mMacroMethod);
-			PeParameter[] prs = new PeParameter[PeGeogtran.MAX_PARAMETERS];
+			PeGeogcs gcs1 = (PeGeogcs)PeFactoryCreate.create(PeDefs.PE_TYPE_GEOGCS,o.mMacroGeogcs1);
+			PeGeogcs gcs2 = (PeGeogcs)PeFactoryCreate.create(PeDefs.PE_TYPE_GEOGCS,o.mMacroGeogcs2);
+			PeMethod mth = (PeMethod)PeFactoryCreate.create(PeDefs.PE_TYPE_METHOD,o.mMacroMethod);
+			PeParameter[] prs = new PeParameter[PeDefs.PE_PARM_MAX];
 
-			for (int i=0;i<PeGeogtran.MAX_PARAMETERS;i++)
+			for (int i=0;i<PeDefs.PE_PARM_MAX;i++)
 			{
 				if (o.mParams[i]!=null)
                 {
@@ -119,16 +118,16 @@ namespace ESRI.ArcGIS.PE
 			// no parameter was stored there.
 			if (o.mDataset!=null)
 			{
-				if (prs[PeGeogtran.MAX_PARAMETERS-1]==null)
+				if (prs[PeDefs.PE_PARM_MAX-1]==null)
 				{
-					prs[PeGeogtran.MAX_PARAMETERS-1] = PeParmList.getParameter(o.mDataset);
+					prs[PeDefs.PE_PARM_MAX-1] = PeParmList.getParameter(o.mDataset);
 
 				}
 				// getParameter may return null for an unknown dataset, so the name is set only
 				// when a parameter exists.
-				if (prs[PeGeogtran.MAX_PARAMETERS-1]!=null)
+				if (prs[PeDefs.PE_PARM_MAX-1]!=null)
 				{
-					prs[PeGeogtran.MAX_PARAMETERS-1].setName(o.mDataset);
+					prs[PeDefs.PE_PARM_MAX-1].setName(o.mDataset);
 				}
 			}
 
@@ -140,12 +139,12 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeFactoryObjVerttran o = (PeFactoryObjVerttran)obj;
 			PeCoordsys crd = null;
-			PeVertcs vrt1 = (PeVertcs)PeFactoryCreate.create(PeFactoryObj.EVERTCS,o.mMacroVertcs1);
-			PeVertcs vrt2 = (PeVertcs)PeFactoryCreate.create(PeFactoryObj.EVERTCS,o.mMacroVertcs2);
-			PeVTMethod mvt = (PeVTMethod)PeFactoryCreate.create(PeFactoryObj.EVTMETHOD,o.mMacroVTMethod);
-			PeParameter[] prs = new PeParameter[PeVerttran.MAX_PARAMETERS];
+			PeVertcs vrt1 = (PeVertcs)PeFactoryCreate.create(PeDefs.PE_TYPE_VERTCS,o.mMacroVertcs1);
+			PeVertcs vrt2 = (PeVertcs)PeFactoryCreate.create(PeDefs.PE_TYPE_VERTCS,o.mMacroVertcs2);
+			PeVTMethod mvt = (PeVTMethod)PeFactoryCreate.create(PeDefs.PE_TYPE_VTMETHOD,o.mMacroVTMethod);
+			PeParameter[] prs = new PeParameter[PeDefs.PE_PARM_MAX];
 
-			for (int i=0;i<PeVerttran.MAX_PARAMETERS;i++)
+			for (int i=0;i<PeDefs.PE_PARM_MAX;i++)
 			{
 				if (o.mParams[i]!=null)
                 {
@@ -160,17 +159,17 @@ namespace ESRI.ArcGIS.PE
 			// parameter.
 			if (o.mDataset!=null)
 			{
-				if (prs[PeVerttran.MAX_PARAMETERS-1]==null)
+				if (prs[PeDefs.PE_PARM_MAX-1]==null)
                 {
-					prs[PeVerttran.MAX_PARAMETERS-1] = PeParmList.getParameter(o.mDataset);
+					prs[PeDefs.PE_PARM_MAX-1] = PeParmList.getParameter(o.mDataset);
                 }
-				prs[PeVerttran.MAX_PARAMETERS-1].setName(o.mDataset);
+				prs[PeDefs.PE_PARM_MAX-1].setName(o.mDataset);
 			}
 
 			// A code of 0 means no coordinate system, and null is then passed to fromArgs.
 			if (o.mMacroCoordsys!=0)
             {
-				crd = (PeCoordsys)PeFactoryCreate.create(PeFactoryObj.ECOORDSYS,o.mMacroCoordsys);
+				crd = (PeCoordsys)PeFactoryCreate.create(PeDefs.PE_TYPE_COORDSYS,o.mMacroCoordsys);
             }
 
 			PeVerttran vtr = PeVerttran.fromArgs(o.mHdr.getName(),crd,vrt1,vrt2,mvt,prs);
@@ -289,7 +288,7 @@ namespace ESRI.ArcGIS.PE
 				if (o != null)
 				{
 					// A BASE status is left as the parser set it; only other statuses override it.
-					if (obj.mHdr.getStatus()!=PeObject.BASE)
+					if (obj.mHdr.getStatus()!=PeDefs.PE_STATUS_NONE)
                     {
 						o.setStatus(obj.mHdr.getStatus());
                     }
@@ -305,25 +304,25 @@ namespace ESRI.ArcGIS.PE
 			//Construct if no wkt
 			switch (type)
 			{
-				case PeFactoryObj.EGEOGCS :
-				case PeFactoryObj.EPROJCS :
-				case PeFactoryObj.EVERTCS :
-				case PeFactoryObj.EHVCOORDSYS :
-				case PeFactoryObj.EDATUM :
-				case PeFactoryObj.EVDATUM :
-				case PeFactoryObj.EGEOGTRAN :
-				case PeFactoryObj.EVERTTRAN :
-				case PeFactoryObj.EANGUNIT :
-				case PeFactoryObj.ELINUNIT :
-				case PeFactoryObj.EAREAUNIT :
-				case PeFactoryObj.EPRIMEM :
-				case PeFactoryObj.ESPHEROID :
-				case PeFactoryObj.EMETADATA :
-				case PeFactoryObj.EMETHOD :
-				case PeFactoryObj.EHTMETHOD :
-				case PeFactoryObj.EVTMETHOD :
-				case PeFactoryObj.EPROJECTION :
-				case PeFactoryObj.EPARAMETER :
+				case PeDefs.PE_TYPE_GEOGCS :
+				case PeDefs.PE_TYPE_PROJCS :
+				case PeDefs.PE_TYPE_VERTCS :
+				case PeDefs.PE_TYPE_HVCOORDSYS :
+				case PeDefs.PE_TYPE_DATUM :
+				case PeDefs.PE_TYPE_VDATUM :
+				case PeDefs.PE_TYPE_GEOGTRAN :
+				case PeDefs.PE_TYPE_VERTTRAN :
+				case PeDefs.PE_TYPE_ANGUNIT :
+				case PeDefs.PE_TYPE_LINUNIT :
+				case PeDefs.PE_TYPE_AREAUNIT :
+				case PeDefs.PE_TYPE_PRIMEM :
+				case PeDefs.PE_TYPE_SPHEROID :
+				case PeDefs.PE_TYPE_METADATA :
+				case PeDefs.PE_TYPE_METHOD :
+				case PeDefs.PE_TYPE_HTMETHOD :
+				case PeDefs.PE_TYPE_VTMETHOD :
+				case PeDefs.PE_TYPE_PROJECTION :
+				case PeDefs.PE_TYPE_PARAMETER :
 					o = createObject(obj);
 					break;
 			}
@@ -346,43 +345,43 @@ namespace ESRI.ArcGIS.PE
 		{
 			switch (obj.mHdr.getType())
 			{
-				case PeFactoryObj.EGEOGCS :
+				case PeDefs.PE_TYPE_GEOGCS :
 					return createGeogcs(obj);
-				case PeFactoryObj.EPROJCS :
+				case PeDefs.PE_TYPE_PROJCS :
 					return createProjcs(obj);
-				case PeFactoryObj.EVERTCS :
+				case PeDefs.PE_TYPE_VERTCS :
 					return createVertcs(obj);
-				case PeFactoryObj.EHVCOORDSYS :
+				case PeDefs.PE_TYPE_HVCOORDSYS :
 					return createHVCoordsys(obj);
-				case PeFactoryObj.EDATUM :
+				case PeDefs.PE_TYPE_DATUM :
 					return createDatum(obj);
-				case PeFactoryObj.EVDATUM :
+				case PeDefs.PE_TYPE_VDATUM :
 					return createVDatum(obj);
-				case PeFactoryObj.EGEOGTRAN :
+				case PeDefs.PE_TYPE_GEOGTRAN :
 					return createGeogtran(obj);
-				case PeFactoryObj.EVERTTRAN :
+				case PeDefs.PE_TYPE_VERTTRAN :
 					return createVerttran(obj);
-				case PeFactoryObj.EANGUNIT :
+				case PeDefs.PE_TYPE_ANGUNIT :
 					return createAngunit(obj);
-				case PeFactoryObj.ELINUNIT :
+				case PeDefs.PE_TYPE_LINUNIT :
 					return createLinunit(obj);
-				case PeFactoryObj.EAREAUNIT :
+				case PeDefs.PE_TYPE_AREAUNIT :
 					return createAreaunit(obj);
-				case PeFactoryObj.EPRIMEM :
+				case PeDefs.PE_TYPE_PRIMEM :
 					return createPrimem(obj);
-				case PeFactoryObj.ESPHEROID :
+				case PeDefs.PE_TYPE_SPHEROID :
 					return createSpheroid(obj);
-				case PeFactoryObj.EMETADATA :
+				case PeDefs.PE_TYPE_METADATA :
 					return createMetadata(obj);
-				case PeFactoryObj.EMETHOD :
+				case PeDefs.PE_TYPE_METHOD :
 					return createMethod(obj);
-				case PeFactoryObj.EHTMETHOD :
+				case PeDefs.PE_TYPE_HTMETHOD :
 					return createHTMethod(obj);
-				case PeFactoryObj.EVTMETHOD :
+				case PeDefs.PE_TYPE_VTMETHOD :
 					return createVTMethod(obj);
-				case PeFactoryObj.EPROJECTION :
+				case PeDefs.PE_TYPE_PROJECTION :
 					return createProjection(obj);
-				case PeFactoryObj.EPARAMETER :
+				case PeDefs.PE_TYPE_PARAMETER :
 					return createParameter(obj);
 			}
 

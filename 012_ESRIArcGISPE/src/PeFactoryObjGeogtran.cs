@@ -10,7 +10,7 @@ namespace ESRI.ArcGIS.PE
 
     public PeFactoryObjGeogtran()
     {
-      mHdr = new PeHeader(PeType.GEOGTRAN);
+      mHdr = new PeHeader(PeDefs.PE_TYPE_GEOGTRAN);
       mMacroGeogcs1 = 0;
       mMacroGeogcs2 = 0;
       mMacroMethod = 0;

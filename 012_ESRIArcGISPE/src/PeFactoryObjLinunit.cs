@@ -16,7 +16,7 @@ namespace ESRI.ArcGIS.PE
 
         public PeFactoryObjLinunit()
         {
-            mHdr = new PeHeader(PeFactory.PE_FACTORY_LINUNIT);
+            mHdr = new PeHeader(PeDefs.PE_TYPE_LINUNIT);
             mFactor = 0.0;
             mRefcode = 0;
         }

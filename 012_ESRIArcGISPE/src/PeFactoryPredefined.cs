@@ -97,7 +97,7 @@ namespace ESRI.ArcGIS.PE
 						key.code = c;
 
 						/* read in the GCS metadata */
-						obj = PeFactoryFind.find(0, PeType.PE_TYPE_PRE_GCSEXTENT, key, 3);
+						obj = PeFactoryFind.find(0, PeDefs.PE_TYPE_METADATA, key, 3);
 						// Only entries whose low four status bits are non-zero are considered; a
 						// found entry with status bits all zero is skipped.
 						if (obj != null&& (obj.mHdr.getStatus() & 15) != 0) 

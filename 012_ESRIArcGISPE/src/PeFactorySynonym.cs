@@ -45,7 +45,7 @@ namespace ESRI.ArcGIS.PE
 
 			PeDatabaseKeySynonym key = new PeDatabaseKeySynonym(name, auth);
 		
-			PeFactoryObj obj = PeDatabase.Search(0, null, type, PeDatabase.PE_DATABASE_SYNONYM, key, PeFactory.PE_SEARCH_BY_SYN_NAME);
+			PeFactoryObj obj = PeDatabase.Search(0, null, type, PeDatabase.DB_REC_SYN, key, PeDatabase.DB_KEY_SYNONYM_S);
 			if ( obj == null )
 				return null;
 
@@ -65,7 +65,7 @@ namespace ESRI.ArcGIS.PE
 
 			PeDatabaseKeySynonym key = new PeDatabaseKeySynonym(name, auth);
 		
-			PeFactoryObj obj = PeDatabase.Search(0, null, type, PeDatabase.PE_DATABASE_SYNONYM, key, PeFactory.PE_SEARCH_BY_ACT_NAME);
+			PeFactoryObj obj = PeDatabase.Search(0, null, type, PeDatabase.DB_REC_SYN, key, PeDatabase.DB_KEY_SYNONYM_A);
 			if ( obj == null )
 				return null;
 

@@ -144,7 +144,7 @@ public bool isWorld()
     }
 	  // The prime meridian goes from degrees to radians and is added before each longitude end is
 	  // normalized.
-	  double p = m_primem * PeMath.D2R;
+	  double p = m_primem * PeDefs.PE_PI180;
 	  double llon = PeMath.delta((m_llon * m_factor) + p);
 	  double rlon = PeMath.delta((m_rlon * m_factor) + p);
 	  double tlat = m_slat * m_factor;
@@ -153,7 +153,7 @@ public bool isWorld()
 	  
 	  // tlat holds the south bound and blat the north despite the names. Both poles and a 2π
 	  // normalized span are required.
-	  return PeMacros.PE_EQ(tlat, -PeMath.PI_OVER_2) && PeMacros.PE_EQ(blat, PeMath.PI_OVER_2) && PeMacros.PE_EQ(lon_delta, 6.2831853071795862);
+	  return PeMacros.PE_EQ(tlat, -PeDefs.PE_PI2) && PeMacros.PE_EQ(blat, PeDefs.PE_PI2) && PeMacros.PE_EQ(lon_delta, 6.2831853071795862);
 }
 /*******************************************************************************/
 public bool isEqual(PeGCSExtent e)
@@ -209,7 +209,7 @@ public double extentArea(double a, double e2)
         // A negative width means the extent crosses ±180: 170° to -170° gives -340°, and adding
         // 360° gives 20°.
         if (lon < 0.0)
-		  lon += PeMath.M_PI_x_2;
+		  lon += PeDefs.PE_2PI;
 
         area = PeMath.lune_surface_area(a, e2, blat, tlat, lon);
 	}
@@ -237,10 +237,10 @@ public int gcs_extent_relation(double lon, double lat, double factor,
     {
        return 0;
     }
-  double gcs_primem = primem * PeMath.D2R;
+  double gcs_primem = primem * PeDefs.PE_PI180;
   double clon = PeMath.delta((lon * factor) + gcs_primem);
   double clat = lat * factor;
-  gcs_primem = this.m_primem * PeMath.D2R;
+  gcs_primem = this.m_primem * PeDefs.PE_PI180;
   double llon = PeMath.delta((this.m_llon * this.m_factor) + gcs_primem);
   double rlon = PeMath.delta((this.m_rlon * this.m_factor) + gcs_primem);
   double blat = this.m_slat * this.m_factor;
@@ -289,10 +289,10 @@ public bool gcs_extent_inside(double lon, double lat, double factor,
     {
        return false;
     }
-  double gcs_primem = primem * PeMath.D2R;
+  double gcs_primem = primem * PeDefs.PE_PI180;
   double clon = PeMath.delta((lon * factor) + gcs_primem);
   double clat = lat * factor;
-  gcs_primem = this.m_primem * PeMath.D2R;
+  gcs_primem = this.m_primem * PeDefs.PE_PI180;
   double llon = PeMath.delta((this.m_llon * this.m_factor) + gcs_primem);
   double rlon = PeMath.delta((this.m_rlon * this.m_factor) + gcs_primem);
   double blat = this.m_slat * this.m_factor;
@@ -353,12 +353,12 @@ public static int gcs_extent_intersect(PeGCSExtent extent1, PeGCSExtent extent2,
 
 	
   e2_completely_within_e1 = false;
-  double gcs_primem = (e2.m_primem * PeMath.D2R);
+  double gcs_primem = (e2.m_primem * PeDefs.PE_PI180);
   double llon2 = PeMath.delta((e2.m_llon * e2.m_factor) + gcs_primem);
   double rlon2 = PeMath.delta((e2.m_rlon * e2.m_factor) + gcs_primem);
   double blat2 = e2.m_slat * e2.m_factor;
   double tlat2 = e2.m_nlat * e2.m_factor;
-  gcs_primem = (e1.m_primem * PeMath.D2R);
+  gcs_primem = (e1.m_primem * PeDefs.PE_PI180);
   double llon1 = PeMath.delta((e1.m_llon * e1.m_factor) + gcs_primem);
   double rlon1 = PeMath.delta((e1.m_rlon * e1.m_factor) + gcs_primem);
   double blat1 = e1.m_slat * e1.m_factor;
@@ -392,10 +392,10 @@ public static int gcs_extent_intersect(PeGCSExtent extent1, PeGCSExtent extent2,
   // 170°..190°.
   if (llon1_grtr_rlon1)
   {
-    orig_min[0] = llon1 - PeMath.PI_x_2;
+    orig_min[0] = llon1 - PeDefs.PE_2PI;
     orig_max[0] = rlon1;
     orig_min[1] = llon1;
-    orig_max[1] = rlon1 + PeMath.PI_x_2;
+    orig_max[1] = rlon1 + PeDefs.PE_2PI;
     count = 2;
   }
   else
@@ -408,10 +408,10 @@ public static int gcs_extent_intersect(PeGCSExtent extent1, PeGCSExtent extent2,
   // Same split for e2; the _lat arrays hold longitudes.
   if (llon2_grtr_rlon2)
   {
-    orig_min_lat[0] = llon2 - PeMath.PI_x_2;
+    orig_min_lat[0] = llon2 - PeDefs.PE_2PI;
     orig_max_lat[0] = rlon2;
     orig_min_lat[1] = llon2;
-    orig_max_lat[1] = rlon2 + PeMath.PI_x_2;
+    orig_max_lat[1] = rlon2 + PeDefs.PE_2PI;
   }
   else
   {
@@ -464,12 +464,12 @@ public static int gcs_extent_intersect(PeGCSExtent extent1, PeGCSExtent extent2,
 				  {
 					  duplicate = true;
 				  } 
-				  else if (PeMacros.PE_EQ(min1, max_lat[m]) || (PeMacros.PE_EQ(min1, -PeMath.M_PI) && PeMacros.PE_EQ(max_lat[m], PeMath.M_PI)))
+				  else if (PeMacros.PE_EQ(min1, max_lat[m]) || (PeMacros.PE_EQ(min1, -PeDefs.PE_PI) && PeMacros.PE_EQ(max_lat[m], PeDefs.PE_PI)))
 				  {
 					  max_lat[m] = max1;
 					  duplicate = true;
 				  }
-				  else if (PeMacros.PE_EQ(max1, min[m]) || (PeMacros.PE_EQ(max1, PeMath.M_PI) && PeMacros.PE_EQ(min[m], -PeMath.M_PI)))
+				  else if (PeMacros.PE_EQ(max1, min[m]) || (PeMacros.PE_EQ(max1, PeDefs.PE_PI) && PeMacros.PE_EQ(min[m], -PeDefs.PE_PI)))
 				  {
 					  min[m] = min1;
 					  duplicate = true;
@@ -495,7 +495,7 @@ public static int gcs_extent_intersect(PeGCSExtent extent1, PeGCSExtent extent2,
 
   // llon1 now holds e1's prime meridian in radians. Pieces are shifted back and divided by e1's
   // factor: -0.349 rad with factor 0.0174532925 and meridian 0 gives -20.
-  llon1 = e1.m_primem * PeMath.D2R;
+  llon1 = e1.m_primem * PeDefs.PE_PI180;
   for (int ii = 0; ii < jj; ii++)
   {
     results[ii].m_llon = (PeMath.delta(min[ii] - llon1)) / e1.m_factor;

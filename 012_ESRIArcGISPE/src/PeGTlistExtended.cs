@@ -43,7 +43,7 @@ public class PeGTlistExtended
 
         // Codes of zero or less get no metadata. The transformation then has no extent and an
         // accuracy of 0.
-        if (code > 0) metadata = PeFactory.metadata(PeFactory.PE_FACTORY_GEOGTRAN, code);
+        if (code > 0) metadata = PeFactory.metadata(PeDefs.PE_TYPE_GEOGTRAN, code);
         if (metadata != null)
         {
             extent = metadata.getGCSExtent();
@@ -109,10 +109,10 @@ public class PeGTlistExtended
     {
         // Only the entries counted and indexed with flag 1 are visited. The loop index depends on
         // that same flag.
-        int count = PeDatabase.Count(dbID, null, PeFactory.PE_FACTORY_GEOGTRAN, 1);
+        int count = PeDatabase.Count(dbID, null, PeDefs.PE_TYPE_GEOGTRAN, 1);
         for (int i = 0; i < count; i++)
         {
-            PeFactoryObj obj = PeDatabase.Index(dbID, PeFactory.PE_FACTORY_GEOGTRAN, 1, i);
+            PeFactoryObj obj = PeDatabase.Index(dbID, PeDefs.PE_TYPE_GEOGTRAN, 1, i);
             if (obj != null)
             {
                 PeFactoryObjGeogtran o = (PeFactoryObjGeogtran)obj;
@@ -261,7 +261,7 @@ public class PeGTlistExtended
             int dir2 = -1;
             if (cs1code == 0 || cs1code == gt1.m_cs1code)
             {
-                dir1 = PeGTTransformations.PE_TRANSFORM_A_B;
+                dir1 = PeDefs.PE_TRANSFORM_1_TO_2;
                 // The same candidate is accepted alone when its far end already equals cs2code.
                 gt2 = gt1;
                 if (cs2code == 0 || cs2code == gt1.m_cs2code)
@@ -282,12 +282,12 @@ public class PeGTlistExtended
                             // cs2code is already handled by the single-step branch.
                             if (gt2.m_cs1code == gt1.m_cs2code && gt2.m_cs2code == cs2code)
                             {
-                                dir2 = PeGTTransformations.PE_TRANSFORM_A_B;
+                                dir2 = PeDefs.PE_TRANSFORM_1_TO_2;
                                 addMatch(v, 2, dir1, dir2, gt1, gt2);
                             }
                             else if (gt2.m_cs2code == gt1.m_cs2code && gt2.m_cs1code == cs2code)
                             {
-                                dir2 = PeGTTransformations.PE_TRANSFORM_B_A;
+                                dir2 = PeDefs.PE_TRANSFORM_2_TO_1;
                                 addMatch(v, 2, dir1, dir2, gt1, gt2);
                             }
                         }
@@ -296,7 +296,7 @@ public class PeGTlistExtended
             }
             else if (cs1code == gt1.m_cs2code)
             {
-                dir1 = PeGTTransformations.PE_TRANSFORM_B_A;
+                dir1 = PeDefs.PE_TRANSFORM_2_TO_1;
                 gt2 = gt1;
                 if (cs2code == 0 || cs2code == gt1.m_cs1code)
                 {
@@ -311,12 +311,12 @@ public class PeGTlistExtended
                             gt2 = gts_array[j];
                             if (gt2.m_cs1code == gt1.m_cs1code && gt2.m_cs2code == cs2code)
                             {
-                                dir2 = PeGTTransformations.PE_TRANSFORM_A_B;
+                                dir2 = PeDefs.PE_TRANSFORM_1_TO_2;
                                 addMatch(v, 2, dir1, dir2, gt1, gt2);
                             }
                             else if (gt2.m_cs2code == gt1.m_cs1code && gt2.m_cs1code == cs2code)
                             {
-                                dir2 = PeGTTransformations.PE_TRANSFORM_B_A;
+                                dir2 = PeDefs.PE_TRANSFORM_2_TO_1;
                                 addMatch(v, 2, dir1, dir2, gt1, gt2);
                             }
                         }
@@ -368,7 +368,7 @@ public class PeGTlistExtended
                 int code = PeFactory.getCode(prjcs);
                 if (code > 0)
                 {
-                    metadata = PeFactory.metadata(PeFactory.PE_FACTORY_PROJCS, code);
+                    metadata = PeFactory.metadata(PeDefs.PE_TYPE_PROJCS, code);
                     prjcs.setMetadata(metadata);
                 }
             }
@@ -386,7 +386,7 @@ public class PeGTlistExtended
                 int code = PeFactory.getCode(geogcs);
                 if (code > 0)
                 {
-                    metadata = PeFactory.metadata(PeFactory.PE_FACTORY_GEOGCS, code);
+                    metadata = PeFactory.metadata(PeDefs.PE_TYPE_GEOGCS, code);
                     geogcs.setMetadata(metadata);
                 }
             }
@@ -602,10 +602,10 @@ public class PeGTlistExtended
 
         PeGTlistExtendedEntry ans;
         PeGeogcs geographic_cs =
-            cs1.getType() == PeCoordsys.PE_TYPE_GEOGCS ? (PeGeogcs)cs1 :
+            cs1.getType() == PeDefs.PE_TYPE_GEOGCS ? (PeGeogcs)cs1 :
             ((PeProjcs)cs1).getGeogcs();
         PeGeogcs geographic_cs2 =
-            cs2.getType() == PeCoordsys.PE_TYPE_GEOGCS ? (PeGeogcs)cs2 :
+            cs2.getType() == PeDefs.PE_TYPE_GEOGCS ? (PeGeogcs)cs2 :
             ((PeProjcs)cs2).getGeogcs();
 
         ans = new PeGTlistExtendedEntry();
@@ -622,7 +622,7 @@ public class PeGTlistExtended
         {
             ans.m_entries[i] = new PeGTlistExtendedGTs();
             ans.m_entries[i].m_geogtran = (PeGeogtran)gts[i].clone();
-            ans.m_entries[i].m_direction = PeGTTransformations.PE_TRANSFORM_A_B;
+            ans.m_entries[i].m_direction = PeDefs.PE_TRANSFORM_1_TO_2;
         }
 
         PeGeogcs geogfrom = geographic_cs;
@@ -633,12 +633,12 @@ public class PeGTlistExtended
             if (geogfrom.isEqual(geogc1))
             {
                 geogfrom = geogc2;
-                ans.m_entries[i].m_direction = PeGTTransformations.PE_TRANSFORM_A_B;
+                ans.m_entries[i].m_direction = PeDefs.PE_TRANSFORM_1_TO_2;
             }
             else if (geogfrom.isEqual(geogc2))
             {
                 geogfrom = geogc1;
-                ans.m_entries[i].m_direction = PeGTTransformations.PE_TRANSFORM_B_A;
+                ans.m_entries[i].m_direction = PeDefs.PE_TRANSFORM_2_TO_1;
             }
             else break;
         }
@@ -677,7 +677,7 @@ public class PeGTlistExtended
 
     public static int geogToGeog(PeGTlistExtendedEntry gtEntry, int n, double[,] coord, double [] h, int transform_direction)
     {
-        int ans = PeTypes.PE_OK;
+        int ans = 0;
         if (gtEntry != null && coord != null && n > 0)
         {
             PeGTlistExtendedGTs[] entries = gtEntry.m_entries;
@@ -685,7 +685,7 @@ public class PeGTlistExtended
             {
                 int dir = entries[i].m_direction;
                 // In reverse, each step's direction is flipped. The step order stays forward.
-                if (transform_direction == PeTypes.PE_TRANSFORM_REVERSE)
+                if (transform_direction == PeDefs.PE_TRANSFORM_2_TO_1)
                     dir = PeMacros.PE_TRANSFORM_REVERSE(dir);
                 ans = PeGTTransformations.geogToGeog(entries[i].m_geogtran, n, coord, h, dir);
                 // Between steps, the coordinates are rescaled from the angular unit of the geogcs
@@ -700,17 +700,17 @@ public class PeGTlistExtended
                     int d2 = entries[i + 1].m_direction;
 
                     // This flip tests the already-flipped dir, not transform_direction.
-                    if (dir == PeTypes.PE_TRANSFORM_REVERSE)
+                    if (dir == PeDefs.PE_TRANSFORM_2_TO_1)
                     {
                         d1 = PeMacros.PE_TRANSFORM_REVERSE(d1);
                         d2 = PeMacros.PE_TRANSFORM_REVERSE(d2);
                     }
 
-                    if (d1 == PeTypes.PE_TRANSFORM_A_B)
+                    if (d1 == PeDefs.PE_TRANSFORM_1_TO_2)
                         g1 = entries[i].m_geogtran.getGeogcs1();
                     else
                         g1 = entries[i].m_geogtran.getGeogcs2();
-                    if (d2 == PeTypes.PE_TRANSFORM_A_B)
+                    if (d2 == PeDefs.PE_TRANSFORM_1_TO_2)
                         g2 = entries[i + 1].m_geogtran.getGeogcs1();
                     else
                         g2 = entries[i + 1].m_geogtran.getGeogcs2();

@@ -33,14 +33,14 @@ namespace ESRI.ArcGIS.PE
     /// <param name="horizon">: the horizon or clip area to use</param>
     /// <param name="coord_type">:
     /// The coord_type should be coded
-    /// as follows: <see cref="PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC"/> or
-    /// <see cref="PeCoordinateType.PE_COORD_TYPE_PROJECTION"/> by way of <see cref="PeCoordinateType"/>. 
+    /// as follows: <see cref="PeDefs.PE_TRANSFORM_G_TO_P"/> or
+    /// <see cref="PeDefs.PE_TRANSFORM_P_TO_G"/> by way of <see cref="PeCoordinateType"/>. 
     /// If the
     /// coordinates being passed in are degrees, or more properly, the angular units
     /// of the coordinate system, then one would pass in a
-    /// coord_type of <see cref="PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC"/>. If
+    /// coord_type of <see cref="PeDefs.PE_TRANSFORM_G_TO_P"/>. If
     /// the two number being passed in are meter along east and
-    /// north, then the coord_type would be <see cref="PeCoordinateType.PE_COORD_TYPE_PROJECTION"/>.       
+    /// north, then the coord_type would be <see cref="PeDefs.PE_TRANSFORM_P_TO_G"/>.       
     /// </param>
     /// <param name="lam_or_x">:Longitude (chosen by type from the range -180.0 to +180.0) or X value</param>
     /// <param name="phi_or_y">:Latitude (in chosen units on the range -90.0 to +90.0) or Y value</param>
@@ -67,7 +67,7 @@ namespace ESRI.ArcGIS.PE
       int idx=0;            // index of current regin
 
       // basics
-      if (coord_type == PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC)
+      if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P)
       {
         // factor converts the coordinate system's angular unit to radians. For degrees it is about
         // 0.0174533.
@@ -87,7 +87,7 @@ namespace ESRI.ArcGIS.PE
           free_horizon = true;
         }
       }
-      else if (coord_type == PeCoordinateType.PE_COORD_TYPE_PROJECTION)
+      else if (coord_type == PeDefs.PE_TRANSFORM_P_TO_G)
       {
         // possible dynamic horizon
         if (horizon == null)
@@ -116,8 +116,8 @@ namespace ESRI.ArcGIS.PE
         // entries.
         for (idx = 0; idx < horizon[0].nump; idx++)
         {
-          if ((horizon[idx].kind == PeHorizon.PE_REGION_KIND_RECTANGLE) ||
-          (horizon[idx].kind == PeHorizon.PE_REGION_KIND_POLYGON))
+          if ((horizon[idx].kind == PeDefs.PE_HORIZON_RECT) ||
+          (horizon[idx].kind == PeDefs.PE_HORIZON_POLY))
           {
             // Once any inclusive region has been seen, misses in later non-inclusive regions no
             // longer mark the point as inside.
@@ -132,7 +132,7 @@ namespace ESRI.ArcGIS.PE
             yshift[0] = 0.0;    // this one is not shifted              
             yshift[1] = 0.0;
             yshift[2] = 0.0;
-            if (coord_type == PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC)
+            if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P)
             {
               switch (horizon[idx].replicate)
               {
@@ -155,7 +155,7 @@ namespace ESRI.ArcGIS.PE
             }
 
             // rectangular polygons
-            if (horizon[idx].kind == PeHorizon.PE_REGION_KIND_RECTANGLE)
+            if (horizon[idx].kind == PeDefs.PE_HORIZON_RECT)
             {
               // Edge tests come before the inclusive test, so a point on the border of a
               // non-inclusive rectangle still reports an edge. A miss in a non-inclusive
@@ -198,7 +198,7 @@ namespace ESRI.ArcGIS.PE
 
               }  /* stop looking at replicates */
             }
-            else if (horizon[idx].kind == PeHorizon.PE_REGION_KIND_POLYGON)
+            else if (horizon[idx].kind == PeDefs.PE_HORIZON_POLY)
             {
               // polygon regions
 
@@ -257,16 +257,16 @@ namespace ESRI.ArcGIS.PE
     /// </summary>
     /// <param name="projcs">:the projected coordinate system to use</param>
     /// <param name="coord_type">:The coord_type should be coded
-    /// as follows: <see cref="PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC"/> or
-    /// <see cref="PeCoordinateType.PE_COORD_TYPE_PROJECTION"/> by way of 
+    /// as follows: <see cref="PeDefs.PE_TRANSFORM_G_TO_P"/> or
+    /// <see cref="PeDefs.PE_TRANSFORM_P_TO_G"/> by way of 
     /// <see cref="PeCoordinateType"/>. 
     /// If the
     /// coordinates being passed in are degrees, or more properly, the angular
     /// units of the coordinate system, then one would pass in a
-    /// coord_type of <see cref="PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC"/>.  
+    /// coord_type of <see cref="PeDefs.PE_TRANSFORM_G_TO_P"/>.  
     /// If the two number being passed in are
     /// meter along east and north, then the coord_type would be
-    /// <see cref="PeCoordinateType.PE_COORD_TYPE_PROJECTION"/>.    
+    /// <see cref="PeDefs.PE_TRANSFORM_P_TO_G"/>.    
     /// </param>
     /// <param name="lam_or_x">:Longitude (chosen by type from the range -180.0 to +180.0) or X value</param>
     /// <param name="phi_or_y">:Latitude (in chosen units on the range -90.0 to +90.0) or Y value</param>
@@ -348,12 +348,12 @@ namespace ESRI.ArcGIS.PE
       double dv = incremental;
 
       // get the input point in geographic coordinates
-      if (coord_type == PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC)
+      if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P)
       {
         lam = lam_or_x;
         phi = phi_or_y;
       }
-      else if (coord_type == PeCoordinateType.PE_COORD_TYPE_PROJECTION)
+      else if (coord_type == PeDefs.PE_TRANSFORM_P_TO_G)
       {
         ux = lam_or_x;
         uy = phi_or_y;
@@ -400,17 +400,17 @@ namespace ESRI.ArcGIS.PE
         if (phi > 0.0)
         {
           // A pole drawn as a single interior point returns 0 for every longitude.
-          if ((pcsInfo.north_pole_location == PePole.PE_POLE_INSIDE &&
-              pcsInfo.north_pole_geometry == PeGeometryType.PE_GEOMETRY_POINT))
+          if ((pcsInfo.north_pole_location == (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS &&
+              pcsInfo.north_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.POINT))
           {
             // the entire pole is a single point, convergence is complete over all
             // longitudes!
             u = 0.0;
             done = true;
           }
-          else if (pcsInfo.north_pole_location == PePole.PE_POLE_BORDER)
+          else if (pcsInfo.north_pole_location == (int)PePCSInfo.POLE_LOCATION.EDGE_PCS)
           {
-            if (pcsInfo.north_pole_geometry == PeGeometryType.PE_GEOMETRY_POINT)
+            if (pcsInfo.north_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.POINT)
             {
               // measure along the central meridian
               lam = pcsInfo.central_meridian;
@@ -422,8 +422,8 @@ namespace ESRI.ArcGIS.PE
               phi = PeMath.mu_to_phi(eccSquared, mv) / unitFactor;
             }
             else
-            if ((pcsInfo.north_pole_geometry == PeGeometryType.PE_GEOMETRY_SECTORED_POLYGON) ||
-                (pcsInfo.north_pole_geometry == PeGeometryType.PE_GEOMETRY_PLANAR_DISC))
+            if ((pcsInfo.north_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.LINE) ||
+                (pcsInfo.north_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.LINE))
             {
               // use the given longitude with a point just below the pole
               tphi = phi;
@@ -431,41 +431,41 @@ namespace ESRI.ArcGIS.PE
               phi = PeMath.mu_to_phi(eccSquared, mv) / unitFactor;
             }
           }
-          else if (pcsInfo.north_pole_location == PePole.PE_POLE_OUTSIDE)	
+          else if (pcsInfo.north_pole_location == (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS)	
           {
             // our hemisphere is located entirely outside of its projection!
             u = Double.NaN;
             done = true;
           }
         }
-        else if ((pcsInfo.south_pole_location == PePole.PE_POLE_INSIDE) &&
-                 (pcsInfo.south_pole_geometry == PeGeometryType.PE_GEOMETRY_POINT))
+        else if ((pcsInfo.south_pole_location == (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS) &&
+                 (pcsInfo.south_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.POINT))
         {
           // the entire pole is a single point, convergence is complete over all
           // longitudes!
           u = 0.0;
           done = true;
         }
-        else if (pcsInfo.south_pole_location == PePole.PE_POLE_BORDER)
+        else if (pcsInfo.south_pole_location == (int)PePCSInfo.POLE_LOCATION.EDGE_PCS)
         {
-          if (pcsInfo.south_pole_geometry == PeGeometryType.PE_GEOMETRY_POINT)
+          if (pcsInfo.south_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.POINT)
           {
             // measure along the central meridian
             lam = pcsInfo.central_meridian;
             // Near the south pole the test point is one step north of the pole, and the input
             // point is left unchanged.
-            mv = -PeDefs.PE_PI_OVER_2 + dv;
+            mv = -PeDefs.PE_PI2 + dv;
             tphi = PeMath.mu_to_phi(eccSquared, mv) / unitFactor;
           }
           else
-          if ((pcsInfo.south_pole_geometry == PeGeometryType.PE_GEOMETRY_SECTORED_POLYGON) ||
-              (pcsInfo.south_pole_geometry == PeGeometryType.PE_GEOMETRY_PLANAR_DISC))
+          if ((pcsInfo.south_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.LINE) ||
+              (pcsInfo.south_pole_geometry == (int)PePCSInfo.POLE_GEOMETRY.LINE))
           {
-            mv = -PeDefs.PE_PI_OVER_2 + dv;
+            mv = -PeDefs.PE_PI2 + dv;
             tphi = PeMath.mu_to_phi(eccSquared, mv) / unitFactor;
           }
         }
-        else if (pcsInfo.south_pole_location == PePole.PE_POLE_OUTSIDE)
+        else if (pcsInfo.south_pole_location == (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS)
         {
           // our hemisphere is located entirely outside of its projection!
           u = Double.NaN;
@@ -479,7 +479,7 @@ namespace ESRI.ArcGIS.PE
       }
 
       // project the input point and the test point
-      if (coord_type == PeCoordinateType.PE_COORD_TYPE_GEOGRAPHIC)
+      if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P)
       {
         // Geographic input needs both points projected. For projected input, ux and uy already
         // hold the input, so only the test point is projected below.

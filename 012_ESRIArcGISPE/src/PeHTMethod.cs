@@ -9,7 +9,7 @@ namespace ESRI.ArcGIS.PE
 
 		private void init ()
 		{
-			mHdr = new PeHeader (TNPOConst.peTYPE_HTMETHOD);
+			mHdr = new PeHeader (PeDefs.PE_TYPE_HTMETHOD);
 			mAuthority = null;
 			mForward = null;
 			mInverse = null;
@@ -24,24 +24,24 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeHTMethListEntry entry = PeHTMethList.getEntry (name);
 			if (entry == null)
-				throw new PeProjectionException ("PeHTMethod()", TNPOConst.pe_ERR_HTMETHOD_UNKNOWN);
+				throw new PeProjectionException ("PeHTMethod()", PeExceptionDefs.PE_ERR_NEW_INVALID_HTMETHOD_NAME);
 			init ();
 			mHdr.setName (PeSynonym.lookup (name, PeHTMethodSyns.getList ()));
-			mHdr.setStatus (TNPOConst.peSTATUS_REF);
+			mHdr.setStatus (PeDefs.PE_STATUS_NEW);
 	
 			PeHTMethList.fillHTMethod (this);
 		}
 
 		internal PeHTMethod (string name, PeHTMethodFunction forward, PeHTMethodFunction inverse)
 		{
-			if (name != null && name.Length >= TNPOConst.peFIELDWIDTH_OBJ_NAME)
-				throw new PeProjectionException ("PeHTMethod()", TNPOConst.pe_ERR_NAME_TOO_LONG, name);
+			if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
+				throw new PeProjectionException ("PeHTMethod()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
 			if (forward == null || inverse == null) {
-				throw new PeProjectionException ("PeHTMethod()", TNPOConst.pe_ERR_ADD_HTMETHOD_NULL);
+				throw new PeProjectionException ("PeHTMethod()", PeExceptionDefs.PE_ERR_NEW_NULL_HTMETHOD);
 			}
 			init ();
 			mHdr.setName (PeSynonym.lookup (name, PeHTMethodSyns.getList ()));
-			mHdr.setStatus (TNPOConst.peSTATUS_REF);
+			mHdr.setStatus (PeDefs.PE_STATUS_NEW);
 			mForward = forward;
 			mInverse = inverse;
 		}
@@ -62,9 +62,9 @@ namespace ESRI.ArcGIS.PE
 			PeHTMethod htmethod = null;
 			try {
 				if (str == null)
-					throw new PeProjectionException ("PeHTMethod.fromString()", TNPOConst.pe_ERR_STR_FORMAT);
+					throw new PeProjectionException ("PeHTMethod.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
 				PeTokenList tl = new PeTokenList ();
-				if (tl.parse (str, TNPOConst.akpe_HTMETHOD) == 0) {
+				if (tl.parse (str, PeDefs.PE_NAME_HTMETHOD) == 0) {
 					htmethod = new PeHTMethod ();
 					htmethod.parse (tl, 0);
 					tl.Delete ();
@@ -114,21 +114,21 @@ namespace ESRI.ArcGIS.PE
     
 		public override string toString ()
 		{
-			return toString (TNPOConst.pe_str_fGeneric);
+			return toString (PeDefs.PE_STR_OPTS_NONE);
 		}
 
 		public override string toString (int mode)
 		{
 			PeAuthority authority = null;
       
-			if ((mode & TNPOConst.pe_str_fAuth) != 0) {
+			if ((mode & PeDefs.PE_STR_AUTH_TOP) != 0) {
 				authority = getAuth ();
-			} else if ((mode & TNPOConst.pe_str_fAuthInline) != 0) {
+			} else if ((mode & PeDefs.PE_STR_AUTH_ALL) != 0) {
 				authority = getAuth ();
-				mode = TNPOConst.pe_str_fGeneric;
+				mode = PeDefs.PE_STR_OPTS_NONE;
 			}
 
-			string str = TNPOConst.akpe_HTMETHOD.ToUpper ()
+			string str = PeDefs.PE_NAME_HTMETHOD.ToUpper ()
 					   + "[\"" + getName () + "\"";
 			if (authority != null)
 				str += "," + authority.toString (mode);
@@ -185,13 +185,13 @@ namespace ESRI.ArcGIS.PE
 				if (tl.getLevel (end) <= header_level)
 					break;
 			int limit = end;
-			if ((end - start) < TNPOConst.pe_HTMethod_nObjTokens)
-				throw new PeProjectionException ("PeHTMethod.parse()", TNPOConst.pe_ERR_CMDSTR_TOO_SHORT);
-			if (!PeString.equals (tl.getString (start), TNPOConst.akpe_HTMETHOD))
-				throw new PeProjectionException ("PeHTMethod.parse()", TNPOConst.pe_ERR_STR_NOT_FOUND, TNPOConst.akpe_HTMETHOD);
+			if ((end - start) < 2)
+				throw new PeProjectionException ("PeHTMethod.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
+			if (!PeString.equals (tl.getString (start), PeDefs.PE_NAME_HTMETHOD))
+				throw new PeProjectionException ("PeHTMethod.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME, PeDefs.PE_NAME_HTMETHOD);
 			start++;
 			if (tl.getLevel (start) > header_level + 1)
-				throw new PeProjectionException ("PeHTMethod.parse()", TNPOConst.pe_ERR_TOO_MANY_TOKENS_IN_SUBCMD);
+				throw new PeProjectionException ("PeHTMethod.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_TOO_MANY_TOKENS);
 			name = tl.getString (start);
 			start++;
       
@@ -199,10 +199,10 @@ namespace ESRI.ArcGIS.PE
 			for (i = start; i < end; ) {
 				if (tl.getLevel (i) < header_level + 1)
 					throw new PeProjectionException ("PeHTMethod.parse()", 460);
-				if (PeString.equals (tl.getString (i), TNPOConst.akpe_AUTHORITY)) {
+				if (PeString.equals (tl.getString (i), PeDefs.PE_NAME_AUTHORITY)) {
 			
 					if (authority != null)
-						throw new PeProjectionException ("PeHTMethod.parse()", TNPOConst.pe_ERR_MULTIPLE_AUTHORITIES);
+						throw new PeProjectionException ("PeHTMethod.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
 					authority = new PeAuthority ();
 					i = authority.parse (tl, i);
 		
@@ -217,7 +217,7 @@ namespace ESRI.ArcGIS.PE
 			}
    
 			mHdr.setName (PeSynonym.lookup (name, PeHTMethodSyns.getList ()));
-			mHdr.setStatus (TNPOConst.peSTATUS_OBJ);
+			mHdr.setStatus (PeDefs.PE_STATUS_STRING);
 			mAuthority = authority;
 
 		        PeHTMethList.fillHTMethod (this);

@@ -51,11 +51,11 @@ namespace ESRI.ArcGIS.PE
     {
       // at least one of coordsys or vertcs has to be not null
       if (coordsys == null && vertcs == null)
-        throw new PeProjectionException("PeHVCoordsys()", PeErrors.PE_ERR_NULL_PARAMETER);
+        throw new PeProjectionException("PeHVCoordsys()", PeExceptionDefs.PE_ERR_NEW_NULL_PARAMETERS);
 
       // This must come before setStatus, since init is what creates mHdr.
       init();
-      mHdr.setStatus(PeStatus.PE_STATUS_NEW);
+      mHdr.setStatus(PeDefs.PE_STATUS_NEW);
       mCoordsys = coordsys;
       mVertcs = vertcs;
     }
@@ -72,17 +72,17 @@ namespace ESRI.ArcGIS.PE
     {
       // A null name skips the length check. A name whose Length equals PE_MAX_CRD_NAME_LEN already
       // throws, so the longest accepted name is one character shorter than the limit.
-      if (name != null && name.Length >= PeDefs.PE_MAX_CRD_NAME_LEN)
-        throw new PeProjectionException("PeHVCoordsys()", PeErrors.PE_ERR_CRD_NAME_TOO_LONG, name);
+      if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
+        throw new PeProjectionException("PeHVCoordsys()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
 
       // at least one of coordsys or vertcs has to be not null
       if (coordsys == null && vertcs == null)
-        throw new PeProjectionException("PeHVCoordsys()", PeErrors.PE_ERR_NULL_PARAMETER);
+        throw new PeProjectionException("PeHVCoordsys()", PeExceptionDefs.PE_ERR_NEW_NULL_PARAMETERS);
 
       init();
       // The stored name is the synonym-table result, so getName may differ from the argument.
       mHdr.setName(PeSynonym.lookup(name, PeHVCoordsysSyns.getList()));
-      mHdr.setStatus(PeStatus.PE_STATUS_NEW);
+      mHdr.setStatus(PeDefs.PE_STATUS_NEW);
       // The given objects are stored, not copied, so Delete on this object also deletes them.
       mCoordsys = coordsys;
       mVertcs = vertcs;
@@ -156,7 +156,7 @@ namespace ESRI.ArcGIS.PE
           // full hvcoordsys, do a formal parse
           PeTokenList tl = new PeTokenList();
           // If tokenizing fails, hv stays null and null is returned without an exception.
-          if (tl.parse(str, "hvcoordsys") == PeErrors.PE_NO_ERROR)
+          if (tl.parse(str, "hvcoordsys") == PeExceptionDefs.PE_ERR_NO_ERROR)
           {
             hv = new PeHVCoordsys();
             // parse throws PeProjectionException on a malformed list. The catch below then turns
@@ -206,7 +206,7 @@ namespace ESRI.ArcGIS.PE
           hv = new PeHVCoordsys(coordsys, vertcs);
           // This replaces the NEW status set by the constructor, so string-built objects are
           // always marked FROM_STRING.
-          hv.mHdr.setStatus(PeStatus.PE_STATUS_FROM_STRING);
+          hv.mHdr.setStatus(PeDefs.PE_STATUS_STRING);
         }
       }
       catch (PeProjectionException)
@@ -326,13 +326,13 @@ namespace ESRI.ArcGIS.PE
     /// <param name="mode">mode
     ///If mode is 0, no authority code, e.g. EPSG or ESRI codes, are written
     ///If mode is 1, any authority code is written if one exists for the
-    ///item.  <see cref="PeProperty.PE_PROPERTY_AUTHORITY_CODE"/> is used
-    ///(and <see cref="PeProperty.PE_PROPERTY_AUTHORITY_ONLY"/> not used)
+    ///item.  <see cref="PeDefs.PE_STR_AUTH_ALL"/> is used
+    ///(and <see cref="PeDefs.PE_STR_AUTH_TOP"/> not used)
     ///It is always acceptable to pass 0.
     ///</param>
     /// <returns>string equivalent of the <see cref="PeCoordsys"/> 
     ///and <see cref="PeVertcs"/>.
-    ///If authority code is to be generated, the property <see cref="PeProperty.PE_PROPERTY_AUTHORITY_CODE"/> is included
+    ///If authority code is to be generated, the property <see cref="PeDefs.PE_STR_AUTH_ALL"/> is included
     ///</returns>
     public override string toString(int mode)
     {
@@ -367,19 +367,19 @@ namespace ESRI.ArcGIS.PE
         // process mode flag so authority code is only included once
         int key = mode;
         // AUTHORITY_ONLY stays set in key, so the children also print authority-only text.
-        if ((key & PeProperty.PE_PROPERTY_AUTHORITY_ONLY) != 0)
+        if ((key & PeDefs.PE_STR_AUTH_TOP) != 0)
         {
           authority = getAuth();
         }
-        else if ((key & PeProperty.PE_PROPERTY_AUTHORITY_CODE) != 0)
+        else if ((key & PeDefs.PE_STR_AUTH_ALL) != 0)
         {
           authority = getAuth();
           // The code flag is cleared for the children so the authority appears only once, at this
           // outer level. Example: mode = AUTHORITY_CODE gives key = 0 for the children, and one
           // AUTHORITY entry is written at the end.
-          key &= ~(PeProperty.PE_PROPERTY_AUTHORITY_CODE | PeProperty.PE_PROPERTY_AUTHORITY_ONLY);
+          key &= ~(PeDefs.PE_STR_AUTH_ALL | PeDefs.PE_STR_AUTH_TOP);
         }
-        s = PeTokens.PE_TOKEN_HVCOORDSYS.ToUpper();
+        s = PeDefs.PE_NAME_HVCOORDSYS.ToUpper();
         // Output order is name, coordsys, vertcs, metadata, authority. The parser accepts these
         // entries in any order.
         str = s + "[\"" + getName() + "\"";
@@ -496,7 +496,7 @@ namespace ESRI.ArcGIS.PE
       // do some range checking and extract range of hvcoordsys, check levels
       if (start >= tl.getSize())
         throw new PeProjectionException("PeHVCoordsys.parse()",
-            PeErrors.PE_ERR_TOKEN_DECODE, PeConvert.itoa(start));
+            PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
 
       // Tokens deeper than this level belong to this entry. end becomes the first later index at
       // or above this level, or the list size.
@@ -515,15 +515,15 @@ namespace ESRI.ArcGIS.PE
       // Fewer than two tokens means the keyword has no name after it.
       if (n < 2)
         throw new PeProjectionException("PeHVCoordsys.parse()",
-          PeErrors.PE_ERR_NULL_TOKEN_SUBLIST);
+          PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
 
       // check token name
-      if (!PeString.equals(tl.getString(start), PeTokens.PE_TOKEN_HVCOORDSYS) &&
-           !PeString.equals(tl.getString(start), PeWkt.PE_WKT_COMPD_CS))
+      if (!PeString.equals(tl.getString(start), PeDefs.PE_NAME_HVCOORDSYS) &&
+           !PeString.equals(tl.getString(start), "compd_cs"))
       {
         // Reached when the keyword is neither HVCOORDSYS nor the WKT COMPD_CS keyword. Both
         // spellings are accepted.
-        throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_REQD_TOKEN_MISSING, PeTokens.PE_TOKEN_HVCOORDSYS);
+        throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS, PeDefs.PE_NAME_HVCOORDSYS);
       }
 
       // we will obtain name and use synonym table to get ESRI name
@@ -531,7 +531,7 @@ namespace ESRI.ArcGIS.PE
 
       // next entry must be name and not space
       if (tl.getLevel(start) > (level + 1))
-        throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_SPACE_NAME_NOT_ALLOWED);
+        throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME);
 
       // The name must sit one level down. A deeper token would be a nested entry, not a name.
       name = tl.getString(start);
@@ -546,49 +546,49 @@ namespace ESRI.ArcGIS.PE
       {
         // every entry must be on at least a level one
         if (tl.getLevel(j) < (level + 1))
-          throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_LOW_LEVEL_ENTRY);
+          throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_LEVEL);
 
-        if (PeString.equals(tl.getString(j), PeTokens.PE_TOKEN_AUTHORITY))
+        if (PeString.equals(tl.getString(j), PeDefs.PE_NAME_AUTHORITY))
         {
           if (authority != null)
-            throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_MULTIPLE_AUTHORITY);
+            throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
 
           authority = new PeAuthority();
           next = authority.parse(tl, j);
           continue;
         }
-        else if (PeString.equals(tl.getString(j), PeTokens.PE_TOKEN_METADATA))
+        else if (PeString.equals(tl.getString(j), PeDefs.PE_NAME_METADATA))
         {
           if (metadata != null)
-            throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_MULTIPLE_METADATA);
+            throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_METADATA);
 
           metadata = new PeMetadata();
           next = metadata.parse(tl, j);
           continue;
         }
-        else if (PeString.equals(tl.getString(j), PeTokens.PE_TOKEN_PROJCS))
+        else if (PeString.equals(tl.getString(j), PeDefs.PE_NAME_PROJCS))
         {
           // PROJCS and GEOGCS share one slot, so one of each also throws MULTIPLE_COORDSYS.
           if (coordsys != null)
-            throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_MULTIPLE_COORDSYS);
+            throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_COORDSYS);
 
           coordsys = new PeProjcs();
           next = ((PeProjcs)coordsys).parse(tl, j);
           continue;
         }
-        else if (PeString.equals(tl.getString(j), PeTokens.PE_TOKEN_GEOGCS))
+        else if (PeString.equals(tl.getString(j), PeDefs.PE_NAME_GEOGCS))
         {
           if (coordsys != null)
-            throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_MULTIPLE_COORDSYS);
+            throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_COORDSYS);
 
           coordsys = new PeGeogcs();
           next = ((PeGeogcs)coordsys).parse(tl, j);
           continue;
         }
-        else if (PeString.equals(tl.getString(j), PeTokens.PE_TOKEN_VERTCS))
+        else if (PeString.equals(tl.getString(j), PeDefs.PE_NAME_VERTCS))
         {
           if (vertcs != null)
-            throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_MULTIPLE_VERTCS);
+            throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_VERTCS);
 
           vertcs = new PeVertcs();
           next = vertcs.parse(tl, j);
@@ -602,12 +602,12 @@ namespace ESRI.ArcGIS.PE
       }
 
       if (coordsys == null && vertcs == null)
-        throw new PeProjectionException("PeHVCoordsys.parse()", PeErrors.PE_ERR_NONEXISTENT_COORDSYS);
+        throw new PeProjectionException("PeHVCoordsys.parse()", PeExceptionDefs.PE_ERR_WKT_MISSING_COORDSYS);
 
       // we did not check validity, but set the status accordingly
       mHdr.setName(PeSynonym.lookup(name, PeHVCoordsysSyns.getList()));
       // Validity is not checked here. The status only records that the object came from text.
-      mHdr.setStatus(PeStatus.PE_STATUS_FROM_STRING);
+      mHdr.setStatus(PeDefs.PE_STATUS_STRING);
 
       // set object members
       mAuthority = authority;

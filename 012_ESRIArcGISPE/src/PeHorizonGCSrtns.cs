@@ -33,8 +33,8 @@ namespace ESRI.ArcGIS.PE
 			// angular radius. delta_degrees is the azimuth step between boundary samples, in
 			// degrees.
 			PeHorizon[] horizon = null;
-			const double two_pi	= PeDefs.FI_PI + PeDefs.FI_PI;
-			const double dtor		= PeDefs.FI_PI/180.0;
+			const double two_pi	= PeDefs.PE_PI + PeDefs.PE_PI;
+			const double dtor		= PeDefs.PE_PI/180.0;
 
 			double x, y, phi, lam;
 			double baz, rlon1, rlat1;
@@ -46,15 +46,15 @@ namespace ESRI.ArcGIS.PE
 			// unwrapping below both compare against this value.
 			lamc = PeMath.delta(lamc);
 			/*  special case for polar aspects */
-			if( PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeMathConst.HALFPI) )
+			if( PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeDefs.PE_PI2) )
 			{
 				double phit;
 				double phib;
 				// A circle centred on a pole is the latitude band between that pole and the pole
 				// minus sigma_include. Example: phic = +HALFPI and sigma_include = 0.5 give
 				// latitudes 1.0708 to HALFPI.
-				if (phic > 0) {phit = PeMathConst.HALFPI; phib = PeMathConst.HALFPI-sigma_include;}
-				else {phit = -PeMathConst.HALFPI+sigma_include; phib = -PeMathConst.HALFPI;}
+				if (phic > 0) {phit = PeDefs.PE_PI2; phib = PeDefs.PE_PI2-sigma_include;}
+				else {phit = -PeDefs.PE_PI2+sigma_include; phib = -PeDefs.PE_PI2;}
 
 				// The band spans two full turns of longitude plus a 2e-7 margin on each side,
 				// which is why replicate stays 0.
@@ -65,7 +65,7 @@ namespace ESRI.ArcGIS.PE
 				{
 				  horizon[0] = new PeHorizon();
 				  horizon[0].nump = 1;
-				  horizon[0].kind = PeDefs.PE_HORIZON_BDY_SIMPLE;
+				  horizon[0].kind = PeDefs.PE_HORIZON_RECT;
 				  horizon[0].inclusive = 1;
 				  horizon[0].replicate = 0;	
 				  horizon[0].size = 2;
@@ -84,7 +84,7 @@ namespace ESRI.ArcGIS.PE
 			}
 
 			/*  special case for equatorial */
-			if( PeMacros.PE_EQ(sigma_include, PeMathConst.HALFPI) &&
+			if( PeMacros.PE_EQ(sigma_include, PeDefs.PE_PI2) &&
 				PeMacros.PE_ZERO(phic) )
 			{
 				/* Do it analytically: hemisphere across the central meridian: */
@@ -92,13 +92,13 @@ namespace ESRI.ArcGIS.PE
 
 				// An equatorial hemisphere is bounded by the meridians lamc-HALFPI and lamc+HALFPI
 				// over the full latitude range. For example, lamc = 0.3 gives -1.2708 to 1.8708.
-				phi = PeMathConst.HALFPI;
-				lam = -PeMathConst.HALFPI;
-				x = lamc-PeMathConst.HALFPI;
-				y = lamc+PeMathConst.HALFPI;
+				phi = PeDefs.PE_PI2;
+				lam = -PeDefs.PE_PI2;
+				x = lamc-PeDefs.PE_PI2;
+				y = lamc+PeDefs.PE_PI2;
 
 				/* note y == x+FI_PI; */
-				if (PeMacros.PE_ABS(lamc) < PeMathConst.HALFPI) repeat = 3;
+				if (PeMacros.PE_ABS(lamc) < PeDefs.PE_PI2) repeat = 3;
 				else
 				{
 				  if (lamc < 0) {
@@ -111,7 +111,7 @@ namespace ESRI.ArcGIS.PE
 				{
 				  horizon[0] = new PeHorizon();
 				  horizon[0].nump = 1;
-				  horizon[0].kind = PeDefs.PE_HORIZON_BDY_SIMPLE;
+				  horizon[0].kind = PeDefs.PE_HORIZON_RECT;
 				  horizon[0].inclusive = 1;
 				  horizon[0].replicate = repeat;
 				  horizon[0].size = 2;
@@ -151,16 +151,16 @@ namespace ESRI.ArcGIS.PE
 			// az is a latitude. The circle reaches a pole exactly when |phic| equals it, misses
 			// the pole below it and contains the pole above it. Example: sigma_include = 0.5 gives
 			// az = 1.0708.
-			az = PeMacros.PE_ABS(PeMathConst.HALFPI-sigma_include);
+			az = PeMacros.PE_ABS(PeDefs.PE_PI2-sigma_include);
 			bool outside = false;
 			// A circle larger than a hemisphere is traced around the antipode instead, and the
 			// result is marked exclusive at the end.
-			if (sigma_include > PeMathConst.HALFPI)
+			if (sigma_include > PeDefs.PE_PI2)
 			{ /* The circle is larger than a hemisphere: use the opposite
 				 center and make the horizon exclusive at the end. */
 				outside = true;
-				sigma_include -= PeMathConst.HALFPI;
-				lamc = PeMath.delta(lamc+PeMathConst.PI);
+				sigma_include -= PeDefs.PE_PI2;
+				lamc = PeMath.delta(lamc+PeDefs.PE_PI);
 				phic = -phic;
 			}
 			// These are captured after the possible flip, so every sample is taken around the
@@ -170,14 +170,14 @@ namespace ESRI.ArcGIS.PE
 			// The arc between latitude az and HALFPI spans sigma_include, or PI - sigma_include
 			// for a flipped circle. Its ground length becomes the distance used for every boundary
 			// sample.
-			PeLineType.geodesic_distance(a, e2, 0.0, az, 0.0, PeMathConst.HALFPI,
+			PeLineType.geodesic_distance(a, e2, 0.0, az, 0.0, PeDefs.PE_PI2,
 							temporary_distance, temporary_az1, null);
 
 			if( PeMacros.PE_EQ(PeMacros.PE_ABS(phic), az) )
 			{ /* Entire circle touches a pole and
 				  has to get divided. */
-				x = lamc-PeMathConst.HALFPI;
-				y = lamc+PeMathConst.HALFPI;
+				x = lamc-PeDefs.PE_PI2;
+				y = lamc+PeDefs.PE_PI2;
 
 				horizon = new PeHorizon[1];
 				horizon[0] = new PeHorizon();
@@ -185,7 +185,7 @@ namespace ESRI.ArcGIS.PE
 				{
 				  if (phic > 0)
 				  {
-				    tmp[0,0] = y; tmp[0,1] = PeMathConst.HALFPI;
+				    tmp[0,0] = y; tmp[0,1] = PeDefs.PE_PI2;
 				    // Azimuth 0 points at the pole, which the explicit pole points replace, so
 				    // samples run from i = 1 to jmax-2. With jmax = 72 the outline gets 73 points.
 				    jmax = jmax-1;
@@ -198,7 +198,7 @@ namespace ESRI.ArcGIS.PE
 				      // jump across the ±PI line. Example: lamc = 3.0 with a sample at -3.0 gives
 				      // baz = -6.0, and the sample moves to 3.2832.
 				      baz = temporary_lon.val-lamc;
-				      if (PeMacros.PE_ABS(baz) > PeMathConst.PI)
+				      if (PeMacros.PE_ABS(baz) > PeDefs.PE_PI)
 				      {
 				          /* Keep the longitude within half a turn
 				             of the center of the projection */ 
@@ -211,23 +211,23 @@ namespace ESRI.ArcGIS.PE
 				    }
 				    // Close the outline along the pole, from lamc-HALFPI back to the starting pole
 				    // point at lamc+HALFPI.
-				    tmp[jmax,0] = x;  tmp[jmax,1] = PeMathConst.HALFPI;
+				    tmp[jmax,0] = x;  tmp[jmax,1] = PeDefs.PE_PI2;
 				    ++jmax;
-				    tmp[jmax,0] = y;  tmp[jmax,1] = PeMathConst.HALFPI;
+				    tmp[jmax,0] = y;  tmp[jmax,1] = PeDefs.PE_PI2;
 				    ++jmax;
 				  }
 				  else
 				  {
-				    tmp[0,0] = x;  tmp[0,1] = -PeMathConst.HALFPI;
+				    tmp[0,0] = x;  tmp[0,1] = -PeDefs.PE_PI2;
 				    jmax = jmax-1;
 				    for (i = 1; i < jmax; i++)
 				    {
 				      // Offsetting the azimuth by -PI starts the sweep pointing at the south pole.
-				      temporary_az1.val = i*delta-PeMathConst.PI;
+				      temporary_az1.val = i*delta-PeDefs.PE_PI;
 				      PeLineType.geodesic_coordinate(a, e2, rlon1, rlat1,
 							temporary_distance.val, temporary_az1.val, temporary_lon, temporary_lat);
 				      baz = temporary_lon.val-lamc;
-				      if (PeMacros.PE_ABS(baz) > PeMathConst.PI)
+				      if (PeMacros.PE_ABS(baz) > PeDefs.PE_PI)
 				      {
 				          /* Keep the longitude within half a turn
 				             of the center of the projection */ 
@@ -238,13 +238,13 @@ namespace ESRI.ArcGIS.PE
 				      }
 				      tmp[i,0] = temporary_lon.val;  tmp[i,1] = temporary_lat.val;
 				    }
-				    tmp[jmax,0] = y;    tmp[jmax,1] = -PeMathConst.HALFPI;
+				    tmp[jmax,0] = y;    tmp[jmax,1] = -PeDefs.PE_PI2;
 				    ++jmax;
-				    tmp[jmax,0] = x;  tmp[jmax,1] = -PeMathConst.HALFPI;
+				    tmp[jmax,0] = x;  tmp[jmax,1] = -PeDefs.PE_PI2;
 				    ++jmax;
 				  }
 
-				  if (PeMacros.PE_ABS(lamc) < PeMathConst.HALFPI)
+				  if (PeMacros.PE_ABS(lamc) < PeDefs.PE_PI2)
 				    repeat = 3;
 				  else
 				  {
@@ -255,7 +255,7 @@ namespace ESRI.ArcGIS.PE
 				  }
 				  horizon[0].nump = 1;
 				  // A complex horizon stores the outline vertices in order instead of two corners.
-				  horizon[0].kind = PeDefs.PE_HORIZON_BDY_COMPLEX;
+				  horizon[0].kind = PeDefs.PE_HORIZON_POLY;
 				  horizon[0].inclusive = 1;
 				  horizon[0].replicate = repeat;
 				  horizon[0].size = jmax;
@@ -283,7 +283,7 @@ namespace ESRI.ArcGIS.PE
 				    PeLineType.geodesic_coordinate(a, e2, rlon1, rlat1,
 						      temporary_distance.val, temporary_az1.val, temporary_lon, temporary_lat);
 				    baz = temporary_lon.val-lamc;
-				    if (PeMacros.PE_ABS(baz) > PeMathConst.PI)
+				    if (PeMacros.PE_ABS(baz) > PeDefs.PE_PI)
 				    {
 				        if (baz > 0)
 				          temporary_lon.val = temporary_lon.val-two_pi;
@@ -296,7 +296,7 @@ namespace ESRI.ArcGIS.PE
 				  // Repeat the first sample so the ring is closed; the size becomes jmax+1.
 				  tmp[i,0] = tmp[0,0];	tmp[i,1] = tmp[0,1];
 				  jmax = jmax+1;
-				  if (PeMacros.PE_ABS(lamc) < PeMathConst.HALFPI)
+				  if (PeMacros.PE_ABS(lamc) < PeDefs.PE_PI2)
 				    repeat = 3;
 				  else
 				  {
@@ -306,7 +306,7 @@ namespace ESRI.ArcGIS.PE
 				    else repeat = 2;
 				  }
 				  horizon[0].nump = 1;
-				  horizon[0].kind = PeDefs.PE_HORIZON_BDY_COMPLEX;
+				  horizon[0].kind = PeDefs.PE_HORIZON_POLY;
 				  horizon[0].inclusive = 1;
 				  horizon[0].replicate = repeat;
 				  horizon[0].size = jmax;
@@ -430,7 +430,7 @@ namespace ESRI.ArcGIS.PE
 				    /* Fill in the horizon 'by hand'.
 				       Anti-clockwize from bottom centre,
 				       -360 degree lon line. */
-				    rtmp[0,0] = -two_pi;	rtmp[0,1] = -PeMathConst.HALFPI;
+				    rtmp[0,0] = -two_pi;	rtmp[0,1] = -PeDefs.PE_PI2;
 				    it = 1;
 				    rtmp[it,0] = -two_pi;
 				    // This finds the latitude where the outline crosses longitude 0. It is taken
@@ -483,8 +483,8 @@ namespace ESRI.ArcGIS.PE
 				      rtmp[it,0] = two_pi;  rtmp[it,1] = rtmp[1,1];
 				      ++it;
 				    }
-				    rtmp[it,0] = two_pi;	rtmp[it,1] = -PeMathConst.HALFPI; ++it;
-				    rtmp[it,0] = -two_pi;	rtmp[it,1] = -PeMathConst.HALFPI;
+				    rtmp[it,0] = two_pi;	rtmp[it,1] = -PeDefs.PE_PI2; ++it;
+				    rtmp[it,0] = -two_pi;	rtmp[it,1] = -PeDefs.PE_PI2;
 				    // jpnt becomes the point count, including the final corner back at (-two_pi,
 				    // south pole).
 				    jpnt = it+1;
@@ -498,7 +498,7 @@ namespace ESRI.ArcGIS.PE
 				    {
 				      // The north-pole case mirrors the south: the sweep starts at azimuth PI and
 				      // the outline is built from +two_pi westward.
-				      temporary_az1.val = i*delta+PeMathConst.PI;
+				      temporary_az1.val = i*delta+PeDefs.PE_PI;
 				      PeLineType.geodesic_coordinate(a, e2, rlon1, rlat1,
 						      temporary_distance.val, temporary_az1.val, temporary_lon, temporary_lat);
 				      tmp[i,0] = temporary_lon.val;	tmp[i,1] = temporary_lat.val;
@@ -548,7 +548,7 @@ namespace ESRI.ArcGIS.PE
 				    /* Having filled the central portion of the horizon,
 				       fill in the +360 to (0 going CCW) to the pole portion.
 				       The North Pole Hemisphere Chart. */
-				    rtmp[0,0] = two_pi; rtmp[0,1] = PeMathConst.HALFPI;
+				    rtmp[0,0] = two_pi; rtmp[0,1] = PeDefs.PE_PI2;
 				    it = 1;
 				    rtmp[it,0] = two_pi;
 				    if (tmp[jjmax+1,0] == 0)
@@ -596,12 +596,12 @@ namespace ESRI.ArcGIS.PE
 				      rtmp[it,0] = -two_pi; rtmp[it,1] = rtmp[1,1];
 				      ++it;
 				    }
-				    rtmp[it,0] = -two_pi;	rtmp[it,1] = PeMathConst.HALFPI; ++it;
-				    rtmp[it,0] = two_pi;	rtmp[it,1] = PeMathConst.HALFPI;
+				    rtmp[it,0] = -two_pi;	rtmp[it,1] = PeDefs.PE_PI2; ++it;
+				    rtmp[it,0] = two_pi;	rtmp[it,1] = PeDefs.PE_PI2;
 				    jpnt = it+1;
 				  }
 				  horizon[0].nump = 1;
-				  horizon[0].kind = PeDefs.PE_HORIZON_BDY_COMPLEX;
+				  horizon[0].kind = PeDefs.PE_HORIZON_POLY;
 				  horizon[0].inclusive = 1;
 				  // The outline already spans -two_pi to +two_pi, so replicate stays 0.
 				  horizon[0].replicate = 0;
@@ -647,7 +647,7 @@ namespace ESRI.ArcGIS.PE
 			PeHorizon[] horizon = null;
 
 			double lamC;
-			double twopi = 2*PeDefs.FI_PI;
+			double twopi = 2*PeDefs.PE_PI;
 			double fixed_long;
 			double x = 0.0, y = 0.0;
 			int repeat = 0;
@@ -668,7 +668,7 @@ namespace ESRI.ArcGIS.PE
 			  a repeated projection through the next closest fixed longitude 
 			  along the axis of the origin.
 			*/
-			fixed_long = (lamC>0)?(-PeDefs.FI_PI+lamC):(PeDefs.FI_PI+lamC);
+			fixed_long = (lamC>0)?(-PeDefs.PE_PI+lamC):(PeDefs.PE_PI+lamC);
 
 			/* Set the bounds of the horizon based on the value of fixed longitude */
 
@@ -703,7 +703,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				horizon[0] = new PeHorizon();
 				horizon[0].nump = 1;
-				horizon[0].kind = PeDefs.PE_HORIZON_BDY_SIMPLE;
+				horizon[0].kind = PeDefs.PE_HORIZON_RECT;
 				horizon[0].inclusive = 1;
 				horizon[0].replicate = repeat;	
 				horizon[0].size = 2;
@@ -711,8 +711,8 @@ namespace ESRI.ArcGIS.PE
 				if (horizon[0].coord != null)
 				{
 					// Latitude covers the full range from pole to pole.
-					horizon[0].coord[0,0] = x;  horizon[0].coord[0,1] = -PeDefs.FI_PIO2;
-					horizon[0].coord[1,0] = y;  horizon[0].coord[1,1] = PeDefs.FI_PIO2;
+					horizon[0].coord[0,0] = x;  horizon[0].coord[0,1] = -PeDefs.PE_PI2;
+					horizon[0].coord[1,0] = y;  horizon[0].coord[1,1] = PeDefs.PE_PI2;
 				}
 				else
 					horizon = null;

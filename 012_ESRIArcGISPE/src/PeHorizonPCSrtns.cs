@@ -16,9 +16,9 @@ namespace ESRI.ArcGIS.PE
 
 			// Centre at a pole: the circle is one parallel, lat = ±(HALF_PI - sigma_include),
 			// walked from longitude ±PI in the direction set by the sign of phic.
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeMacros.HALF_PI))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeDefs.PE_PI2))
 			{
-				lat = (PeMacros.HALF_PI - sigma_include) * PeMacros.PE_SGN(1.0, phic);
+				lat = (PeDefs.PE_PI2 - sigma_include) * PeMacros.PE_SGN(1.0, phic);
 				// Number of samples on a full turn, rounded. With delta_degrees = 0.25 this gives
 				// 1440, so the outline holds 1441 points counting the closing copy.
 				n = (int)(360.0 / delta_degrees + 0.5);
@@ -57,7 +57,7 @@ namespace ESRI.ArcGIS.PE
 					}
 				}
 			}
-			else if (PeMacros.PE_EQ(sigma_include, PeMacros.HALF_PI) && PeMacros.PE_ZERO(phic))
+			else if (PeMacros.PE_EQ(sigma_include, PeDefs.PE_PI2) && PeMacros.PE_ZERO(phic))
 			{
 				n = (int)(360.0 / delta_degrees + 0.5);
 
@@ -73,7 +73,7 @@ namespace ESRI.ArcGIS.PE
 						if ((outl[0].coord = new double[outl[0].size, 2]) != null)
 						{
 							outl[0].coord[0,0] = lamc;
-							outl[0].coord[0,1] = PeMacros.HALF_PI;
+							outl[0].coord[0,1] = PeDefs.PE_PI2;
 
 							// k is the index of the south-pole point, halfway round. With n =
 							// 1440, k = 720.
@@ -81,21 +81,21 @@ namespace ESRI.ArcGIS.PE
 
 							for (i=1; i < k; ++i)
 							{
-								outl[0].coord[i,0] = lamc + PeMacros.HALF_PI;
-								outl[0].coord[i,1] = PeMacros.HALF_PI - ((double)i * delta_degrees * deg2rad);
+								outl[0].coord[i,0] = lamc + PeDefs.PE_PI2;
+								outl[0].coord[i,1] = PeDefs.PE_PI2 - ((double)i * delta_degrees * deg2rad);
 							}
 
 							outl[0].coord[k,0] = lamc;
-							outl[0].coord[k,1] = - PeMacros.HALF_PI;
+							outl[0].coord[k,1] = - PeDefs.PE_PI2;
 
 							for (i=k + 1; i < n; ++i)
 							{
-								outl[0].coord[i,0] = lamc - PeMacros.HALF_PI;
-								outl[0].coord[i,1] = - PeMacros.HALF_PI + ((double)(i - k) * delta_degrees * deg2rad);
+								outl[0].coord[i,0] = lamc - PeDefs.PE_PI2;
+								outl[0].coord[i,1] = - PeDefs.PE_PI2 + ((double)(i - k) * delta_degrees * deg2rad);
 							}
 
 							outl[0].coord[n,0] = lamc;
-							outl[0].coord[n,1] = PeMacros.HALF_PI;
+							outl[0].coord[n,1] = PeDefs.PE_PI2;
 						}
 						else
 						{
@@ -121,7 +121,7 @@ namespace ESRI.ArcGIS.PE
 
 						// sigma is the colatitude of the circle's edge. Comparing |phic| with it
 						// tells whether the circle reaches a pole, contains one, or neither.
-						sigma = PeMacros.PE_ABS(PeMacros.HALF_PI - sigma_include);
+						sigma = PeMacros.PE_ABS(PeDefs.PE_PI2 - sigma_include);
 
 						// The circle passes exactly through a pole. Only n - 1 of the geographic
 						// points are kept and the ring is closed with a copy of its first point.
@@ -273,14 +273,14 @@ namespace ESRI.ArcGIS.PE
 						/* Start at the South pole at longitude = 0.
 						----*/
 						worldhor[0].coord[0,0] = 0.0;
-						worldhor[0].coord[0,1] = -PeMacros.HALF_PI;
+						worldhor[0].coord[0,1] = -PeDefs.PE_PI2;
 
 						delta = deg2rad * 0.1e0;
 
 						for (i = 1, k = 1; i <= polar_io; ++i, ++k)
 						{
-							phi = -PeMacros.HALF_PI + ((double)i * delta);
-							worldhor[0].coord[k,0] = -PeMacros.PI + radian_delta;
+							phi = -PeDefs.PE_PI2 + ((double)i * delta);
+							worldhor[0].coord[k,0] = -PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -296,7 +296,7 @@ namespace ESRI.ArcGIS.PE
 						for (i = 1; i <= polar_io; ++i, ++k)
 						{
 							phi = phi_start + ((double)i * delta);
-							worldhor[0].coord[k,0] = -PeMacros.PI + radian_delta;
+							worldhor[0].coord[k,0] = -PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -309,17 +309,17 @@ namespace ESRI.ArcGIS.PE
 						for (i = 1; i < polar_io; ++i, ++k)
 						{
 							phi = phi_start + ((double)i * delta);
-							worldhor[0].coord[k,0] = -PeMacros.PI + radian_delta;
+							worldhor[0].coord[k,0] = -PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
 						worldhor[0].coord[k,0] = 0.0;
-						worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+						worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 
 						for (i = 1, ++k; i <= polar_io; ++i, ++k)
 						{
-							phi = PeMacros.HALF_PI - ((double)i * delta);
-							worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
+							phi = PeDefs.PE_PI2 - ((double)i * delta);
+							worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -332,7 +332,7 @@ namespace ESRI.ArcGIS.PE
 						for (i = 1; i <= polar_io; ++i, ++k)
 						{
 							phi = phi_start - ((double)i * delta);
-							worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
+							worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -343,12 +343,12 @@ namespace ESRI.ArcGIS.PE
 						for (i = 1; i < polar_io; ++i, ++k)
 						{
 							phi = phi_start - ((double)i * delta);
-							worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
+							worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
 						worldhor[0].coord[k,0] = 0.0;
-						worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 					}
 				}
 			}
@@ -397,15 +397,15 @@ namespace ESRI.ArcGIS.PE
 					{
 						/* Start at the South pole at longitude -180.
 						----*/
-						worldhor[0].coord[0,0] = - PeMacros.PI + radian_delta;
-						worldhor[0].coord[0,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[0,0] = - PeDefs.PE_PI + radian_delta;
+						worldhor[0].coord[0,1] = - PeDefs.PE_PI2;
 
 						
 						polar_delta = deg2rad * delta_degrees_polar;
 						for (ii = 1, k = 1; ii <= polar_io; ++ii, ++k)
 						{
-							phi = - PeMacros.HALF_PI + ((double)ii * polar_delta);
-							worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
+							phi = - PeDefs.PE_PI2 + ((double)ii * polar_delta);
+							worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -414,7 +414,7 @@ namespace ESRI.ArcGIS.PE
 						for (ii = 1; ii <= lat_io; ++ii, ++k)
 						{
 							phi = phi_start + ((double)ii * equator_delta);
-							worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
+							worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -423,24 +423,24 @@ namespace ESRI.ArcGIS.PE
 						for (ii = 1; ii < polar_io; ++ii, ++k)
 						{
 							phi = phi_start + ((double)ii * polar_delta);
-							worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
+							worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
-						worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
-						worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
+						worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 
 						// Second north corner: the top edge of the outline runs straight along the
 						// pole.
 						k++;
-						worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
-						worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
+						worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 
 						polar_delta = deg2rad * delta_degrees_polar;
 						for (ii = 1, ++k; ii <= polar_io; ++ii, ++k)
 						{
-							phi = PeMacros.HALF_PI - ((double)ii * polar_delta);
-							worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
+							phi = PeDefs.PE_PI2 - ((double)ii * polar_delta);
+							worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -449,7 +449,7 @@ namespace ESRI.ArcGIS.PE
 						for (ii = 1; ii <= lat_io; ++ii, ++k)
 						{
 							phi = phi_start - ((double)ii * equator_delta);
-							worldhor[0].coord[k,0] =  PeMacros.PI - radian_delta;
+							worldhor[0].coord[k,0] =  PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
@@ -458,18 +458,18 @@ namespace ESRI.ArcGIS.PE
 						for (ii = 1; ii < polar_io; ++ii, ++k)
 						{
 							phi = phi_start - ((double)ii * polar_delta);
-							worldhor[0].coord[k,0] =  PeMacros.PI - radian_delta;
+							worldhor[0].coord[k,0] =  PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 						}
 
-						worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
-						worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
+						worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 
 						// Closing corner at the start longitude, which makes the south pole an
 						// edge as well.
 						k++;
-						worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
-						worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
+						worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 					}
 				}
 			}
@@ -513,17 +513,17 @@ namespace ESRI.ArcGIS.PE
 
 						for (i = 0, k = 0; i < max_f; ++i, ++k)
 						{
-							phi = - PeMacros.HALF_PI + ((double)i * equator_delta);
+							phi = - PeDefs.PE_PI2 + ((double)i * equator_delta);
 
-							worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
+							worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
 							worldhor[0].coord[k,1] = phi;
 
 						}
 
 						/* Go to the north edge.
 						*/
-						worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
-						worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
+						worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 
 						max_f = (int)(360.0 / delta_degrees + .5);
 
@@ -531,32 +531,32 @@ namespace ESRI.ArcGIS.PE
 						{
 							// Points along the north edge start from -PI, not from -PI +
 							// radian_delta; only the corners are offset.
-							lam = - PeMacros.PI + ((double)i * equator_delta);
+							lam = - PeDefs.PE_PI + ((double)i * equator_delta);
 
 							worldhor[0].coord[k,0] = lam;
-							worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+							worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 						}
 
 						max_f = (int)(180.0 / delta_degrees + .5);
 
 						/* Go to the east edge.
 						*/
-						worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
-						worldhor[0].coord[k,1] = PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
+						worldhor[0].coord[k,1] = PeDefs.PE_PI2;
 
 						for (i = 1, ++k; i < max_f; ++i, ++k)
 						{
-							phi = PeMacros.HALF_PI - ((double)i * equator_delta);
+							phi = PeDefs.PE_PI2 - ((double)i * equator_delta);
 
-							worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
+							worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
 							worldhor[0].coord[k,1] = phi;
 
 						}
 
 						/* Go to the south edge and along it.
 						*/
-						worldhor[0].coord[k,0] = PeMacros.PI - radian_delta;
-						worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = PeDefs.PE_PI - radian_delta;
+						worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 
 						max_f = (int)(360.0 / delta_degrees + .5);
 
@@ -565,14 +565,14 @@ namespace ESRI.ArcGIS.PE
 							lam = 3.141592653589793 - ((double)i * equator_delta);
 
 							worldhor[0].coord[k,0] = lam;
-							worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+							worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 
 						}
 
 						/* Close the outline at the starting point.
 						*/
-						worldhor[0].coord[k,0] = - PeMacros.PI + radian_delta;
-						worldhor[0].coord[k,1] = - PeMacros.HALF_PI;
+						worldhor[0].coord[k,0] = - PeDefs.PE_PI + radian_delta;
+						worldhor[0].coord[k,1] = - PeDefs.PE_PI2;
 
 					}
 				}
@@ -611,7 +611,7 @@ namespace ESRI.ArcGIS.PE
 
 			// Both standard parallels sit at the same pole. The outline is the opposite pole as a
 			// line of latitude -side*HALF_PI, one full turn with a closing point.
-			if (PeMacros.PE_EQ(lat1, lat2) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.HALF_PI))
+			if (PeMacros.PE_EQ(lat1, lat2) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 			{
 				if ((outl = new PeHorizon[1]) != null)
 				{
@@ -620,7 +620,7 @@ namespace ESRI.ArcGIS.PE
 					if (lat1 > 0.0) side = 1.0;
 					else side = -1.0;
 				
-					lat = (-PeMacros.HALF_PI) * side;
+					lat = (-PeDefs.PE_PI2) * side;
 				
 					if ((outl[0] = new PeHorizon()) != null)
 					{
@@ -634,7 +634,7 @@ namespace ESRI.ArcGIS.PE
 							io  = am - 1;
 							for (i = 0; i < io; ++i)
 							{
-								lon = ((double)PeMacros.PI - (double)i * delta) * side;
+								lon = ((double)PeDefs.PE_PI - (double)i * delta) * side;
 
 								outl[0].coord[i,0] = lon;
 								outl[0].coord[i,1] = lat;
@@ -655,7 +655,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				/* Standard parallels are symmetric, the line is the
 				   great circle of the equator. */
-				if (!PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.HALF_PI))
+				if (!PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 				{
 					if ((outl = new PeHorizon[1]) != null)
 					{
@@ -669,9 +669,9 @@ namespace ESRI.ArcGIS.PE
 							{
 
 								outl[0].coord[0,0] = - 3.1415926535895933;
-								outl[0].coord[0,1] = - PeMacros.HALF_PI;
+								outl[0].coord[0,1] = - PeDefs.PE_PI2;
 								outl[0].coord[1,0] = 3.1415926535895933;
-								outl[0].coord[1,1] = PeMacros.HALF_PI;
+								outl[0].coord[1,1] = PeDefs.PE_PI2;
 							}
 							else
 							{
@@ -683,8 +683,8 @@ namespace ESRI.ArcGIS.PE
 			}
 
 			/* Check if one parallel is at the pole. */
-			else if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.HALF_PI) || 
-					PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.HALF_PI))
+			else if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2) || 
+					PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2))
 			{
 				if ((outl = new PeHorizon[1]) != null)
 				{
@@ -692,7 +692,7 @@ namespace ESRI.ArcGIS.PE
 					// corner, the opposite pole point and the closing point.
 					am = (int)(360.0 / delta_degrees + 0.5) + 3;
 
-					if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.HALF_PI))
+					if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 					{
 						if (lat1 > 0.0) side = 1.0;
 						else side = -1.0;
@@ -703,7 +703,7 @@ namespace ESRI.ArcGIS.PE
 						else side = -1.0;
 					}
 
-					lat = (-PeMacros.HALF_PI) * side;
+					lat = (-PeDefs.PE_PI2) * side;
 				
 					if ((outl[0] = new PeHorizon()) != null)
 					{
@@ -721,7 +721,7 @@ namespace ESRI.ArcGIS.PE
 
 							for (i = 1; i < io; ++i)
 							{
-								lon = ((double)PeMacros.PI - (double)i * delta) * side;
+								lon = ((double)PeDefs.PE_PI - (double)i * delta) * side;
 
 								outl[0].coord[i,0] = lon;
 								outl[0].coord[i,1] = lat;
@@ -732,7 +732,7 @@ namespace ESRI.ArcGIS.PE
 							++io;
 
 							outl[0].coord[io,0] = 0.0;
-							outl[0].coord[io,1] = PeMacros.HALF_PI * side;
+							outl[0].coord[io,1] = PeDefs.PE_PI2 * side;
 
 							++io;
 							outl[0].coord[io,0] = outl[0].coord[0, 0];
@@ -756,14 +756,14 @@ namespace ESRI.ArcGIS.PE
 					if (lat1 > 0.0) side = 1.0;
 					else side = -1.0;
 
-					lat = (-PeMacros.HALF_PI) * side;
+					lat = (-PeDefs.PE_PI2) * side;
 
 					// side is set again from the parallel farther from the equator, which
 					// overrides the value chosen from lat1 alone just above.
 					if (PeMacros.PE_ABS(lat1) > PeMacros.PE_ABS(lat2)) side = (lat1 > 0.0 ? 1.0 : -1.0);
 					else side = (lat2 > 0.0 ? 1.0 : -1.0);
 
-					lat = - PeMacros.HALF_PI * side;
+					lat = - PeDefs.PE_PI2 * side;
 
 					t = -lat;
 					// t1 is the near-pole latitude nudged 2e-6 radian toward the equator. The
@@ -789,7 +789,7 @@ namespace ESRI.ArcGIS.PE
 						 						
 							for (i = 1, j = 1; i < am; ++i, ++j)
 							{
-								lon = ((double)PeMacros.PI - (double)i * delta) * side;
+								lon = ((double)PeDefs.PE_PI - (double)i * delta) * side;
 
 								outl[0].coord[j,0] = lon;
 								outl[0].coord[j,1] = lat;
@@ -804,7 +804,7 @@ namespace ESRI.ArcGIS.PE
 
 							for (i = 1, ++j; i < am; ++i, ++j)
 							{
-								lon = ((double)-PeMacros.PI + (double)i * delta) * side;
+								lon = ((double)-PeDefs.PE_PI + (double)i * delta) * side;
 
 								outl[0].coord[j,0] = lon;
 								outl[0].coord[j,1] = t1;

@@ -7,23 +7,23 @@ namespace ESRI.ArcGIS.PE
 		internal static PeHorizon [] horizonGCS (double [] sph, double [] parm)
 		{
 			PeHorizon [] horizons = null;
-			double phi1 = parm[TNPOConst.pe_HztParm_phi_1];
-			double phi2 = parm[TNPOConst.pe_HztParm_phi_2];
-			double phiOffset = PeMath.PE_TWOPI + 2e-07;
-			if (PeMacros.PE_EQ(phi1, phi2) && PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2)) {
+			double phi1 = parm[PeDefs.PE_PARM_PHI1];
+			double phi2 = parm[PeDefs.PE_PARM_PHI2];
+			double phiOffset = PeDefs.PE_2PI + 2e-07;
+			if (PeMacros.PE_EQ(phi1, phi2) && PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)) {
 				horizons = new PeHorizon [1];
 				if (horizons != null) {
 					horizons[0] = new PeHorizon ();
 					horizons[0].nump = 1;
-					horizons[0].kind = TNPOConst.pe_PeHorizon_kind_latbound;
-					horizons[0].inclusive = (int) TNPOConst.pe_PeHorizon_flag_inclusive;
+					horizons[0].kind = PeDefs.PE_HORIZON_RECT;
+					horizons[0].inclusive = (int) PeDefs.PE_HORIZON_INCLUSIVE;
 					horizons[0].size = 2;
 					horizons[0].coord = new double [horizons[0].size, 2];
 					if (horizons[0].coord != null) {
 						horizons[0].coord [0, 0] = -(phiOffset);
-						horizons[0].coord [0, 1]= -PeMath.PE_PI_OVER_2;
+						horizons[0].coord [0, 1]= -PeDefs.PE_PI2;
 						horizons[0].coord [1, 0]= phiOffset;
-						horizons[0].coord [1, 1] = PeMath.PE_PI_OVER_2;
+						horizons[0].coord [1, 1] = PeDefs.PE_PI2;
 					} else {
 						horizons = null;
 					}
@@ -37,14 +37,14 @@ namespace ESRI.ArcGIS.PE
 		internal static PeHorizon [] horizonPCS (double [] sph, double [] parm)
 		{
 			PeHorizon [] horizons = null;
-			double phi1 = parm[TNPOConst.pe_HztParm_phi_1];
-			double phi2 = parm[TNPOConst.pe_HztParm_phi_2];
+			double phi1 = parm[PeDefs.PE_PARM_PHI1];
+			double phi2 = parm[PeDefs.PE_PARM_PHI2];
 
 			if (PeMacros.PE_EQ(phi1, -phi2) &&
-					PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2))
+					PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 				return horizons;
 
-			parm[TNPOConst.pe_HztParm_dLonC] = 0;
+			parm[PeDefs.PE_PARM_LAM0] = 0;
 			horizons = PeHorizonPCSrtns.conic1 (sph, parm);
 			if (horizons != null)
 				PePrjAlbers.forward (sph, parm, horizons[0].size, horizons[0].coord, null, null);
@@ -53,56 +53,56 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults (PeParameter[] parms)
 		{
-			parms[TNPOConst.pe_ParmFmt_falseEasting] = PeParmList.getParameter (TNPOConst.pe_ParmList_falseEasting);
-			parms[TNPOConst.pe_ParmFmt_falseNorthing] = PeParmList.getParameter (TNPOConst.pe_ParmList_falseNorthing);
-			parms[TNPOConst.pe_ParmFmt_dLonC] = PeParmList.getParameter (TNPOConst.pe_ParmList_dLonC);
-			parms[TNPOConst.pe_ParmFmt_scaleFactor] = PeParmList.getParameter (TNPOConst.pe_ParmList_scaleFactor);
-			parms[TNPOConst.pe_ParmFmt_phi1] = PeParmList.getParameter (TNPOConst.pe_ParmList_phi1);
-			parms[TNPOConst.pe_ParmFmt_phi2] = PeParmList.getParameter (TNPOConst.pe_ParmList_phi2);
+			parms[PeDefs.PE_PARM_X0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[PeDefs.PE_PARM_Y0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[PeDefs.PE_PARM_LAM0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+			parms[PeDefs.PE_PARM_K0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_SCALE_FACTOR);
+			parms[PeDefs.PE_PARM_PHI1] = PeParmList.getParameter (PeParameterDefs.PE_PAR_STANDARD_PARALLEL_1);
+			parms[PeDefs.PE_PARM_PHI2] = PeParmList.getParameter (PeParameterDefs.PE_PAR_STANDARD_PARALLEL_2);
 
-			return TNPOConst.pe_ParmFmt_numParms;
+			return 6;
 		}
 
 		internal static int pcsinfo (PePCSInfo pcsinfo, PeProjcs projcs, double [] sph, double ang,
 							 double [] parm)
 		{
-			double phi1 = parm[TNPOConst.pe_HztParm_phi_1];
-			double phi2 = parm[TNPOConst.pe_HztParm_phi_2];
+			double phi1 = parm[PeDefs.PE_PARM_PHI1];
+			double phi2 = parm[PeDefs.PE_PARM_PHI2];
 
 			pcsinfo.is_entire_world = true;
 			if (PeMacros.PE_EQ(phi1, -phi2) &&
-					PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2)) {
+					PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)) {
 				return -1;
 			}
 
 			if (PeMacros.PE_EQ(phi1, -phi2)) {
-				pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-				pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_point;
-				pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-				pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_point;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				pcsinfo.is_horizon_convex_hull = true;
 			}
-			else if (PeMacros.PE_EQ(phi1, phi2) && PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2)) {
+			else if (PeMacros.PE_EQ(phi1, phi2) && PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)) {
 				pcsinfo.is_horizon_convex_hull = true;
 				if (phi1 > 0) {		/*  North is top center  */
-					pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_top;
-					pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_side;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
-					pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 				}
 				else {				/*  South is top left */
-					pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
-					pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_top;
-					pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_side;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 				}
 			}
-			else if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2) ||
-					 PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeMath.PE_PI_OVER_2)) {
+			else if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2) ||
+					 PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeDefs.PE_PI2)) {
 				double ctop, rho1, rho2, CA, CB;
-				int one_pole = (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2))
+				int one_pole = (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 						 ? (int) PeMacros.PE_SGN (1, phi1) : (int) PeMacros.PE_SGN (1, phi2);
 				double a = sph[0];
 				double es = sph[1];
@@ -110,18 +110,18 @@ namespace ESRI.ArcGIS.PE
 				/*  one_pole is  1 = North is top one line/one side
 				 *              -1 = South is top one line/one side  */
 				if (one_pole > 0) {
-					pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_side;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
-					pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 				}
 				else {
-					pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
-					pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-					pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_side;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 				}
 				if (PeMacros.PE_SPHERE(es))
 					ctop = (Math.Sin (phi1) + Math.Sin (phi2)) / 2;
@@ -147,11 +147,11 @@ namespace ESRI.ArcGIS.PE
 				pcsinfo.is_densification_needed = true;
 			}
 			else {
-				pcsinfo.north_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-				pcsinfo.north_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 
-				pcsinfo.south_pole_location = TNPOConst.pe_PCSVertexInfo_pole_side;
-				pcsinfo.south_pole_geometry = TNPOConst.pe_PCSVertexInfo_pole_line;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 				pcsinfo.is_horizon_convex_hull = false;
 				pcsinfo.is_densification_needed = true;
 			}
@@ -160,12 +160,12 @@ namespace ESRI.ArcGIS.PE
 			 *  Because of that we don't set the flag is_left_right_intersection.  */
 
 			pcsinfo.is_central_meridian_vertical = true;
-			pcsinfo.central_meridian = parm[TNPOConst.pe_HztParm_dLonC] / ang;
+			pcsinfo.central_meridian = parm[PeDefs.PE_PARM_LAM0] / ang;
 			return 0;
 		}
 
 		internal static PeHorzListEntry vector = new PeHorzListEntry (
-			TNPOConst.akpe_AlbersConicalEqualArea,
+			PeProjectionDefs.PE_PRJ_ALBERS,
 			new PeHorizonFunction (PeHznAlbers.horizonGCS),
 			new PeHorizonFunction(PeHznAlbers.horizonPCS),
 			null, null,

@@ -12,13 +12,13 @@ namespace ESRI.ArcGIS.PE
 			PeHorizon[] hrzn = null;
 			double a = sph[0];
 			double f = sph[1];
-			double pi = PeMath.PE_TWO_PI;
-			double d2r = PeMath.PE_DEG_TO_RAD;
-			double lamc = parm[PeConvert.PROJECTIONPARM_CM];
+			double pi = PeDefs.PE_2PI;
+			double d2r = PeDefs.PE_PI180;
+			double lamc = parm[PeDefs.PE_PARM_LAM0];
 			double phic = parm[6];
 			// The centre is within 2e-7 rad of a pole, so the valid region becomes a lat/lon box
 			// that stops short of the opposite pole.
-			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			if(PeDefs.PE_PI2 - PeMacros.PE_ABS(phic) < 2.0e-7)
 			{
 				double xlim0 = -pi - 2.0e-7;
 				double xlim1 = +pi + 2.0e-7;
@@ -26,22 +26,22 @@ namespace ESRI.ArcGIS.PE
 				double ylim1;
 				if(phic > 0.0)
 				{
-					ylim = -PeMath.PE_HALF_PI + 2.0e-7;
-					ylim1 = PeMath.PE_HALF_PI;
+					ylim = -PeDefs.PE_PI2 + 2.0e-7;
+					ylim1 = PeDefs.PE_PI2;
 				}
 				else
 				{
-					ylim = -PeMath.PE_HALF_PI;
-					ylim1 = PeMath.PE_HALF_PI - 2.0e-7;
+					ylim = -PeDefs.PE_PI2;
+					ylim1 = PeDefs.PE_PI2 - 2.0e-7;
 				}
 				hrzn = new PeHorizon[1];
 				if(hrzn != null)
 				{
 					hrzn[0] = new PeHorizon();
 					hrzn[0].nump = 1;
-					hrzn[0].kind = PeHorizon.HORIZON_OUTER;
-					hrzn[0].inclusive = PeHorizon.HORIZON_OPEN;
-					hrzn[0].replicate = PeHorizon.HORIZON_NO_REPLICATION;
+					hrzn[0].kind = PeDefs.PE_HORIZON_POLY;
+					hrzn[0].inclusive = PeDefs.PE_HORIZON_EXCLUSIVE;
+					hrzn[0].replicate = PeDefs.PE_HORIZON_REPLICATE_NONE;
 					hrzn[0].size = 2;
 					hrzn[0].coord = new double[hrzn[0].size, 2];
 					if(hrzn[0].coord != null)
@@ -62,7 +62,7 @@ namespace ESRI.ArcGIS.PE
 				double es = 1.0 - Math.Sqrt(1.0 - f);
 				// The radius is PI reduced by a flattening-dependent term and by 0.25°, which
 				// keeps the antipode out of the region.
-				double r = (PeMath.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
+				double r = (PeDefs.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
 				hrzn = PeHorizonGCSrtns.circleSetup(a, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
 			}
 			return hrzn;
@@ -72,14 +72,14 @@ namespace ESRI.ArcGIS.PE
 			PeHorizon[] hrzn = null;
 			double a = sph[0];
 			double f = sph[1];
-			double lamc = parm[PeConvert.PROJECTIONPARM_CM];
+			double lamc = parm[PeDefs.PE_PARM_LAM0];
 			double phic = parm[6];
 			double step = PeMath.PE_QUARTER;
-			double d2r = PeMath.PE_DEG_TO_RAD;
+			double d2r = PeDefs.PE_PI180;
 			double x,xstep;
 			double y;
 			int k,n;
-			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			if(PeDefs.PE_PI2 - PeMacros.PE_ABS(phic) < 2.0e-7)
 			{
 				// This is the opposite pole's latitude, pulled in by 2e-7 rad. It is sampled every
 				// 0.25° in longitude, giving 1440 points plus a repeated closing point.
@@ -90,14 +90,14 @@ namespace ESRI.ArcGIS.PE
 				{
 					hrzn[0] = new PeHorizon();
 					hrzn[0].nump = 1;
-					hrzn[0].kind = PeHorizon.HORIZON_CENTERLINE;
-					hrzn[0].inclusive = PeHorizon.HORIZON_OPEN;
-					hrzn[0].replicate = PeHorizon.HORIZON_NO_REPLICATION;
+					hrzn[0].kind = PeDefs.PE_HORIZON_LINE;
+					hrzn[0].inclusive = PeDefs.PE_HORIZON_EXCLUSIVE;
+					hrzn[0].replicate = PeDefs.PE_HORIZON_REPLICATE_NONE;
 					hrzn[0].size = n+1;
 					hrzn[0].coord = new double[hrzn[0].size , 2];
 					if(hrzn[0].coord != null)
 					{
-						x = PeMacros.PE_SGN(PeMath.PE_PI, phic);
+						x = PeMacros.PE_SGN(PeDefs.PE_PI, phic);
 						xstep = d2r * (-PeMacros.PE_SGN(step, phic));
 						for(k=0; k < n; k++)
 						{
@@ -118,7 +118,7 @@ namespace ESRI.ArcGIS.PE
 			else
 			{
 				double es = 1.0 - Math.Sqrt(1.0 - f);
-				double r = (PeMath.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
+				double r = (PeDefs.PE_PI*(1.0 - es * Math.Cos(phic))) - PeMath.PE_QUARTER*d2r;
 				hrzn = PeHorizonPCSrtns.circleSetup(a, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
 			}
 			if(hrzn != null)
@@ -129,9 +129,9 @@ namespace ESRI.ArcGIS.PE
 		}
 		static internal int defaults(PeParameter[] parms)
 		{
-			parms[PeConvert.PROJECTIONPARM_FE] = PeParmList.getParameter(PeConvert.PARM_STD_FE);
-			parms[PeConvert.PROJECTIONPARM_FN] = PeParmList.getParameter(PeConvert.PARM_STD_FN);
-			parms[PeConvert.PROJECTIONPARM_CM] = PeParmList.getParameter(PeConvert.PARM_STD_CMLNG);
+			parms[PeDefs.PE_PARM_X0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[PeDefs.PE_PARM_Y0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[PeDefs.PE_PARM_LAM0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			parms[6] = PeParmList.getParameter(100021);
 			return 4;
 		}
@@ -142,9 +142,9 @@ namespace ESRI.ArcGIS.PE
 			double angular_validity_boundary;		// angle from the focal point to the horizon
 			// The pole-status rules below use this angle. A pole is inside when its distance from
 			// the centre, PI/2 ∓ phic, is less than the boundary.
-			if(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic) < 2.0e-7)
+			if(PeDefs.PE_PI2 - PeMacros.PE_ABS(phic) < 2.0e-7)
 			{
-				angular_validity_boundary = (PeMath.PE_PI - 2.0e-7) - PeMacros.PE_ABS(PeMath.PE_HALF_PI - PeMacros.PE_ABS(phic));
+				angular_validity_boundary = (PeDefs.PE_PI - 2.0e-7) - PeMacros.PE_ABS(PeDefs.PE_PI2 - PeMacros.PE_ABS(phic));
 				pcsinfo.is_entire_world = true;
 			}
 			else
@@ -152,132 +152,132 @@ namespace ESRI.ArcGIS.PE
 				double f = sph[1];
 				double es = 1.0 - Math.Sqrt(1.0 - f);
 
-				angular_validity_boundary = PeMath.PE_PI*(1.0 - es * Math.Cos(phic)) - PeMacros.PE_DEG_TO_RAD(0.25);
+				angular_validity_boundary = PeDefs.PE_PI*(1.0 - es * Math.Cos(phic)) - PeMacros.PE_DEG_TO_RAD(0.25);
 
 				es = PeMacros.PE_DEG_TO_RAD(179.0);
 				// Coverage counts as the entire world once the boundary passes 179°.
 				pcsinfo.is_entire_world = (angular_validity_boundary > es);
 			}
-			if(angular_validity_boundary > PeMath.PE_HALF_PI)
+			if(angular_validity_boundary > PeDefs.PE_PI2)
 			{
-				angular_validity_boundary -= PeMath.PE_HALF_PI;
+				angular_validity_boundary -= PeDefs.PE_PI2;
 				if(PeMacros.PE_ABS(phic) < angular_validity_boundary)
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				}
 				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), angular_validity_boundary))
 				{
 					if(phic > 0.0)
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 					}
 					else
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 					}
 				}
 				else
 				{
 					if(phic > 0.0)
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 					}
 					else
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 					}
 				}
 			}
-			else if(PeMacros.PE_EQ(angular_validity_boundary, PeMath.PE_HALF_PI))
+			else if(PeMacros.PE_EQ(angular_validity_boundary, PeDefs.PE_PI2))
 			{
 				if(PeMacros.PE_ZERO(phic))
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				}
 				else if(phic > 0.0)
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 				}
 				else
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				}
 			}
-			else  // angular_validity_boundary < PeMath.PE_HALF_PI
+			else  // angular_validity_boundary < PeDefs.PE_PI2
 			{
-				angular_validity_boundary = PeMath.PE_HALF_PI - angular_validity_boundary;
+				angular_validity_boundary = PeDefs.PE_PI2 - angular_validity_boundary;
 				if(PeMacros.PE_ABS(phic) < angular_validity_boundary)
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 				}
 				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), angular_validity_boundary))
 				{
 					if(phic > 0.0)
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 					}
 					else
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 					}
 				}
 				else
 				{
 					if(phic > 0.0)
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 					}
 					else
 					{
-						pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-						pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-						pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-						pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+						pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+						pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+						pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+						pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 					}
 				}
 			}
 			pcsinfo.is_central_meridian_vertical = true;
-			pcsinfo.central_meridian = parm[PeConvert.PROJECTIONPARM_CM]/ang;
+			pcsinfo.central_meridian = parm[PeDefs.PE_PARM_LAM0]/ang;
 			return 0;
 		}
 		static internal PeHorzListEntry vector = new PeHorzListEntry(
-			PeCoordSysDecoder.PE_CALC_HORZ_NEW_AZEQUIDIST,
+			PeProjectionDefs.PE_PRJ_AZIMUTHAL_EQUIDISTANT,
 			horizonGCS,
 			horizonPCS,
 			null,

@@ -61,19 +61,19 @@ namespace ESRI.ArcGIS.PE
         double lon1, lon2;
 
         // Slightly more than two full turns each way, so no longitude is clipped.
-        lon1=-PeMathConst.TWO_PI-2.0e-07;
-        lon2=PeMathConst.TWO_PI+2.0e-07;
+        lon1=-PeDefs.PE_2PI-2.0e-07;
+        lon2=PeDefs.PE_2PI+2.0e-07;
         
         // The box stops short of the pole opposite the centre, which is a point of infinite extent
         // in this projection.
         if (lat0>0)
           {
           lat1=-alat1;
-          lat2=PeMathConst.HALF_PI;
+          lat2=PeDefs.PE_PI2;
           }
         else
           {
-          lat1=-PeMathConst.HALF_PI;
+          lat1=-PeDefs.PE_PI2;
           lat2=alat1;
           }
         rtnptr = new PeHorizon[1];
@@ -103,7 +103,7 @@ namespace ESRI.ArcGIS.PE
       else
         {
         // Just under 180 degrees from the centre, stopping short of the antipode.
-        angle=179.75*PeMathConst.DEG_TO_RAD;
+        angle=179.75*PeDefs.PE_PI180;
 
         rtnptr = PeHorizonGCSrtns.circleSetup(a, 0, lon0, o_lon_beta, angle, 0.25);
         }
@@ -137,10 +137,10 @@ namespace ESRI.ArcGIS.PE
       /* Cut out a little bit so we avoid getting edges distorted due to numeric errors.
          Distortion creeps in arounds 0.25 degrees.
        */
-      double reduction=0.25*PeMathConst.DEG_TO_RAD;
+      double reduction=0.25*PeDefs.PE_PI180;
       // Stays lat0 unless the geocentric conversion below replaces it.
       double lat0b=lat0;
-      double maxangle=PeMathConst.PI-reduction;
+      double maxangle=PeDefs.PE_PI-reduction;
       int auth_type;
 
       bool new_sphere;
@@ -176,7 +176,7 @@ namespace ESRI.ArcGIS.PE
 
       // Centre within 2e-7 rad of a pole: the horizon is the single antipodal point, drawn as a
       // ring.
-      if (PeMathConst.HALF_PI-PeMacros.PE_ABS(lat0b)<2.0e-07) /* N pole */
+      if (PeDefs.PE_PI2-PeMacros.PE_ABS(lat0b)<2.0e-07) /* N pole */
         {
         double yy;
 
@@ -202,9 +202,9 @@ namespace ESRI.ArcGIS.PE
 
             /* LAT will be the same for all points */
             /* LON needs to be adjustedfor the center */
-            lon=PeMacros.PE_SGN(PeMathConst.PI, lat0b);
+            lon=PeMacros.PE_SGN(PeDefs.PE_PI, lat0b);
             // Longitude steps against the sign of lat0b, starting from +pi or -pi.
-            lon_inc=PeMathConst.DEG_TO_RAD*-PeMacros.PE_SGN(n_angle, lat0b);
+            lon_inc=PeDefs.PE_PI180*-PeMacros.PE_SGN(n_angle, lat0b);
             for (i=0;i<numpts;i++)
               {
               rtnptr[0].coord[i, 0] = lon;

@@ -32,18 +32,18 @@ namespace ESRI.ArcGIS.PE
 			double sqrt_es;
 			double ab;
 			double a,y;
-			double HALF_PI=PeMath.HALFPI;
+			double HALF_PI=PeDefs.PE_PI2;
 			double minY,maxY;
 			double minX,maxX;
 
 			radius=sph[0];
 			es=sph[1];
-            ab=Math.Sqrt(0.75); //Math.cos(PeMath.PI/6.0);
+            ab=Math.Sqrt(0.75); //Math.cos(PeDefs.PE_PI/6.0);
 
 	        if(PeMacros.PE_SPHERE(es))
 	        {
 		        // With radius 1, x spans ±2.7207 (pi*ab) and y spans ±1.1547 (1/ab).
-		        minX=-radius*ab*PeMath.PI;
+		        minX=-radius*ab*PeDefs.PE_PI;
 		        maxX=-minX;
 		        minY= -radius/ab;
 		        maxY=-minY;
@@ -55,7 +55,7 @@ namespace ESRI.ArcGIS.PE
 		        // y is the polar value of q for authalic latitude. As es approaches zero it tends
 		        // to 2, so maxY approaches radius/a, matching the spherical radius/ab.
 		        y=1.0-Math.Log((1.0-sqrt_es)/(1.0+sqrt_es))/(2.0*sqrt_es)*(1.0-es);
-		        minX=-radius*a*PeMath.PI;
+		        minX=-radius*a*PeDefs.PE_PI;
 		        maxX=-minX;
 		        minY= -radius/(2.0*a)*y;
 		        maxY=-minY;
@@ -88,19 +88,19 @@ namespace ESRI.ArcGIS.PE
 		internal static int 
 		defaults(PeParameter[] parms)
 		{
-			parms[0]=PeParmList.getParameter(PeParmCodes.PE_PARM_FE);
-			parms[1]=PeParmList.getParameter(PeParmCodes.PE_PARM_FN);
-			parms[2]=PeParmList.getParameter(PeParmCodes.PE_PARM_LC);
+			parms[0]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2]=PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			return 3;
 		}
 
 		internal static int 
 		pcsinfo(PePCSInfo pcsinfo,PeProjcs projcs,double[] sph,double ang,double[] parm)
 		{
-			pcsinfo.north_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
-			pcsinfo.north_pole_geometry=((int)pcs_pole_geometry.PE_POLE_IS_LINEAR);
-			pcsinfo.south_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
-			pcsinfo.south_pole_geometry=((int)pcs_pole_geometry.PE_POLE_IS_LINEAR);
+			pcsinfo.north_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
+			pcsinfo.north_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.LINE);
+			pcsinfo.south_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
+			pcsinfo.south_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.LINE);
 			pcsinfo.is_horizon_convex_hull=true;
 			pcsinfo.is_entire_world=true;
 			pcsinfo.is_central_meridian_vertical=true;

@@ -25,8 +25,8 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 	 * 5 sectors. We let the polar aspect routines do all of the work.
 	 */
 
-	double central = parm [(int)PeProjParmId.PE_PARM_LON_CENTER];
-	double lat0 = parm [(int)PeProjParmId.PE_PARM_LAT_CENTER];
+	double central = parm [(int)PeDefs.PE_PARM_LAMC];
+	double lat0 = parm [(int)PeDefs.PE_PARM_PHIC];
 	double d2r = 0.017453292519943295;
 
 	// At a pole the star is a split azimuthal equidistant, so the polar routines build it.
@@ -179,9 +179,9 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 		    	int size = (j < 5) ? npts*2 : npts * 2 - 1;
 
 		    	hznptr[j].nump        = last;
-		    	hznptr[j].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		    	hznptr[j].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
-		    	hznptr[j].replicate   = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		    	hznptr[j].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		    	hznptr[j].inclusive   = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
+		    	hznptr[j].replicate   = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		    	hznptr[j].size        = size;
 		    	hznptr[j].coord = new double [hznptr[j].size, 2];
 
@@ -256,9 +256,9 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 				if (in_north)
 					{
 		        	hznptr[horz].nump      = last;
-		        	hznptr[horz].kind      = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		        	hznptr[horz].inclusive = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
-		        	hznptr[horz].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		        	hznptr[horz].kind      = (int)PeDefs.PE_HORIZON_POLY;
+		        	hznptr[horz].inclusive = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
+		        	hznptr[horz].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		        	// 721 ring points from 360 degrees down to 0 degrees in 0.5 degree steps, plus
 		        	// three corners that close the strip at the pole: 724 in all.
 		        	hznptr[horz].size      = 724;
@@ -289,9 +289,9 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 
 				/* small circle around the antipode of the center */
 	        	hznptr[circle].nump      = last;
-	        	hznptr[circle].kind      = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-	        	hznptr[circle].inclusive = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
-	        	hznptr[circle].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+	        	hznptr[circle].kind      = (int)PeDefs.PE_HORIZON_POLY;
+	        	hznptr[circle].inclusive = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
+	        	hznptr[circle].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 	        	hznptr[circle].size      = 361;
 	        	hznptr[circle].coord     = new double [hznptr[circle].size, 2];
 	        	if (hznptr[circle].coord != null) {
@@ -366,31 +366,31 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 			     */
 
 			    if (PeMath.delta (central) < epsln6) {
-					hznptr[0].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+					hznptr[0].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 			    } else if (PeMath.delta (central) > 0.0) {
-					hznptr[0].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+					hznptr[0].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 			    } else {
-					hznptr[0].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+					hznptr[0].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 				}
 
 		     	if (in_north)
 				{
 				datum_shift_adjustment = hznptr[5].coord[0, 0];
 				if ( datum_shift_adjustment < epsln6)
-			    	hznptr[5].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+			    	hznptr[5].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 				else if (datum_shift_adjustment > 0.0)
-			    	hznptr[5].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+			    	hznptr[5].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 				else
-			    	hznptr[5].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+			    	hznptr[5].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 				}
 
 				/* the circle replicates toward the side of its first longitude */
 			    if (hznptr[circle].coord[0, 0] > 0.0)
-					hznptr[circle].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+					hznptr[circle].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 			    else if (hznptr [circle].coord[0,0] < 0.0)
-					hznptr[circle].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+					hznptr[circle].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 			    else
-					hznptr[circle].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+					hznptr[circle].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 
 			    /* Special methods for the other 4 sectors */
 			    
@@ -402,11 +402,11 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 					delta_lat = PeMacros.PE_SGN (1.0, hznptr[j].coord[0, 0]);
 
 					if ((delta_lon * delta_lat) < 0)
-						hznptr[j].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+						hznptr[j].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 					else if (delta_lon < 0)
-						hznptr[j].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+						hznptr[j].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 					else
-						hznptr[j].replicate = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+						hznptr[j].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 				}
 
 			    /* fix latitudes if ellipsoidal */
@@ -436,7 +436,7 @@ internal static PeHorizon[] horizonPCS (double[] sph, double[] parm)
 	PeHorizon[] hznptr;
 	double lat0;
 
-	lat0 = parm[(int)PeProjParmId.PE_PARM_LAT_CENTER];
+	lat0 = parm[(int)PeDefs.PE_PARM_PHIC];
 
 	if (PeMacros.PE_EQ (PeMacros.PE_ABS (lat0), 0.5 * Pi))
 		return (PeHznBerghausStarNP.horizonPCS (sph, parm));
@@ -461,7 +461,7 @@ internal static PeHorizon[] horizonPCS (double[] sph, double[] parm)
 
 	a = sph[0];
 	f = sph[1];
-	lat0 = parm [(int)PeProjParmId.PE_PARM_LAT_CENTER];
+	lat0 = parm [(int)PeDefs.PE_PARM_PHIC];
 
 	geo_tol = (PeMacros.PE_ABS(lat0) > 85.0 * d2r) ? 0.025 : 0.1;
 
@@ -525,9 +525,9 @@ internal static PeHorizon[] horizonPCS (double[] sph, double[] parm)
 	if (hznptr != null) {
 		hznptr[0] = new PeHorizon();
 		hznptr[0].nump        = 1;
-		hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_INCLUSIVE;
-		hznptr[0].replicate   = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_INCLUSIVE;
+		hznptr[0].replicate   = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		hznptr[0].size        = hznsize;
 		hznptr[0].coord = new double [hznptr[0].size, 2];
 		if (hznptr[0].coord != null) {
@@ -562,8 +562,8 @@ internal static PeHorizon[] horizonPCS (double[] sph, double[] parm)
 
 	if (hznptr != null) {
 		/* project the outline in the north polar aspect */
-		parm[(int)PeProjParmId.PE_PARM_LON_CENTER] = 0.0;
-		parm [(int)PeProjParmId.PE_PARM_LAT_CENTER] = 0.5 * Pi ;
+		parm[(int)PeDefs.PE_PARM_LAMC] = 0.0;
+		parm [(int)PeDefs.PE_PARM_PHIC] = 0.5 * Pi ;
 		points = PePrjBerghausStar.forward (sph, parm, hznptr[0].size, hznptr[0].coord, null, null);
 	}
 
@@ -572,32 +572,32 @@ internal static PeHorizon[] horizonPCS (double[] sph, double[] parm)
 
 internal static int defaults (PeParameter[] parms)
 {
-	parms [(int)PeProjParmId.PE_PARM_FALSE_EASTING] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_FALSE_EASTING);
-	parms [(int)PeProjParmId.PE_PARM_FALSE_NORTHING] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_FALSE_NORTHING);
-	parms [(int)PeProjParmId.PE_PARM_LON_CENTER] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_CENTRAL_MERIDIAN);
-	parms [(int)PeProjParmId.PE_PARM_LAT_CENTER] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_LATITUDE_OF_ORIGIN);
-	parms [(int)PeProjParmId.PE_PARM_ELLIPSOID] = PeParmList.getParameter (PECustomParmType.PE_PARMTYPE_ELLIPSOIDAL);
+	parms [(int)PeDefs.PE_PARM_X0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_EASTING);
+	parms [(int)PeDefs.PE_PARM_Y0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_NORTHING);
+	parms [(int)PeDefs.PE_PARM_LAMC] = PeParmList.getParameter (PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+	parms [(int)PeDefs.PE_PARM_PHIC] = PeParmList.getParameter (PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
+	parms [(int)PeDefs.PE_PARM_AUXS] = PeParmList.getParameter (PeParameterDefs.PE_PAR_AUXILIARY_SPHERE_TYPE);
 	return (5);
 }
 
 internal static int pcsinfo (PePCSInfo pcsinfo, PeProjcs projcs, double[] sph, double ang, double[] parm)
 {
-	double lat0 = parm[(int)PeProjParmId.PE_PARM_LAT_CENTER];
+	double lat0 = parm[(int)PeDefs.PE_PARM_PHIC];
 	// For a southern origin the north pole is drawn as a line. Otherwise it is a point.
-	pcsinfo.north_pole_location = (lat0 > 0.0) ? (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_ON_EDGE : ((lat0 < 0.0) ? (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_OUTSIDE : (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_IN_MIDDLE);
-	pcsinfo.north_pole_geometry = (lat0 >= 0.0 ? (int)PePCSInfoPoleForm.PE_PCSINFO_POLE_POINT : (int)PePCSInfoPoleForm.PE_PCSINFO_POLE_LINE);
-	pcsinfo.south_pole_location = (PeMacros.PE_EQ (lat0, 0.5 * Math.PI)) ? (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_IN_MIDDLE : (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_ON_EDGE;
-	pcsinfo.south_pole_geometry = (int)PePCSInfoPoleForm.PE_PCSINFO_POLE_POINT;
+	pcsinfo.north_pole_location = (lat0 > 0.0) ? (int)PePCSInfo.POLE_LOCATION.EDGE_PCS : ((lat0 < 0.0) ? (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS : (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS);
+	pcsinfo.north_pole_geometry = (lat0 >= 0.0 ? (int)PePCSInfo.POLE_GEOMETRY.POINT : (int)PePCSInfo.POLE_GEOMETRY.LINE);
+	pcsinfo.south_pole_location = (PeMacros.PE_EQ (lat0, 0.5 * Math.PI)) ? (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS : (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+	pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 	pcsinfo.is_horizon_edge_duplicated = true;
 	pcsinfo.is_entire_world = true;
 	pcsinfo.is_central_meridian_vertical = true;
-	pcsinfo.central_meridian = parm[(int)PeProjParmId.PE_PARM_LON_CENTER] / ang;
+	pcsinfo.central_meridian = parm[(int)PeDefs.PE_PARM_LAMC] / ang;
 	return (0);
 }
 
 /*--------------------------------------------------*/
 /* Berghaus Star horizon structure */
-internal static PeHorzListEntry vector = new PeHorzListEntry (PEPcsTypeCode.PCS_TYPE_BERGHAUS, new PeHorizonFunction (horizonGCS), new PeHorizonFunction (horizonPCS), null, null, new PePCSDefaultsFunction (defaults), new PePCSInfoFunction (pcsinfo));
+internal static PeHorzListEntry vector = new PeHorzListEntry (PeProjectionDefs.PE_PRJ_BERGHAUS_STAR, new PeHorizonFunction (horizonGCS), new PeHorizonFunction (horizonPCS), null, null, new PePCSDefaultsFunction (defaults), new PePCSInfoFunction (pcsinfo));
 
 
 } /* PeHznBerghausStar */

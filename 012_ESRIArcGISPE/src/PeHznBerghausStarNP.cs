@@ -22,7 +22,7 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 	 * For northern aspect Berghaus star, do the north polar aspect of the azim. equidistant
 	 * and partition it into 5 sectors.
 	 */
-	double central = parm [(int)PeProjParmId.PE_PARM_LON_CENTER];
+	double central = parm [(int)PeDefs.PE_PARM_LAMC];
 	double d2r = 0.017453292519943295;
 
 	double geo_tol = 0.25;
@@ -50,11 +50,11 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 	    // The replication side follows the longitude of the sector's first point. A longitude
 	    // within tolerance of zero replicates both ways.
 	    if (PeMacros.PE_ABS (lon_sector[i]) <= 2.0E-7)
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 	    else if (lon_sector[i] > 0.0)
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 	    else
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 	}
 
 	hznptr = new PeHorizon[5];
@@ -63,8 +63,8 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 		for (i = 0; i < 5; i++) {
 			hznptr[i] = new PeHorizon();
 			hznptr[i].nump        = 5;
-			hznptr[i].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-			hznptr[i].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
+			hznptr[i].kind        = (int)PeDefs.PE_HORIZON_POLY;
+			hznptr[i].inclusive   = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
 			hznptr[i].replicate   = replicate[i];
 			// At 0.25 degree jlmt = 360. Each leg uses 360 slots and the two equator points add 2,
 			// for 722 in all.
@@ -148,9 +148,9 @@ internal static PeHorizon[] horizonPCS(double[] sph, double[] parm)
 	if (hznptr != null) {
 		hznptr[0] = new PeHorizon();
 		hznptr[0].nump        = 1;
-		hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_INCLUSIVE;
-		hznptr[0].replicate   = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_INCLUSIVE;
+		hznptr[0].replicate   = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		hznptr[0].size        = size;
 		hznptr[0].coord = new double [hznptr[0].size, 2];
 		if (hznptr[0].coord != null) {
@@ -182,8 +182,8 @@ internal static PeHorizon[] horizonPCS(double[] sph, double[] parm)
 		} /* hzn not null */
 
 	/* project the outline in the north polar aspect */
-	parm[(int)PeProjParmId.PE_PARM_LON_CENTER] = 0.0;
-	parm[(int)PeProjParmId.PE_PARM_LAT_CENTER] = 0.5 * Pi ;
+	parm[(int)PeDefs.PE_PARM_LAMC] = 0.0;
+	parm[(int)PeDefs.PE_PARM_PHIC] = 0.5 * Pi ;
 	if (hznptr != null) {
 		i = PePrjBerghausStar.forward (sph, parm, hznptr[0].size, hznptr[0].coord, null, null);
 	}

@@ -19,7 +19,7 @@ internal static PeHorizon[] horizonGCS(double[]  sph, double[] parm)
 	PeHorizon[] hznptr = null;
 
 	double a;
-	double central = parm [(int)PeProjParmId.PE_PARM_LON_CENTER];
+	double central = parm [(int)PeDefs.PE_PARM_LAMC];
 	double d2r = 0.017453292519943295;
 
 	double geo_tol = 0.25;
@@ -41,11 +41,11 @@ internal static PeHorizon[] horizonGCS(double[]  sph, double[] parm)
 
 	for (i = 0; i < 5; i++) {
 	    if (PeMacros.PE_ABS (lon_sector[i]) <= 2.0E-7)
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_BOTH;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 	    else if (lon_sector[i] > 0.0)
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_EAST;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
 	    else
-			replicate [i] = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_WEST;
+			replicate [i] = (int)PeDefs.PE_HORIZON_REPLICATE_LEFT;
 	}
 
 	hznptr = new PeHorizon[5];
@@ -54,8 +54,8 @@ internal static PeHorizon[] horizonGCS(double[]  sph, double[] parm)
 		for (i = 0; i < 5; i++) {
 		hznptr [i] = new PeHorizon();
 		hznptr[i].nump        = 5;
-		hznptr[i].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		hznptr[i].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
+		hznptr[i].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		hznptr[i].inclusive   = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
 		hznptr[i].replicate   = replicate[i];
 		// The size is the same 722 as the north polar case, with the legs going up to +90 degrees
 		// instead of down.

@@ -32,7 +32,7 @@ namespace ESRI.ArcGIS.PE
 			double				phi1;
 			double				phi;
 			double				h = 0.0 , del , suby;
-			double				anglestep = PeMacros.M_PI / 180.0;
+			double				anglestep = PeDefs.PE_PI / 180.0;
 			double				steps = 0.05 ;
 			double               phifinal, sinphi1;
 			int                 isign, isub, i, pos;
@@ -135,10 +135,10 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults(PeParameter[] parms)
 		{
-			parms[0] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_EASTING);
-			parms[1] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_NORTHING);
-			parms[2] = PeParmList.getParameter(PePCSInfo.PE_PARM_CENTRAL_MERIDIAN);
-			parms[3] = PeParmList.getParameter(PePCSInfo.PE_PARM_STANDARD_PARALLEL_1);
+			parms[0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+			parms[3] = PeParmList.getParameter(PeParameterDefs.PE_PAR_STANDARD_PARALLEL_1);
 			return 4;
 		}
 

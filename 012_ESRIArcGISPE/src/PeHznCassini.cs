@@ -65,8 +65,8 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 		   hznptr[0] = new PeHorizon();
 		   hznptr[0].nump        = 1;
 		   // This is a closed five-corner ring, so the last corner repeats the first.
-		   hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		   hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_EXCLUSIVE;
+		   hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		   hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_EXCLUSIVE;
 		   hznptr[0].replicate   = crossm;
 		   hznptr[0].size        = 5;
 		   hznptr[0].coord = new double [hznptr[0].size, 2];
@@ -108,8 +108,8 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 		if (hznptr != null) {
 		   hznptr[0] = new PeHorizon();
 		   hznptr[0].nump        = 1;
-		   hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_OPEN;
-		   hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_INCLUSIVE;
+		   hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		   hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_INCLUSIVE;
 		   hznptr[0].replicate   = crossm;
 		   hznptr[0].size        = 2;
 		   hznptr[0].coord = new double [hznptr[0].size, 2];
@@ -151,9 +151,9 @@ internal static PeHorizon[] horizonPCS(double[] sph, double[] parm)
 		if (hznptr != null) {
 		   hznptr[0] = new PeHorizon();
 		   hznptr[0].nump        = 1;
-		   hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_OPEN;
-		   hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_INCLUSIVE;
-		   hznptr[0].replicate   = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		   hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		   hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_INCLUSIVE;
+		   hznptr[0].replicate   = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		   hznptr[0].size        = 2;
 		   hznptr[0].coord = new double [hznptr[0].size, 2];
 		   if (hznptr[0].coord != null) {
@@ -188,9 +188,9 @@ internal static PeHorizon[] horizonPCS(double[] sph, double[] parm)
 		if (hznptr != null) {
 		   hznptr[0] = new PeHorizon();
 		   hznptr[0].nump        = 1;
-		   hznptr[0].kind        = (int)PeHorizonDataClosureType.HORIZON_CORNERS_CLOSED;
-		   hznptr[0].inclusive   = (int)PeHorizonDataInclusionType.HORIZON_INCLUSIVE;
-		   hznptr[0].replicate   = (int)PeHorizonDataReplicationType.HORIZON_REPLICATION_NONE;
+		   hznptr[0].kind        = (int)PeDefs.PE_HORIZON_POLY;
+		   hznptr[0].inclusive   = (int)PeDefs.PE_HORIZON_INCLUSIVE;
+		   hznptr[0].replicate   = (int)PeDefs.PE_HORIZON_REPLICATE_NONE;
 		   hznptr[0].size        = ncorners;
 		   hznptr[0].coord = new double [hznptr[0].size, 2];
 		   if (hznptr[0].coord != null) {
@@ -241,11 +241,11 @@ internal static PeHorizon[] horizonPCS(double[] sph, double[] parm)
 /// </summary>
 internal static int defaults (PeParameter[] parms)
 {
-	parms [(int)PeProjParmId.PE_PARM_FALSE_EASTING] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_FALSE_EASTING);
-	parms [(int)PeProjParmId.PE_PARM_FALSE_NORTHING] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_FALSE_NORTHING);
-	parms [(int)PeProjParmId.PE_PARM_SCALE_FACTOR] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_SCALE_FACTOR);
-	parms [(int)PeProjParmId.PE_PARM_LON_CENTER] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_CENTRAL_MERIDIAN);
-	parms [(int)PeProjParmId.PE_PARM_LAT_CENTER] = PeParmList.getParameter (PePCSParmType.PE_PARMTYPE_LATITUDE_OF_ORIGIN);
+	parms [(int)PeDefs.PE_PARM_X0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_EASTING);
+	parms [(int)PeDefs.PE_PARM_Y0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_FALSE_NORTHING);
+	parms [(int)PeDefs.PE_PARM_K0] = PeParmList.getParameter (PeParameterDefs.PE_PAR_SCALE_FACTOR);
+	parms [(int)PeDefs.PE_PARM_LAMC] = PeParmList.getParameter (PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+	parms [(int)PeDefs.PE_PARM_PHIC] = PeParmList.getParameter (PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
 	return (5);
 }
 
@@ -254,16 +254,16 @@ internal static int pcsinfo (PePCSInfo pcsinfo, PeProjcs projcs, double[] sph, d
 {
 	double f = sph[1];
 	if (PeMacros.PE_SPHERE (f)) {
-		pcsinfo.north_pole_location          = (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_ON_EDGE;
-		pcsinfo.south_pole_location          = (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_ON_EDGE;
+		pcsinfo.north_pole_location          = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+		pcsinfo.south_pole_location          = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
 		pcsinfo.is_entire_world              = true;
 	} else {
-		pcsinfo.north_pole_location          = (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_IN_MIDDLE;
-		pcsinfo.south_pole_location          = (int)PePCSInfoPolePosition.PE_PCSINFO_POLE_IN_MIDDLE;
+		pcsinfo.north_pole_location          = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+		pcsinfo.south_pole_location          = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
 		pcsinfo.is_entire_world              = false;
 	}
-	pcsinfo.north_pole_geometry          = (int)PePCSInfoPoleForm.PE_PCSINFO_POLE_POINT;
-	pcsinfo.south_pole_geometry          = (int)PePCSInfoPoleForm.PE_PCSINFO_POLE_POINT;
+	pcsinfo.north_pole_geometry          = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+	pcsinfo.south_pole_geometry          = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 	pcsinfo.is_horizon_convex_hull       = true;
 	pcsinfo.is_central_meridian_vertical = true;
 	// Converts the central meridian from radians into the caller's angular unit.
@@ -272,7 +272,7 @@ internal static int pcsinfo (PePCSInfo pcsinfo, PeProjcs projcs, double[] sph, d
 }
 
 /* Cassini horizon structure */
-internal static PeHorzListEntry vector = new PeHorzListEntry (PEPcsTypeCode.PCS_TYPE_CASS, new PeHorizonFunction (horizonGCS), new PeHorizonFunction (horizonPCS), null, null, new PePCSDefaultsFunction (defaults), new PePCSInfoFunction (pcsinfo));
+internal static PeHorzListEntry vector = new PeHorzListEntry (PeProjectionDefs.PE_PRJ_CASSINI, new PeHorizonFunction (horizonGCS), new PeHorizonFunction (horizonPCS), null, null, new PePCSDefaultsFunction (defaults), new PePCSInfoFunction (pcsinfo));
 } /* PeHznCassini */
 
 } // namespace ESRI.ArcGIS.PE

@@ -39,20 +39,20 @@ namespace ESRI.ArcGIS.PE
 		internal static int 
 		defaults(PeParameter[] parms)
 		{
-			parms[0]=PeParmList.getParameter(PeParmCodes.PE_PARM_FE);
-			parms[1]=PeParmList.getParameter(PeParmCodes.PE_PARM_FN);
-			parms[2]=PeParmList.getParameter(PeParmCodes.PE_PARM_LC);
+			parms[0]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2]=PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			return 3;
 		}
 
 		internal static int 
 		pcsinfo(PePCSInfo pcsinfo,PeProjcs projcs,double[] sph,double ang,double[] parm)
 		{
-			pcsinfo.north_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
+			pcsinfo.north_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
 			// Each pole maps to a single point, unlike the linear poles of Plate Carree.
-			pcsinfo.north_pole_geometry=((int)pcs_pole_geometry.PE_POLE_POINT);
-			pcsinfo.south_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
-			pcsinfo.south_pole_geometry=((int)pcs_pole_geometry.PE_POLE_POINT);
+			pcsinfo.north_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.POINT);
+			pcsinfo.south_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
+			pcsinfo.south_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.POINT);
 			pcsinfo.is_horizon_convex_hull=true;
 			pcsinfo.is_entire_world=true;
 			pcsinfo.is_central_meridian_vertical=true;

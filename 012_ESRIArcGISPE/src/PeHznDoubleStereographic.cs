@@ -104,19 +104,19 @@ namespace ESRI.ArcGIS.PE
 
 		  // Beyond 90 degrees the map covers more than a hemisphere, so the leftover angle past 90
 		  // decides whether the far pole is still inside.
-		  if (angle > PeMath.PE_HALFPI)
+		  if (angle > PeDefs.PE_PI2)
 		  {
 			  // subtract from a full hemisphere
-			  angle = angle - (PeMath.PE_HALFPI);
+			  angle = angle - (PeDefs.PE_PI2);
 
         // is the pole on the projection center?
         if (PeMacros.PE_ABS(false_center_lat) < angle)
 			  {
 				  // both poles in the map
-				  pcsinfo.north_pole_location = (int)PeLocation.PE_WITHIN;
-          pcsinfo.north_pole_geometry = (int)PeGeometry.peLine;
-				  pcsinfo.south_pole_location = (int)PeLocation.PE_WITHIN;
-          pcsinfo.south_pole_geometry = (int)PeGeometry.peLine;
+				  pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				  pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 			  }
 
 			  // is the angle exactly opposite the north or south pole?
@@ -124,82 +124,82 @@ namespace ESRI.ArcGIS.PE
 			  {
           if (false_center_lat > 0.0)
           {
-            pcsinfo.north_pole_location = (int)PeLocation.PE_WITHIN;
-            pcsinfo.north_pole_geometry = (int)PeGeometry.peLine;
-				    pcsinfo.south_pole_location = (int)PeLocation.peAtEdge;
-            pcsinfo.south_pole_geometry = (int)PeGeometry.peLine;
+            pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+            pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
           }
           else
           {
-            pcsinfo.north_pole_location = (int)PeLocation.peAtEdge;
-            pcsinfo.north_pole_geometry = (int)PeGeometry.peLine;
-				    pcsinfo.south_pole_location = (int)PeLocation.PE_WITHIN;
-            pcsinfo.south_pole_geometry = (int)PeGeometry.peLine;
+            pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				    pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+            pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
           }
 			  }
 
 			  // the north pole is exactly or mostly opposite the projection center point
 			  else if (false_center_lat > 0.0)
 			  {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peLine;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peNone;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			  }
 
 			  // the south pole is exactly or mostly opposite the projection center point
 			  else
 			  {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peNone;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peLine;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 			  }
 		  }
-		  else if (PeMacros.PE_EQ(angle, PeMath.PE_HALFPI))
+		  else if (PeMacros.PE_EQ(angle, PeDefs.PE_PI2))
 		  {
 			  // a full hemisphere is being used
 
         if (PeMacros.PE_ZERO(false_center_lat))
 			  {
-          pcsinfo.north_pole_location = (int)PeLocation.peAtEdge;
-          pcsinfo.north_pole_geometry = (int)PeGeometry.peLine;
-				  pcsinfo.south_pole_location = (int)PeLocation.peAtEdge;
-          pcsinfo.south_pole_geometry = (int)PeGeometry.peLine;
+          pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+          pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				  pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+          pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 			  }
 
         // the north pole is exactly or mostly opposite the projection center point
         else if (false_center_lat > 0.0)
 			  {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peLine;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peNone;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			  }
 
 			  // the south pole is exactly or mostly opposite the projection center point
 			  else
 			  {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peNone;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peLine;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 			  }
 		  }
 		  else
 		  {
 			  // Below a hemisphere the angle becomes the center's pole distance limit; a pole is
 			  // inside only if |false_center_lat| exceeds it.
-			  angle = PeMath.PE_HALFPI - angle;
+			  angle = PeDefs.PE_PI2 - angle;
 
         // is the pole on the projection center line?
         if (PeMacros.PE_ABS(false_center_lat) < angle)
 			  {
 				  // no poles in the map
-				  pcsinfo.north_pole_location = (int)PeLocation.PE_NWHERE;
-          pcsinfo.north_pole_geometry = (int)PeGeometry.peNone;
-				  pcsinfo.south_pole_location = (int)PeLocation.PE_NWHERE;
-          pcsinfo.south_pole_geometry = (int)PeGeometry.peNone;
+				  pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				  pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			  }
 
 			  // is the pole exactly on the projection edge?
@@ -207,36 +207,36 @@ namespace ESRI.ArcGIS.PE
 			  {
           if (false_center_lat > 0.0)
           {
-            pcsinfo.north_pole_location = (int)PeLocation.peAtEdge;
-            pcsinfo.north_pole_geometry = (int)PeGeometry.peLine;
-            pcsinfo.south_pole_location = (int)PeLocation.PE_NWHERE;
-            pcsinfo.south_pole_geometry = (int)PeGeometry.peNone;
+            pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+            pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+            pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
           }
           else
           {
-            pcsinfo.north_pole_location = (int)PeLocation.PE_NWHERE;
-            pcsinfo.north_pole_geometry = (int)PeGeometry.peNone;
-            pcsinfo.south_pole_location = (int)PeLocation.peAtEdge;
-            pcsinfo.south_pole_geometry = (int)PeGeometry.peLine;
+            pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+            pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+            pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+            pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.LINE;
           }
 			  }
 
         // the north pole is exactly or mostly opposite the projection center point
         else if (false_center_lat > 0.0)
         {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peLine;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peNone;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			  }
 
 			  // the south pole is exactly or mostly opposite the projection center point
 			  else
 			  {
-				  pcsinfo.north_pole_location   = (int)PeLocation.PE_NWHERE;
-          pcsinfo.north_pole_geometry   = (int)PeGeometry.peNone;
-				  pcsinfo.south_pole_location   = (int)PeLocation.PE_WITHIN;
-          pcsinfo.south_pole_geometry   = (int)PeGeometry.peLine;
+				  pcsinfo.north_pole_location   = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+          pcsinfo.north_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				  pcsinfo.south_pole_location   = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+          pcsinfo.south_pole_geometry   = (int)PePCSInfo.POLE_GEOMETRY.LINE;
 			  }
 		  }
 

@@ -1,4 +1,3 @@
-using ESRI.ArcGIS.PE.Util;
 
 namespace ESRI.ArcGIS.PE {
     /// <summary>

@@ -1,5 +1,4 @@
 using System;
-using ESRI.ArcGIS.PE.Util;
 
 namespace ESRI.ArcGIS.PE {
 

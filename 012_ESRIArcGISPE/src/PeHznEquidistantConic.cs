@@ -45,12 +45,12 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults(PeParameter[] parms)
 		{
-			parms[0] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_EASTING);
-			parms[1] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_NORTHING);
-			parms[2] = PeParmList.getParameter(PePCSInfo.PE_PARM_CENTRAL_MERIDIAN);
-			parms[6] = PeParmList.getParameter(PePCSInfo.PE_PARM_LATITUDE_OF_ORIGIN);
-			parms[3] = PeParmList.getParameter(PePCSInfo.PE_PARM_STANDARD_PARALLEL_1);
-			parms[4] = PeParmList.getParameter(PePCSInfo.PE_PARM_STANDARD_PARALLEL_2);
+			parms[0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+			parms[6] = PeParmList.getParameter(PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
+			parms[3] = PeParmList.getParameter(PeParameterDefs.PE_PAR_STANDARD_PARALLEL_1);
+			parms[4] = PeParmList.getParameter(PeParameterDefs.PE_PAR_STANDARD_PARALLEL_2);
 			return 6;
 		}
 		internal static int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double[] sph, double ang, double[] parm)

@@ -41,22 +41,22 @@ internal class PeHznEquidistantCylindricalAuxiliarySphere
 			int lattype = (int)(parm[12]+.001);
 			switch(lattype)
 			{
-			case PePeAuxSphereType.NAUT_GEOCENTRIC:
+			case PeDefs.PE_AUXS_USE_SEMI_MAJOR_RADIUS_N:
 				// Geocentric
 				k0 = a;
 				k1 = k0 * Math.Cos(k30);
 				break;
-			case PePeAuxSphereType.NAUT_RECTIFYING:
+			case PeDefs.PE_AUXS_USE_SEMI_MINOR_RADIUS_N:
 				// Rectifying
 				k0 = a * Math.Sqrt(1.0 - e);
 				k1 = k0 * Math.Sqrt(1.0 - e) * Math.Cos(k30);
 				break;
-			case PePeAuxSphereType.NAUT_AUTHALIC:
+			case PeDefs.PE_AUXS_USE_AUTHALIC_RADIUS_ONLY_N:
 				// Authalic
 				k0 = PeMath.auth_r(a,e);
 				k1 = k0 * Math.Cos(k30);
 				break;
-			case PePeAuxSphereType.NAUT_CONFORMAL:
+			case PeDefs.PE_AUXS_USE_AUTHALIC_SPHERE_N:
 				// Conformal
 				k0 = PeMath.auth_r(a,e);
 				// The conformal type takes the cosine of the converted standard parallel.
@@ -75,8 +75,8 @@ internal class PeHznEquidistantCylindricalAuxiliarySphere
 		{
 			hrzs[0] = new PeHorizon();
 			hrzs[0].nump = 1;
-			hrzs[0].kind = PeHorzKind.PE_HORZKIND_EXTERIOR;
-			hrzs[0].inclusive = PeHorzInclusion.PE_INCLUDES_BOTH_POLES;
+			hrzs[0].kind = PeDefs.PE_HORIZON_RECT;
+			hrzs[0].inclusive = PeDefs.PE_HORIZON_INCLUSIVE;
 			hrzs[0].replicate = 0;
 			// Two corners, lower-left then upper-right, bound the rectangle.
 			hrzs[0].size = 2;
@@ -87,9 +87,9 @@ internal class PeHznEquidistantCylindricalAuxiliarySphere
 				// Example: a sphere with a = 6378137 and parallel 0 gives x about ±20037508.34 and
 				// y ±10018754.17.
 				hrzs[0].coord[0,0] = k1 * -Math.PI + 0.000001;
-				hrzs[0].coord[0,1] = k0 * -PeMacros.HALF_PI;
+				hrzs[0].coord[0,1] = k0 * -PeDefs.PE_PI2;
 				hrzs[0].coord[1,0] = k1 * Math.PI - 0.000001;
-				hrzs[0].coord[1,1] = k0 * PeMacros.HALF_PI;
+				hrzs[0].coord[1,1] = k0 * PeDefs.PE_PI2;
 			}
 			else
 				hrzs = null;

@@ -35,10 +35,10 @@ namespace ESRI.ArcGIS.PE
         rtnptr[0].coord=new double[rtnptr[0].size, 2];
         if (rtnptr[0].coord!=null)
           {
-          rtnptr[0].coord[0,0]=x0*(-PeMathConst.PI)+1.0e-6;
-          rtnptr[0].coord[0,1]=(a+x0)*Math.Tan(0.25*-PeMathConst.PI);
-          rtnptr[0].coord[1,0]=x0*PeMathConst.PI-1.0e-6;
-          rtnptr[0].coord[1,1]=(a+x0)*Math.Tan(0.25*PeMathConst.PI);
+          rtnptr[0].coord[0,0]=x0*(-PeDefs.PE_PI)+1.0e-6;
+          rtnptr[0].coord[0,1]=(a+x0)*Math.Tan(0.25*-PeDefs.PE_PI);
+          rtnptr[0].coord[1,0]=x0*PeDefs.PE_PI-1.0e-6;
+          rtnptr[0].coord[1,1]=(a+x0)*Math.Tan(0.25*PeDefs.PE_PI);
           }
         else
           rtnptr=null;

@@ -10,9 +10,9 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeHorizon[] hrzn = null;
 			double ang = sph[0];
-			double lamc = parm[PeConvert.PROJECTIONPARM_LOR];
-			double phic = parm[PeConvert.PROJECTIONPARM_LAR];
-			double d2r = PeMath.PE_DEG_TO_RAD;
+			double lamc = parm[PeDefs.PE_PARM_LAM0];
+			double phic = parm[PeDefs.PE_PARM_PHI0];
+			double d2r = PeDefs.PE_PI180;
 			// This is the 75° angular radius of the valid cap around (LOR, LAR).
 			double r = 75.0 * d2r;
 			hrzn = PeHorizonGCSrtns.circleSetup(ang, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
@@ -22,9 +22,9 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeHorizon[] hrzn = null;
 			double ang = sph[0];
-			double lamc = parm[PeConvert.PROJECTIONPARM_LOR];
-			double phic = parm[PeConvert.PROJECTIONPARM_LAR];
-			double d2r = PeMath.PE_DEG_TO_RAD;
+			double lamc = parm[PeDefs.PE_PARM_LAM0];
+			double phic = parm[PeDefs.PE_PARM_PHI0];
+			double d2r = PeDefs.PE_PI180;
 			double r = 75.0 * d2r;
 			hrzn = PeHorizonPCSrtns.circleSetup(ang, 0.0, lamc, phic, r, PeMath.PE_QUARTER);
 			if(hrzn != null)
@@ -35,69 +35,69 @@ namespace ESRI.ArcGIS.PE
 		}
 		static internal int defaults(PeParameter[] parms)
 		{
-			parms[PeConvert.PROJECTIONPARM_FE] = PeParmList.getParameter(PeConvert.PARM_STD_FE);
-			parms[PeConvert.PROJECTIONPARM_FN] = PeParmList.getParameter(PeConvert.PARM_STD_FN);
-			parms[PeConvert.PROJECTIONPARM_LOR] = PeParmList.getParameter(PeConvert.PARM_STD_LGOFOR);
-			parms[PeConvert.PROJECTIONPARM_LAR] = PeParmList.getParameter(PeConvert.PARM_STD_LTOFOR);
+			parms[PeDefs.PE_PARM_X0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[PeDefs.PE_PARM_Y0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[PeDefs.PE_PARM_LAM0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_LONGITUDE_OF_ORIGIN);
+			parms[PeDefs.PE_PARM_PHI0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
 			return 4;
 		}
 		static internal int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double []sph, double ang, double []parm)
 		{
-			double lat0 = parm[PeConvert.PROJECTIONPARM_LAR];
+			double lat0 = parm[PeDefs.PE_PARM_PHI0];
 			pcsinfo.is_horizon_edge_duplicated = false;
 			pcsinfo.is_horizon_convex_hull = true;
 			pcsinfo.is_entire_world = false;
 			// With a 75° cap, a pole lies within the cap only when the centre latitude is more
 			// than 15° from the equator. This limit decides whether each pole is outside, on the
 			// edge, or inside.
-			double low_limit = (1e7)*PeMath.PE_AUX_NEW_ZERO;
+			double low_limit = (1e7)*PeDefs.PE_EPS;
 			if(PeMacros.PE_ABS(lat0) < low_limit)
 			{
-				pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-				pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-				pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-				pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			}
 			else if(PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), low_limit))
 			{
 				if(lat0 > 0.0)
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 				}
 				else
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				}
 			}
 			else
 			{
 				if(lat0 > 0.0)
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 				}
 				else
 				{
-					pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_OUTSIDE;
-					pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_OUTSIDE;
-					pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_INSIDE;
-					pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+					pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
+					pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+					pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+					pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 				}
 			}
 			pcsinfo.is_central_meridian_vertical = true;
-			pcsinfo.central_meridian = parm[PeConvert.PROJECTIONPARM_LOR]/ang;
+			pcsinfo.central_meridian = parm[PeDefs.PE_PARM_LAM0]/ang;
 			return 0;
 		}
 		static internal PeHorzListEntry vector = new PeHorzListEntry(
-			PeCoordSysDecoder.PE_CALC_HORZ_NEW_GNOMONIC,
+			PeProjectionDefs.PE_PRJ_GNOMONIC,
 			horizonGCS,
 			horizonPCS,
 			null,

@@ -41,7 +41,7 @@ namespace ESRI.ArcGIS.PE
             {
                 // A bounding rectangle is traced into a dense closed polygon so that it stays
                 // curved when projected. Any other horizon kind is copied in reverse.
-                if (pcs_hznh[0].kind == (int)PeHorizon.Kind.BOUNDING_RECTANGLE)
+                if (pcs_hznh[0].kind == (int)PeDefs.PE_HORIZON_RECT)
                 {
                     double lon_min = pcs_hznh[0].coord[0, 0];
                     double lat_min = pcs_hznh[0].coord[0, 1];
@@ -54,13 +54,13 @@ namespace ESRI.ArcGIS.PE
                     num = (int)((178.0 + 358.0) * 2 / incr + 0.5) + 1;
                     double incr_rad;
                     double cood;
-                    incr_rad = PeMath.DEG_TO_RAD * incr;
+                    incr_rad = PeDefs.PE_PI180 * incr;
                     hznh = new PeHorizon[1];
                     if (hznh != null)
                     {
                         hznh[0] = new PeHorizon();
                         hznh[0].nump = 1;
-                        hznh[0].kind = (int)PeHorizon.Kind.VISIBILITY;
+                        hznh[0].kind = (int)PeDefs.PE_HORIZON_POLY;
                         hznh[0].inclusive = 1;
                         hznh[0].replicate = 0;
                         hznh[0].size = num;
@@ -128,7 +128,7 @@ namespace ESRI.ArcGIS.PE
                     {
                         hznh[0] = new PeHorizon();
                         hznh[0].nump = 1;
-                        hznh[0].kind = (int)PeHorizon.Kind.VISIBILITY;
+                        hznh[0].kind = (int)PeDefs.PE_HORIZON_POLY;
                         hznh[0].inclusive = 1;
                         hznh[0].replicate = 0;
                         hznh[0].size = num;
@@ -149,7 +149,7 @@ namespace ESRI.ArcGIS.PE
                                 // has the same latitude, k is not advanced, so the next vertex
                                 // overwrites this one. A run of points along a pole line collapses
                                 // to one, and j is decremented again to skip that duplicate.
-                                if (PeMacros.PE_EQ(PeMacros.PE_ABS(hznh[0].coord[k, 1]), PeMath.M_PI / 2.0) && PeMacros.PE_EQ(hznh[0].coord[k, 1], pcs_hznh[0].coord[j, 1]))
+                                if (PeMacros.PE_EQ(PeMacros.PE_ABS(hznh[0].coord[k, 1]), PeDefs.PE_PI / 2.0) && PeMacros.PE_EQ(hznh[0].coord[k, 1], pcs_hznh[0].coord[j, 1]))
                                     j--;
                                 else
                                     k++;
@@ -193,9 +193,9 @@ namespace ESRI.ArcGIS.PE
                 // Multiplying by ang converts horizon latitudes to radians before comparing them
                 // with pi/2.
                 lat = gcs_hrzn[0].coord[i, 1] * ang;
-                if (PeMacros.PE_EQ(lat, PeMath.M_PI / 2.0))
+                if (PeMacros.PE_EQ(lat, PeDefs.PE_PI / 2.0))
                     vertex_north_pole = true;
-                else if (PeMacros.PE_EQ(lat, -PeMath.M_PI / 2.0))
+                else if (PeMacros.PE_EQ(lat, -PeDefs.PE_PI / 2.0))
                     vertex_south_pole = true;
                 // The scan stops early once both poles have been found.
                 if (vertex_north_pole && vertex_south_pole)
@@ -267,7 +267,7 @@ namespace ESRI.ArcGIS.PE
                     dist = dist_X.val / a;
                     // Antipodal control points (distance of pi on the unit sphere) give no unique
                     // geodesic, so the call fails with -1.
-                    if (PeMacros.PE_EQ(dist, PeMath.M_PI))
+                    if (PeMacros.PE_EQ(dist, PeDefs.PE_PI))
                         return -1;
                     // Coincident control points give no midpoint, so the first point's longitude
                     // is used.
@@ -286,13 +286,13 @@ namespace ESRI.ArcGIS.PE
                         // undefined. A longitude 90 degrees from one point is used instead, chosen
                         // by which pole the midpoint lands on.
                         if (PeMacros.PE_EQ(lat_0, lat_1)
-                            && PeMacros.PE_EQ(PeMacros.PE_ABS(PeMath.delta(lon_0 - lon_1)), PeMath.M_PI)
-                            && PeMacros.PE_EQ(PeMacros.PE_ABS(lat_X.val), PeMath.M_PI / 2.0))
+                            && PeMacros.PE_EQ(PeMacros.PE_ABS(PeMath.delta(lon_0 - lon_1)), PeDefs.PE_PI)
+                            && PeMacros.PE_EQ(PeMacros.PE_ABS(lat_X.val), PeDefs.PE_PI / 2.0))
                         {
                             if (lat_X.val > 0.0)
-                                lon_center = PeMath.delta(lon_1 + PeMath.M_PI / 2.0);
+                                lon_center = PeMath.delta(lon_1 + PeDefs.PE_PI / 2.0);
                             else
-                                lon_center = PeMath.delta(lon_0 + PeMath.M_PI / 2.0);
+                                lon_center = PeMath.delta(lon_0 + PeDefs.PE_PI / 2.0);
                         }
                         else
                         {
@@ -316,8 +316,8 @@ namespace ESRI.ArcGIS.PE
                     // The meridian is vertical for a north-south azimuth (0 or pi). It is also
                     // vertical for an east-west azimuth, but only when the offset parm[11] is
                     // zero.
-                    if (PeMacros.PE_ZERO(azimuth) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth), PeMath.M_PI) ||
-                        PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth), PeMath.M_PI / 2.0) && PeMacros.PE_ZERO(offset))
+                    if (PeMacros.PE_ZERO(azimuth) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth), PeDefs.PE_PI) ||
+                        PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth), PeDefs.PE_PI / 2.0) && PeMacros.PE_ZERO(offset))
                         pcsinfo.is_central_meridian_vertical = true;
                     else
                         pcsinfo.is_central_meridian_vertical = false;
@@ -329,11 +329,11 @@ namespace ESRI.ArcGIS.PE
                     double azimuth_1 = PeMath.delta(parm[14]);
                     // For rectified skew, both parm[14] and parm[7] must be north-south, or both
                     // must be east-west with a zero offset.
-                    if ((PeMacros.PE_ZERO(azimuth_1) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_1), PeMath.M_PI)) &&
-                        (PeMacros.PE_ZERO(azimuth_2) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_2), PeMath.M_PI)))
+                    if ((PeMacros.PE_ZERO(azimuth_1) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_1), PeDefs.PE_PI)) &&
+                        (PeMacros.PE_ZERO(azimuth_2) || PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_2), PeDefs.PE_PI)))
                         pcsinfo.is_central_meridian_vertical = true;
-                    else if (PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_1), PeMath.M_PI / 2.0) &&
-                             PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_2), PeMath.M_PI / 2.0) && PeMacros.PE_ZERO(offset_2))
+                    else if (PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_1), PeDefs.PE_PI / 2.0) &&
+                             PeMacros.PE_EQ(PeMacros.PE_ABS(azimuth_2), PeDefs.PE_PI / 2.0) && PeMacros.PE_ZERO(offset_2))
                         pcsinfo.is_central_meridian_vertical = true;
                     else
                         pcsinfo.is_central_meridian_vertical = false;
@@ -347,7 +347,7 @@ namespace ESRI.ArcGIS.PE
                     // Here parm[8] and parm[9] are treated as angles. The line is vertical when
                     // they are equal or opposite, or when both latitudes are zero.
                     double delta = PeMacros.PE_ABS(PeMath.delta(azimuth_21 - azimuth_22));
-                    if (PeMacros.PE_ZERO(delta) || PeMacros.PE_EQ(delta, PeMath.M_PI))
+                    if (PeMacros.PE_ZERO(delta) || PeMacros.PE_EQ(delta, PeDefs.PE_PI))
                         pcsinfo.is_central_meridian_vertical = true;
                     else if (PeMacros.PE_ZERO(lat_2_1) && PeMacros.PE_EQ(lat_2_1, lat_2_2))
                         pcsinfo.is_central_meridian_vertical = true;

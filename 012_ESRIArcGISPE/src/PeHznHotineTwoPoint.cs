@@ -36,22 +36,22 @@ namespace ESRI.ArcGIS.PE
 				// Two identical points define no line, so no horizon is returned (null).
 				return hznArray;
 			}
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1),PeConstants.PE_PIO2)
-				&& PeMacros.PE_EQ(PeMacros.PE_ABS(phi2),PeConstants.PE_PIO2) &&
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1),PeDefs.PE_PI2)
+				&& PeMacros.PE_EQ(PeMacros.PE_ABS(phi2),PeDefs.PE_PI2) &&
 				PeMacros.PE_EQ(phi1,phi2))
 			{
 				// Both points on the same pole also leave the central line undefined.
 				return hznArray;
 			}
 
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(alpha_c),PeConstants.PE_PIO2))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(alpha_c),PeDefs.PE_PI2))
 			{
 				// Pulls values sitting on ±pi/2 just inside the pole, keeping tan and log terms
 				// finite.
 				alpha_c = PeMacros.PE_SGN( 1.5707961267948967, 
 					alpha_c);
 			}
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1),PeConstants.PE_PIO2) )
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1),PeDefs.PE_PI2) )
 			{
 				phi1 = PeMacros.PE_SGN( 1.5707961267948967, 
 					phi1);
@@ -59,7 +59,7 @@ namespace ESRI.ArcGIS.PE
 				// longitude.
 				lam1 = lam2;
 			}
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi2),PeConstants.PE_PIO2) )
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi2),PeDefs.PE_PI2) )
 			{
 				phi2 = PeMacros.PE_SGN( 1.5707961267948967, 
 					phi2);
@@ -77,7 +77,7 @@ namespace ESRI.ArcGIS.PE
 			* compute gamma0 (formula 20)
 			*/
 			gammac = alpha_c == 0.0 ? 0.0 : Math.Log( 
-				Math.Tan(PeConstants.PE_QUARTER_PI + PeMath.phi_to_chi( ecc, alpha_c)/2.0) );
+				Math.Tan(PeDefs.PE_PI4 + PeMath.phi_to_chi( ecc, alpha_c)/2.0) );
 			alphac = w1 * gammac;
 
 			double asterm;
@@ -91,9 +91,9 @@ namespace ESRI.ArcGIS.PE
 			* compute gamma1, gamma2 and alpha1, alpha2 (formula 22,24)
 			*/
 			D = (phi1 == 0.0) ? 0.0 : Math.Log( Math.Tan(
-				PeConstants.PE_QUARTER_PI + PeMath.phi_to_chi(ecc,phi1) / 2.0) );
+				PeDefs.PE_PI4 + PeMath.phi_to_chi(ecc,phi1) / 2.0) );
 			E = (phi2 == 0.0) ? 0.0 : Math.Log( Math.Tan(
-				PeConstants.PE_QUARTER_PI + PeMath.phi_to_chi(ecc,phi2) / 2.0) );
+				PeDefs.PE_PI4 + PeMath.phi_to_chi(ecc,phi2) / 2.0) );
 			/*
 			*  compute A and lam_c
 			*/
@@ -101,9 +101,9 @@ namespace ESRI.ArcGIS.PE
 			deltaLam = lam1 -lam2;
 			// Wraps the longitude span across the antimeridian, e.g. lam1 = 3.0, lam2 = -3.0 gives
 			// lam2 = 3.28 and a span of -0.28.
-			if ( Math.Abs(deltaLam) > PeConstants.PE_PI )
+			if ( Math.Abs(deltaLam) > PeDefs.PE_PI )
 			{
-				lam2 += PeMacros.PE_SGN(PeConstants.PE_TWOPI,deltaLam);
+				lam2 += PeMacros.PE_SGN(PeDefs.PE_2PI,deltaLam);
 			}
 			double lam_c = PeMath.delta( ((lam1 + lam2) / 2.0) - ( Math.Atan(
 				Math.Tan(A*(lam1 - lam2)) * Math.Tanh(A * (D + E) + C) / 
@@ -127,9 +127,9 @@ namespace ESRI.ArcGIS.PE
 				
 				// Folds the geodesic azimuth into [-pi/2, pi/2] so it matches the range of the
 				// atan branch.
-				if ( Math.Abs( alpha ) > PeConstants.PE_PIO2 )
+				if ( Math.Abs( alpha ) > PeDefs.PE_PI2 )
 				{
-					alpha = ( Math.Abs( alpha ) - PeConstants.PE_PI ) * PeMacros.PE_SGN( 1.0, alpha );
+					alpha = ( Math.Abs( alpha ) - PeDefs.PE_PI ) * PeMacros.PE_SGN( 1.0, alpha );
 				}
 			}
 			else

@@ -247,21 +247,21 @@ namespace ESRI.ArcGIS.PE {
 			// When |alphac| is under 30 degrees both poles lie along the central meridian and are
 			// ignored. Otherwise the sign of alphac picks which pole shows as a point.
 			if (PeMacros.PE_ABS (alphac) < limit) {
-				pcsinfo.north_pole_location = PeNorthPoleLocation.AlongZeroOrCentralMeridian;
-				pcsinfo.north_pole_geometry = PeNorthPoleGeometry.Ignore;
-				pcsinfo.south_pole_location = PeSouthPoleLocation.AlongZeroOrCentralMeridian;
-				pcsinfo.south_pole_geometry = PeSouthPoleGeometry.Ignore;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 				
 			} else if (alphac > 0.0) {
-				pcsinfo.north_pole_location = PeNorthPoleLocation.WithinProjectedArea;
-				pcsinfo.north_pole_geometry = PeNorthPoleGeometry.Point;
-				pcsinfo.south_pole_location = PeSouthPoleLocation.AlongZeroOrCentralMeridian;
-				pcsinfo.south_pole_geometry = PeSouthPoleGeometry.Ignore;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
 			} else {
-				pcsinfo.north_pole_location = PeNorthPoleLocation.AlongZeroOrCentralMeridian;
-				pcsinfo.north_pole_geometry = PeNorthPoleGeometry.Ignore;
-				pcsinfo.south_pole_location = PeSouthPoleLocation.WithinProjectedArea;
-				pcsinfo.south_pole_geometry = PeSouthPoleGeometry.Point;
+				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+				pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.NONE;
+				pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.INSIDE_PCS;
+				pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 			}
 			// The central meridian counts as vertical only at longitude 0 or +/-180 degrees.
 			if ( PeMacros.PE_ZERO (lonc) || PeMacros.PE_EQ (PeMacros.PE_ABS (lonc), System.Math.PI) ) {

@@ -39,10 +39,10 @@ namespace ESRI.ArcGIS.PE
 				r[0].coord=new double[r[0].size,2];
 				if(r[0].coord!=null)
 				{
-					r[0].coord[0,0]=E*-PeMath.PI+1.0e-6;
-					r[0].coord[0,1]=E*-PeMath.HALFPI;
-					r[0].coord[1,0]=E*PeMath.PI-1.0e-6;
-					r[0].coord[1,1]=E*PeMath.HALFPI;
+					r[0].coord[0,0]=E*-PeDefs.PE_PI+1.0e-6;
+					r[0].coord[0,1]=E*-PeDefs.PE_PI2;
+					r[0].coord[1,0]=E*PeDefs.PE_PI-1.0e-6;
+					r[0].coord[1,1]=E*PeDefs.PE_PI2;
 				}
 				else
 					r=null;
@@ -51,9 +51,9 @@ namespace ESRI.ArcGIS.PE
 		}
 		internal static int defaults(PeParameter[] parms)
 		{
-			parms[0]=PeParmList.getParameter(PeParmCodes.PE_PARM_FE);
-			parms[1]=PeParmList.getParameter(PeParmCodes.PE_PARM_FN);
-			parms[2]=PeParmList.getParameter(PeParmCodes.PE_PARM_LC);
+			parms[0]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1]=PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2]=PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			return 3;
 		}
 
@@ -61,10 +61,10 @@ namespace ESRI.ArcGIS.PE
 		pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double[] sph,double ang, double[] parm)
 		{
 			// Both poles lie outside the world and are linear, forming the top and bottom edges.
-			pcsinfo.north_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
-			pcsinfo.north_pole_geometry=((int)pcs_pole_geometry.PE_POLE_IS_LINEAR);
-			pcsinfo.south_pole_location=((int)pcs_pole_location.PE_POLE_OUTSIDE_WORLD);
-			pcsinfo.south_pole_geometry=((int)pcs_pole_geometry.PE_POLE_IS_LINEAR);
+			pcsinfo.north_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
+			pcsinfo.north_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.LINE);
+			pcsinfo.south_pole_location=((int)PePCSInfo.POLE_LOCATION.EDGE_PCS);
+			pcsinfo.south_pole_geometry=((int)PePCSInfo.POLE_GEOMETRY.LINE);
 			pcsinfo.is_horizon_convex_hull=true;
 			pcsinfo.is_entire_world=true;
 			pcsinfo.is_central_meridian_vertical=true;

@@ -14,7 +14,7 @@ namespace ESRI.ArcGIS.PE
 			PeHorizon[] hrzn = null;
 			hrzn = PeHorizonPCSrtns.worldPointPolesSetup(0.25, 0.0000000000002);
 			// The outline is projected about CM 0. This writes into the caller's parm array.
-			parm[PeConvert.PROJECTIONPARM_CM] = 0.0;
+			parm[PeDefs.PE_PARM_LAM0] = 0.0;
 			if(hrzn != null)
 			{
 				PePrjPolyconic.forward(sph, parm, hrzn[0].size, hrzn[0].coord, null, null);
@@ -23,9 +23,9 @@ namespace ESRI.ArcGIS.PE
 		}
 		static internal int defaults(PeParameter[] parms)
 		{
-			parms[PeConvert.PROJECTIONPARM_FE] = PeParmList.getParameter(PeConvert.PARM_STD_FE);
-			parms[PeConvert.PROJECTIONPARM_FN] = PeParmList.getParameter(PeConvert.PARM_STD_FN);
-			parms[PeConvert.PROJECTIONPARM_CM] = PeParmList.getParameter(PeConvert.PARM_STD_CMLNG);
+			parms[PeDefs.PE_PARM_X0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[PeDefs.PE_PARM_Y0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[PeDefs.PE_PARM_LAM0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			// Slot 6 is the latitude of origin that the azimuthal code reads as phic. Its default
 			// comes from parameter code 100021.
 			parms[6] = PeParmList.getParameter(100021);
@@ -33,20 +33,20 @@ namespace ESRI.ArcGIS.PE
 		}
 		static internal int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double []sph, double ang, double []parm)
 		{
-			pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-			pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-			pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-			pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+			pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+			pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+			pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+			pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 
 			pcsinfo.is_horizon_convex_hull = true;
 			pcsinfo.is_entire_world = true;
 
 			pcsinfo.is_central_meridian_vertical = true;
-			pcsinfo.central_meridian = parm[PeConvert.PROJECTIONPARM_CM]/ang;
+			pcsinfo.central_meridian = parm[PeDefs.PE_PARM_LAM0]/ang;
 			return 0;
 		}
 		static internal PeHorzListEntry vector = new PeHorzListEntry(
-			PeCoordSysDecoder.PE_CALC_HORZ_NEW_POLYCONIC,
+			PeProjectionDefs.PE_PRJ_POLYCONIC,
 			horizonGCS,
 			horizonPCS,
 			null,

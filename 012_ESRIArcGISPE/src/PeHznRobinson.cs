@@ -61,9 +61,9 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults(PeParameter[] parms){
 
-			parms[0] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_EASTING);
-			parms[1] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_NORTHING);
-			parms[2] = PeParmList.getParameter(PePCSInfo.PE_PARM_CENTRAL_MERIDIAN);
+			parms[0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[2] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			return 3;
 		}
 		internal static int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double[] sph, double ang, double[] parm)

@@ -15,7 +15,7 @@ namespace ESRI.ArcGIS.PE
 			// Builds the world outline and then projects it in place. CM is set to 0 first, so the
 			// caller's parm array is changed.
 			hrzn = PeHorizonPCSrtns.worldPointPolesSetup(0.25, 0.0000000000002);
-			parm[PeConvert.PROJECTIONPARM_CM] = 0.0;
+			parm[PeDefs.PE_PARM_LAM0] = 0.0;
 			if(hrzn != null)
 			{
 				PePrjSinusoidal.forward(sph, parm, hrzn[0].size, hrzn[0].coord, null, null);
@@ -24,28 +24,28 @@ namespace ESRI.ArcGIS.PE
 		}
 		static internal int defaults(PeParameter[] parms)
 		{
-			parms[PeConvert.PROJECTIONPARM_FE] = PeParmList.getParameter(PeConvert.PARM_STD_FE);
-			parms[PeConvert.PROJECTIONPARM_FN] = PeParmList.getParameter(PeConvert.PARM_STD_FN);
-			parms[PeConvert.PROJECTIONPARM_CM] = PeParmList.getParameter(PeConvert.PARM_STD_CMLNG);
+			parms[PeDefs.PE_PARM_X0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[PeDefs.PE_PARM_Y0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[PeDefs.PE_PARM_LAM0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
 			// Returns the number of default parameters that were filled in.
 			return 3;
 		}
 		static internal int pcsinfo(PePCSInfo pcsinfo, PeProjcs projcs, double []sph, double ang, double []parm)
 		{
-			pcsinfo.north_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-			pcsinfo.north_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
-			pcsinfo.south_pole_location = PeHorizon.HORIZON_POLES_EDGE;
-			pcsinfo.south_pole_geometry = PeHorizon.HORIZON_POLES_ENTIRELY_INSIDE;
+			pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+			pcsinfo.north_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
+			pcsinfo.south_pole_location = (int)PePCSInfo.POLE_LOCATION.EDGE_PCS;
+			pcsinfo.south_pole_geometry = (int)PePCSInfo.POLE_GEOMETRY.POINT;
 
 			pcsinfo.is_horizon_convex_hull = true;
 			pcsinfo.is_entire_world = true;
 
 			pcsinfo.is_central_meridian_vertical = true;
-			pcsinfo.central_meridian = parm[PeConvert.PROJECTIONPARM_CM]/ang;
+			pcsinfo.central_meridian = parm[PeDefs.PE_PARM_LAM0]/ang;
 			return 0;
 		}
 		static internal PeHorzListEntry vector = new PeHorzListEntry(
-			PeCoordSysDecoder.PE_CALC_HORZ_NEW_SINUSOIDAL,
+			PeProjectionDefs.PE_PRJ_SINUSOIDAL,
 			horizonGCS,
 			horizonPCS,
 			null,

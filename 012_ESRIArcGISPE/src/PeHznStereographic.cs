@@ -24,7 +24,7 @@ namespace ESRI.ArcGIS.PE
 			double				a , anglestep , phi1 , phi2 , lam0 , phimax;
 
 			a = sph[0];
-			anglestep = (PeMacros.M_PI / 180.0);
+			anglestep = (PeDefs.PE_PI / 180.0);
 
 			phi1 = parm[6];
 			phi2 = parm[5];
@@ -58,7 +58,7 @@ namespace ESRI.ArcGIS.PE
 			lam0 = parm[2];
 
 			delta = 0.25;		/*degree (20+ use .5; 10+ use .25;*/
-			anglestep = (PeMacros.M_PI / 180.0);
+			anglestep = (PeDefs.PE_PI / 180.0);
 			phimax = Math.PI - (Math.PI / 4.0) * phi2;
 			phimax = (phimax > Math.PI - anglestep) ? (Math.PI - anglestep) : phimax ;
 			phimax = (phimax < anglestep) ? anglestep : phimax ; 
@@ -73,11 +73,11 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults(PeParameter[] parms)
 		{
-			parms[0] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_EASTING);
-			parms[1] = PeParmList.getParameter(PePCSInfo.PE_PARM_FALSE_NORTHING);
-			parms[5] = PeParmList.getParameter(PePCSInfo.PE_PARM_SCALE_FACTOR);
-			parms[2] = PeParmList.getParameter(PePCSInfo.PE_PARM_CENTRAL_MERIDIAN);
-			parms[6] = PeParmList.getParameter(PePCSInfo.PE_PARM_LATITUDE_OF_ORIGIN);
+			parms[0] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_EASTING);
+			parms[1] = PeParmList.getParameter(PeParameterDefs.PE_PAR_FALSE_NORTHING);
+			parms[5] = PeParmList.getParameter(PeParameterDefs.PE_PAR_SCALE_FACTOR);
+			parms[2] = PeParmList.getParameter(PeParameterDefs.PE_PAR_CENTRAL_MERIDIAN);
+			parms[6] = PeParmList.getParameter(PeParameterDefs.PE_PAR_LATITUDE_OF_ORIGIN);
 			// Parameter slots follow the parm indexes used above: 2 is the central meridian, 5 the
 			// scale factor and 6 the latitude of origin. The return value counts the filled
 			// entries.
@@ -147,7 +147,7 @@ namespace ESRI.ArcGIS.PE
 					}
 				}
 			} 
-			else if(PeMacros.PE_EQ (maxphi , PeMacros.M_PI_2)) 
+			else if(PeMacros.PE_EQ (maxphi , PeDefs.PE_PI2)) 
 			{
 				if(PeMacros.PE_ZERO (phi)) 
 				{
@@ -175,7 +175,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				// For radii under 90 degrees, a pole is inside only if the origin's distance from
 				// that pole is within the radius.
-				maxphi = PeMacros.M_PI_2 - maxphi;
+				maxphi = PeDefs.PE_PI2 - maxphi;
 				if(PeMacros.PE_ABS (phi) < maxphi) 
 				{
 					pcsinfo.north_pole_location = 0;

@@ -82,7 +82,7 @@ namespace ESRI.ArcGIS.PE
       c2_flag = false;
       // A point on a pole or on opposite meridians makes the general longitude wrapping fail, so
       // those layouts are handled separately.
-      if (PeMacros.PE_EQ(Math.Abs(phi_p2.val), PeMath.pi_1_2) || PeMacros.PE_EQ(Math.Abs(phi_p1.val), PeMath.pi_1_2))
+      if (PeMacros.PE_EQ(Math.Abs(phi_p2.val), PeDefs.PE_PI2) || PeMacros.PE_EQ(Math.Abs(phi_p1.val), PeDefs.PE_PI2))
         c1_flag = true;
       if (PeMacros.PE_EQ(Math.Abs(PeMath.delta(l_p1.val - l_p2.val)), Math.PI))
         c2_flag = true;
@@ -111,16 +111,16 @@ namespace ESRI.ArcGIS.PE
         // rz is +1 or -1 for the hemisphere of the polar point and mirrors the fixed pole edges
         // into that hemisphere.
         rz = (PeMacros.PE_SGN(1,l) > 0 ? 1.0 : -1.0);
-        t = rz * PeMath.pi_1_2;
+        t = rz * PeDefs.PE_PI2;
 
         nump = 720;
         PeLineType.geodesic_densify_segment(a, 0.0, 0.0, th, 0.0, l, coord1, 0.0, nump);
         k = 0;
         coord2[k,0] = rz * -Math.PI;
-        coord2[k,1] = rz * PeMath.pi_1_2;
+        coord2[k,1] = rz * PeDefs.PE_PI2;
         k++;
         coord2[k,0] = rz * Math.PI;
-        coord2[k,1] = rz * PeMath.pi_1_2;
+        coord2[k,1] = rz * PeDefs.PE_PI2;
         k++;
         r = coord1[(nump-1),1];
         PeLineType.geodesic_coordinate(a, 0.0, 0.0, r, siz, t, d2, d3);
@@ -132,8 +132,8 @@ namespace ESRI.ArcGIS.PE
         k++;
         r = coord1[(nump-2),1];
         // Fills the gap between the last densified latitude and the pole in ten equal steps.
-        dt = (rz * PeMath.pi_1_2 - r)/(double)10.0;
-        r = rz * PeMath.pi_1_2;
+        dt = (rz * PeDefs.PE_PI2 - r)/(double)10.0;
+        r = rz * PeDefs.PE_PI2;
         for(i = 1; i < 10; i++) {
           r = r - dt;
           PeLineType.geodesic_coordinate(a, 0.0, 0.0, r, siz, t, d2, d3);
@@ -196,8 +196,8 @@ namespace ESRI.ArcGIS.PE
           replicate = (w > 0.0 ? 2 : 1);
 
         rz = (PeMacros.PE_SGN(1,lat_1) > 0 ? 1.0 : -1.0);
-        t = rz * -PeMath.pi_1_2;
-        l1 = rz * PeMath.pi_1_2;
+        t = rz * -PeDefs.PE_PI2;
+        l1 = rz * PeDefs.PE_PI2;
 
         // starting line
         az.val = t + rz * t;
@@ -232,7 +232,7 @@ namespace ESRI.ArcGIS.PE
           k++;
         }
         PeLineType.geodesic_coordinate(a, 0.0, 0.0, l1, siz, t, null, d3);
-        coord2[k,0] = rz * -PeMath.pi_1_2;
+        coord2[k,0] = rz * -PeDefs.PE_PI2;
         coord2[k,1] = d3.val;
         k++;
 
@@ -369,7 +369,7 @@ namespace ESRI.ArcGIS.PE
         PeLineType.geodesic_distance(a, 0.0, hhlim, phi_p1.val, bblim, phi_p2.val, null, az, null);
         // Each cap starts perpendicular to the line and turns through 18 steps of 10 degrees,
         // which is a half circle around the end point.
-        az.val = PeMath.delta(az.val + PeMath.pi_1_2);
+        az.val = PeMath.delta(az.val + PeDefs.PE_PI2);
 
         dt = 10.0 * ang_d;
         k = 0;
@@ -385,14 +385,14 @@ namespace ESRI.ArcGIS.PE
         // control point, giving one side of the band; the reverse loop gives the other side.
         for (i = 0; i < j; i++) {
 	        PeLineType.geodesic_distance(a, 0.0, coord1[i,0], coord1[i,1], bblim, phi_p2.val, null, az, null);
-	        PeLineType.geodesic_coordinate(a, 0.0, coord1[i,0], coord1[i,1], siz, PeMath.delta(az.val - PeMath.pi_1_2), d2, d3);
+	        PeLineType.geodesic_coordinate(a, 0.0, coord1[i,0], coord1[i,1], siz, PeMath.delta(az.val - PeDefs.PE_PI2), d2, d3);
 	        coord2[k,0] = d2.val;
 	        coord2[k,1] = d3.val;
 	        k++;
         }
 
         PeLineType.geodesic_distance(a, 0.0, bblim, phi_p2.val, hhlim, phi_p1.val, null, az, null);
-        az.val = PeMath.delta(az.val + PeMath.pi_1_2);
+        az.val = PeMath.delta(az.val + PeDefs.PE_PI2);
         for (i = 0; i < 18; i++) {
 	        PeLineType.geodesic_coordinate(a, 0.0, bblim, phi_p2.val, siz, az.val, d2, d3);
 	        coord2[k,0] = d2.val;
@@ -402,7 +402,7 @@ namespace ESRI.ArcGIS.PE
         }
         for (i = j; i > 0; i--) {
 	        PeLineType.geodesic_distance(a, 0.0, coord1[i,0], coord1[i,1], hhlim, phi_p1.val, null, az, null);
-	        PeLineType.geodesic_coordinate(a, 0.0, coord1[i,0], coord1[i,1], siz,PeMath.delta(az.val - PeMath.pi_1_2), d2, d3);
+	        PeLineType.geodesic_coordinate(a, 0.0, coord1[i,0], coord1[i,1], siz,PeMath.delta(az.val - PeDefs.PE_PI2), d2, d3);
 	        coord2[k,0] = d2.val;
 	        coord2[k,1] = d3.val;
 	        k++;
@@ -432,10 +432,10 @@ namespace ESRI.ArcGIS.PE
               coord1[k,1] = d3.val;
               k++;
               coord1[k,0] = rz * -Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
               coord1[k,1] = d3.val;
@@ -444,10 +444,10 @@ namespace ESRI.ArcGIS.PE
               coord1[(k-1),0] = rz * -Math.PI;
               r = coord1[(k-1),1];
               coord1[k,0] = rz * -Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
               coord1[k,1] = r;
@@ -463,10 +463,10 @@ namespace ESRI.ArcGIS.PE
               coord1[k,1] = r;
               k++;
               coord1[k,0] = rz * -Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
-              coord1[k,1] = rz * PeMath.pi_1_2;
+              coord1[k,1] = rz * PeDefs.PE_PI2;
               k++;
               coord1[k,0] = rz * Math.PI;
               coord1[k,1] = r;

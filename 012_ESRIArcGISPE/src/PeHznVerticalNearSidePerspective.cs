@@ -168,7 +168,7 @@ namespace ESRI.ArcGIS.PE {
             
             // Converts the horizon radius into the smallest absolute center latitude at which a
             // pole reaches the edge.
-            lat_max = PeMacros.PE_HALFPI - lat_max;
+            lat_max = PeDefs.PE_PI2 - lat_max;
             
             // Pole codes used below: 0 means not visible, 1 means on the edge and 2 means inside
             // the visible region.

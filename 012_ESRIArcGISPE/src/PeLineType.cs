@@ -133,17 +133,17 @@ namespace ESRI.ArcGIS.PE
 			// code still yields a geodesic answer rather than an error.
 			switch (linetype)
 			{
-				case PeMacros.PE_LINETYPE_GEODESIC:
+				case PeDefs.PE_LINETYPE_GEODESIC:
 				default:
 					PeLineType.geodesic_distance(a, e2, lam1, phi1, lam2, phi2, distance, az12, az21);
 					break;
-				case PeMacros.PE_LINETYPE_GREAT_ELLIPTIC:
+				case PeDefs.PE_LINETYPE_GREAT_ELLIPTIC:
 					PeLineType.great_elliptic_distance(a, e2, lam1, phi1, lam2, phi2, distance, az12, az21);
 					break;
-				case PeMacros.PE_LINETYPE_NORMAL_SECTION:
+				case PeDefs.PE_LINETYPE_NORMAL_SECTION:
 					PeLineType.normal_section_distance(a, e2, lam1, phi1, lam2, phi2, distance, az12, az21);
 					break;
-				case PeMacros.PE_LINETYPE_LOXODROME:
+				case PeDefs.PE_LINETYPE_LOXODROME:
 					PeLineType.loxodrome_distance(a, e2, lam1, phi1, lam2, phi2, distance, az12, az21);
 					break;
 			}
@@ -164,17 +164,17 @@ namespace ESRI.ArcGIS.PE
 			// geodesic.
 			switch (linetype)
 			{
-				case PeMacros.PE_LINETYPE_GEODESIC:
+				case PeDefs.PE_LINETYPE_GEODESIC:
 				default:
 					PeLineType.geodesic_coordinate(a, e2, lam1, phi1, distance, az12, lam2, phi2);
 					break;
-				case PeMacros.PE_LINETYPE_GREAT_ELLIPTIC:
+				case PeDefs.PE_LINETYPE_GREAT_ELLIPTIC:
 					PeLineType.great_elliptic_coordinate(a, e2, lam1, phi1, distance, az12, lam2, phi2);
 					break;
-				case PeMacros.PE_LINETYPE_NORMAL_SECTION:
+				case PeDefs.PE_LINETYPE_NORMAL_SECTION:
 					PeLineType.normal_section_coordinate(a, e2, lam1, phi1, distance, az12, lam2, phi2);
 					break;
-				case PeMacros.PE_LINETYPE_LOXODROME:
+				case PeDefs.PE_LINETYPE_LOXODROME:
 					PeLineType.loxodrome_coordinate(a, e2, lam1, phi1, distance, az12, lam2, phi2);
 					break;
 			}

@@ -33,15 +33,15 @@ namespace ESRI.ArcGIS.PE
 
 			// A latitude past a pole is folded back and the longitude moves half a turn. For
 			// example, phi = 100° becomes 80° at lam + 180°.
-			if(PeMacros.PE_ABS(phi1) > PeMath.PE_HALF_PI)
+			if(PeMacros.PE_ABS(phi1) > PeDefs.PE_PI2)
 			{
-				phi1 = PeMacros.PE_SGN(PeMath.PE_PI, phi1) - phi1;
-				lam1 = PeMath.delta(lam1 + PeMath.PE_PI);
+				phi1 = PeMacros.PE_SGN(PeDefs.PE_PI, phi1) - phi1;
+				lam1 = PeMath.delta(lam1 + PeDefs.PE_PI);
 			}
-			if(PeMacros.PE_ABS(phi2) > PeMath.PE_HALF_PI)
+			if(PeMacros.PE_ABS(phi2) > PeDefs.PE_PI2)
 			{
-				phi2 = PeMacros.PE_SGN(PeMath.PE_PI, phi2) - phi2;
-				lam2 = PeMath.delta(lam2 + PeMath.PE_PI);
+				phi2 = PeMacros.PE_SGN(PeDefs.PE_PI, phi2) - phi2;
+				lam2 = PeMath.delta(lam2 + PeDefs.PE_PI);
 			}
 
 			double dlam = PeMath.delta(lam2 - lam1);
@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				// The points are the same, or both are the same pole, so the distance is zero and
 				// the azimuth is undefined.
-				if(PeMacros.PE_EQ(lam1, lam2) || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+				if(PeMacros.PE_EQ(lam1, lam2) || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 				{
 					if(distance != null)
 					{
@@ -71,27 +71,27 @@ namespace ESRI.ArcGIS.PE
 			// to pole the azimuth follows the meridian of lam2.
 			if(PeMacros.PE_EQ(phi1, -phi2))
 			{
-				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 				{
 					if(distance != null)
 					{
-						distance.val = a * PeMath.PE_PI;
+						distance.val = a * PeDefs.PE_PI;
 					}
 					if(az12 != null)
 					{
-						az12.val = phi1 > 0.0 ? PeMath.delta(PeMath.PE_PI - PeMath.delta(lam2)) : PeMath.delta(lam2);
+						az12.val = phi1 > 0.0 ? PeMath.delta(PeDefs.PE_PI - PeMath.delta(lam2)) : PeMath.delta(lam2);
 					}
 					if(az21 != null)
 					{
-						az21.val = phi1 > 0.0 ? PeMath.delta(lam2) : PeMath.delta(PeMath.PE_PI - PeMath.delta(lam2));
+						az21.val = phi1 > 0.0 ? PeMath.delta(lam2) : PeMath.delta(PeDefs.PE_PI - PeMath.delta(lam2));
 					}
 					return;
 				}
-				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(dlam), PeMath.PE_PI))
+				else if(PeMacros.PE_EQ(PeMacros.PE_ABS(dlam), PeDefs.PE_PI))
 				{
 					if(distance != null)
 					{
-						distance.val = a * PeMath.PE_PI;
+						distance.val = a * PeDefs.PE_PI;
 					}
 					if(az12 != null)
 					{
@@ -105,12 +105,12 @@ namespace ESRI.ArcGIS.PE
 				}
 			}
 			// At exactly ±PI/2 the cosine is forced to 0 so that rounding leaves no tiny residue.
-			double c1 = (PeMacros.PE_ABS(phi1) == PeMath.PE_HALF_PI) ? 0.0 : Math.Cos(phi1);
+			double c1 = (PeMacros.PE_ABS(phi1) == PeDefs.PE_PI2) ? 0.0 : Math.Cos(phi1);
 			double s1 = Math.Sin(phi1);
-			double c2 = (PeMacros.PE_ABS(phi2) == PeMath.PE_HALF_PI) ? 0.0 : Math.Cos(phi2);
+			double c2 = (PeMacros.PE_ABS(phi2) == PeDefs.PE_PI2) ? 0.0 : Math.Cos(phi2);
 			double s2 = Math.Sin(phi2);
-			double cd = (PeMacros.PE_ABS(dlam) == PeMath.PE_HALF_PI) ? 0.0 : Math.Cos(dlam);
-			double sd = (PeMacros.PE_ABS(dlam) == PeMath.PE_PI) ? 0.0 : Math.Sin(dlam);
+			double cd = (PeMacros.PE_ABS(dlam) == PeDefs.PE_PI2) ? 0.0 : Math.Cos(dlam);
+			double sd = (PeMacros.PE_ABS(dlam) == PeDefs.PE_PI) ? 0.0 : Math.Sin(dlam);
 			if(distance != null)
 			{
 				double sp = Math.Sin((phi2 - phi1)/2.0);
@@ -123,9 +123,9 @@ namespace ESRI.ArcGIS.PE
 			{
 				// At a pole every direction is along a meridian, so the azimuth comes from the
 				// longitude of the other point.
-				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 				{
-					az12.val = phi1 < 0.0 ? lam2 : PeMath.delta(PeMath.PE_PI - lam2);
+					az12.val = phi1 < 0.0 ? lam2 : PeMath.delta(PeDefs.PE_PI - lam2);
 				}
 				else
 				{
@@ -134,16 +134,16 @@ namespace ESRI.ArcGIS.PE
 			}
 			if(az21 != null)
 			{
-				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeMath.PE_HALF_PI))
+				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeDefs.PE_PI2))
 				{
-					az21.val = phi2 < 0.0 ? lam1 : PeMath.delta(PeMath.PE_PI - lam1);
+					az21.val = phi2 < 0.0 ? lam1 : PeMath.delta(PeDefs.PE_PI - lam1);
 				}
 				else
 				{
 					az21.val = Math.Atan2(c1 * sd, s2 * c1 * cd - c2 * s1);
 					// The back-azimuth is turned half a turn so that it points from point 2 back
 					// to point 1.
-					az21.val = PeMath.delta(az21.val + PeMath.PE_PI);
+					az21.val = PeMath.delta(az21.val + PeDefs.PE_PI);
 				}
 			}
 		}
@@ -166,28 +166,28 @@ namespace ESRI.ArcGIS.PE
 
 			lam1 = PeMath.delta(lam1);
 			phi1 = PeMath.delta(phi1);
-			if(PeMacros.PE_ABS(phi1) > PeMath.PE_HALF_PI)
+			if(PeMacros.PE_ABS(phi1) > PeDefs.PE_PI2)
 			{
-				phi1 = PeMacros.PE_SGN(PeMath.PE_PI, phi1) - phi1;
-				lam1 = PeMath.delta(lam1 + PeMath.PE_PI);
+				phi1 = PeMacros.PE_SGN(PeDefs.PE_PI, phi1) - phi1;
+				lam1 = PeMath.delta(lam1 + PeDefs.PE_PI);
 			}
 			// At a pole the longitude has no meaning, so it is fixed at 0 so that theta alone
 			// gives lam2.
-			if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+			if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 			{
 				lam1 = 0.0;
 			}
 			az12 = PeMath.delta(az12);
 
-			double caz = (PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeMath.PE_HALF_PI)) ? 0.0 : Math.Cos(az12);
-			double saz = (PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeMath.PE_PI)) ? 0.0 : Math.Sin(az12);
-			double cph1 = (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI)) ? 0.0 : Math.Cos(phi1);
+			double caz = (PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeDefs.PE_PI2)) ? 0.0 : Math.Cos(az12);
+			double saz = (PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeDefs.PE_PI)) ? 0.0 : Math.Sin(az12);
+			double cph1 = (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)) ? 0.0 : Math.Cos(phi1);
 			double sph1 = Math.Sin(phi1);
 			// The distance is turned into a central angle. A distance of a*PI reaches the
 			// antipode.
 			double adist = distance/a;
-			double cad = (PeMacros.PE_EQ(PeMacros.PE_ABS(adist), PeMath.PE_HALF_PI)) ? 0.0 : Math.Cos(adist);
-			double sad = (PeMacros.PE_EQ(PeMacros.PE_ABS(adist), PeMath.PE_PI)) ? 0.0 : Math.Sin(adist);
+			double cad = (PeMacros.PE_EQ(PeMacros.PE_ABS(adist), PeDefs.PE_PI2)) ? 0.0 : Math.Cos(adist);
+			double sad = (PeMacros.PE_EQ(PeMacros.PE_ABS(adist), PeDefs.PE_PI)) ? 0.0 : Math.Sin(adist);
 
 			double phic = Math.Asin(sph1*cad + cph1*sad*caz);
 
@@ -198,20 +198,20 @@ namespace ESRI.ArcGIS.PE
 
 			if(lam2 != null)
 			{
-				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeMath.PE_HALF_PI))
+				if(PeMacros.PE_EQ(PeMacros.PE_ABS(phic), PeDefs.PE_PI2))
 				{
 					// When the end point is a pole, lam2 is taken from the azimuth if it is the
 					// opposite pole, and stays lam1 otherwise.
 					lam2.val = (PeMacros.PE_EQ(phi1, -phic)) ? 
-					((phic < 0.0) ? az12 : PeMath.delta(PeMath.PE_PI - az12)) : lam1;
+					((phic < 0.0) ? az12 : PeMath.delta(PeDefs.PE_PI - az12)) : lam1;
 				}
 				else
 				{
 					// From a pole to its antipode the longitude comes from the azimuth, because
 					// atan2 would receive (0, 0).
-					if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI) && PeMacros.PE_EQ(adist, PeMath.PE_PI))
+					if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2) && PeMacros.PE_EQ(adist, PeDefs.PE_PI))
 					{
-						lam2.val = phi1 < 0.0 ? az12 : PeMath.delta(PeMath.PE_PI - az12);
+						lam2.val = phi1 < 0.0 ? az12 : PeMath.delta(PeDefs.PE_PI - az12);
 					}
 					else
 					{
@@ -257,12 +257,12 @@ namespace ESRI.ArcGIS.PE
 			delta = (int)PeMacros.PE_SGN(1.0, dlam)*(int)PeMacros.PE_SGN(1.0, radius);
 			if(delta < 0)
 			{
-				radius = PeMath.delta(radius + PeMath.PE_PI);
+				radius = PeMath.delta(radius + PeDefs.PE_PI);
 			}
 
 			// The start point already lies on lamx, or at a pole where every meridian meets, so
 			// the distance is 0.
-			if(PeMacros.PE_ZERO(dlam) || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+			if(PeMacros.PE_ZERO(dlam) || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 			{
 				if(phix != null)
 				{
@@ -284,28 +284,28 @@ namespace ESRI.ArcGIS.PE
 			}
 			// A path due north or south never leaves its own meridian, so it can only meet lamx at
 			// the pole it heads toward.
-			if(PeMacros.PE_ZERO(radius) || PeMacros.PE_EQ(PeMacros.PE_ABS(radius), PeMath.PE_PI))
+			if(PeMacros.PE_ZERO(radius) || PeMacros.PE_EQ(PeMacros.PE_ABS(radius), PeDefs.PE_PI))
 			{
 				if(phix != null)
 				{
-					phix.val = PeMacros.PE_SGN(PeMath.PE_HALF_PI, phi1);
+					phix.val = PeMacros.PE_SGN(PeDefs.PE_PI2, phi1);
 				}
 				if(dist1x != null)
 				{
-					dist1x.val = a * (PeMath.PE_HALF_PI - PeMacros.PE_ABS(phi1));
+					dist1x.val = a * (PeDefs.PE_PI2 - PeMacros.PE_ABS(phi1));
 				}
 				if(az1x != null)
 				{
-					az1x.val = PeMath.PE_HALF_PI - PeMacros.PE_SGN(PeMath.PE_HALF_PI, phi1);
+					az1x.val = PeDefs.PE_PI2 - PeMacros.PE_SGN(PeDefs.PE_PI2, phi1);
 				}
 				if(azx1 != null)
 				{
-					azx1.val = PeMacros.PE_SGN(1.0, phi1) > 0.0 ? PeMath.delta(PeMath.PE_PI - lam1) : PeMath.delta(lam1);
+					azx1.val = PeMacros.PE_SGN(1.0, phi1) > 0.0 ? PeMath.delta(PeDefs.PE_PI - lam1) : PeMath.delta(lam1);
 				}
 				return;
 			}
 			// Along the equator the crossing is reached after |dlam| of arc.
-			if(PeMacros.PE_ZERO(phi1) && PeMacros.PE_EQ(PeMacros.PE_ABS(radius), PeMath.PE_HALF_PI))
+			if(PeMacros.PE_ZERO(phi1) && PeMacros.PE_EQ(PeMacros.PE_ABS(radius), PeDefs.PE_PI2))
 			{
 				if(phix != null)
 				{
@@ -317,11 +317,11 @@ namespace ESRI.ArcGIS.PE
 				}
 				if(az1x != null)
 				{
-					az1x.val = PeMath.PE_HALF_PI * PeMacros.PE_SGN(1.0, dlam);
+					az1x.val = PeDefs.PE_PI2 * PeMacros.PE_SGN(1.0, dlam);
 				}
 				if(azx1 != null)
 				{
-					azx1.val = PeMath.PE_HALF_PI * PeMacros.PE_SGN(1.0 , -dlam);
+					azx1.val = PeDefs.PE_PI2 * PeMacros.PE_SGN(1.0 , -dlam);
 				}
 				return;
 			}
@@ -360,7 +360,7 @@ namespace ESRI.ArcGIS.PE
 					}
 				}
 				// jump to solution on another hemisphere
-				azx= PeMath.PE_PI - azx;
+				azx= PeDefs.PE_PI - azx;
 			}
 
 			double phi = Math.Asin(e*Math.Cos(theta) + m*Math.Sin(theta)*d);
@@ -378,7 +378,7 @@ namespace ESRI.ArcGIS.PE
 			}
 			if(azx1 != null)
 			{
-				azx1.val = PeMath.delta(Math.Atan2(m*s, Math.Sin(phi)*m*r-Math.Cos(phi)*e) + PeMath.PE_PI);
+				azx1.val = PeMath.delta(Math.Atan2(m*s, Math.Sin(phi)*m*r-Math.Cos(phi)*e) + PeDefs.PE_PI);
 			}
 		}
 		/// <summary>
@@ -423,15 +423,15 @@ namespace ESRI.ArcGIS.PE
 			}
 			// From a pole the azimuth itself selects the meridian, and the equator is a quarter
 			// circle away.
-			if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_HALF_PI))
+			if(PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
 			{
 				if(lamx != null)
 				{
-					lamx.val = (phi1 < 0.0) ? c : PeMath.delta(PeMath.PE_PI - c);
+					lamx.val = (phi1 < 0.0) ? c : PeMath.delta(PeDefs.PE_PI - c);
 				}
 				if(dist1x != null)
 				{
-					dist1x.val = a * PeMath.PE_HALF_PI;
+					dist1x.val = a * PeDefs.PE_PI2;
 				}
 				if(az1x != null)
 				{
@@ -439,13 +439,13 @@ namespace ESRI.ArcGIS.PE
 				}
 				if(azx1 != null)
 				{
-					azx1.val = phi1 < 0.0 ? PeMath.PE_PI : 0.0;
+					azx1.val = phi1 < 0.0 ? PeDefs.PE_PI : 0.0;
 				}
 				return;
 			}
 			// A path along a meridian crosses the equator at the same longitude after |phi1| of
 			// arc.
-			if(PeMacros.PE_ZERO(c) || PeMacros.PE_EQ(PeMacros.PE_ABS(c), PeMath.PE_PI))
+			if(PeMacros.PE_ZERO(c) || PeMacros.PE_EQ(PeMacros.PE_ABS(c), PeDefs.PE_PI))
 			{
 				if(lamx != null)
 				{
@@ -457,24 +457,24 @@ namespace ESRI.ArcGIS.PE
 				}
 				if(az1x != null)
 				{
-					az1x.val = (phi1 < 0.0) ? 0.0 : PeMath.PE_PI;
+					az1x.val = (phi1 < 0.0) ? 0.0 : PeDefs.PE_PI;
 				}
 				if(azx1 != null)
 				{
-					azx1.val = (phi1 < 0.0) ? PeMath.PE_PI : 0.0;
+					azx1.val = (phi1 < 0.0) ? PeDefs.PE_PI : 0.0;
 				}
 				return;
 			}
 			// A path due east or west crosses the equator 90° away in longitude.
-			if(PeMacros.PE_EQ(PeMacros.PE_ABS(c), PeMath.PE_HALF_PI))
+			if(PeMacros.PE_EQ(PeMacros.PE_ABS(c), PeDefs.PE_PI2))
 			{
 				if(lamx != null)
 				{
-					lamx.val = PeMath.delta(lam1 + PeMacros.PE_SGN(PeMath.PE_HALF_PI, c));
+					lamx.val = PeMath.delta(lam1 + PeMacros.PE_SGN(PeDefs.PE_PI2, c));
 				}
 				if(dist1x != null)
 				{
-					dist1x.val = a * PeMath.PE_HALF_PI;
+					dist1x.val = a * PeDefs.PE_PI2;
 				}
 				if(az1x != null)
 				{
@@ -482,7 +482,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				if(azx1 != null)
 				{
-					azx1.val = (PeMath.PE_HALF_PI - phi1) * PeMacros.PE_SGN(1.0, -c);
+					azx1.val = (PeDefs.PE_PI2 - phi1) * PeMacros.PE_SGN(1.0, -c);
 				}
 				return;
 			}
@@ -491,11 +491,11 @@ namespace ESRI.ArcGIS.PE
 			// from the southern one.
 			if(phi1 > 0.0)
 			{
-				delta = PeMacros.PE_ABS(c) < PeMath.PE_HALF_PI ? PeMath.delta(c + PeMath.PE_PI) : c;
+				delta = PeMacros.PE_ABS(c) < PeDefs.PE_PI2 ? PeMath.delta(c + PeDefs.PE_PI) : c;
 			}
 			else
 			{
-				delta = PeMacros.PE_ABS(c) > PeMath.PE_HALF_PI ? PeMath.delta(c + PeMath.PE_PI) : c;
+				delta = PeMacros.PE_ABS(c) > PeDefs.PE_PI2 ? PeMath.delta(c + PeDefs.PE_PI) : c;
 			}
 			// Napier's rule for the right spherical triangle gives the longitude offset; the arc
 			// then comes from cos c = cos a cos b.
@@ -516,7 +516,7 @@ namespace ESRI.ArcGIS.PE
 			if(azx1 != null)
 			{
 				double ss = -1.0 * Math.Sin(delta) * Math.Cos(phi1);
-				azx1.val = phi1 > 0.0 ? Math.Asin(ss) : PeMacros.PE_SGN(PeMath.PE_PI, ss) - Math.Asin(ss);
+				azx1.val = phi1 > 0.0 ? Math.Asin(ss) : PeMacros.PE_SGN(PeDefs.PE_PI, ss) - Math.Asin(ss);
 			}
 		}
 	}

@@ -85,7 +85,7 @@ namespace ESRI.ArcGIS.PE
 					return ;
 				}
 				// if delta lambda is 180
-				if(PeMacros. PE_EQ (PeMacros.PE_ABS(theta) , PeMacros. M_PI )) 
+				if(PeMacros. PE_EQ (PeMacros.PE_ABS(theta) , PeDefs.PE_PI )) 
 				{
 					// Antipodal points across 180 degrees of longitude: the distance is again
 					// twice the quarter-meridian. The azimuths are fixed at zero because the line
@@ -176,8 +176,8 @@ namespace ESRI.ArcGIS.PE
 				lam = Math.Atan2 (-vect3[1] , -vect3[0]);
 
 				// find the two polar lunes that could contain our coordinates
-				j1 = PeMath.delta (lam - PeMacros. M_PI_2) ;
-				j2 = PeMath.delta (lam + PeMacros. M_PI_2) ;
+				j1 = PeMath.delta (lam - PeDefs.PE_PI2) ;
+				j2 = PeMath.delta (lam + PeDefs.PE_PI2) ;
 				j3 = PeMacros.PE_ABS (PeMath.delta (lam1 - j1));
 				j4 = PeMacros.PE_ABS (PeMath.delta (lam1 - j2));
 				// find the polar lune nearest to the first coord
@@ -262,20 +262,20 @@ namespace ESRI.ArcGIS.PE
 			if(distance < 0.0) 
 			{
 				distance = PeMacros.PE_ABS (distance);
-				az12 = PeMath.delta (az12 + PeMacros. M_PI );
+				az12 = PeMath.delta (az12 + PeDefs.PE_PI );
 			}
 
 			// check for back side of the world
 			lam1 = PeMath.delta (lam1);
 			phi1 = PeMath.delta (phi1);
-			if(PeMacros.PE_ABS (phi1) > PeMacros. M_PI_2) 
+			if(PeMacros.PE_ABS (phi1) > PeDefs.PE_PI2) 
 			{
-				lam1 = PeMath.delta (lam1 + PeMacros.M_PI);
+				lam1 = PeMath.delta (lam1 + PeDefs.PE_PI);
 				// A latitude past a pole is folded back: the longitude moves 180 degrees and the
 				// latitude mirrors about the pole.
-				phi1 = PeMacros.PE_SGN ( PeMacros.M_PI , phi1 ) - phi1 ;
+				phi1 = PeMacros.PE_SGN ( PeDefs.PE_PI , phi1 ) - phi1 ;
 			}
-			if (PeMacros. PE_EQ (PeMacros.PE_ABS (phi1) , PeMacros. M_PI_2 )) 
+			if (PeMacros. PE_EQ (PeMacros.PE_ABS (phi1) , PeDefs.PE_PI2 )) 
 			{
 				// At a pole the longitude is arbitrary, so it is pinned to 0 to make the pole
 				// branch deterministic.
@@ -287,11 +287,11 @@ namespace ESRI.ArcGIS.PE
 			{
 				// From the equator, the ellipse's greatest latitude is the complement of the
 				// azimuth. For example, an azimuth of 30 degrees gives 60 degrees.
-				cpsi = PeMacros.PE_ABS (PeMacros. M_PI_2 - PeMacros.PE_ABS (az12));
+				cpsi = PeMacros.PE_ABS (PeDefs.PE_PI2 - PeMacros.PE_ABS (az12));
 				psi = PeMath.phig_to_phi (e2 , cpsi);
 				w = 1.0 - PeMath.w(e2 , PeMath.phi_to_eta (e2 , psi));
 				w2 = w * (2.0 - w);
-				mu = distance / PeMath.q90 (a , w2) * (PeMacros. M_PI_2);
+				mu = distance / PeMath.q90 (a , w2) * (PeDefs.PE_PI2);
 				psi = PeMath.mu_to_phi (w2 , mu);
 				phig = PeMath.phi_to_phig (w2 , psi);
 
@@ -304,12 +304,12 @@ namespace ESRI.ArcGIS.PE
 			}
 
 			// check for sitting on North or South pole
-			else if(PeMacros. PE_EQ (PeMacros.PE_ABS (phi1) , PeMacros. M_PI_2 )) 
+			else if(PeMacros. PE_EQ (PeMacros.PE_ABS (phi1) , PeDefs.PE_PI2 )) 
 			{
 				d = PeMath.q90 (a , e2) ;
 				theta = 2.0 * d;
-				if(PeMacros. PE_SGN ( PeMacros.M_PI_2 , phi1 ) > 0.0)
-					cpsi = PeMath.delta (PeMacros.M_PI - az12);
+				if(PeMacros. PE_SGN ( PeDefs.PE_PI2 , phi1 ) > 0.0)
+					cpsi = PeMath.delta (PeDefs.PE_PI - az12);
 				else
 					cpsi = az12;
 				mu = d - distance;
@@ -320,7 +320,7 @@ namespace ESRI.ArcGIS.PE
 				{
 					if(lam2 != null)
 						lam2.val = cpsi ;
-					psi = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeMacros.M_PI_2 , phi1 ) ) ;
+					psi = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeDefs.PE_PI2 , phi1 ) ) ;
 					if(phi2 != null)
 						phi2.val = psi ;
 				} 
@@ -334,16 +334,16 @@ namespace ESRI.ArcGIS.PE
 						distance -= sign * theta;
 						mu = d - distance ;
 						if(phi2 != null)
-							phi2.val = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeMacros.M_PI_2 , phi1 ) ) ;
+							phi2.val = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeDefs.PE_PI2 , phi1 ) ) ;
 					} 
 					else 
 					{
 						if(lam2 != null)
-							lam2.val = PeMath.delta (cpsi + PeMacros. M_PI);
+							lam2.val = PeMath.delta (cpsi + PeDefs.PE_PI);
 						distance = (sign + 1) * theta - distance;
 						mu = d - distance;
 						if(phi2 != null)
-							phi2.val = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeMacros.M_PI_2 , phi1 ) ) ;
+							phi2.val = PeMath.mu_to_phi (e2 , mu / d * PeMacros. PE_SGN ( PeDefs.PE_PI2 , phi1 ) ) ;
 					}
 				}
 			} 
@@ -362,7 +362,7 @@ namespace ESRI.ArcGIS.PE
 				sign = (int)(PeMacros. PE_SGN (1 , eta1));
 				// d selects the direction (+1/-1) along the lune centerline, from whether the
 				// heading points poleward in the start's hemisphere.
-				if(PeMacros.PE_ABS (theta) <= PeMacros.M_PI_2)
+				if(PeMacros.PE_ABS (theta) <= PeDefs.PE_PI2)
 					d = 1;
 				else
 					d = -1;
@@ -370,7 +370,7 @@ namespace ESRI.ArcGIS.PE
 
 				if(d > 0) 
 				{
-					PeMath.delta (theta + PeMacros. M_PI) ;
+					PeMath.delta (theta + PeDefs.PE_PI) ;
 				}
 
 				// Compute the longitude of the leg start on that centerline
@@ -379,7 +379,7 @@ namespace ESRI.ArcGIS.PE
 
 				// compute the geocentric latitude from the north or south
 				PeLineTypeGreatCircle.distance (a , lam2p.val , 0.0, lam1 , eta1 , null, idist1 , null);
-				psi = PeMacros.PE_ABS ((PeMacros. M_PI_2) - PeMacros.PE_ABS (idist1.val));
+				psi = PeMacros.PE_ABS ((PeDefs.PE_PI2) - PeMacros.PE_ABS (idist1.val));
 				cpsi = PeMath.phig_to_phi (e2 , psi) ;
 				w = 1.0 - PeMath.w (e2 , PeMath.phi_to_eta (e2 , cpsi));
 				w2 = w * (2.0 - w);
@@ -406,10 +406,10 @@ namespace ESRI.ArcGIS.PE
 				mu += distance * d ;
 
 				// if the destination is on the same side as the origin, return the same hemisphere azimuth; otherwise, flip it
-				theta = (mu > 0) ? idist1.val : PeMath.delta (idist1.val + PeMacros.M_PI) ;
+				theta = (mu > 0) ? idist1.val : PeMath.delta (idist1.val + PeDefs.PE_PI) ;
 
 				// convert the Cartesian distance to mu
-				d = PeMacros.PE_ABS (mu) / PeMath.q90 (a , w2) * PeMacros. M_PI_2 ;
+				d = PeMacros.PE_ABS (mu) / PeMath.q90 (a , w2) * PeDefs.PE_PI2 ;
 
 				// convert mu to psi
 				psi = PeMath.mu_to_phi (w2 , d) ;

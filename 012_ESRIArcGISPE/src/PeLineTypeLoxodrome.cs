@@ -36,9 +36,9 @@ namespace ESRI.ArcGIS.PE
       L = PeMath.delta((double)(lam2 - lam1));
 
       pole1 = PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi1)),
-          PeMath.PE_PI_OVER_2);
+          PeDefs.PE_PI2);
       pole2 = PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi2)),
-          PeMath.PE_PI_OVER_2);
+          PeDefs.PE_PI2);
 
       // Same latitude with zero longitude change, or at a pole, is one point. Distance and
       // azimuths are zero.
@@ -118,7 +118,7 @@ namespace ESRI.ArcGIS.PE
       {
         // The reverse azimuth is the forward one plus pi, since the bearing never changes along a
         // rhumb line.
-        azth2 = PeMath.delta(loxodrome + PeMath.PE_PI);
+        azth2 = PeMath.delta(loxodrome + PeDefs.PE_PI);
         // At a pole the azimuth is set by the longitude of the other point. The pole-to-pole case
         // keeps the computed values.
         if (!pole1 || !pole2)
@@ -128,12 +128,12 @@ namespace ESRI.ArcGIS.PE
             if (pole1)
             {
               loxodrome = (phi1 < 0) ? lam2
-                      : PeMath.delta(PeMath.PE_PI - lam2);
+                      : PeMath.delta(PeDefs.PE_PI - lam2);
             }
             else if (pole2)
             {
               azth2 = (phi2 < 0) ? lam1
-                      : PeMath.delta(PeMath.PE_PI - lam1);
+                      : PeMath.delta(PeDefs.PE_PI - lam1);
             }
           }
         }
@@ -169,34 +169,34 @@ namespace ESRI.ArcGIS.PE
       if (distance < 0)
       {
         distance = PeMacros.PE_ABS(distance);
-        az12 = PeMath.delta(az12 + PeMath.PE_PI);
+        az12 = PeMath.delta(az12 + PeDefs.PE_PI);
       }
 
       if (PeMacros.PE_SPHERE(e2))
       {
         pole1 = PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi1)),
-            PeMath.PE_PI_OVER_2);
+            PeDefs.PE_PI2);
         // From a pole the path is a meridian at a longitude set by the azimuth. Travel past the
         // opposite pole, more than pi of arc, flips to the antipodal meridian.
         if (pole1)
         {
           lam2_ret = (phi1 < 0) ? az12
-                      : PeMath.delta(PeMath.PE_PI - az12);
+                      : PeMath.delta(PeDefs.PE_PI - az12);
 
           fsub2 = distance / a;
-          fsub2 = PeMath.fmod(fsub2, PeMath.PE_2PI);
-          if (fsub2 <= PeMath.PE_PI)
+          fsub2 = PeMath.fmod(fsub2, PeDefs.PE_2PI);
+          if (fsub2 <= PeDefs.PE_PI)
           {
             phi2_ret = phi1 - PeMacros.PE_SGN(fsub2, phi1);
           }
           else
           {
-            lam2_ret = PeMath.delta(lam2_ret + PeMath.PE_PI);
-            phi2_ret = -phi1 + PeMacros.PE_SGN(fsub2 - PeMath.PE_PI, phi1);
+            lam2_ret = PeMath.delta(lam2_ret + PeDefs.PE_PI);
+            phi2_ret = -phi1 + PeMacros.PE_SGN(fsub2 - PeDefs.PE_PI, phi1);
           }
         }
         else if (PeMacros.PE_EQ((double)(PeMacros.PE_ABS(az12)),
-            PeMath.PE_PI_OVER_2))
+            PeDefs.PE_PI2))
         {
           lam2_ret = PeMath.delta(lam1 + PeMacros.PE_SGN(distance, az12)
                       / (a * Math.Cos(phi1)));
@@ -208,16 +208,16 @@ namespace ESRI.ArcGIS.PE
           // the loxodrome ends.
           phi2_ret = phi1 + distance * Math.Cos(az12) / a;
 
-          if ((double)(PeMacros.PE_ABS(phi2_ret)) > PeMath.PE_PI_OVER_2)
+          if ((double)(PeMacros.PE_ABS(phi2_ret)) > PeDefs.PE_PI2)
           {
-            phi2_ret = PeMacros.PE_SGN(PeMath.PE_PI_OVER_2, phi2_ret);
+            phi2_ret = PeMacros.PE_SGN(PeDefs.PE_PI2, phi2_ret);
           }
 
           if (PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi2_ret)),
-              PeMath.PE_PI_OVER_2)
+              PeDefs.PE_PI2)
               && (PeMacros.PE_ZERO(az12)
               || PeMacros.PE_EQ((double)(PeMacros.PE_ABS(az12)),
-              PeMath.PE_PI)))
+              PeDefs.PE_PI)))
           {
             lam2_ret = lam1;
           }
@@ -249,31 +249,31 @@ namespace ESRI.ArcGIS.PE
       else
       {
         pole1 = PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi1)),
-            PeMath.PE_PI_OVER_2);
+            PeDefs.PE_PI2);
 
         if (pole1)
         {
           lam2_ret = (phi1 < 0) ? az12
-                      : PeMath.delta(PeMath.PE_PI - az12);
+                      : PeMath.delta(PeDefs.PE_PI - az12);
 
           // On the ellipsoid, pole travel is measured in rectifying latitude, through rect_r, and
           // then turned back into geodetic latitude.
           fsub2 = distance / PeMath.rect_r(a, e2);
-          fsub2 = PeMath.fmod(fsub2, PeMath.PE_2PI);
-          if (fsub2 <= PeMath.PE_PI)
+          fsub2 = PeMath.fmod(fsub2, PeDefs.PE_2PI);
+          if (fsub2 <= PeDefs.PE_PI)
           {
             fsub1 = phi1 - PeMacros.PE_SGN(fsub2, phi1);
             phi2_ret = PeMath.mu_to_phi(e2, fsub1);
           }
           else
           {
-            lam2_ret = PeMath.delta(lam2_ret + PeMath.PE_PI);
-            fsub1 = -phi1 + PeMacros.PE_SGN(fsub2 - PeMath.PE_PI, phi1);
+            lam2_ret = PeMath.delta(lam2_ret + PeDefs.PE_PI);
+            fsub1 = -phi1 + PeMacros.PE_SGN(fsub2 - PeDefs.PE_PI, phi1);
             phi2_ret = PeMath.mu_to_phi(e2, fsub1);
           }
         }
         else if (PeMacros.PE_EQ((double)(PeMacros.PE_ABS(az12)),
-            PeMath.PE_PI_OVER_2))
+            PeDefs.PE_PI2))
         {
           lam2_ret
               = PeMath.delta(lam1 + PeMacros.PE_SGN(distance, az12) * PeMath.w(e2, phi1)
@@ -295,9 +295,9 @@ namespace ESRI.ArcGIS.PE
           phi2_ret = PeMath.mu_to_phi(e2, fsub1);
 
           if (PeMacros.PE_EQ((double)(PeMacros.PE_ABS(phi2_ret)),
-              PeMath.PE_PI_OVER_2) && (PeMacros.PE_ZERO(az12)
+              PeDefs.PE_PI2) && (PeMacros.PE_ZERO(az12)
               || PeMacros.PE_EQ((double)(PeMacros.PE_ABS(az12)),
-              PeMath.PE_PI)))
+              PeDefs.PE_PI)))
           {
             lam2_ret = lam1;
           }

@@ -118,7 +118,7 @@ namespace ESRI.ArcGIS.PE
       if (PeMacros.PE_EQ(phi1, phi2))
       {
         if (PeMacros.PE_EQ(lam1, lam2)
-            || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2))
+            || PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
         {
           if (distance != null) distance.val = 0;
           if (az12 != null) az12.val = 0;
@@ -131,22 +131,22 @@ namespace ESRI.ArcGIS.PE
       // meridian arcs, since q90 is the quarter meridian.
       if (PeMacros.PE_EQ(phi1, -phi2))
       {
-        if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2))
+        if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2))
         {
           // Pole to pole the azimuth is taken from the second longitude. From the north pole every
           // direction points south, so the value is pi minus that longitude.
           if (distance != null) distance.val = 2 * PeMath.q90(a, e2);
           if (az12 != null)
             az12.val = phi1 > 0
-                    ? PeMath.delta(PeMath.PE_PI - PeMath.delta((double)(lam2)))
+                    ? PeMath.delta(PeDefs.PE_PI - PeMath.delta((double)(lam2)))
                     : PeMath.delta((double)(lam2));
           if (az21 != null)
             az21.val = phi1 > 0
                     ? PeMath.delta((double)(lam2))
-                    : PeMath.delta(PeMath.PE_PI - PeMath.delta((double)(lam2)));
+                    : PeMath.delta(PeDefs.PE_PI - PeMath.delta((double)(lam2)));
           return;
         }
-        if (PeMacros.PE_EQ(PeMacros.PE_ABS(L), PeMath.PE_PI))
+        if (PeMacros.PE_EQ(PeMacros.PE_ABS(L), PeDefs.PE_PI))
         {
           if (distance != null) distance.val = 2 * PeMath.q90(a, e2);
           if (az12 != null) az12.val = 0;
@@ -158,10 +158,10 @@ namespace ESRI.ArcGIS.PE
       // A pole, a shared meridian, opposite meridians or an equatorial start all make the normal
       // section a meridian or equator plane. The great-elliptic type handles these without the
       // plane fit below.
-      if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2)
-          || PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeMath.PE_PI_OVER_2)
+      if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)
+          || PeMacros.PE_EQ(PeMacros.PE_ABS(phi2), PeDefs.PE_PI2)
           || PeMacros.PE_EQ(lam1, lam2)
-          || PeMacros.PE_EQ(PeMacros.PE_ABS(L), PeMath.PE_PI)
+          || PeMacros.PE_EQ(PeMacros.PE_ABS(L), PeDefs.PE_PI)
           || PeMacros.PE_ZERO(phi1))
       {
         PeLineTypeGreatElliptic.distance(a, e2, lam1, phi1, lam2, phi2,
@@ -234,7 +234,7 @@ namespace ESRI.ArcGIS.PE
       phi1_0 = (q1 + q2) / 2.0;
       A0p = PeMath2.zabs(node1 - lam0, q1 - phi1_0);
 
-      row_ratio1 = phi1_0 / m * PeMath.PE_PI_OVER_2;
+      row_ratio1 = phi1_0 / m * PeDefs.PE_PI2;
       // Newton-style iteration, capped at 100 steps, for the latitude on the ellipsoid matching
       // the section centre's height. If it has not converged after 100 steps, the last value is
       // used.
@@ -305,13 +305,13 @@ namespace ESRI.ArcGIS.PE
 
       // Angles past 90 degrees are folded to their supplements so the arc is measured the short
       // way around the section ellipse.
-      if ((PeMacros.PE_ABS(alpha) >= PeMath.PE_PI_OVER_2)
-          && (PeMacros.PE_ABS(beta) >= PeMath.PE_PI_OVER_2)
-          || PeMacros.PE_ABS(alpha - beta) > PeMath.PE_PI)
+      if ((PeMacros.PE_ABS(alpha) >= PeDefs.PE_PI2)
+          && (PeMacros.PE_ABS(beta) >= PeDefs.PE_PI2)
+          || PeMacros.PE_ABS(alpha - beta) > PeDefs.PE_PI)
       {
-        alpha = (PeMath.PE_PI - PeMacros.PE_ABS(alpha)) *
+        alpha = (PeDefs.PE_PI - PeMacros.PE_ABS(alpha)) *
                 PeMacros.PE_SGN(1.0, alpha);
-        beta = (PeMath.PE_PI - PeMacros.PE_ABS(beta)) * PeMacros.PE_SGN(1.0, beta);
+        beta = (PeDefs.PE_PI - PeMacros.PE_ABS(beta)) * PeMacros.PE_SGN(1.0, beta);
       }
 
       // The central angles become latitudes on the section ellipse. The meridian-arc function q
@@ -337,12 +337,12 @@ namespace ESRI.ArcGIS.PE
         c1 = PeMath2.zabs(PeMath.delta((double)(lam2 - lam_ret.val)),
             phi2 - phi_ret.val);
         coordinate(a, e2, lam1, phi1, C1,
-            PeMath.delta((double)(K1 + PeMath.PE_PI)), lam_ret, phi_ret);
+            PeMath.delta((double)(K1 + PeDefs.PE_PI)), lam_ret, phi_ret);
         col_ratio = PeMath2.zabs(PeMath.delta((double)(lam2 - lam_ret.val)),
             phi2 - phi_ret.val);
         if (col_ratio < c1)
         {
-          K1 = PeMath.delta((double)(K1 + PeMath.PE_PI));
+          K1 = PeMath.delta((double)(K1 + PeDefs.PE_PI));
         }
       }
 
@@ -372,7 +372,7 @@ namespace ESRI.ArcGIS.PE
         Np = PeMath.n(R, e2, phi2) * Math.Cos(phi2);
         apex[X] = 0;
         apex[Y] = 0;
-        apex[Z] = p2[Z] + Math.Tan(PeMath.PE_PI_OVER_2 - PeMacros.PE_ABS(phi2))
+        apex[Z] = p2[Z] + Math.Tan(PeDefs.PE_PI2 - PeMacros.PE_ABS(phi2))
                   * Np * PeMacros.PE_SGN(1, phi2);
         tangent[X] = Np * Math.Cos(lam2) - Np * Math.Sin(lam2);
         tangent[Y] = Np * Math.Sin(lam2) + Np * Math.Cos(lam2);
@@ -393,11 +393,11 @@ namespace ESRI.ArcGIS.PE
       // toward the first point.
       if (K1 > 0 && K2 > 0)
       {
-        K2 = PeMath.delta(K2 + PeMath.PE_PI);
+        K2 = PeMath.delta(K2 + PeDefs.PE_PI);
       }
       else if (K1 < 0 && K2 < 0)
       {
-        K2 = PeMath.delta(K2 + PeMath.PE_PI);
+        K2 = PeMath.delta(K2 + PeDefs.PE_PI);
       }
 
       if (distance != null) distance.val = C1;
@@ -503,25 +503,25 @@ namespace ESRI.ArcGIS.PE
       if (distance < 0)
       {
         distance = PeMacros.PE_ABS(distance);
-        az12 = PeMath.delta((double)(az12 + PeMath.PE_PI));
+        az12 = PeMath.delta((double)(az12 + PeDefs.PE_PI));
       }
 
       lam1 = PeMath.delta(lam1);
       phi1 = PeMath.delta(phi1);
       // Latitudes past a pole are reflected back into range across the pole, with the longitude
       // moved by pi.
-      if ((double)(PeMacros.PE_ABS(phi1)) > PeMath.PE_PI_OVER_2)
+      if ((double)(PeMacros.PE_ABS(phi1)) > PeDefs.PE_PI2)
       {
-        lam1 = PeMath.delta((double)(lam1 + PeMath.PE_PI));
-        phi1 = PeMacros.PE_SGN(PeMath.PE_PI, phi1) - phi1;
+        lam1 = PeMath.delta((double)(lam1 + PeDefs.PE_PI));
+        phi1 = PeMacros.PE_SGN(PeDefs.PE_PI, phi1) - phi1;
       }
 
       // Pole or equator starts, and due north or south azimuths, give meridian or equator
       // sections, so the great-elliptic type handles them.
-      if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeMath.PE_PI_OVER_2)
+      if (PeMacros.PE_EQ(PeMacros.PE_ABS(phi1), PeDefs.PE_PI2)
           || PeMacros.PE_ZERO(phi1)
           || PeMacros.PE_ZERO(az12)
-          || PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeMath.PE_PI))
+          || PeMacros.PE_EQ(PeMacros.PE_ABS(az12), PeDefs.PE_PI))
       {
         PeLineTypeGreatElliptic.coordinate(a, e2, lam1, phi1, distance, az12,
             lam2, phi2);
@@ -547,7 +547,7 @@ namespace ESRI.ArcGIS.PE
 
       // V is a point offset from p1 along the azimuth in the tangent plane. With p1 and the axis
       // point n it defines the section plane.
-      lam2_ret = PeMath.delta((double)(PeMath.PE_PI_OVER_2 - az12));
+      lam2_ret = PeMath.delta((double)(PeDefs.PE_PI2 - az12));
       sinlamx = Math.Sin(lam2_ret);
       cu = Math.Cos(phi1);
 
@@ -591,7 +591,7 @@ namespace ESRI.ArcGIS.PE
 
       A0p = PeMath2.zabs(row_ratio1 - lam0, q1 - phi1_0);
 
-      c1 = phi1_0 / m * PeMath.PE_PI_OVER_2;
+      c1 = phi1_0 / m * PeDefs.PE_PI2;
       for (j = 0; j < 100; j++)
       {
         Ne = PeMath.w(e2, c1);
@@ -644,7 +644,7 @@ namespace ESRI.ArcGIS.PE
       // the azimuth's direction. It is then turned back into a latitude on that ellipse.
       q2 = q1 + (deltaK1 * PeMacros.PE_SGN(1, az12));
       row_ratio1 = q2 / PeMath.q90(ar, gamma3);
-      deltaK2 = PeMath.delta((double)(row_ratio1 * PeMath.PE_PI_OVER_2));
+      deltaK2 = PeMath.delta((double)(row_ratio1 * PeDefs.PE_PI2));
       gamma2 = PeMath.mu_to_phi(gamma3, deltaK2);
       N1 = PeMath.n(ar, gamma3, gamma2);
       num = N1 * Math.Sin(gamma2) * (1 - gamma3);

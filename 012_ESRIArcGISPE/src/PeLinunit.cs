@@ -14,7 +14,7 @@ public class PeLinunit : PeUnit
 void init()
 {
 	/* initialize & adopt the header */
-	mHdr = new PeHeader(PeObjType.PE_OBJ_LINUNIT);
+	mHdr = new PeHeader(PeDefs.PE_TYPE_LINUNIT);
 	
 	/* initialize other attributes */
 	mAuthority = (PeAuthority) null;
@@ -49,11 +49,11 @@ public PeLinunit(
 	// Names of 80 characters or more are rejected.
 	if ((name != null) && (name.Length >= 80))
 		throw new PeProjectionException(
-			"PeLinunit()", PeErrorCodes.PE_ERR_NAME_TOO_LONG,
+			"PeLinunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG,
 			name);
 	if (factor <= 0.0)
 		throw new PeProjectionException(
-			"PeLinunit()", PeErrorCodes.PE_ERR_NEGATIVE_VALUE,
+			"PeLinunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR,
 			PeConvert.dtoa(factor));
 
 	// The name is canonicalized before validation, so validateLinunit sees the canonical name. The
@@ -64,7 +64,7 @@ public PeLinunit(
 	init();
 
 	mHdr.setName(temp_name);
-	mHdr.setStatus(PeOkStatus.PE_OK_FULLY);
+	mHdr.setStatus(PeDefs.PE_STATUS_NEW);
 
 	mPlural = null;
 	mAbbr = null;
@@ -82,11 +82,11 @@ public PeLinunit(
 {
 	if ((name != null) && (name.Length >= 80))
 		throw new PeProjectionException(
-			"PeLinunit()", PeErrorCodes.PE_ERR_NAME_TOO_LONG,
+			"PeLinunit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG,
 			name);
 	if (factor <= 0.0)
 		throw new PeProjectionException(
-			"PeLinunit()", PeErrorCodes.PE_ERR_NEGATIVE_VALUE,
+			"PeLinunit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR,
 			PeConvert.dtoa(factor));
 
 	String temp_name = fixName(name);
@@ -95,7 +95,7 @@ public PeLinunit(
 	init();
 
 	mHdr.setName(temp_name);
-	mHdr.setStatus(PeOkStatus.PE_OK_FULLY);
+	mHdr.setStatus(PeDefs.PE_STATUS_NEW);
 
 	mDisplay = display;
 	mPlural = plural;
@@ -149,7 +149,7 @@ public static PeLinunit fromString(
 	{
 		if (str == null)
 			throw new PeProjectionException(
-				"PeLinunit.fromString()", PeErrorCodes.PE_ERR_NULL_INPUT);
+				"PeLinunit.fromString()", PeExceptionDefs.PE_ERR_WKT_NULL_STRING);
 		PeTokenList tl = new PeTokenList();
 		// The second parse runs only when the first does not return 0. If neither does, null is
 		// returned.
@@ -261,14 +261,14 @@ public override String toString(int mode)
 	int new_mode = mode;
 		
 	/* resolve the mode */
-	if ((new_mode & PeToStringMode.PE_TOSTRVERB) != 0)
+	if ((new_mode & PeDefs.PE_STR_OPTS_NONE) != 0)
 		auth = getAuth();
-	else if ((new_mode & PeToStringMode.PE_TOSTRCODE) != 0)
+	else if ((new_mode & PeDefs.PE_STR_AUTH_TOP) != 0)
 	{
 		// Code mode drops the verbose and code flags before the authority is printed.
 		auth = getAuth();
-		new_mode &= ~(PeToStringMode.PE_TOSTRVERB|
-					  PeToStringMode.PE_TOSTRCODE);
+		new_mode &= ~(PeDefs.PE_STR_OPTS_NONE|
+					  PeDefs.PE_STR_AUTH_TOP);
 	}
 
 	/* build the string */
@@ -276,7 +276,7 @@ public override String toString(int mode)
 		getName() + "\"," + PeConvert.dtoa(mFactor);
 	// This tests the caller's mode, not new_mode. A null display, plural or abbreviation prints as
 	// empty quotes.
-	if ((mode & PeToStringMode.PE_TOSTRPREETTY) != 0)
+	if ((mode & PeDefs.PE_STR_OPTS_NONE) != 0)
 	{
 		s += ",\"";
 		s += mDisplay;
@@ -358,7 +358,7 @@ double value = 0.0;
 	if (start >= tl.getSize())
 		throw new PeProjectionException(
 								"PeLinunit.parse()",
-		PeErrorCodes.PE_ERR_PARSE_INVALID_START_INDEX,PeConvert.itoa(start));
+		PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX,PeConvert.itoa(start));
 
 	// get level of the linunit item
 	level = tl.getLevel(start);
@@ -376,14 +376,14 @@ double value = 0.0;
 	if (count < 3)
 		throw new PeProjectionException(
 			"PeLinunit.parse()",
-			PeErrorCodes.PE_ERR_PARSE_INSUFFICIENT_TOKENS);
+			PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
 	
 	/* LINUNIT ID */
 	if (!PeString.equals(tl.getString(start),"linunit") &&
 		!PeString.equals(tl.getString(start),"unit"))
 		throw new PeProjectionException(
 			"PeLinunit.parse()",
-			PeErrorCodes.PE_ERR_PARSE_INVALID_KEYWORD,"unit");
+			PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME,"unit");
 	
 	/* NAME */
 	++start;
@@ -391,7 +391,7 @@ double value = 0.0;
 	if (tl.getLevel(start) > level+1)
 		throw new PeProjectionException(
 			"PeLinunit.parse()",
-			PeErrorCodes.PE_ERR_PARSE_BAD_LEVEL);
+			PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_LEVEL);
 	name = tl.getString(start);
 
 	/* VALUE */
@@ -401,7 +401,7 @@ double value = 0.0;
 	if (value <= 0.0)
 		throw new PeProjectionException(
 			"PeLinunit.parse()",
-			PeErrorCodes.PE_ERR_POSITIVE_REQUIRED,
+			PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR,
 			PeConvert.dtoa(value));
 
     ++start; // we are now done with the required fields
@@ -419,7 +419,7 @@ double value = 0.0;
 			if (auth != null)
 				throw new PeProjectionException(
 					"PeLinunit.parse()",
-					PeErrorCodes.PE_ERR_PARSE_MULTIPLE_OCCURANCES);
+					PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
 				
 			auth = new PeAuthority();
 			ii = auth.parse(tl, i);
@@ -467,7 +467,7 @@ double value = 0.0;
 	/* set the object attributes */
 	mHdr.setName(name);
 	// Parsed units are marked partly set up, constructed ones fully.
-	mHdr.setStatus(PeOkStatus.PE_OK_PARTLY);
+	mHdr.setStatus(PeDefs.PE_STATUS_STRING);
 	mAuthority = auth;
 	mDisplay = display;
 	mPlural = plural;

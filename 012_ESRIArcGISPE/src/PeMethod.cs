@@ -15,7 +15,7 @@ namespace ESRI.ArcGIS.PE
 		private void
 		init()
 		{
-			mHdr=new PeHeader(PeHdrKind.TPeMethod);
+			mHdr=new PeHeader(PeDefs.PE_TYPE_METHOD);
 			mAuthority=null;
 			mForward=null;
 			mInverse=null;

@@ -54,8 +54,8 @@ PeDouble hgt = new PeDouble();
 		lat2 = phi.val; lon2 = lam.val; h2 = hgt.val;
 
 		// Clamping to ±π/2 absorbs rounding past the poles.
-		coord[i,1] = lat2 > PeMacros.HALF_PI ? PeMacros.HALF_PI :
-					 lat2 < -PeMacros.HALF_PI ? -PeMacros.HALF_PI : lat2;
+		coord[i,1] = lat2 > PeDefs.PE_PI2 ? PeDefs.PE_PI2 :
+					 lat2 < -PeDefs.PE_PI2 ? -PeDefs.PE_PI2 : lat2;
 		coord[i,0] = PeMath.delta(lon2);
 		if (h != null)
 			h[i] = h2;
@@ -111,8 +111,8 @@ PeDouble hgt_res = new PeDouble();
 		PeMath.cart_to_curv(a1,e1,x,y,z,phi_res,lam_res,hgt_res);
 		lat1 = phi_res.val; lon1 = lam_res.val; h1 = hgt_res.val;
 
-		coord[i,1] = lat1 > PeMacros.HALF_PI ? PeMacros.HALF_PI :
-					 lat1 < -PeMacros.HALF_PI ? -PeMacros.HALF_PI : lat1;
+		coord[i,1] = lat1 > PeDefs.PE_PI2 ? PeDefs.PE_PI2 :
+					 lat1 < -PeDefs.PE_PI2 ? -PeDefs.PE_PI2 : lat1;
 		coord[i,0] = PeMath.delta(lon1);
 		if (h != null)
 			h[i] = h1;

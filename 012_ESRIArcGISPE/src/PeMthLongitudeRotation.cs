@@ -2,7 +2,7 @@ namespace ESRI.ArcGIS.PE
 {
     internal class PeMthLongitudeRotation
     {
-        internal static PeMthListEntry vector = new PeMthListEntry(9601, "EPSG", "7.8.4", "Longitude_Rotation", new PeMethodFunction(forward), new PeMethodFunction(inverse), null, new PeGTDefaultsFunction(defaults));
+        internal static PeMethListEntry vector = new PeMethListEntry(9601, "EPSG", "7.8.4", "Longitude_Rotation", new PeMethodFunction(forward), new PeMethodFunction(inverse), null, new PeGTDefaultsFunction(defaults));
 
 
         /// <summary>

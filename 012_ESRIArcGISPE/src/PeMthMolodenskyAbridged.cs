@@ -62,7 +62,7 @@ namespace ESRI.ArcGIS.PE
 					ht = ht+dh;
 					// The shifted latitude is clamped to ±π/2 and the longitude is wrapped back
 					// into range.
-					coord[i,1] = lat>PeMacros.PE_PIO2?PeMacros.PE_PIO2:(lat<-PeMacros.PE_PIO2?-PeMacros.PE_PIO2:lat);
+					coord[i,1] = lat>PeDefs.PE_PI2?PeDefs.PE_PI2:(lat<-PeDefs.PE_PI2?-PeDefs.PE_PI2:lat);
 					coord[i,0] = PeMath.delta(lon);
 					if(h!=null) h[i] = (ht);
 				}

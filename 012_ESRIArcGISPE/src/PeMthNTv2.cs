@@ -549,8 +549,8 @@ namespace ESRI.ArcGIS.PE
 			}
 			else if(sp.Equals("RADIANS "))
 			{
-				hdr_conv = (180.0)/PeConstant.PE_PI;
-				dat_conv = (180.0*60.0*60.0)/PeConstant.PE_PI;
+				hdr_conv = (180.0)/PeDefs.PE_PI;
+				dat_conv = (180.0*60.0*60.0)/PeDefs.PE_PI;
 			}
 			else
 			{
@@ -1160,13 +1160,13 @@ namespace ESRI.ArcGIS.PE
 			c = sph2[0];
 			d = sph2[1];
 
-			u = parm[(int)WParameterIndex.DX];
-			v = parm[(int)WParameterIndex.DY];
-			w = parm[(int)WParameterIndex.DZ];
-			x = parm[(int)WParameterIndex.RX];
-			y = parm[(int)WParameterIndex.RY];
-			z = parm[(int)WParameterIndex.RZ];
-			aa = parm[(int)WParameterIndex.SF];
+			u = parm[(int)PeDefs.PE_PARM_DX];
+			v = parm[(int)PeDefs.PE_PARM_DY];
+			w = parm[(int)PeDefs.PE_PARM_DZ];
+			x = parm[(int)PeDefs.PE_PARM_RX];
+			y = parm[(int)PeDefs.PE_PARM_RY];
+			z = parm[(int)PeDefs.PE_PARM_RZ];
+			aa = parm[(int)PeDefs.PE_PARM_DS];
 
 			// Rotations are taken as radians here; parm must already be converted.
 			csx = System.Math.Sin(x);
@@ -1233,8 +1233,8 @@ namespace ESRI.ArcGIS.PE
 
 				// Latitude is clamped to ±π/2 so rounding in cart_to_curv cannot push it past a
 				// pole.
-				coord[j,1] = k>PeConstant.HALF_PI?PeConstant.HALF_PI:
-				    (k<-PeConstant.HALF_PI?(-PeConstant.HALF_PI):k);
+				coord[j,1] = k>PeDefs.PE_PI2?PeDefs.PE_PI2:
+				    (k<-PeDefs.PE_PI2?(-PeDefs.PE_PI2):k);
 				coord[j,0] = PeMath.delta(l);
 				if(h!=null)
 				{
@@ -1268,13 +1268,13 @@ namespace ESRI.ArcGIS.PE
 			c = sph2[0];
 			d = sph2[1];
 
-			u = parm[(int)WParameterIndex.DX];
-			v = parm[(int)WParameterIndex.DY];
-			w = parm[(int)WParameterIndex.DZ];
-			x = parm[(int)WParameterIndex.RX];
-			y = parm[(int)WParameterIndex.RY];
-			z = parm[(int)WParameterIndex.RZ];
-			aa = parm[(int)WParameterIndex.SF];
+			u = parm[(int)PeDefs.PE_PARM_DX];
+			v = parm[(int)PeDefs.PE_PARM_DY];
+			w = parm[(int)PeDefs.PE_PARM_DZ];
+			x = parm[(int)PeDefs.PE_PARM_RX];
+			y = parm[(int)PeDefs.PE_PARM_RY];
+			z = parm[(int)PeDefs.PE_PARM_RZ];
+			aa = parm[(int)PeDefs.PE_PARM_DS];
 
 			csx = System.Math.Sin(x);
 			csy = System.Math.Sin(y);
@@ -1357,8 +1357,8 @@ namespace ESRI.ArcGIS.PE
 				f = y0.val;
 				i = z0.val;
 
-				coord[j,1] = e>PeConstant.HALF_PI ? PeConstant.HALF_PI:
-					(e<-PeConstant.HALF_PI?-PeConstant.HALF_PI:e);
+				coord[j,1] = e>PeDefs.PE_PI2 ? PeDefs.PE_PI2:
+					(e<-PeDefs.PE_PI2?-PeDefs.PE_PI2:e);
 				coord[j,0] = PeMath.delta(f);
 				if(h!=null)
 				{
@@ -1371,19 +1371,19 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int defaults(PeParameter[] parms)
 		{
-			parms[(int)WParameterIndex.DX] =
+			parms[(int)PeDefs.PE_PARM_DX] =
 				PeParmList.getParameter(100040); // X-axis translation
-			parms[(int)WParameterIndex.DY] =
+			parms[(int)PeDefs.PE_PARM_DY] =
 				PeParmList.getParameter(100041); // Y-axis translation
-			parms[(int)WParameterIndex.DZ] =
+			parms[(int)PeDefs.PE_PARM_DZ] =
 				PeParmList.getParameter(100042); // Z-axis translation
-			parms[(int)WParameterIndex.RX] =
+			parms[(int)PeDefs.PE_PARM_RX] =
 				PeParmList.getParameter(100043); // X-axis rotation
-			parms[(int)WParameterIndex.RY] =
+			parms[(int)PeDefs.PE_PARM_RY] =
 				PeParmList.getParameter(100044); // Y-axis rotation
-			parms[(int)WParameterIndex.RZ] =
+			parms[(int)PeDefs.PE_PARM_RZ] =
 				PeParmList.getParameter(100045); // Z-axis rotation
-			parms[(int)WParameterIndex.SF] =
+			parms[(int)PeDefs.PE_PARM_DS] =
 				PeParmList.getParameter(100046); // Scale difference
 
 			// Returns the number of parameters this method uses, seven here, against one for NTv2.

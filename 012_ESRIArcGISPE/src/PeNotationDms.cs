@@ -23,7 +23,7 @@ namespace ESRI.ArcGIS.PE{
 			int num_digits,
 			string[] str
 		) {
-			double angfac=PeDefaults.PE_ANGUNIT_FACTOR;
+			double angfac=PeDefs.PE_PI180;
 			if (coord==null || str==null || n<=0) {
 				return 0;
 			}
@@ -46,11 +46,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>PeConstant.PE_MAXLAT) {
-					lat=PeConstant.PE_MAXLAT;
+				if (lat>90.0) {
+					lat=90.0;
 				}
-				else if (lat<-PeConstant.PE_MAXLAT) {
-					lat=-PeConstant.PE_MAXLAT;
+				else if (lat<-90.0) {
+					lat=-90.0;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);
@@ -60,29 +60,29 @@ namespace ESRI.ArcGIS.PE{
 				lon=PeMacros.PE_ABS(lon);
 				double deg1=Math.Floor(lat);
 				double deg2=Math.Floor(lon);
-				lat=(lat-deg1)*PeConstant.PE_MIN_60;
-				lon=(lon-deg2)*PeConstant.PE_MIN_60;
+				lat=(lat-deg1)*60.0;
+				lon=(lon-deg2)*60.0;
 				double min1=Math.Floor(lat);
 				double min2=Math.Floor(lon);
 
-				double sec1=(lat-min1)*PeConstant.PE_MIN_60;
-				double sec2=(lon-min2)*PeConstant.PE_MIN_60;
+				double sec1=(lat-min1)*60.0;
+				double sec2=(lon-min2)*60.0;
 				// Rounding can print 60 seconds; e.g. 59.99995 becomes 0 seconds with the minute
 				// carried, and 60 minutes carries into the degree.
-				if (PeMacros.PE_EQ_EPS(sec1,PeConstant.PE_MIN_60,
+				if (PeMacros.PE_EQ_EPS(sec1,60.0,
 						0.0001)) {
 					sec1=0.0;
 					min1++;
-					if (min1==PeConstant.PE_MIN_60) {
+					if (min1==60.0) {
 						min1=0;
 						deg1++;
 					}
 				}
-				if (PeMacros.PE_EQ_EPS(sec2,PeConstant.PE_MIN_60,
+				if (PeMacros.PE_EQ_EPS(sec2,60.0,
 						0.0001)) {
 					sec2=0.0;
 					min2++;
-					if (min2==PeConstant.PE_MIN_60) {
+					if (min2==60.0) {
 						min2=0;
 						deg2++;
 					}
@@ -107,7 +107,7 @@ namespace ESRI.ArcGIS.PE{
 			string[] str,
 			double[,] coord
 		) {
-			double angfac=PeDefaults.PE_ANGUNIT_FACTOR;
+			double angfac=PeDefs.PE_PI180;
 			PeDouble lat=new PeDouble();
 			PeDouble lon=new PeDouble();
 			int n_good=0;
@@ -121,7 +121,7 @@ namespace ESRI.ArcGIS.PE{
 				coord[i,1]=double.NaN;
 				coord[i,0]=double.NaN;
 				if (str[i]!=null) {
-					if (PeNotationDmsConvert.str_to_lat_lon(str[i],lat,lon)==PeStatus.PE_OK) {
+					if (PeNotationDmsConvert.str_to_lat_lon(str[i],lat,lon)==0) {
 						// Divides by the unit factor to turn radians into the units of the
 						// coordinate system.
 						coord[i,1]=PeMacros.PE_DEG_TO_RAD(lat.val)/angfac;
@@ -140,7 +140,7 @@ namespace ESRI.ArcGIS.PE{
 			int num_digits,
 			string[] str
 		) {
-			double angfac=PeDefaults.PE_ANGUNIT_FACTOR;
+			double angfac=PeDefs.PE_PI180;
 			if (coord==null || str==null || n<=0) {
 				return 0;
 			}
@@ -160,11 +160,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>PeConstant.PE_MAXLAT) {
-					lat=PeConstant.PE_MAXLAT;
+				if (lat>90.0) {
+					lat=90.0;
 				}
-				else if (lat<-PeConstant.PE_MAXLAT) {
-					lat=-PeConstant.PE_MAXLAT;
+				else if (lat<-90.0) {
+					lat=-90.0;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);
@@ -174,15 +174,15 @@ namespace ESRI.ArcGIS.PE{
 				lon=PeMacros.PE_ABS(lon);
 				double deg1=Math.Floor(lat);
 				double deg2=Math.Floor(lon);
-				double min1=(lat-deg1)*PeConstant.PE_MIN_60;
-				double min2=(lon-deg2)*PeConstant.PE_MIN_60;
+				double min1=(lat-deg1)*60.0;
+				double min2=(lon-deg2)*60.0;
 				// Carries a minute that rounds to 60 into the degree.
-				if (PeMacros.PE_EQ_EPS(min1,PeConstant.PE_MIN_60,
+				if (PeMacros.PE_EQ_EPS(min1,60.0,
 						0.0001)) {
 					min1=0.0;
 					deg1++;
 				}
-				if (PeMacros.PE_EQ_EPS(min2,PeConstant.PE_MIN_60,
+				if (PeMacros.PE_EQ_EPS(min2,60.0,
 						0.0001)) {
 					min2=0.0;
 					deg2++;
@@ -215,7 +215,7 @@ namespace ESRI.ArcGIS.PE{
 			int num_digits,
 			string[] str
 		) {
-			double angfac=PeDefaults.PE_ANGUNIT_FACTOR;
+			double angfac=PeDefs.PE_PI180;
 			if (coord==null || str==null || n<=0) {
 				return 0;
 			}
@@ -235,11 +235,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>PeConstant.PE_MAXLAT) {
-					lat=PeConstant.PE_MAXLAT;
+				if (lat>90.0) {
+					lat=90.0;
 				}
-				else if (lat<-PeConstant.PE_MAXLAT) {
-					lat=-PeConstant.PE_MAXLAT;
+				else if (lat<-90.0) {
+					lat=-90.0;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);

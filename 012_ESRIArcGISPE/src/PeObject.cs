@@ -68,7 +68,7 @@ public abstract bool isEqual(PeObject peobj);
 
 public abstract string toString();
 /// <summary>
-/// mode is a bit mask of peObject.PE_TO_STRING_* flags, which decide whether an authority is
+/// mode is a bit mask of PeDefs.PE_STR_OPTS_NONE* flags, which decide whether an authority is
 /// written.
 /// </summary>
 public abstract string toString(int mode);
@@ -196,100 +196,99 @@ public static PeObject fromStringByType(int type, string str)
   switch (type)
   {
       //PE_PRJ_GEOGCS --
-      case (int)peGeogtranType.PE_PRJ_GEOGCS:
+      case (int)PeDefs.PE_TYPE_GEOGCS:
       return PeGeogcs.fromString(str);
 
       //PE_PRJ_PROJCS --
-      case (int)peGeogtranType.PE_PRJ_PROJCS:
+      case (int)PeDefs.PE_TYPE_PROJCS:
       return PeProjcs.fromString(str);
 
       //PE_PRJ_VERTCS --
-      case (int)peGeogtranType.PE_PRJ_VERTCS:
+      case (int)PeDefs.PE_TYPE_VERTCS:
       return PeVertcs.fromString(str);
 
       //PE_PRJ_GEOXYZCS --
-      case (int)peGeogtranType.PE_PRJ_GEOXYZCS:
+      case (int)PeDefs.PE_TYPE_GEOXYZCS:
       return PeGeoxyzcs.fromString(str);
 
       //PE_PRJ_ADJCS --
-      case (int)peGeogtranType.PE_PRJ_ADJCS:
-      // PE_PRJ_ADJCS maps to PeHVCoordsys, while PE_PRJ_ADJHCS below maps to PeAdjhcs.
+      case (int)PeDefs.PE_TYPE_HVCOORDSYS:
       return PeHVCoordsys.fromString(str);
 
       //PE_PRJ_DATUM --
-      case (int)peGeogtranType.PE_PRJ_DATUM:
+      case (int)PeDefs.PE_TYPE_DATUM:
       return PeDatum.fromString(str);
 
       //PE_PRJ_VDATUM --
-      case (int)peGeogtranType.PE_PRJ_VDATUM:
+      case (int)PeDefs.PE_TYPE_VDATUM:
       return PeVDatum.fromString(str);
 
       //PE_PRJ_GEOGTRAN --
-      case (int)peGeogtranType.PE_PRJ_GEOGTRAN:
+      case (int)PeDefs.PE_TYPE_GEOGTRAN:
       return PeGeogtran.fromString(str);
 
       //PE_PRJ_VERTTRAN --
-      case (int)peGeogtranType.PE_PRJ_VERTTRAN:
+      case (int)PeDefs.PE_TYPE_VERTTRAN:
       return PeVerttran.fromString(str);
 
       //PE_PRJ_UNIT --
-      case (int)peGeogtranType.PE_PRJ_UNIT:
+      case (int)PeDefs.PE_TYPE_UNIT:
       return PeUnit.fromString(str);
 
       //PE_PRJ_ANGUNIT --
-      case (int)peGeogtranType.PE_PRJ_ANGUNIT:
+      case (int)PeDefs.PE_TYPE_ANGUNIT:
       return PeAngunit.fromString(str);
 
       //PE_PRJ_LINUNIT --
-      case (int)peGeogtranType.PE_PRJ_LINUNIT:
+      case (int)PeDefs.PE_TYPE_LINUNIT:
       return PeLinunit.fromString(str);
 
       //PE_PRJ_AREAUNIT --
-      case (int)peGeogtranType.PE_PRJ_AREAUNIT:
+      case (int)PeDefs.PE_TYPE_AREAUNIT:
       return PeAreaunit.fromString(str);
 
       //PE_PRJ_PRIMEM --
-      case (int)peGeogtranType.PE_PRJ_PRIMEM:
+      case (int)PeDefs.PE_TYPE_PRIMEM:
       return PePrimem.fromString(str);
 
       //PE_PRJ_SPHEROID --
-      case (int)peGeogtranType.PE_PRJ_SPHEROID:
+      case (int)PeDefs.PE_TYPE_SPHEROID:
       return PeSpheroid.fromString(str);
 
       //PE_PRJ_METHOD --
-      case (int)peGeogtranType.PE_PRJ_METHOD:
+      case (int)PeDefs.PE_TYPE_METHOD:
       return PeMethod.fromString(str);
 
       //PE_PRJ_HTMETHOD --
-      case (int)peGeogtranType.PE_PRJ_HTMETHOD:
+      case (int)PeDefs.PE_TYPE_HTMETHOD:
       return PeHTMethod.fromString(str);
 
       //PE_PRJ_VTMETHOD --
-      case (int)peGeogtranType.PE_PRJ_VTMETHOD:
+      case (int)PeDefs.PE_TYPE_VTMETHOD:
       return PeVTMethod.fromString(str);
 
       //PE_PRJ_PROJECTION --
-      case (int)peGeogtranType.PE_PRJ_PROJECTION:
+      case (int)PeDefs.PE_TYPE_PROJECTION:
       return PeProjection.fromString(str);
 
       //PE_PRJ_PARAMETER --
-      case (int)peGeogtranType.PE_PRJ_PARAMETER:
+      case (int)PeDefs.PE_TYPE_PARAMETER:
       return PeParameter.fromString(str);
 
       //PE_PRJ_ARRAY --
-      case (int)peGeogtranType.PE_PRJ_ARRAY:
+      case (int)PeDefs.PE_TYPE_ARRAY:
       return PeArray.fromString(str);
 
       //PE_PRJ_ADJHCS --
-      case (int)peGeogtranType.PE_PRJ_ADJHCS:
+      case (int)PeDefs.PE_TYPE_ADJHCS:
       return PeAdjhcs.fromString(str);
 
       //PE_PRJ_AUTHORITY --
-      case (int)peGeogtranType.PE_PRJ_AUTHORITY:
+      case (int)PeDefs.PE_TYPE_AUTHORITY:
       return PeAuthority.fromString(str);
 
       //PE_PRJ_METADATA --
-      case (int)peGeogtranType.PE_PRJ_METADATA:
+      case (int)PeDefs.PE_TYPE_METADATA:
       return PeMetadata.fromString(str);
 
       //default --

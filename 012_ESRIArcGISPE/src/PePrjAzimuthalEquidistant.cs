@@ -73,15 +73,15 @@ namespace ESRI.ArcGIS.PE
 
 				if (PeMacros.PE_SPHERE(e))
 				{
-					if(PeMacros.PE_EQ(lat0,PeMath.HALFPI))
+					if(PeMacros.PE_EQ(lat0,PeDefs.PE_PI2))
 					{
-						k = (PeMath.HALFPI - lat) * a;
+						k = (PeDefs.PE_PI2 - lat) * a;
 						x = k * Math.Sin(d);
 						y = -k * Math.Cos(d);
 					}
-					else if(PeMacros.PE_EQ(lat0,-PeMath.HALFPI))
+					else if(PeMacros.PE_EQ(lat0,-PeDefs.PE_PI2))
 					{
-						k = (PeMath.HALFPI + lat) * a;
+						k = (PeDefs.PE_PI2 + lat) * a;
 						x = k * Math.Sin(d);
 						y = k * Math.Cos(d);
 					}
@@ -108,17 +108,17 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					if(PeMacros.PE_EQ(lat0,PeMath.HALFPI))
+					if(PeMacros.PE_EQ(lat0,PeDefs.PE_PI2))
 					{
 						mu = PeMath3.phi_to_mu_wconst(e,lat,parm2);
-					    k = (PeMath.HALFPI - mu) * lat_m;
+					    k = (PeDefs.PE_PI2 - mu) * lat_m;
 						x = k * Math.Sin(d);
 						y = -k * Math.Cos(d);
 					}
-					else if(PeMacros.PE_EQ(lat0,-PeMath.HALFPI))
+					else if(PeMacros.PE_EQ(lat0,-PeDefs.PE_PI2))
 					{
 						mu = PeMath3.phi_to_mu_wconst(e,lat,parm2);
-						k = (PeMath.HALFPI + mu) * lat_m;
+						k = (PeDefs.PE_PI2 + mu) * lat_m;
 						x = k * Math.Sin(d);
 						y = k * Math.Cos(d);
 					}
@@ -200,12 +200,12 @@ namespace ESRI.ArcGIS.PE
 						lat_double.val = lat0;
 						lon_double.val = 0;
 					}
-					else if(PeMacros.PE_EQ(lat0,PeMath.HALFPI))
+					else if(PeMacros.PE_EQ(lat0,PeDefs.PE_PI2))
 					{
 						lat_double.val = Math.Asin(cos_angle);
 						lon_double.val = Math.Atan2(x,-y);
 					}
-					else if(PeMacros.PE_EQ(lat0,-PeMath.HALFPI))
+					else if(PeMacros.PE_EQ(lat0,-PeDefs.PE_PI2))
 					{
 						lat_double.val = -Math.Asin(cos_angle);
 						lon_double.val = Math.Atan2(x,y);
@@ -224,15 +224,15 @@ namespace ESRI.ArcGIS.PE
 						lat_double.val = lat0;
 						lon_double.val = 0;
 					}
-					else if (PeMacros.PE_EQ(lat0,PeMath.HALFPI))
+					else if (PeMacros.PE_EQ(lat0,PeDefs.PE_PI2))
 					{
-						lat = PeMath.HALFPI * (1.0 - rh / rad_m);
+						lat = PeDefs.PE_PI2 * (1.0 - rh / rad_m);
 						lat_double.val= PeMath3.mu_to_phi_wconst(e,lat,parm2);
 						lon_double.val = Math.Atan2(x,-y);
 					}
-					else if (PeMacros.PE_EQ(lat0,-PeMath.HALFPI))
+					else if (PeMacros.PE_EQ(lat0,-PeDefs.PE_PI2))
 					{
-						lat = PeMath.HALFPI * (rh / rad_m - 1.0);
+						lat = PeDefs.PE_PI2 * (rh / rad_m - 1.0);
 					    lat_double.val= PeMath3.mu_to_phi_wconst(e,lat,parm2);
 						lon_double.val = Math.Atan2(x,y);
 					}
@@ -288,7 +288,7 @@ namespace ESRI.ArcGIS.PE
 			else
 			{
 				rad_m=PeMath.rect_r(a,e);
-				lat_m = rad_m * PeMath.HALFPI;
+				lat_m = rad_m * PeDefs.PE_PI2;
 				r.dvals[0] =lat_m;
 				r.dvals[1] = rad_m;
 				parm2 =new double[r.dvals.Length-2];

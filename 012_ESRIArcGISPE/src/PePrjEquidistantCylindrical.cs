@@ -25,8 +25,8 @@ namespace ESRI.ArcGIS.PE {
 			int k, n_out;
 
 			a		= sph[0];
-			lam0	= parm[PeProjection.PE_PAR_CENTRAL_MERIDIAN];
-			phis	= parm[PeProjection.PE_PAR_STANDARD_PARALLEL_1];
+			lam0	= parm[PeDefs.PE_PARM_LAM0];
+			phis	= parm[PeDefs.PE_PARM_PHI1];
 
 			cosphs	= a*Math.Cos(phis);
 			n_out	= 0;
@@ -59,8 +59,8 @@ namespace ESRI.ArcGIS.PE {
 			int k, n_out;
 
 			a		= sph[0];
-			lam0	= parm[PeProjection.PE_PAR_CENTRAL_MERIDIAN];
-			phis	= parm[PeProjection.PE_PAR_STANDARD_PARALLEL_1];
+			lam0	= parm[PeDefs.PE_PARM_LAM0];
+			phis	= parm[PeDefs.PE_PARM_PHI1];
 
 			cosphs	= a*Math.Cos(phis);
 			n_out	= 0;

@@ -57,23 +57,23 @@ namespace ESRI.ArcGIS.PE
 
 				// At a polar centre latitude the azimuth is undefined. So the centre moves just
 				// off the pole, and the central longitude and azimuth are re-derived from g.
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeMath.PI_over_2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeDefs.PE_PI2))
 				{
-					al = PeMacros.PE_SGN(PeMath.PI_over_2 - PHI_DELTA, al);
+					al = PeMacros.PE_SGN(PeDefs.PE_PI2 - PHI_DELTA, al);
 					lonc = al > 0 ? PeMath.delta(g + Math.PI) : PeMath.delta(g);
 					g = al > 0 ? 0.0 : Math.PI;
 				}
 
 				g = PeMath.delta(g);
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(g), PeMath.PI_over_2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(g), PeDefs.PE_PI2))
 				{
-					g = PeMath.PI_over_2;
+					g = PeDefs.PE_PI2;
 				}
 				else
 				{
 					// This folds an azimuth outside ±90 degrees into that range by adding or
 					// removing 180 degrees. For example, 120 degrees becomes -60 degrees.
-					if (PeMacros.PE_ABS(g) > PeMath.PI_over_2)
+					if (PeMacros.PE_ABS(g) > PeDefs.PE_PI2)
 						g -= PeMacros.PE_SGN(Math.PI, g);
 				}
 
@@ -88,7 +88,7 @@ namespace ESRI.ArcGIS.PE
 				t = prmn * a * Math.Sqrt(1.0 - b) / (1.0 - b * sinvv * sinvv);
 				delam = (al == 0)
 					? 0
-					: Math.Log(Math.Tan(PeMath.PI_over_4 + PeMath3.phi_to_chi_wconst(b, al, cosp_to_taneps2) / 2));
+					: Math.Log(Math.Tan(PeDefs.PE_PI4 + PeMath3.phi_to_chi_wconst(b, al, cosp_to_taneps2) / 2));
 				vv = prmn * delam;
 
 				x0 = t / (a * cosvv / PeMath.w(b, al));
@@ -99,7 +99,7 @@ namespace ESRI.ArcGIS.PE
 				d = t * prmc / prmn;
 				gamma = Math.Asin(Math.Sin(g) / x0);
 				half_gamma = gamma / 2.0;
-				c = (PeMacros.PE_ABS(gamma) == (PeMath.PI_over_2)) ? 0.0 : Math.Cos(gamma);
+				c = (PeMacros.PE_ABS(gamma) == (PeDefs.PE_PI2)) ? 0.0 : Math.Cos(gamma);
 				slat = Math.Sin(gamma);
 				sincos = Math.Sinh(vv + prmd) * Math.Tan(gamma);
 				// This keeps the argument of Asin inside [-1, 1] despite rounding.
@@ -116,19 +116,19 @@ namespace ESRI.ArcGIS.PE
 				g = coord[itxt, 0];
 				// Points at a pole take a closed form, because the general formula's tangent of
 				// the conformal latitude would overflow there.
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeMath.PI_over_2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeDefs.PE_PI2))
 				{
 					y = d * al;
 					x = (gamma == 0)
 						? 0
-						: d * Math.Log(Math.Tan(PeMath.PI_over_4 - half_gamma * PeMacros.PE_SGN(1, al)));
+						: d * Math.Log(Math.Tan(PeDefs.PE_PI4 - half_gamma * PeMacros.PE_SGN(1, al)));
 				}
 				else
 				{
 					sincos = prmn * PeMath.delta(g - prmc);
 					w = (al == 0)
 						? 0
-						: Math.Log(Math.Tan(PeMath.PI_over_4 + PeMath3.phi_to_chi_wconst(b, al, cosp_to_taneps2) / 2));
+						: Math.Log(Math.Tan(PeDefs.PE_PI4 + PeMath3.phi_to_chi_wconst(b, al, cosp_to_taneps2) / 2));
 					sinvv = prmn * w + prmd;
 					cosvv = Math.Sinh(sinvv);
 					y = d * Math.Atan2((c * cosvv + slat * Math.Sin(sincos)), Math.Cos(sincos));
@@ -181,21 +181,21 @@ namespace ESRI.ArcGIS.PE
 				al = parm[11];
 				ag = parm[7];
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeMath.PI_over_2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeDefs.PE_PI2))
 				{
-					al = PeMacros.PE_SGN(PeMath.PI_over_2 - PHI_DELTA, al);
+					al = PeMacros.PE_SGN(PeDefs.PE_PI2 - PHI_DELTA, al);
 					lonc = al > 0 ? PeMath.delta(ag + Math.PI) : PeMath.delta(ag);
 					ag = al > 0 ? 0.0 : Math.PI;
 				}
 
 				ag = PeMath.delta(ag);
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(ag), PeMath.PI_over_2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(ag), PeDefs.PE_PI2))
 				{
-					ag = PeMath.PI_over_2;
+					ag = PeDefs.PE_PI2;
 				}
 				else
 				{
-					if (PeMacros.PE_ABS(ag) > PeMath.PI_over_2)
+					if (PeMacros.PE_ABS(ag) > PeDefs.PE_PI2)
 						ag -= PeMacros.PE_SGN(Math.PI, ag);
 				}
 
@@ -208,7 +208,7 @@ namespace ESRI.ArcGIS.PE
 				PeMath3.chi_conformal_constants(b, chi_consts, 3);
 				delam = (al == 0)
 										? 0
-										: Math.Log(Math.Tan(PeMath.PI_over_4 + PeMath3.phi_to_chi_wconst(b, al, chi_consts) / 2));
+										: Math.Log(Math.Tan(PeDefs.PE_PI4 + PeMath3.phi_to_chi_wconst(b, al, chi_consts) / 2));
 				uu = prmn * delam;
 
 				w = t / (a * dd / PeMath.w(b, al));
@@ -218,7 +218,7 @@ namespace ESRI.ArcGIS.PE
 				// into radians.
 				prmc = prmn / (t * prmc);
 				clat = Math.Asin(Math.Sin(ag) / w);
-				slat = ((PeMacros.PE_ABS(clat) == PeMath.PI_over_2))
+				slat = ((PeMacros.PE_ABS(clat) == PeDefs.PE_PI2))
 						? 0.0
 						: Math.Cos(clat);
 				h = Math.Sin(clat);
@@ -243,11 +243,11 @@ namespace ESRI.ArcGIS.PE
 				// Rounding can push sincos to ±1 or past it, where the log would fail. Such points
 				// snap to the nearest pole.
 				if (PeMacros.PE_ABS(sincos) >= 1.0)
-					al = PeMacros.PE_SGN(PeMath.PI_over_2, sincos);
+					al = PeMacros.PE_SGN(PeDefs.PE_PI2, sincos);
 				else
 				{
 					d = (0.5 * Math.Log((1.0 + sincos) / (1.0 - sincos)) - prmd) / prmn;
-					c = 2 * Math.Atan(Math.Pow(f, d)) - PeMath.PI_over_2;
+					c = 2 * Math.Atan(Math.Pow(f, d)) - PeDefs.PE_PI2;
 					al = PeMath3.chi_to_phi_wconst(b, c, chi_consts);
 				}
 
@@ -287,27 +287,27 @@ namespace ESRI.ArcGIS.PE
 			ziob_const.ivals[0] = len_int;
 			ziob_const.ivals[1] = len_dbl;
 
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeMath.PI_over_2))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(al), PeDefs.PE_PI2))
 			{
-				al = PeMacros.PE_SGN(PeMath.PI_over_2 - delta, al);
+				al = PeMacros.PE_SGN(PeDefs.PE_PI2 - delta, al);
 				lonc = al > 0 ? PeMath.delta(g + Math.PI) : PeMath.delta(g);
 				g = al > 0 ? 0.0 : Math.PI;
 			}
 
 			g = PeMath.delta(g);
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(g), PeMath.PI_over_2))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(g), PeDefs.PE_PI2))
 			{
-				g = PeMath.PI_over_2;
+				g = PeDefs.PE_PI2;
 			}
 			else
 			{
-				if (PeMacros.PE_ABS(g) > PeMath.PI_over_2)
+				if (PeMacros.PE_ABS(g) > PeDefs.PE_PI2)
 					g -= PeMacros.PE_SGN(Math.PI, g);
 			}
 
 			cosp = Math.Cos(al);
 			sinvv = Math.Sin(al);
-			cosal = (PeMacros.PE_ABS(g) == (PeMath.PI_over_2)) ? 0.0 : Math.Cos(g);
+			cosal = (PeMacros.PE_ABS(g) == (PeDefs.PE_PI2)) ? 0.0 : Math.Cos(g);
 			sinal = Math.Sin(g);
 
 			N = Math.Sqrt(1.0 + b * cosp * cosp * cosp * cosp / (1 - b));
@@ -320,7 +320,7 @@ namespace ESRI.ArcGIS.PE
 			Array.Copy(psi, 0, ziob_const.dvals, 11, psi.Length);
 			delam = (al == 0)
 				? 0
-				: Math.Log(Math.Tan(PeMath.PI_over_4 + PeMath3.phi_to_chi_wconst(b, al, psi) / 2));
+				: Math.Log(Math.Tan(PeDefs.PE_PI4 + PeMath3.phi_to_chi_wconst(b, al, psi) / 2));
 			prmn = N * delam;
 
 			dd = Vv / (a * cosp / PeMath.w(b, al));
@@ -335,7 +335,7 @@ namespace ESRI.ArcGIS.PE
 			// half_gamma.
 			sin_lco = lam / 2.0;
 
-			cos_lco = (PeMacros.PE_ABS(lam) == (PeMath.PI_over_2)) ? 0.0 : Math.Cos(lam);
+			cos_lco = (PeMacros.PE_ABS(lam) == (PeDefs.PE_PI2)) ? 0.0 : Math.Cos(lam);
 			sinvv = Math.Sin(lam);
 			delam = Math.Sinh(prmn + prmd) * Math.Tan(lam);
 			delam = PeMacros.PE_ABS(delam) > 1.0 ? (delam < 0.0 ? -1.0 : 1.0) : delam;

@@ -55,27 +55,27 @@ namespace ESRI.ArcGIS.PE
 				{
 					return (0);
 				}
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(lat1, lat2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2) && PeMacros.PE_EQ(lat1, lat2))
 				{
 					return (0);
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeDefs.PE_PI2))
 				{
-					lat0 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat0);
+					lat0 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat0);
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 				{
 					// A point at the pole has no meaningful longitude, so it takes the other
 					// point's longitude.
-					lat1 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat1);
+					lat1 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat1);
 					lon1 = lon2;
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2))
 				{
-					lat2 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat2);
+					lat2 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat2);
 					lon2 = lon1;
 				}
 				coslat0 = Math.Cos(lat0);
@@ -93,7 +93,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fm = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat0, chic_cons) / 2.0));
+					fm = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat0, chic_cons) / 2.0));
 				}
 
 				fom = fo * fm;
@@ -114,7 +114,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fk = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat1, chic_cons) / 2.0));
+					fk = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat1, chic_cons) / 2.0));
 				}
 
 				if (lat2 == 0.0)
@@ -123,7 +123,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fl = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat2, chic_cons) / 2.0));
+					fl = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat2, chic_cons) / 2.0));
 				}
 
 				fg = fo / 2.0;
@@ -132,9 +132,9 @@ namespace ESRI.ArcGIS.PE
 				// This wraps lon2 by 2π so that the two points lie on the short way round. For
 				// example, lon1 = 3.0 and lon2 = -3.0 gives fa = 6.0, so lon2 becomes about 3.283
 				// and the difference becomes about -0.283.
-				if (Math.Abs(fa) > PeMacros.PE_PI)
+				if (Math.Abs(fa) > PeDefs.PE_PI)
 				{
-					lon2 = lon2 + PeMacros.PE_SGN((2.0 * PeMacros.PE_PI), fa);
+					lon2 = lon2 + PeMacros.PE_SGN((2.0 * PeDefs.PE_PI), fa);
 				}
 
 				fc = PeMath.delta((lon1 + lon2) / 2.0 - Math.Atan(Math.Tan(fg * (lon1 - lon2)) * Math.Tanh((fg * (fk + fl) + fh)) / Math.Tanh((fg * (fk - fl)))) / fo);
@@ -150,9 +150,9 @@ namespace ESRI.ArcGIS.PE
 					PeDouble retAz = new PeDouble();
 					PeLineType.geodesic_distance(fa12, 0.0, lon1, 0.0, lon2, lat2, sbfaz, dGe, retAz);
 					sphr = dGe.val;
-					if (Math.Abs(sphr) > PeMacros.PE_HALF_PI)
+					if (Math.Abs(sphr) > PeDefs.PE_PI2)
 					{
-						sphr = (Math.Abs(sphr) - PeMacros.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
+						sphr = (Math.Abs(sphr) - PeDefs.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
 					}
 				}
 				else
@@ -163,7 +163,7 @@ namespace ESRI.ArcGIS.PE
 				fj = sphr / 2.0;
 				// The cosine is forced to exactly 0 at ±π/2, because Math.Cos returns a tiny
 				// non-zero value there.
-				cosphr = Math.Abs(sphr) == PeMacros.PE_HALF_PI ? 0.0 : Math.Cos(sphr);
+				cosphr = Math.Abs(sphr) == PeDefs.PE_PI2 ? 0.0 : Math.Cos(sphr);
 				sinphr = Math.Sin(sphr);
 			}
 			int no_of_points = 0;
@@ -174,10 +174,10 @@ namespace ESRI.ArcGIS.PE
 				lon = coord[k, 0];
 				// At a pole, the general formulas divide by a cosh that grows without bound, so x
 				// and y are taken directly from the latitude and the half-azimuth.
-				if (PeMacros.PE_EQ(Math.Abs(lat), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(Math.Abs(lat), PeDefs.PE_PI2))
 				{
 					yv = tau * lat;
-					xv = sphr == 0.0 ? 0.0 : tau * Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) - fj * PeMacros.PE_SGN(1.0, lat)));
+					xv = sphr == 0.0 ? 0.0 : tau * Math.Log(Math.Tan((PeDefs.PE_PI4) - fj * PeMacros.PE_SGN(1.0, lat)));
 				}
 				else
 				{
@@ -188,7 +188,7 @@ namespace ESRI.ArcGIS.PE
 					}
 					else
 					{
-						tmp3 = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat, chic_cons) / (2.0)));
+						tmp3 = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat, chic_cons) / (2.0)));
 					}
 
 					whcp = fo * tmp3 + fh;
@@ -263,25 +263,25 @@ namespace ESRI.ArcGIS.PE
 				{
 					return (0);
 				}
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(lat1, lat2))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2) && PeMacros.PE_EQ(lat1, lat2))
 				{
 					return (0);
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeDefs.PE_PI2))
 				{
-					lat0 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat0);
+					lat0 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat0);
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 				{
-					lat1 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat1);
+					lat1 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat1);
 					lon1 = lon2;
 				}
 
-				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI))
+				if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2))
 				{
-					lat2 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - PHI_DELTA), lat2);
+					lat2 = PeMacros.PE_SGN((PeDefs.PE_PI2 - PHI_DELTA), lat2);
 					lon2 = lon1;
 				}
 				coslat0 = Math.Cos(lat0);
@@ -296,7 +296,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fm = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat0, chic_cons) / 2.0));
+					fm = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat0, chic_cons) / 2.0));
 				}
 
 				fb = fn / (fa12 * coslat0 / PeMath.w(e2, lat0));
@@ -315,7 +315,7 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fk = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat1, chic_cons) / 2.0));
+					fk = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat1, chic_cons) / 2.0));
 				}
 
 				if (lat2 == 0.0)
@@ -324,15 +324,15 @@ namespace ESRI.ArcGIS.PE
 				}
 				else
 				{
-					fl = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat2, chic_cons) / 2.0));
+					fl = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat2, chic_cons) / 2.0));
 				}
 
 				fg = fo / 2.0;
 
 				fa = lon1 - lon2;
-				if (Math.Abs(fa) > PeMacros.PE_PI)
+				if (Math.Abs(fa) > PeDefs.PE_PI)
 				{
-					lon2 = lon2 + PeMacros.PE_SGN((2.0 * PeMacros.PE_PI), fa);
+					lon2 = lon2 + PeMacros.PE_SGN((2.0 * PeDefs.PE_PI), fa);
 				}
 
 				fc = PeMath.delta((lon1 + lon2) / 2.0 - Math.Atan(Math.Tan(fg * (lon1 - lon2)) * Math.Tanh((fg * (fk + fl) + fh)) / Math.Tanh((fg * (fk - fl)))) / fo);
@@ -345,16 +345,16 @@ namespace ESRI.ArcGIS.PE
 					PeDouble retAz = new PeDouble();
 					PeLineType.geodesic_distance(fa12, 0.0, lon1, 0.0, lon2, lat2, sbfaz, dGe, retAz);
 					sphr = dGe.val;
-					if (Math.Abs(sphr) > PeMacros.PE_HALF_PI)
+					if (Math.Abs(sphr) > PeDefs.PE_PI2)
 					{
-						sphr = (Math.Abs(sphr) - PeMacros.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
+						sphr = (Math.Abs(sphr) - PeDefs.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
 					}
 				}
 				else
 				{
 					sphr = Math.Atan(Math.Sin(fo * PeMath.delta(lon1 - fc)) / Math.Sinh(fo * fk + fh));
 				}
-				cosphr = Math.Abs(sphr) == PeMacros.PE_HALF_PI ? 0.0 : Math.Cos(sphr);
+				cosphr = Math.Abs(sphr) == PeDefs.PE_PI2 ? 0.0 : Math.Cos(sphr);
 				sinphr = Math.Sin(sphr);
 			}
 			int no_of_points = 0;
@@ -426,7 +426,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				return (null);
 			}
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI) && PeMacros.PE_EQ(lat1, lat2))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2) && PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2) && PeMacros.PE_EQ(lat1, lat2))
 			{
 				return (null);
 			}
@@ -439,20 +439,20 @@ namespace ESRI.ArcGIS.PE
 			c.ivals[0] = (no_of_ivals);
 			c.ivals[1] = (no_of_dvals);
 
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeMacros.PE_HALF_PI))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeDefs.PE_PI2))
 			{
-				lat0 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - e), lat0);
+				lat0 = PeMacros.PE_SGN((PeDefs.PE_PI2 - e), lat0);
 			}
 
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeMacros.PE_HALF_PI))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat1), PeDefs.PE_PI2))
 			{
-				lat1 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - e), lat1);
+				lat1 = PeMacros.PE_SGN((PeDefs.PE_PI2 - e), lat1);
 				lon1 = lon2;
 			}
 
-			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeMacros.PE_HALF_PI))
+			if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat2), PeDefs.PE_PI2))
 			{
-				lat2 = PeMacros.PE_SGN((PeMacros.PE_HALF_PI - e), lat2);
+				lat2 = PeMacros.PE_SGN((PeDefs.PE_PI2 - e), lat2);
 				lon2 = lon1;
 			}
 			coslat0 = Math.Cos(lat0);
@@ -470,7 +470,7 @@ namespace ESRI.ArcGIS.PE
 			}
 			else
 			{
-				fm = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat0, tmpa) / 2.0));
+				fm = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat0, tmpa) / 2.0));
 			}
 			fy = fn * fm;
 			fz = fo / (fa12 * coslat0 / PeMath.w(e2, lat0));
@@ -485,7 +485,7 @@ namespace ESRI.ArcGIS.PE
 			}
 			else
 			{
-				fk = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat1, tmpa) / 2.0));
+				fk = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat1, tmpa) / 2.0));
 			}
 			if (lat2 == 0.0)
 			{
@@ -493,13 +493,13 @@ namespace ESRI.ArcGIS.PE
 			}
 			else
 			{
-				fl = Math.Log(Math.Tan((PeMacros.PE_QUARTER_PI) + PeMath3.phi_to_chi_wconst(e2, lat2, tmpa) / 2.0));
+				fl = Math.Log(Math.Tan((PeDefs.PE_PI4) + PeMath3.phi_to_chi_wconst(e2, lat2, tmpa) / 2.0));
 			}
 			fg = fn / 2.0;
 			fya = lon1 - lon2;
-			if (Math.Abs(fya) > PeMacros.PE_PI)
+			if (Math.Abs(fya) > PeDefs.PE_PI)
 			{
-				lon2 = lon2 + PeMacros.PE_SGN((2 * PeMacros.PE_PI), fya);
+				lon2 = lon2 + PeMacros.PE_SGN((2 * PeDefs.PE_PI), fya);
 			}
 			fc = PeMath.delta((lon1 + lon2) / 2.0 - Math.Atan(Math.Tan(fg * (lon1 - lon2)) * Math.Tanh((fg * (fk + fl) + fh)) / Math.Tanh((fg * (fk - fl)))) / fn);
 			if (PeMacros.PE_SPHERE(e2) && lat1 == 0.0)
@@ -510,9 +510,9 @@ namespace ESRI.ArcGIS.PE
 				PeDouble retAz = new PeDouble();
 				PeLineType.geodesic_distance(fa12, 0.0, lon1, 0.0, lon2, lat2, sbfaz, dGe, retAz);
 				sphr = dGe.val;
-				if (Math.Abs(sphr) > PeMacros.PE_HALF_PI)
+				if (Math.Abs(sphr) > PeDefs.PE_PI2)
 				{
-					sphr = (Math.Abs(sphr) - PeMacros.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
+					sphr = (Math.Abs(sphr) - PeDefs.PE_PI) * PeMacros.PE_SGN(1.0, sphr);
 				}
 			}
 			else
@@ -521,12 +521,12 @@ namespace ESRI.ArcGIS.PE
 			}
 			tau = sphr / 2.0;
 			// Forced to 0 at ±π/2 for the same reason as in forward.
-			cosphr = Math.Abs(sphr) == PeMacros.PE_HALF_PI ? 0.0 : Math.Cos(sphr);
+			cosphr = Math.Abs(sphr) == PeDefs.PE_PI2 ? 0.0 : Math.Cos(sphr);
 			sinphr = Math.Sin(sphr);
 			// The rotation angle for the centred variant. Its sine and cosine go to dvals[5] and
 			// dvals[6].
 			sphir2 = Math.Asin(fz * sinphr);
-			cossphir2 = Math.Abs(sphr) == PeMacros.PE_HALF_PI ? 0.0 : Math.Cos(sphir2);
+			cossphir2 = Math.Abs(sphr) == PeDefs.PE_PI2 ? 0.0 : Math.Cos(sphir2);
 			sinsphir2 = Math.Sin(sphir2);
 			tmp = Math.Sinh(fy + fh) * Math.Tan(sphr);
 			// Clamped to [-1, 1] so that Math.Asin never returns NaN through rounding.

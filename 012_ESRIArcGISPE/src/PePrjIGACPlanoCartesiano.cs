@@ -237,7 +237,7 @@ namespace ESRI.ArcGIS.PE
 			latitude_of_origin = parm[11];
 			latitude_longitude_threshold = parm[15];
 
-			theta = (PeMacros.PE_PIO2 - 2.0 * margin);
+			theta = (PeDefs.PE_PI2 - 2.0 * margin);
 
 			if(PeMacros.PE_SPHERE(rf))
 			{
@@ -265,7 +265,7 @@ namespace ESRI.ArcGIS.PE
 
 				double h_sub_l;
 				double lat = PeMacros.PE_ABS(latitude_of_origin);
-				double alt  = PeMacros.PE_PIO2 - (small_domain + margin);
+				double alt  = PeDefs.PE_PI2 - (small_domain + margin);
 				// Near the poles the small-domain band is made narrower so that band plus margin
 				// never goes past 90°.
 				if(lat >= alt) {

@@ -66,17 +66,17 @@ namespace ESRI.ArcGIS.PE
 
                 if (PeMacros.PE_SPHERE(e))
                 {		/* spherical form */
-                    if (PeMacros.PE_EQ(lat_zero, PeDefsLocal.PE_HALFPI))
+                    if (PeMacros.PE_EQ(lat_zero, PeDefs.PE_PI2))
                     {	/* north pole case */
                         // Rq is 2a here, so den is the polar radius 2a sin(45° - lat/2). Example:
                         // lat 0 gives 2a x 0.7071, about 1.414a.
-                        den = Rq * Math.Sin(PeDefs.PE_FORTPI - 0.5 * lat_coord);
+                        den = Rq * Math.Sin(PeDefs.PE_PI4 - 0.5 * lat_coord);
                         lon_coord = den * Math.Sin(lon_wrap);
                         lat_coord = -den * Math.Cos(lon_wrap);
                     }
-                    else if (PeMacros.PE_EQ(lat_zero, -PeDefsLocal.PE_HALFPI))
+                    else if (PeMacros.PE_EQ(lat_zero, -PeDefs.PE_PI2))
                     {	/* south pole case */
-                        den = Rq * Math.Cos(PeDefs.PE_FORTPI - 0.5 * lat_coord);
+                        den = Rq * Math.Cos(PeDefs.PE_PI4 - 0.5 * lat_coord);
                         lon_coord = den * Math.Sin(lon_wrap);
                         lat_coord = den * Math.Cos(lon_wrap);
                     }
@@ -126,15 +126,15 @@ namespace ESRI.ArcGIS.PE
                     // The ellipsoidal branches project the authalic latitude beta on a sphere of
                     // radius radius_p. The polar forms use Rq, which is 2 radius_p.
                     beta = PeMath3.phi_to_beta_wconst(e, lat_coord, d1);
-                    if (PeMacros.PE_EQ(lat_zero, PeDefsLocal.PE_HALFPI))
+                    if (PeMacros.PE_EQ(lat_zero, PeDefs.PE_PI2))
                     {	/* North polar aspect */
-                        den = Rq * Math.Sin(PeDefs.PE_FORTPI - 0.5 * beta);
+                        den = Rq * Math.Sin(PeDefs.PE_PI4 - 0.5 * beta);
                         lon_coord = den * Math.Sin(lon_wrap);
                         lat_coord = -den * Math.Cos(lon_wrap);
                     }
-                    else if (PeMacros.PE_EQ(lat_zero, -PeDefsLocal.PE_HALFPI))
+                    else if (PeMacros.PE_EQ(lat_zero, -PeDefs.PE_PI2))
                     {	/* South polar aspect */
-                        den = Rq * Math.Cos(PeDefs.PE_FORTPI - 0.5 * beta);
+                        den = Rq * Math.Cos(PeDefs.PE_PI4 - 0.5 * beta);
                         lon_coord = den * Math.Sin(lon_wrap);
                         lat_coord = den * Math.Cos(lon_wrap);
                     }
@@ -263,12 +263,12 @@ namespace ESRI.ArcGIS.PE
                         // distance, at most pi.
                         if (ce > 1.0) ce = 1.0;
                         ce = 2.0 * Math.Asin(ce);
-                        if (PeMacros.PE_EQ(lat_zero, PeDefsLocal.PE_HALFPI))
+                        if (PeMacros.PE_EQ(lat_zero, PeDefs.PE_PI2))
                         {	/* north pole case */
                             lat = Math.Asin(Math.Cos(ce));
                             lon_wrap = Math.Atan2(lon_coord, -lat_coord);
                         }
-                        else if (PeMacros.PE_EQ(lat_zero, -PeDefsLocal.PE_HALFPI))
+                        else if (PeMacros.PE_EQ(lat_zero, -PeDefs.PE_PI2))
                         {	/* south pole case */
                             lat = Math.Asin(-Math.Cos(ce));
                             lon_wrap = Math.Atan2(lon_coord, lat_coord);
@@ -298,7 +298,7 @@ namespace ESRI.ArcGIS.PE
                         lat = lat_zero;
                         lon_wrap = 0.0;
                     }
-                    else if (PeMacros.PE_EQ(lat_zero, PeDefsLocal.PE_HALFPI))
+                    else if (PeMacros.PE_EQ(lat_zero, PeDefs.PE_PI2))
                     {	/* Polar aspect */
                         den = rho / radius_p;
                         // den becomes rho²/(2 radius_p²), which equals 1 - sin(beta). Clamping at
@@ -310,7 +310,7 @@ namespace ESRI.ArcGIS.PE
                         lat = PeMath3.beta_to_phi_wconst(e, lat, d1);
                         lon_wrap = Math.Atan2(lon_coord, -lat_coord);
                     }
-                    else if (PeMacros.PE_EQ(lat_zero, -PeDefsLocal.PE_HALFPI))
+                    else if (PeMacros.PE_EQ(lat_zero, -PeDefs.PE_PI2))
                     {	/* South polar aspect */
                         den = rho / radius_p;
                         den *= 0.5 * den;
@@ -421,7 +421,7 @@ namespace ESRI.ArcGIS.PE
                 q = 0.0;
                 // At either pole q stays 0, and so does rq. The polar branches never read them,
                 // and this avoids dividing by cos_beta, which is zero there.
-                if (!PeMacros.PE_EQ(PeMacros.PE_ABS(lat_coord), PeDefsLocal.PE_HALFPI))
+                if (!PeMacros.PE_EQ(PeMacros.PE_ABS(lat_coord), PeDefs.PE_PI2))
                 {
                     if (PeMacros.PE_ZERO(lat_coord)) q = 1.0;
                     else

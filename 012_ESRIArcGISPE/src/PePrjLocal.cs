@@ -304,20 +304,20 @@ namespace ESRI.ArcGIS.PE
 				lat0_dash = PeMath.phi_to_phig(rf,lat0);	// geog -> lat0_dash
 				zabs = PeMath.phi_to_eta(rf,lat0);
 				dx = PeMath2.zabs(a*System.Math.Cos(zabs),a*System.Math.Sqrt(1- rf)*System.Math.Sin(zabs));
-				lat1 = ((PeMacros.PE_PIO2 - PeMacros.PE_ABS(lat0))* PeMacros.PE_SGN(1.0,lat0));
+				lat1 = ((PeDefs.PE_PI2 - PeMacros.PE_ABS(lat0))* PeMacros.PE_SGN(1.0,lat0));
 				zabs = PeMath.phi_to_eta(rf,lat1);
 				dy = PeMath2.zabs(a*System.Math.Cos(zabs),a*System.Math.Sqrt(1-rf)*System.Math.Sin(zabs));
 				dz = PeMacros.PE_ABS(lat0) + PeMath.phi_to_phig(rf,PeMacros.PE_ABS(lat1));
 				a0 = System.Math.Sin(dz)*dy;
 				t4 = 1-(a0*a0)/(a*a);
 				row1_ = dx*System.Math.Cos(PeMacros.PE_ABS(lat0-lat0_dash));
-				if ((PeMacros.PE_ZERO(lat0) || (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0),PeMacros.PE_PIO2))))
+				if ((PeMacros.PE_ZERO(lat0) || (PeMacros.PE_EQ(PeMacros.PE_ABS(lat0),PeDefs.PE_PI2))))
 				{
 					row2_ = row1_;lo = row1_;
 				}
 				else
 				{
-					lat1 = dy*System.Math.Sin(PeMacros.PE_PIO2-dz);
+					lat1 = dy*System.Math.Sin(PeDefs.PE_PI2-dz);
 					if ( lat0 > 0.0 )
 					{
 						row2_ = row1_ + lat1;lo = row1_-lat1;

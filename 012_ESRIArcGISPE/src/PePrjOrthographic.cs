@@ -127,7 +127,7 @@ namespace ESRI.ArcGIS.PE
 
 					// At a pole, the general Atan2 form loses the longitude, so the polar form is
 					// used.
-					longitude = PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeMacros.HALFPI)
+					longitude = PeMacros.PE_EQ(PeMacros.PE_ABS(lat0), PeDefs.PE_PI2)
 						? System.Math.Atan2(x, y * PeMacros.PE_SGN(1.0, (-lat0)))
 			            : System.Math.Atan2(x * sinc, rh * cosphi0 * cosc - y * sinphi0 * sinc);
 			        latitude = System.Math.Asin(cosc * sinphi0 + y * sinc * cosphi0 / rh);

@@ -135,7 +135,7 @@ namespace ESRI.ArcGIS.PE
           // Use spherical formulae for calculations.
           lat = y / a;
 
-          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat), (PeMacros.PI / 2.0)))
+          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat), (PeDefs.PE_PI / 2.0)))
             lam = 0.0;
           else
             lam = (x / (a * Math.Cos(lat)));
@@ -146,7 +146,7 @@ namespace ESRI.ArcGIS.PE
           mu = y / me;
           lat = PeMath3.mu_to_phi_wconst(es, mu, rconst);
 
-          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat), (PeMacros.PI / 2.0)))
+          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lat), (PeDefs.PE_PI / 2.0)))
             lam = 0.0;
           else
           {
@@ -155,10 +155,10 @@ namespace ESRI.ArcGIS.PE
         }
 
         // make sure we didn't go too far wrt +/- 180 degrees
-        if (Math.Abs(lam) > PeMacros.PI)
+        if (Math.Abs(lam) > PeDefs.PE_PI)
         {
-          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lam), PeMacros.PI))
-            lam = PeMacros.PE_SGN(PeMacros.PI, lam);
+          if (PeMacros.PE_EQ(PeMacros.PE_ABS(lam), PeDefs.PE_PI))
+            lam = PeMacros.PE_SGN(PeDefs.PE_PI, lam);
         }
 
         lon = lam + lon_0;

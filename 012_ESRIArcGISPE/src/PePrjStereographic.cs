@@ -10,7 +10,7 @@ namespace ESRI.ArcGIS.PE
 		/// </summary>
 		internal static PeProjListEntry vector = new PeProjListEntry
 		(
-		PeConstants_Peppm.PE_PRJCOD_STEREO,
+		PeProjectionDefs.PE_PRJ_STEREOGRAPHIC,
 		"ESRI","10.1.0","Stereographic",
 		new PeProjectionFunction(forward),
 		new PeProjectionFunction(inverse),
@@ -59,12 +59,12 @@ namespace ESRI.ArcGIS.PE
 			int	j;
 			int cnt = 0;
 
-			a = sph[PeConstants_Peppm.PE_ITH_AXIS];
-			band = sph[PeConstants_Peppm.PE_ITH_BAND];
+			a = sph[PeDefs.PE_SPH_A];
+			band = sph[PeDefs.PE_SPH_E2];
 			
-			k = parm[PeConstants_Peppm.PE_ITH_SCALE];
-			clat =  parm[PeConstants_Peppm.PE_ITH_ORG_LAT];
-			clon = parm[PeConstants_Peppm.PE_ITH_CENT_MER];
+			k = parm[PeDefs.PE_PARM_K0];
+			clat =  parm[PeDefs.PE_PARM_PHI0];
+			clon = parm[PeDefs.PE_PARM_LAM0];
 
 			if(dconst == null)
 			{
@@ -115,17 +115,17 @@ namespace ESRI.ArcGIS.PE
 						z = denom * cosphi * Math.Sin(x);
 						p = denom * Math.Sin(y);
 					}
-					else if (PeMacros.PE_EQ(clat, PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, PeDefs.PE_PI2))
 					{
 						// On the central meridian p is negative, so it lies below the pole; the
 						// south polar case drops the sign.
-						q = rho * Math.Tan(PeConstants_Peppm.PE_FORTHPI - y/2.0);
+						q = rho * Math.Tan(PeDefs.PE_PI4 - y/2.0);
 						z = q * Math.Sin(x);
 						p = -q * Math.Cos(x);
 					}
-					else if (PeMacros.PE_EQ(clat, -PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, -PeDefs.PE_PI2))
 					{
-						q = rho * Math.Tan(PeConstants_Peppm.PE_FORTHPI + y/2.0);
+						q = rho * Math.Tan(PeDefs.PE_PI4 + y/2.0);
 						z = q * Math.Sin(x);
 						p = q * Math.Cos(x);
 					}
@@ -153,17 +153,17 @@ namespace ESRI.ArcGIS.PE
 						z = a2 * coschi * Math.Sin(x);
 						p = a2 * sinchi;					
 					}
-					else if (PeMacros.PE_EQ(clat, PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, PeDefs.PE_PI2))
 					{
-						q = Math.Tan(PeConstants_Peppm.PE_FORTHPI - chi/2.0);
+						q = Math.Tan(PeDefs.PE_PI4 - chi/2.0);
 						// Dividing by k2 matches the inverse, which multiplies rh/rho by k2.
 						a3 = rho * q/k2;
 						z = a3 * Math.Sin(x);
 						p = -a3 * Math.Cos(x);
 					}
-					else if (PeMacros.PE_EQ(clat, -PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, -PeDefs.PE_PI2))
 					{
-						q = Math.Tan(PeConstants_Peppm.PE_FORTHPI + chi/2.0);
+						q = Math.Tan(PeDefs.PE_PI4 + chi/2.0);
 						a3 = rho * q/k2;
 						z = a3 * Math.Sin(x);
 						p = a3 * Math.Cos(x);
@@ -221,12 +221,12 @@ namespace ESRI.ArcGIS.PE
 			int	j;
 			int cnt = 0;
 
-			a = sph[PeConstants_Peppm.PE_ITH_AXIS];
-			band = sph[PeConstants_Peppm.PE_ITH_BAND];
+			a = sph[PeDefs.PE_SPH_A];
+			band = sph[PeDefs.PE_SPH_E2];
 			
-			k = parm[PeConstants_Peppm.PE_ITH_SCALE];
-			clat =  parm[PeConstants_Peppm.PE_ITH_ORG_LAT];
-			clon = parm[PeConstants_Peppm.PE_ITH_CENT_MER];
+			k = parm[PeDefs.PE_PARM_K0];
+			clat =  parm[PeDefs.PE_PARM_PHI0];
+			clon = parm[PeDefs.PE_PARM_LAM0];
 
 			if(dconst == null)
 			{
@@ -279,12 +279,12 @@ namespace ESRI.ArcGIS.PE
 						lat = Math.Asin(y/rh * sinc);
 						lon = Math.Atan2(x*sinc, rh*cosc);
 					}
-					else if (PeMacros.PE_EQ(clat, PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, PeDefs.PE_PI2))
 					{
 						lat = Math.Asin(cosc);
 						lon = Math.Atan2(x, -y);
 					}					
-					else if (PeMacros.PE_EQ(clat, -PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, -PeDefs.PE_PI2))
 					{
 						lat = -Math.Asin(cosc);
 						lon = Math.Atan2(x,y);
@@ -310,17 +310,17 @@ namespace ESRI.ArcGIS.PE
 						lat = PeMath3.chi_to_phi_wconst(band, Math.Asin(y/rh * sinc), mu4);
 						lon = Math.Atan2(x*sinc, rh*cosc);
 					}
-					else if (PeMacros.PE_EQ(clat, PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, PeDefs.PE_PI2))
 					{
 						// Inverts forward's a3 = rho·q/k2 to recover tan(π/4 − chi/2).
 						tphi = rh/rho * k2;
-						lat = PeMath3.chi_to_phi_wconst(band, PeConstants_Peppm.PE_HALF_PI - 2 * Math.Atan(tphi), mu4);
+						lat = PeMath3.chi_to_phi_wconst(band, PeDefs.PE_PI2 - 2 * Math.Atan(tphi), mu4);
 						lon = Math.Atan2(x, -y);
 					}					
-					else if (PeMacros.PE_EQ(clat, -PeConstants_Peppm.PE_HALF_PI))
+					else if (PeMacros.PE_EQ(clat, -PeDefs.PE_PI2))
 					{
 						tphi = rh/rho * k2;
-						lat = -PeMath3.chi_to_phi_wconst(band, PeConstants_Peppm.PE_HALF_PI - 2 * Math.Atan(tphi), mu4);
+						lat = -PeMath3.chi_to_phi_wconst(band, PeDefs.PE_PI2 - 2 * Math.Atan(tphi), mu4);
 						lon = Math.Atan2(x,y);
 					}										
 					else
@@ -360,10 +360,10 @@ namespace ESRI.ArcGIS.PE
 			int	cd_len;
             double es;
 
-			a = sph[PeConstants_Peppm.PE_ITH_AXIS];
-			band = sph[PeConstants_Peppm.PE_ITH_BAND];
-			k = parm[PeConstants_Peppm.PE_ITH_SCALE];
-			clat =  parm[PeConstants_Peppm.PE_ITH_ORG_LAT];
+			a = sph[PeDefs.PE_SPH_A];
+			band = sph[PeDefs.PE_SPH_E2];
+			k = parm[PeDefs.PE_PARM_K0];
+			clat =  parm[PeDefs.PE_PARM_PHI0];
 			
 			ci_len = PeConstants_Peppm.PE_CONST_STEREO_IVALS;
 			if (PeMacros.PE_SPHERE(band))
@@ -436,9 +436,9 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int forward(double[] sph, double[] parm, int n_in, double[,] coord, int[] iconst, double[] dconst)
 		{
-			double a = sph[PeConstants_Peppm.PE_ITH_AXIS];
-			double clon = parm[PeConstants_Peppm.PE_ITH_CENT_MER];
-			double clat = parm[PeConstants_Peppm.PE_ITH_ORG_LAT];
+			double a = sph[PeDefs.PE_SPH_A];
+			double clon = parm[PeDefs.PE_PARM_LAM0];
+			double clat = parm[PeDefs.PE_PARM_PHI0];
 			double y;
 			double x;
 			double lon;
@@ -461,12 +461,12 @@ namespace ESRI.ArcGIS.PE
 				{
 				  // At a pole the latitude becomes the signed literal just under π/2, keeping
 				  // tan(π/4 + y/2) finite.
-				  if (PeMacros.PE_EQ(PeMacros.PE_ABS(y), PeConstants_Peppm.PE_HALF_PI))
+				  if (PeMacros.PE_EQ(PeMacros.PE_ABS(y), PeDefs.PE_PI2))
 				  {
 					y = PeMacros.PE_SGN(1.570796326794891, y);
 				  }
-				  x = a * lon * (y - clat) / (Math.Log(Math.Tan((PeConstants_Peppm.PE_PI * 0.25) + (y * 0.5)) / 
-					Math.Tan((PeConstants_Peppm.PE_PI * 0.25) + (clat * 0.5))));
+				  x = a * lon * (y - clat) / (Math.Log(Math.Tan((PeDefs.PE_PI * 0.25) + (y * 0.5)) / 
+					Math.Tan((PeDefs.PE_PI * 0.25) + (clat * 0.5))));
 				  // The y output is the distance along the meridian from the origin latitude, e.g.
 				  // a = 1, clat = 0 and latitude π/4 give about 0.785.
 				  zs = a * (y - clat);
@@ -480,9 +480,9 @@ namespace ESRI.ArcGIS.PE
 
 		internal static int inverse(double[] sph, double[] parm, int n_in, double[,] coord, int[] iconst, double[] dconst)
 		{
-			double	a = sph[PeConstants_Peppm.PE_ITH_AXIS];
-			double clon = parm[PeConstants_Peppm.PE_ITH_CENT_MER];
-			double clat = parm[PeConstants_Peppm.PE_ITH_ORG_LAT];
+			double	a = sph[PeDefs.PE_SPH_A];
+			double clon = parm[PeDefs.PE_PARM_LAM0];
+			double clat = parm[PeDefs.PE_PARM_PHI0];
 			double x;
 			double y;
 			double lon;
@@ -504,13 +504,13 @@ namespace ESRI.ArcGIS.PE
 				else 
 				{
 				  lat = (y /a) + clat;
-				  lon = x / ((lat - clat) * a) * Math.Log(Math.Tan((PeConstants_Peppm.PE_PI * 0.25) + (lat * 0.5)) / 
-					Math.Tan((PeConstants_Peppm.PE_PI * 0.25) + (clat * 0.5)));
+				  lon = x / ((lat - clat) * a) * Math.Log(Math.Tan((PeDefs.PE_PI * 0.25) + (lat * 0.5)) / 
+					Math.Tan((PeDefs.PE_PI * 0.25) + (clat * 0.5)));
 				  // A result beyond π but within tolerance of it is pinned to ±π before the
 				  // central meridian is added.
-				  if(Math.Abs(lon) > PeConstants_Peppm.PE_PI && PeMacros.PE_EQ(Math.Abs(lon), PeConstants_Peppm.PE_PI))
+				  if(Math.Abs(lon) > PeDefs.PE_PI && PeMacros.PE_EQ(Math.Abs(lon), PeDefs.PE_PI))
 				  {
-					lon = PeMacros.PE_SGN(PeConstants_Peppm.PE_PI, lon);
+					lon = PeMacros.PE_SGN(PeDefs.PE_PI, lon);
 				  }
 				}
 				coord[j,1] = lat;

@@ -137,7 +137,7 @@ class PePrjStereographicSouthPole
       // The origin is the south pole. Longitude there is undefined and set to 0.
       if (PeMacros.PE_EQ(rho, 0.0))
 	{
-	lat = -PeConstDouble.M_HALFPI;
+	lat = -PeDefs.PE_PI2;
 	lon = 0.0;
 	}
       else if (PeMacros.PE_SPHERE(eccentricity))
@@ -150,7 +150,7 @@ class PePrjStereographicSouthPole
       else
 	{
         tangent = rho/muf*e_sqr;
-	tmp = PeConstDouble.M_HALFPI - 2.0*Math.Atan(tangent);
+	tmp = PeDefs.PE_PI2 - 2.0*Math.Atan(tangent);
 	lat = -PeMath3.chi_to_phi_wconst(eccentricity, tmp, cc);
 	lon= Math.Atan2(x,y);
 	}
@@ -189,7 +189,7 @@ class PePrjStereographicSouthPole
     if (PeMacros.PE_SPHERE(e))
       {
       double ssinf;
-      p0s = PeMacros.PE_ABS(-PeConstDouble.M_HALFPI - standard_parallel);
+      p0s = PeMacros.PE_ABS(-PeDefs.PE_PI2 - standard_parallel);
       ssinf = 0.5 * (1.0 + Math.Cos(p0s));
       muf = 2.0*a*ssinf;
       
@@ -218,7 +218,7 @@ class PePrjStereographicSouthPole
     }
 	
 	internal static PeProjListEntry vector = new PeProjListEntry(
-	    (int) (PeProjectionId.STEREOGRAPHIC_SOUTH_POLE) /* pe_id_projection */,
+	    (int) (PeProjectionDefs.PE_PRJ_STEREOGRAPHIC_SOUTH_POLE) /* pe_id_projection */,
 	    "ESRI" /* pe_id_authority */,
 	    "10.1.0" /* pe_version */,
 	    "Stereographic_South_Pole" /* name */,

@@ -7,6 +7,6 @@ namespace ESRI.ArcGIS.PE
 		/// rather than having its own.
 		/// </summary>
 		internal static PeProjListEntry vector = new PeProjListEntry
-			(PeProjection.TRANSVERSE_MERCATOR,"ESRI","10.1.0","Transverse_Mercator",new PeProjectionFunction(PePrjGaussKruger.forward),new PeProjectionFunction(PePrjGaussKruger.inverse),new PePCSConstFunction(PePrjGaussKruger.constants));
+			(PeProjectionDefs.PE_PRJ_TRANSVERSE_MERCATOR,"ESRI","10.1.0","Transverse_Mercator",new PeProjectionFunction(PePrjGaussKruger.forward),new PeProjectionFunction(PePrjGaussKruger.inverse),new PePCSConstFunction(PePrjGaussKruger.constants));
 	}
 }

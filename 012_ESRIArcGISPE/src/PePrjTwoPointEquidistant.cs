@@ -265,7 +265,7 @@ internal static int inverse(
 /// </summary>
 internal static PeProjListEntry vector = 
       new PeProjListEntry(
-            (int)(peProjectionEnum.pePrjTwoPointEquidistance),
+            (int)(PeProjectionDefs.PE_PRJ_TWO_POINT_EQUIDISTANT),
             "ESRI",
             "10.1.0",
             "Two_Point_Equidistant",

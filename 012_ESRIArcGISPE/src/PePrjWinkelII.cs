@@ -62,7 +62,7 @@ class PePrjWinkelII {
 	}
 
 	internal static PeProjListEntry vector = new PeProjListEntry(
-	  (int) (PeProjectionId.WINKEL_II) /* code */,
+	  (int) (PeProjectionDefs.PE_PRJ_WINKEL_II) /* code */,
 	  "ESRI" /* pe_id_authority */,
 	  "10.1.0" /* pe_version */,
 	  "Winkel_II" /* name */,	

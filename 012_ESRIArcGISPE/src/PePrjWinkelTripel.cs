@@ -585,7 +585,7 @@ namespace ESRI.ArcGIS.PE
 		}
 		
 		internal static PeProjListEntry vector = new PeProjListEntry(
-			(int) PeProjectionId.WINKEL_TRIPEL,					/* code */
+			(int) PeProjectionDefs.PE_PRJ_WINKEL_TRIPEL,					/* code */
 			"ESRI" /* pe_id_authority */,
 			"10.1.0" /* pe_version */,
 			"Winkel_Tripel" /* name */,

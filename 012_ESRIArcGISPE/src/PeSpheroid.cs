@@ -20,7 +20,7 @@ private double mFlattening;
 
 private void init()
 {
-  mHdr = new PeHeader((uint)peObject.peSPHEROID_TYPE);
+  mHdr = new PeHeader((int)PeDefs.PE_TYPE_SPHEROID);
   mAuthority  = null;
   mAxis       = 0;
   mFlattening = 0;
@@ -44,21 +44,21 @@ public PeSpheroid(
   if (name != null && name.Length >= 80)
   {
       throw new PeProjectionException("PeSpheroid()",
-                                     PeErrorCode.VALUE_OUT_OF_RANGE,
+                                     PeExceptionDefs.PE_ERR_NEW_INVALID_NUM_VALUES,
                                      name);
   }
 
   if (axis < 0)
   {
       throw new PeProjectionException("PeSpheroid()",
-                                     PeErrorCode.SPHEROID_BAD_SEMI_MAJOR,
+                                     PeExceptionDefs.PE_ERR_NEW_INVALID_SPHEROID_AXIS,
                                      PeConvert.dtoa(axis));
   }
 
   if (flattening < 0 || flattening > 1)
   {
       throw new PeProjectionException("PeSpheroid()",
-                                     PeErrorCode.SPHEROID_BAD_FLATTENING,
+                                     PeExceptionDefs.PE_ERR_NEW_INVALID_SPHEROID_FLATTENING,
                                      PeConvert.dtoa(flattening));
   }
 
@@ -104,7 +104,7 @@ public static PeSpheroid fromString(string str)
     {
     if (str == null)
     throw new PeProjectionException("PeSpheroid.fromString()",
-                                   PeErrorCode.NULL_INPUT);
+                                   PeExceptionDefs.PE_ERR_WKT_NULL_STRING);
 
     PeTokenList tl = new PeTokenList();
     if (tl.parse(str, "spheroid") == 0)
@@ -189,14 +189,14 @@ public override string toString(int mode)
 
   int tmask = mode;
 
-  if((tmask & (int)peObject.PE_TO_STRING_CODE) != 0)
+  if((tmask & (int)PeDefs.PE_STR_AUTH_ALL) != 0)
     {
       mAuthority  = getAuth();
     }
-  else if((tmask & (int)peObject.PE_TO_STRING_AUTHORITY) != 0)
+  else if((tmask & (int)PeDefs.PE_STR_AUTH_TOP) != 0)
     {
       mAuthority  = getAuth();
-      tmask      &= ~((int)peObject.PE_TO_STRING_AUTHORITY | (int)peObject.PE_TO_STRING_CODE);
+      tmask      &= ~((int)PeDefs.PE_STR_AUTH_TOP | (int)PeDefs.PE_STR_AUTH_ALL);
     }
 
     double eccentricity;
@@ -287,7 +287,7 @@ internal int parse(
 
   if (start >= tl.getSize())
         throw new PeProjectionException("PeSpheroid.parse()",
-                                       PeErrorCode.UNEXPECTED_ERROR, PeConvert.itoa(start));
+                                       PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
 
 
   int level, nend, end;
@@ -307,19 +307,19 @@ internal int parse(
   // Keyword, name, axis and inverse flattening make at least four tokens.
   if (chunk_size < 2+1+1 ){
     throw new PeProjectionException("PeSpheroid.parse()",
-                                   PeErrorCode.BAD_UNKNOWN_TOKEN);
+                                   PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME);
   }
 
   if (!PeString.equals(tl.getString(start), "spheroid")){
     throw new PeProjectionException("PeSpheroid.parse()",
-                                   PeErrorCode.MISSING_OPEN_BRACKET, "spheroid");
+                                   PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX, "spheroid");
   }
 
   start++;  //skip the keyword...
 
   if (tl.getLevel(start) > level+1){
     throw new PeProjectionException("PeSpheroid.parse()",
-                                    PeErrorCode.MISSING_CLOSE_BRACKET);
+                                    PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
   }
 
   name = tl.getString(start);
@@ -329,7 +329,7 @@ internal int parse(
   // A zero axis is accepted here and in the constructor.
   if (axis < 0) {
      throw new PeProjectionException("PeSpheroid()",
-                                     PeErrorCode.SPHEROID_BAD_AXIS,
+                                     PeExceptionDefs.PE_ERR_NEW_INVALID_SPHEROID_AXIS,
                                      PeConvert.dtoa(axis));
   }
 
@@ -340,7 +340,7 @@ internal int parse(
   // flattening lands in (0, 1].
   if (flattening != 0 && flattening < 1) {
       throw new PeProjectionException("PeSpheroid()",
-                                      PeErrorCode.SPHEROID_BAD_ECCENCENTRICITY,
+                                      PeExceptionDefs.PE_ERR_NEW_INVALID_SPHEROID_FLATTENING,
                                      PeConvert.dtoa(flattening));
   }
 
@@ -354,13 +354,13 @@ internal int parse(
   for (nend = start;  nend < end;  nend = count){
     if (tl.getLevel(nend) < level+1){
       throw new PeProjectionException("PeSpheroid()",
-                                     PeErrorCode.UNEXPECTED_NUM_ARGS);
+                                     PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
     }
 
     if (PeString.equals(tl.getString(nend), "authority")){
       if (authority != null){
         throw new PeProjectionException("PeSpheroid()",
-                                       PeErrorCode.DUPLICATE_KEYWORD);
+                                       PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
       }
       authority = new PeAuthority();
       count = authority.parse(tl, nend);

@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.PE
         {
             // The header takes the generic unit subtype, where PeAngunit uses the angular one.
             // Because this replaces mHdr, it must run before the name and status are set.
-            mHdr = new PeHeader(PeSubtype.ESRI_UNIT);
+            mHdr = new PeHeader(PeDefs.PE_TYPE_UNIT);
             mAuthority = null;
             mFactor = 0.0;
             mRefcode = 0;
@@ -69,16 +69,16 @@ namespace ESRI.ArcGIS.PE
             // Throws when the name is at least MAX_NAME_LEN long or the factor is not above 0.0. A
             // null name skips the length check.
             string newname;
-            if (name != null && name.Length >= PeDefs.MAX_NAME_LEN)
+            if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
             {
                 throw new PeProjectionException(
-                   "PeUnit()", PeDefs.PEE_NAME_TOO_LONG, name);
+                   "PeUnit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
             }
 
             if (factor <= 0.0)
             {
                 throw new PeProjectionException(
-                    "PeUnit()", PeDefs.PEE_BAD_UNITS, PeConvert.dtoa(factor));
+                    "PeUnit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR, PeConvert.dtoa(factor));
             }
             // The synonym is resolved before validation so that validateAny sees the resolved name
             // and may adjust the factor for it.
@@ -112,16 +112,16 @@ namespace ESRI.ArcGIS.PE
         public PeUnit(string name, string display, string plural, string abbr, double factor)
         {
             string newname;
-            if (name != null && name.Length >= PeDefs.MAX_NAME_LEN)
+            if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
             {
                 throw new PeProjectionException(
-                   "PeUnit()", PeDefs.PEE_NAME_TOO_LONG, name);
+                   "PeUnit()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
             }
 
             if (factor <= 0.0)
             {
                 throw new PeProjectionException(
-                    "PeUnit()", PeDefs.PEE_BAD_UNITS, PeConvert.dtoa(factor));
+                    "PeUnit()", PeExceptionDefs.PE_ERR_NEW_INVALID_UNIT_FACTOR, PeConvert.dtoa(factor));
             }
             newname = fixName(name);
             factor = PeUnitValidate.validateAny(factor, newname);
@@ -188,10 +188,10 @@ namespace ESRI.ArcGIS.PE
             {
                 if (str == null)
                 {
-                    throw new PeProjectionException("PeUnit.fromString()", PeDefs.PEE_MEM);
+                    throw new PeProjectionException("PeUnit.fromString()", PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
                 }
                 PeTokenList tl = new PeTokenList();
-                if (tl.parse(str, "unit") == PeDefs.PE_OK)
+                if (tl.parse(str, "unit") == 0)
                 {
                     unit = new PeUnit();
                     unit.parse(tl, 0);
@@ -263,7 +263,7 @@ namespace ESRI.ArcGIS.PE
 
         public override string toString()
         {
-            return toString(PeDefs.PE_TO_STR_NORMAL);
+            return toString(PeDefs.PE_STR_OPTS_NONE);
         }
 
         public override string toString(int mode)
@@ -272,19 +272,19 @@ namespace ESRI.ArcGIS.PE
             int new_mode = mode;
             // PE_TO_STR_AUTH writes the authority and keeps the mode. PE_TO_STR_FIX_AUTH alone
             // writes it but clears both flags in the mode given to the authority.
-            if ((new_mode & PeDefs.PE_TO_STR_AUTH) != 0)
+            if ((new_mode & PeDefs.PE_STR_AUTH_TOP) != 0)
                 auth = getAuth();
-            else if ((new_mode & PeDefs.PE_TO_STR_FIX_AUTH) != 0)
+            else if ((new_mode & PeDefs.PE_STR_AUTH_ALL) != 0)
             {
                 auth = getAuth();
-                new_mode &= ~(PeDefs.PE_TO_STR_AUTH | PeDefs.PE_TO_STR_FIX_AUTH);
+                new_mode &= ~(PeDefs.PE_STR_AUTH_TOP | PeDefs.PE_STR_AUTH_ALL);
             }
 
             // The output is the upper-cased UNIT keyword, then the quoted name and the factor,
             // optionally the three quoted attributes, then the authority, closed by "]".
-            string str = PeWktConstants.UNIT.ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
+            string str = PeDefs.PE_NAME_UNIT.ToUpper() + "[\"" + getName() + "\"," + PeConvert.dtoa(mFactor);
             // Null attributes concatenate as empty strings and are written as "".
-            if ((mode & PeDefs.PE_TO_STR_ALL_ATTR) != 0)
+            if ((mode & PeDefs.PE_STR_AUTH_ALL) != 0)
             {
                 str += ",\"";
                 str += mDisplay;
@@ -372,7 +372,7 @@ namespace ESRI.ArcGIS.PE
             if (start >= tl.getSize())
             {
                 throw new PeProjectionException("PeUnit.parse()",
-                                                PeDefs.PEE_LIST_SYNTAX,
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX,
                                                 PeConvert.itoa(start));
             }
 
@@ -386,19 +386,19 @@ namespace ESRI.ArcGIS.PE
             last = i;
             count = last - start;
             // count includes the keyword token itself.
-            if (count < PeWktParameter.REQ_LIST_COUNT)
+            if (count < 3)
             {
                 throw new PeProjectionException("PeUnit.parse()",
-                                                PeDefs.PEE_BAD_PARM_COUNT);
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
             }
 
 
-            // Only the exact PeWktConstants.UNIT keyword is accepted here.
-            if (!(PeString.equals(tl.getString(start), PeWktConstants.UNIT)))
+            // Only the exact PeDefs.PE_NAME_UNIT keyword is accepted here.
+            if (!(PeString.equals(tl.getString(start), PeDefs.PE_NAME_UNIT)))
             {
                 throw new PeProjectionException("PeUnit.parse()",
-                                                PeDefs.PEE_BAD_PARM_STRING,
-                                                PeWktConstants.UNIT);
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME,
+                                                PeDefs.PE_NAME_UNIT);
             }
             ++start;
 
@@ -406,7 +406,7 @@ namespace ESRI.ArcGIS.PE
             if (tl.getLevel(start) > status + 1)
             {
                 throw new PeProjectionException("PeUnit.parse()",
-                                                PeDefs.PEE_BAD_LIST_LEVEL);
+                                                PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_LEVEL);
             }
 
             /* attribute 1, name */
@@ -429,11 +429,11 @@ namespace ESRI.ArcGIS.PE
             // abbreviation.
             for (i = start; i < last; i = next)
             {
-                if (PeString.equals(tl.getString(i), PeWktConstants.AUTHORITY))
+                if (PeString.equals(tl.getString(i), PeDefs.PE_NAME_AUTHORITY))
                 {
                     /* authority */
                     if (authority != null)
-                        throw new PeProjectionException("PeUnit.parse()", PeDefs.PEE_BAD_AUTH);
+                        throw new PeProjectionException("PeUnit.parse()", PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
                     authority = new PeAuthority();
                     next = authority.parse(tl, i);
                 }
@@ -485,7 +485,7 @@ namespace ESRI.ArcGIS.PE
 
             mHdr.setName(name);
             // Parsed units get USER_OBJ_AUTHVALID, where the constructors set status 1.
-            mHdr.setStatus(PeHeader.USER_OBJ_AUTHVALID);
+            mHdr.setStatus(PeDefs.PE_STATUS_USER);
             mAuthority = authority;
             mDisplay = display;
             mPlural = plural;

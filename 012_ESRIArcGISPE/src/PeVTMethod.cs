@@ -22,7 +22,7 @@ private PeVTConstFunction  mVTconstfunc;
 
 private void init()
 {
-  mHdr = new PeHeader((uint)peObject.peVTMETHOD_TYPE);
+  mHdr = new PeHeader((int)PeDefs.PE_TYPE_VTMETHOD);
 
   mAuthority     = null;
   mForward       = null;
@@ -49,7 +49,7 @@ public PeVTMethod(string name)
   if (entry == null)
   {
         throw new PeProjectionException("PeVTMethod()",
-                                PeErrorCode.VTMETHOD_NOT_FOUND);
+                                PeExceptionDefs.PE_ERR_NEW_INVALID_VTMETHOD_NAME);
   }
 
   init();
@@ -74,13 +74,13 @@ internal PeVTMethod(
   if (name != null  &&  name.Length >= 80)
   {
         throw new PeProjectionException("PeVTMethod()",
-                                       PeErrorCode.VALUE_OUT_OF_RANGE);
+                                       PeExceptionDefs.PE_ERR_NEW_INVALID_NUM_VALUES);
   }
 
   if (forward == null  ||  inverse == null)
   {
         throw new PeProjectionException("PeVTMethod()",
-                                       PeErrorCode.NULL_OBJECT);
+                                       PeExceptionDefs.PE_ERR_NEW_NULL_VTMETHOD);
   }
 
   init();
@@ -122,7 +122,7 @@ public static PeVTMethod fromString(string  str)
     {
     if (str == null)
     throw new PeProjectionException("PeVTMethod.fromString()",
-                                   PeErrorCode.NULL_INPUT);
+                                   PeExceptionDefs.PE_ERR_WKT_NULL_STRING);
 
     PeTokenList tl = new PeTokenList();
     if (tl.parse(str, "vtmethod") == 0)
@@ -214,14 +214,14 @@ public override string toString(int mode)
 
   int tmask = mode;
 
-  if((tmask & (int)peObject.PE_TO_STRING_CODE) != 0)
+  if((tmask & (int)PeDefs.PE_STR_AUTH_ALL) != 0)
     {
       mAuthority  = getAuth();
     }
-  else if((tmask & (int)peObject.PE_TO_STRING_AUTHORITY) != 0)
+  else if((tmask & (int)PeDefs.PE_STR_AUTH_TOP) != 0)
     {
       mAuthority  = getAuth();
-      tmask      &= ~((int)peObject.PE_TO_STRING_AUTHORITY | (int)peObject.PE_TO_STRING_CODE);
+      tmask      &= ~((int)PeDefs.PE_STR_AUTH_TOP | (int)PeDefs.PE_STR_AUTH_ALL);
     }
 
     String temp;
@@ -338,7 +338,7 @@ internal int parse(
 
   if (start >= tl.getSize())
         throw new PeProjectionException("PeVTMethod.parse()",
-                                       PeErrorCode.UNEXPECTED_ERROR, PeConvert.itoa(start));
+                                       PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
 
 
   int level, nend, end;
@@ -359,12 +359,12 @@ internal int parse(
   // At least the keyword and the name are required.
   if (chunk_size < 2 ){
     throw new PeProjectionException("PeVTMethod.parse()",
-                                   PeErrorCode.BAD_UNKNOWN_TOKEN);
+                                   PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME);
   }
 
   if (!PeString.equals(tl.getString(start), "vtmethod")){
     throw new PeProjectionException("PeVTMethod.parse()",
-                                   PeErrorCode.MISSING_OPEN_BRACKET, "vtmethod");
+                                   PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX, "vtmethod");
   }
 
   start++;  //skip the keyword...
@@ -372,7 +372,7 @@ internal int parse(
   // The name must be a direct child of the keyword.
   if (tl.getLevel(start) > level+1){
     throw new PeProjectionException("PeVTMethod.parse()",
-                                    PeErrorCode.MISSING_CLOSE_BRACKET);
+                                    PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_SYNTAX);
   }
 
   name = tl.getString(start);
@@ -382,13 +382,13 @@ internal int parse(
   for (nend = start;  nend < end;  nend = count){
     if (tl.getLevel(nend) < level+1){
       throw new PeProjectionException("PeVTMethod.parse()",
-                                     PeErrorCode.UNEXPECTED_NUM_ARGS);
+                                     PeExceptionDefs.PE_ERR_WKT_SYNTAX_INSUFFICIENT_TOKENS);
     }
 
     if (PeString.equals(tl.getString(nend), "authority")){
       if (authority != null){
         throw new PeProjectionException("PeVTMethod.parse()",
-                                       PeErrorCode.DUPLICATE_KEYWORD);
+                                       PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
       }
       authority = new PeAuthority();
       // authority.parse returns the index after its own chunk, which becomes the next item.

@@ -58,8 +58,8 @@ int dir = direction;
 switch (dir)
 {
   //peVTTransForward, peVTTransInverse --
-  case (int)peVerttranDirection.peVTTransForward:
-  case (int)peVerttranDirection.peVTTransInverse:
+  case (int)PeDefs.PE_TRANSFORM_1_TO_2:
+  case (int)PeDefs.PE_TRANSFORM_2_TO_1:
 
   if ((verttran == null) || (h == null) || (n <= 0)) return 0;
 
@@ -104,7 +104,7 @@ switch (dir)
   int vtmeth = vertMethod.getCode();
 
   //choose direction...
-  method = ((direction == (int)peVerttranDirection.peVTTransForward)) ? forward : inverse;
+  method = ((direction == (int)PeDefs.PE_TRANSFORM_1_TO_2)) ? forward : inverse;
 
   //fill allowed parms with their defaults, given inputs...
   parms = vertcs1.getParameters();
@@ -184,7 +184,7 @@ switch (dir)
   switch (dir)
   {
   //case PE_VTTRANS_FORWARD --
-  case (int)peVerttranDirection.peVTTransForward:
+  case (int)PeDefs.PE_TRANSFORM_1_TO_2:
     // Heights enter the method in its working units: forward uses (h - so) * f0, so so = 10 and f0
     // = 0.3048 turn 110 into 30.48. The loop is skipped for factor 1 and shift 0.
     if (f0 != 1 || so != 0)
@@ -197,7 +197,7 @@ switch (dir)
     break;
 
   //case PE_VTTRANS_INVERSE --
-  case (int)peVerttranDirection.peVTTransInverse:
+  case (int)PeDefs.PE_TRANSFORM_2_TO_1:
     if (df0 != 1 || zf_df0 != 0)
     {
       for (i = 0; i < n; i++)
@@ -214,7 +214,7 @@ switch (dir)
   switch (dir)
   {
   //case PE_VTTRANS_FORWARD --
-  case (int)peVerttranDirection.peVTTransForward:
+  case (int)PeDefs.PE_TRANSFORM_1_TO_2:
     if (df0 != 1 || zf_df0 != 0)
     {
       for (i = 0; i < n; i++)
@@ -225,7 +225,7 @@ switch (dir)
     break;
 
   //case PE_VTTRANS_INVERSE --
-  case (int)peVerttranDirection.peVTTransInverse:
+  case (int)PeDefs.PE_TRANSFORM_2_TO_1:
     if (f0 != 1 || so != 0)
     {
         for (i = 0; i < n; i++)
@@ -251,13 +251,13 @@ return 0;
     //PeVert1ToVert2() --
     public static int vert1ToVert2(PeVerttran verttran, int n, double[,] coord, double[] h)
     {
-        return vertToVert(verttran, n, coord, h, (int)peVerttranDirection.peVTTransForward);
+        return vertToVert(verttran, n, coord, h, (int)PeDefs.PE_TRANSFORM_1_TO_2);
     }
 
     //PeVert2ToVert1() --
     public static int vert2ToVert1(PeVerttran verttran, int n, double[,] coord, double[] h)
     {
-        return vertToVert(verttran, n, coord, h, (int)peVerttranDirection.peVTTransInverse);
+        return vertToVert(verttran, n, coord, h, (int)PeDefs.PE_TRANSFORM_2_TO_1);
     }
 }
 

@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.PE
 		/// </summary>
 		private void init()
 		{
-			mHdr = new PeHeader(PeConstants_Peppm.PE_PETYPE_VERTTRANSF);
+			mHdr = new PeHeader(PeDefs.PE_TYPE_VERTTRAN);
 			mAuthority = null;
 			mMetadata = null;
 			mCoordsys = null;
@@ -59,7 +59,7 @@ namespace ESRI.ArcGIS.PE
 			mVTMethod = null;
 			mParameters = null;
 			mVTconstants = null;
-			mConstStatus = PeConstants_Peppm.PE_VT_NOTLOADED;
+			mConstStatus = PeDefs.PE_CONSTANTS_NOTLOADED;
 		}
 
 		internal PeVerttran()
@@ -83,22 +83,22 @@ namespace ESRI.ArcGIS.PE
 		{
 			// All checks run before init, so nothing is built for a rejected call. A null name
 			// passes; a name of PE_MAX_NAME_LENGTH characters or more is rejected.
-			if (name != null && name.Length >= PeConstants_Peppm.PE_MAX_NAME_LENGTH)
-				throw new PeProjectionException("PeVerttran()", PeError.PE_ERR_NAME_TOO_LONG, name);
+			if (name != null && name.Length >= PeDefs.PE_NAME_MAX)
+				throw new PeProjectionException("PeVerttran()", PeExceptionDefs.PE_ERR_NEW_NAME_TOO_LONG, name);
 			if (vertcs1 == null)
-				throw new PeProjectionException("PeVerttran()", PeError.PE_ERR_MISSING_SOURCE_VERT_CS);
+				throw new PeProjectionException("PeVerttran()", PeExceptionDefs.PE_ERR_WKT_MISSING_VERTCS1);
 			if (vertcs2 == null)
-				throw new PeProjectionException("PeVerttran()",PeError.PE_ERR_MISSING_TARGET_VERT_CS);
+				throw new PeProjectionException("PeVerttran()",PeExceptionDefs.PE_ERR_WKT_MISSING_VERTCS2);
 			if (vtmethod == null)
-				throw new PeProjectionException("PeVerttran()",PeError.PE_ERR_MISSING_VERTICAL_TRANSFORM_METHOD);
+				throw new PeProjectionException("PeVerttran()",PeExceptionDefs.PE_ERR_WKT_MISSING_VTMETHOD);
 			if (parameters == null)
-				throw new PeProjectionException("PeVerttran()",PeError.PE_ERR_TRANSFORM_PARMS);
+				throw new PeProjectionException("PeVerttran()",PeExceptionDefs.PE_ERR_NEW_NULL_PARAMETERS);
 
 			init();
 			// The name goes through the synonym list, so an alias is stored under its listed name.
 			mHdr.setName(PeSynonym.lookup(name, PeVerttranSyns.getList()));
 			// Built from arguments the object is marked partial; parse marks it complete.
-			mHdr.setStatus(PeConstants_Peppm.PE_PESTATUS_PARTIAL);
+			mHdr.setStatus(PeDefs.PE_STATUS_NEW);
 			mAuthority = null;
 			// Coordsys may be null. The passed objects become owned by this object: Delete frees
 			// them, so they must not also belong to another object.
@@ -196,8 +196,8 @@ namespace ESRI.ArcGIS.PE
 			if (this.mParameters != null)
 			{
 				// The full slot layout is copied so each parameter keeps its index.
-				verttran.mParameters = new PeParameter[PeConstants_Peppm.PE_PARM_LEN];
-				for (int k=0; k<PeConstants_Peppm.PE_PARM_LEN; k++)
+				verttran.mParameters = new PeParameter[PeDefs.PE_PARM_MAX];
+				for (int k=0; k<PeDefs.PE_PARM_MAX; k++)
 				{
 					if (this.mParameters[k] == null)
 						verttran.mParameters[k] = null;
@@ -240,7 +240,7 @@ namespace ESRI.ArcGIS.PE
 			mVTconstants = null;
 			if (mParameters != null) 
 			{
-				for (int k=0; k<PeConstants_Peppm.PE_PARM_LEN; k++) 
+				for (int k=0; k<PeDefs.PE_PARM_MAX; k++) 
 				{
 					if (mParameters[k] != null) 
 					{
@@ -286,7 +286,7 @@ namespace ESRI.ArcGIS.PE
 				{
 					// Slot-by-slot comparison: the same parameter must sit at the same index in
 					// both.
-					for (k = 0; k < PeConstants_Peppm.PE_PARM_LEN; k++)
+					for (k = 0; k < PeDefs.PE_PARM_MAX; k++)
 					{
 						if ((this.mParameters[k] == null && verttran.mParameters[k] != null) ||
 							(this.mParameters[k] != null && verttran.mParameters[k] == null))
@@ -311,7 +311,7 @@ namespace ESRI.ArcGIS.PE
 		/// <returns>A string representation of the vertical coordinate transformation.</returns>
 		public override string toString()
 		{
-			return this.toString(PeConstants_Ppo.PE_PRINT_FULL);
+			return this.toString(PeDefs.PE_STR_AUTH_ALL);
 		}	
 		/// <summary>
 		/// Returns a string representation of the vertical coordinate transformation.
@@ -326,12 +326,12 @@ namespace ESRI.ArcGIS.PE
 			// With AUTH the mode passes unchanged and every nested object prints its authority
 			// too. With only NAMED this object prints its authority, but both bits are cleared for
 			// nested objects.
-			if ((modecode & PeConstants_Ppo.PE_PRINT_AUTH) !=0L)
+			if ((modecode & PeDefs.PE_STR_AUTH_TOP) !=0L)
 				temp_auth = this.getAuth();
-			else if ((modecode & PeConstants_Ppo.PE_PRINT_NAMED) != 0L)
+			else if ((modecode & PeDefs.PE_STR_OPTS_NONE) != 0L)
 			{
 				temp_auth = this.getAuth();
-				modecode &= ~(PeConstants_Ppo.PE_PRINT_AUTH | PeConstants_Ppo.PE_PRINT_NAMED);
+				modecode &= ~(PeDefs.PE_STR_AUTH_TOP | PeDefs.PE_STR_OPTS_NONE);
 			}
  			// Output order is name, optional coordinate system, source, target, method, parameters
  			// in slot order, metadata, authority. Source must come before target, since parse
@@ -342,7 +342,7 @@ namespace ESRI.ArcGIS.PE
 			pname.Append(mVertcs1.toString(modecode) + "," + mVertcs2.toString(modecode) + "," + mVTMethod.toString(modecode));
 			if (mParameters != null)
 			{
-				for (int k=0; k<PeConstants_Peppm.PE_PARM_LEN; k++) 
+				for (int k=0; k<PeDefs.PE_PARM_MAX; k++) 
 				{
 					if (mParameters[k] != null) 
 					{
@@ -481,24 +481,24 @@ namespace ESRI.ArcGIS.PE
 			{
 				// The grid-name parameter slot must be set whenever the method has a constant
 				// function; its name is what the loader receives.
-				String filename = mParameters[PeConstants_Peppm.PE_PARM_GRIDNAME].getName();
+				String filename = mParameters[PeDefs.PE_PARM_ND].getName();
 				mVTconstants = constfunc(filename);
 				// A null result from the loader sets PE_VT_ERROR and returns false, with no
 				// constants cached.
 				if (mVTconstants != null)
 				{
-					mConstStatus = PeConstants_Peppm.PE_VT_LOADED;
+					mConstStatus = PeDefs.PE_CONSTANTS_LOADED;
 					status = true;
 				}
 				else
 				{
-					mConstStatus = PeConstants_Peppm.PE_VT_ERROR;
+					mConstStatus = PeDefs.PE_CONSTANTS_CANTLOAD;
 					status = false;
 				}
 			}
 			else
 			{
-				mConstStatus = PeConstants_Peppm.PE_VT_CHANGED;
+				mConstStatus = PeDefs.PE_CONSTANTS_NOTUSED;
 				status = true;
 			}
 			return status;
@@ -541,7 +541,7 @@ namespace ESRI.ArcGIS.PE
 			PeVertcs temp_vertcs1 = null;
 			PeVertcs temp_vertcs2 = null;
 			PeVTMethod temp_vt = null;
-			PeParameter[] temp_parms = new PeParameter[PeConstants_Peppm.PE_PARM_LEN];
+			PeParameter[] temp_parms = new PeParameter[PeDefs.PE_PARM_MAX];
 			String temp_name = null;
 			int indent;
 			int stop;
@@ -552,8 +552,8 @@ namespace ESRI.ArcGIS.PE
 
 		
 			if (start >= tl.getSize())
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_INVALID_TOKEN_START_INDEX, PeConvert.itoa(start));
-			for (k=0;k<PeConstants_Peppm.PE_PARM_LEN;k++)
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_TOKEN_INDEX, PeConvert.itoa(start));
+			for (k=0;k<PeDefs.PE_PARM_MAX;k++)
 				temp_parms[k] = null;
 			// The subtree ends at the first later token not deeper than the keyword. E.g. levels
 			// 0,1,1,2,1,0 from start 0 give stop 5.
@@ -569,11 +569,11 @@ namespace ESRI.ArcGIS.PE
 			if (length < 2)
 				throw new PeProjectionException("PeVerttran.parse()", 459);
 			if (!PeString.equals(tl.getString(start), "verttran"))
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_INVALID_TOKEN,"verttran");
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_SYNTAX_INVALID_OBJECT_NAME,"verttran");
 			start++;
 			// The name must be a direct child; a deeper token here means there is none.
 			if (tl.getLevel(start) > (indent+1))
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_NO_VERTTRAN_NAME);
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_SYNTAX_NAME_NOT_FOUND);
 			temp_name = tl.getString(start);
 			start++;
 			// Children may come in any order; each branch sets next to the index after that
@@ -585,14 +585,14 @@ namespace ESRI.ArcGIS.PE
 				if (PeString.equals(tl.getString(k), "authority"))
 				{
 					if (temp_auth != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_AUTHORITIES);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_AUTHORITY);
 					temp_auth = new PeAuthority();
 					next = temp_auth.parse(tl, k);
 				}
 				else if (PeString.equals(tl.getString(k), "metadata"))
 				{
 					if (temp_meta != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_METADATA);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_METADATA);
 					temp_meta = new PeMetadata();
 					next = temp_meta.parse(tl, k);
 				}
@@ -600,14 +600,14 @@ namespace ESRI.ArcGIS.PE
 				{
 					// At most one coordinate system, geographic or projected.
 					if (temp_geogcs != null || temp_projcs != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_CS);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_COORDSYS);
 					temp_projcs = new PeProjcs();
 					next = temp_projcs.parse(tl, k);
 				}
 				else if (PeString.equals(tl.getString(k), "geogcs"))
 				{
 					if (temp_geogcs != null || temp_projcs != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_CS);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_COORDSYS);
 					temp_geogcs = new PeGeogcs();
 					next = temp_geogcs.parse(tl, k);
 				}
@@ -616,7 +616,7 @@ namespace ESRI.ArcGIS.PE
 					// The first vertcs is the source and the second the target; a third is
 					// rejected.
 					if (temp_vertcs1 != null && temp_vertcs2 != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_VERT_CS);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_VERTCS);
 					if (temp_vertcs1 == null)
 					{
 						temp_vertcs1 = new PeVertcs();
@@ -631,7 +631,7 @@ namespace ESRI.ArcGIS.PE
 				else if (PeString.equals(tl.getString(k), "vtmethod"))
 				{
 					if (temp_vt != null)
-						throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_MULTIPLE_VERTTRAN);
+						throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_VTMETHOD);
 					temp_vt = new PeVTMethod();
 					next = temp_vt.parse(tl, k);
 				}
@@ -647,12 +647,12 @@ namespace ESRI.ArcGIS.PE
 						String temp = temp_parm.getName();
 						PeParmListEntry entry = PeParmList.getEntry(temp);
 						if (entry == null)
-							throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_UNRECOGNIZED_PARAMETER);
-						if ((entry.mType & PeConstants_Peppm.PE_PETYPE_VERTTRANSF) == 0)
-							throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_INVALID_PARAMETER_TYPE);
+							throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_INVALID_PARAMETER);
+						if ((entry.mType & PeDefs.PE_TYPE_VERTTRAN) == 0)
+							throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_INVALID_PARAMETER);
 						int index = entry.mIndex;
 						if (temp_parms[index] != null)
-							throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_PARAMETER_DEFINED_TWICE, temp);
+							throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_DUPLICATE_PARAMETER, temp);
 						temp_parms[index] = temp_parm;
 					}
 					// For parameters and unknown keywords alike, next skips all deeper tokens, so
@@ -672,13 +672,13 @@ namespace ESRI.ArcGIS.PE
 				temp_coordsys = temp_projcs;
 			// Source, target and method are mandatory.
 			if (temp_vertcs1 == null)
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_NO_SOURCE_VERT_CS);
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_MISSING_VERTCS1);
 			if (temp_vertcs2 == null)
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_NO_TARGET_VERT_CS);
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_MISSING_VERTCS2);
 			if (temp_vt == null)
-				throw new PeProjectionException("PeVerttran.parse()",PeError.PE_ERR_NO_VERTICAL_TRANSFORM_METHOD);
+				throw new PeProjectionException("PeVerttran.parse()",PeExceptionDefs.PE_ERR_WKT_MISSING_VTMETHOD);
 			mHdr.setName(PeSynonym.lookup(temp_name, PeVerttranSyns.getList()));
-			mHdr.setStatus(PeConstants_Peppm.PE_PESTATUS_COMPLETE);
+			mHdr.setStatus(PeDefs.PE_STATUS_STRING);
 			mAuthority = temp_auth;
 			mMetadata = temp_meta;
 			mCoordsys = temp_coordsys;

@@ -75,7 +75,7 @@ internal class PeVtmEGM84
 		{
 		// Fills only the vertical dataset name slot. The caller owns the array and must size it to
 		// hold that index.
-		parms[(int)PeParameterId.VERTICAL_DATASET_NAME] = PeParmList.getParameter(100047);
+		parms[(int)PeParameterDefs.PE_PAR_NAME_DATASET] = PeParmList.getParameter(100047);
 		return 1;
 		}
 

@@ -253,8 +253,8 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 				obj.mRlon=ac.mRlon;
 				// Built-in area bounds always use the default prime meridian and angular unit
 				// factor.
-				obj.mPrimem=PeDefaults.PE_PRIMEM;
-				obj.mFactor=PeDefaults.PE_ANGUNIT_FACTOR;
+				obj.mPrimem=0.0;
+				obj.mFactor=PeDefs.PE_PI180;
 				obj.mAccuracy=m.mAccuracy;
 			}
 			return obj;

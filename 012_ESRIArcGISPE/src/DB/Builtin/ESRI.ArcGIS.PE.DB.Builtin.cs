@@ -26,43 +26,43 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		{
 			switch ( type )
 			{
-				case (int)esriPEOverrideType.esriPE_Geogcs:
+				case (int)PeDefs.PE_TYPE_GEOGCS:
 					return PeGeogcsSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Projcs:
+				case (int)PeDefs.PE_TYPE_PROJCS:
 					return PeProjcsSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Vertcs:
+				case (int)PeDefs.PE_TYPE_VERTCS:
 					return PeVertcsSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Geoxyzcs:
+				case (int)PeDefs.PE_TYPE_GEOXYZCS:
 					return PeGeoxyzcsSyns.getList();
-				case (int)esriPEOverrideType.esriPE_HVcoordsys:
+				case (int)PeDefs.PE_TYPE_HVCOORDSYS:
 					return PeHVCoordsysSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Datum:
+				case (int)PeDefs.PE_TYPE_DATUM:
 					return PeDatumSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Vdatum:
+				case (int)PeDefs.PE_TYPE_VDATUM:
 					return PeVDatumSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Geogtran:
+				case (int)PeDefs.PE_TYPE_GEOGTRAN:
 					return PeGeogtranSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Verttran:
+				case (int)PeDefs.PE_TYPE_VERTTRAN:
 					return PeVerttranSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Angunit:
+				case (int)PeDefs.PE_TYPE_ANGUNIT:
 					return PeAngunitSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Linunit:
+				case (int)PeDefs.PE_TYPE_LINUNIT:
 					return PeLinunitSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Areaunit:
+				case (int)PeDefs.PE_TYPE_AREAUNIT:
 					return PeAreaunitSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Primem:
+				case (int)PeDefs.PE_TYPE_PRIMEM:
 					return PePrimemSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Spheroid:
+				case (int)PeDefs.PE_TYPE_SPHEROID:
 					return PeSpheroidSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Method:
+				case (int)PeDefs.PE_TYPE_METHOD:
 					return PeMethodSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Hortransmethod:
+				case (int)PeDefs.PE_TYPE_HTMETHOD:
 					return PeHTMethodSyns.getList();
-				case (int)esriPEOverrideType.esriPE_VertTransmethod:
+				case (int)PeDefs.PE_TYPE_VTMETHOD:
 					return PeVTMethodSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Projection:
+				case (int)PeDefs.PE_TYPE_PROJECTION:
 					return PeProjectionSyns.getList();
-				case (int)esriPEOverrideType.esriPE_Parameter:
+				case (int)PeDefs.PE_TYPE_PARAMETER:
 					return PeParameterSyns.getList();
 				default:
 					return null;
@@ -136,7 +136,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 			int n = -1;
 			// Synonym lookups use a binary search, so each table must stay sorted by compareS
 			// order (synonym name, then authority) or matches will be missed.
-			if ( keytype == (int) esriPEDBKeyType.esriPEDB_KT_SYNONYM )//4
+			if ( keytype == (int) PeDatabase.DB_KEY_SYNONYM_S )//4
 			{
 				// The probe entry is passed as the first comparer argument, so its authority
 				// decides whether "*" acts as a wildcard.
@@ -239,7 +239,7 @@ namespace ESRI.ArcGIS.PE
 
 		public PeFactoryObjVerttran() 
 		{
-			mHdr = new PeHeader( (int)esriPEOverrideType.esriPE_Verttran );//524288
+			mHdr = new PeHeader( (int)PeDefs.PE_TYPE_VERTTRAN );//524288
 			mMacroCoordsys = 0;
 			mMacroVertcs1 = 0;
 			mMacroVertcs2 = 0;
@@ -293,7 +293,7 @@ namespace ESRI.ArcGIS.PE
 		public double mFlattening;
 		public PeFactoryObjSpheroid() 
 		{
-			mHdr = new PeHeader( (int)esriPEOverrideType.esriPE_Spheroid );//2048
+			mHdr = new PeHeader( (int)PeDefs.PE_TYPE_SPHEROID );//2048
 			mAxis = 0;
 			mFlattening = 0;
 		}

@@ -14,7 +14,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		internal static int Open(PeDatabaseInfo db)
 		{
 		   // Fails if mode bit 1 is requested, since the store cannot be written.
-		   if ((db.dbMode & 1) != 0) return PeResult.FAILURE;
+		   if ((db.dbMode & 1) != 0) return (-1);
 		
 		   //
 		   // Always open spatial reference database as read-only
@@ -30,7 +30,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		   db.dbVerMajor = 10;
 		   db.dbVerMinor = 1;
 		   db.dbVerRelease = 0;
-		   return PeResult.SUCCESS;
+		   return 0;
 		}
 
 		internal static void Close(PeDatabaseInfo db)
@@ -47,32 +47,32 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 
 		internal static int Create(PeDatabaseInfo db, int objtype, int rectype)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 		
 		internal static int Delete(PeDatabaseInfo db, int objtype, int rectype)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 
 		internal static int Flush(PeDatabaseInfo db, int objtype, int rectype)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 		
 		internal static int Addrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 
 		internal static int Updrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 
 		internal static int Delrec(PeDatabaseInfo db, int objtype, int rectype, PeDatabaseKey key)
 		{
-		   return PeResult.FAILURE;
+		   return (-1);
 		}
 
 		/// <summary>
@@ -87,23 +87,23 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		   {
 		      switch (objtype)
 		      {
-		      case PeDBtype.PE_DBTYPE_GCS:		// all coordsys, datum, ellipsoid,
-		      case PeDBtype.PE_DBTYPE_PCS:		// geoxyz, projection, hv, linear
-		      case PeDBtype.PE_DBTYPE_VCS:		// vertical, angular, area units,
-		      case PeDBtype.PE_DBTYPE_GEOXYZ:	// prime meridian, geogtran,
-		      case PeDBtype.PE_DBTYPE_HVC:		// and transfortions
-		      case PeDBtype.PE_DBTYPE_HD:
-		      case PeDBtype.PE_DBTYPE_VD:
-		      case PeDBtype.PE_DBTYPE_GT:
-		      case PeDBtype.PE_DBTYPE_VT:
-		      case PeDBtype.PE_DBTYPE_ANGU:
-		      case PeDBtype.PE_DBTYPE_LINU:
-		      case PeDBtype.PE_DBTYPE_AREAU:
-		      case PeDBtype.PE_DBTYPE_PM:
-		      case PeDBtype.PE_DBTYPE_SPH:
+		      case PeDefs.PE_TYPE_GEOGCS:		// all coordsys, datum, ellipsoid,
+		      case PeDefs.PE_TYPE_PROJCS:		// geoxyz, projection, hv, linear
+		      case PeDefs.PE_TYPE_VERTCS:		// vertical, angular, area units,
+		      case PeDefs.PE_TYPE_GEOXYZCS:	// prime meridian, geogtran,
+		      case PeDefs.PE_TYPE_HVCOORDSYS:		// and transfortions
+		      case PeDefs.PE_TYPE_DATUM:
+		      case PeDefs.PE_TYPE_VDATUM:
+		      case PeDefs.PE_TYPE_GEOGTRAN:
+		      case PeDefs.PE_TYPE_VERTTRAN:
+		      case PeDefs.PE_TYPE_ANGUNIT:
+		      case PeDefs.PE_TYPE_LINUNIT:
+		      case PeDefs.PE_TYPE_AREAUNIT:
+		      case PeDefs.PE_TYPE_PRIMEM:
+		      case PeDefs.PE_TYPE_SPHEROID:
 		         return PeDBbuiltinObject.count(objtype);
 
-		      case PeDBtype.PE_DBTYPE_METAD:
+		      case PeDefs.PE_TYPE_METADATA:
 		         return PeDBbuiltinMetadata.count();
 
 		      // Literal value used for the definition-string type in this switch, unlike the named
@@ -111,31 +111,31 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		      case 33554432: //defstring
 		         return PeDBbuiltinDefstring.count();
 		
-		      case PeDBtype.PE_DBTYPE_GPROJM:
+		      case PeDefs.PE_TYPE_METHOD:
 		         return PeMethList.getSize();
 		
-		      case PeDBtype.PE_DBTYPE_HTRNM:
+		      case PeDefs.PE_TYPE_HTMETHOD:
 		         return PeHTMethList.getSize();
 		
-		      case PeDBtype.PE_DBTYPE_VTRNM:
+		      case PeDefs.PE_TYPE_VTMETHOD:
 		         return PeVTMethList.getSize();
 		
-		      case PeDBtype.PE_DBTYPE_PROJ:
+		      case PeDefs.PE_TYPE_PROJECTION:
 		         return PeProjList.getSize();
 		
-		      case PeDBtype.PE_DBTYPE_PARA:
+		      case PeDefs.PE_TYPE_PARAMETER:
 		         return PeParmList.getSize();
 		      }
 		   }
 		   break;
 
-		   case PeDBrectype.PE_DBRECTYPE_CHGCD:
+		   case PeDatabase.DB_REC_CHG:
 		      return PeDBbuiltinCodechange.count(objtype);
 
-		   case PeDBrectype.PE_DBRECTYPE_DEPRE:
+		   case PeDatabase.DB_REC_DEP:
 		      return PeDBbuiltinDeprecated.count(objtype);
 
-		   case PeDBrectype.PE_DBRECTYPE_SYN:
+		   case PeDatabase.DB_REC_SYN:
 		      return PeDBbuiltinSynonym.count(objtype);
 		   }
 		
@@ -154,50 +154,50 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		
 		   switch (rectype)
 		   {
-		   case PeDBrectype.PE_DBRECTYPE_CHGCD:
+		   case PeDatabase.DB_REC_CHG:
 		      obj = PeDBbuiltinCodechange.index(objtype, n);
 		      break;
 		   
-		   case PeDBrectype.PE_DBRECTYPE_DEPRE:
+		   case PeDatabase.DB_REC_DEP:
 		      obj = PeDBbuiltinDeprecated.index(objtype, n);
 		      break;
 		  
-		   case PeDBrectype.PE_DBRECTYPE_SYN:
+		   case PeDatabase.DB_REC_SYN:
 		      obj = PeDBbuiltinSynonym.index(objtype, n);
 		      break;
 		
-		   case PeDBrectype.PE_DBRECTYPE_DATA:
+		   case PeDatabase.DB_REC_OBJ:
 		   {
 		      switch (objtype)
 		      {
-		      case PeDBtype.PE_DBTYPE_GCS:
-		      case PeDBtype.PE_DBTYPE_PCS:
-		      case PeDBtype.PE_DBTYPE_VCS:
-		      case PeDBtype.PE_DBTYPE_GEOXYZ:
-		      case PeDBtype.PE_DBTYPE_HVC:
-		      case PeDBtype.PE_DBTYPE_HD:
-		      case PeDBtype.PE_DBTYPE_VD:
-		      case PeDBtype.PE_DBTYPE_GT:
-		      case PeDBtype.PE_DBTYPE_VT:
-		      case PeDBtype.PE_DBTYPE_ANGU:
-		      case PeDBtype.PE_DBTYPE_LINU:
-		      case PeDBtype.PE_DBTYPE_AREAU:
-		      case PeDBtype.PE_DBTYPE_PM:
-		      case PeDBtype.PE_DBTYPE_SPH:
+		      case PeDefs.PE_TYPE_GEOGCS:
+		      case PeDefs.PE_TYPE_PROJCS:
+		      case PeDefs.PE_TYPE_VERTCS:
+		      case PeDefs.PE_TYPE_GEOXYZCS:
+		      case PeDefs.PE_TYPE_HVCOORDSYS:
+		      case PeDefs.PE_TYPE_DATUM:
+		      case PeDefs.PE_TYPE_VDATUM:
+		      case PeDefs.PE_TYPE_GEOGTRAN:
+		      case PeDefs.PE_TYPE_VERTTRAN:
+		      case PeDefs.PE_TYPE_ANGUNIT:
+		      case PeDefs.PE_TYPE_LINUNIT:
+		      case PeDefs.PE_TYPE_AREAUNIT:
+		      case PeDefs.PE_TYPE_PRIMEM:
+		      case PeDefs.PE_TYPE_SPHEROID:
 		         bobj = PeDBbuiltinObject.index(objtype, n);
 		         if (bobj != null) obj = bobj.toObj();
 				 break;
              
-		      case PeDBtype.PE_DBTYPE_DEFSTRING:
+		      case PeDefs.PE_TYPE_DEFSTRING:
 		         obj = PeDBbuiltinDefstring.index(n);
 		         break;
 		      
-		      case PeDBtype.PE_DBTYPE_METAD:
+		      case PeDefs.PE_TYPE_METADATA:
 		         obj =  PeDBbuiltinMetadata.index(n);
 		         break;
 		      }
 		   
-		      if (obj != null) obj.mHdr.setStatus(PeHeader.PE_HDR_BUILTIN);
+		      if (obj != null) obj.mHdr.setStatus(PeDefs.PE_STATUS_CODE);
 		      break;
 		   }
 		   }
@@ -211,7 +211,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		
 		   switch (rectype)
 		   {
-		   case PeDBrectype.PE_DBRECTYPE_CHGCD:
+		   case PeDatabase.DB_REC_CHG:
 		   {
 		      // The key is cast without checking keytype, so change-code searches require a code
 		      // key.
@@ -221,10 +221,10 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		      break;
 		   }
 		   
-		   case PeDBrectype.PE_DBRECTYPE_DEPRE:
+		   case PeDatabase.DB_REC_DEP:
 		   {
 		      // Deprecated records answer only code keys; any other key type yields null.
-		      if (keytype == PeDatabase.PE_DBKEY_CODE)
+		      if (keytype == PeDatabase.DB_KEY_CODE)
 		      {
 		         PeDatabaseKeyCode codekey = (PeDatabaseKeyCode)key;
 		         code = codekey.code;
@@ -233,46 +233,46 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		      break;
 		   }
 		   
-		   case PeDBrectype.PE_DBRECTYPE_SYN:
+		   case PeDatabase.DB_REC_SYN:
 		   {
 		      // Synonym records answer only synonym-name or alias keys.
-		      if ((keytype == PeDatabase.PE_DBKEY_SYN_NAME) || 
-				  (keytype == PeDatabase.PE_DBKEY_SYN_ALIAS) )
+		      if ((keytype == PeDatabase.DB_KEY_SYNONYM_S) || 
+				  (keytype == PeDatabase.DB_KEY_SYNONYM_A) )
 		         obj = PeDBbuiltinSynonym.search(objtype, key, keytype);
 		      break;
 		   }
 		   
-		   case PeDBrectype.PE_DBRECTYPE_DATA:
+		   case PeDatabase.DB_REC_OBJ:
 		   {
 		      switch (objtype)
 		      {
-		      case PeDBtype.PE_DBTYPE_GCS:
-		      case PeDBtype.PE_DBTYPE_PCS:
-		      case PeDBtype.PE_DBTYPE_VCS:
-		      case PeDBtype.PE_DBTYPE_GEOXYZ:
-		      case PeDBtype.PE_DBTYPE_HVC:
-		      case PeDBtype.PE_DBTYPE_HD:
-		      case PeDBtype.PE_DBTYPE_VD:
-		      case PeDBtype.PE_DBTYPE_GT:
-		      case PeDBtype.PE_DBTYPE_VT:
-		      case PeDBtype.PE_DBTYPE_ANGU:
-		      case PeDBtype.PE_DBTYPE_LINU:
-		      case PeDBtype.PE_DBTYPE_AREAU:
-		      case PeDBtype.PE_DBTYPE_PM:
-		      case PeDBtype.PE_DBTYPE_SPH:
+		      case PeDefs.PE_TYPE_GEOGCS:
+		      case PeDefs.PE_TYPE_PROJCS:
+		      case PeDefs.PE_TYPE_VERTCS:
+		      case PeDefs.PE_TYPE_GEOXYZCS:
+		      case PeDefs.PE_TYPE_HVCOORDSYS:
+		      case PeDefs.PE_TYPE_DATUM:
+		      case PeDefs.PE_TYPE_VDATUM:
+		      case PeDefs.PE_TYPE_GEOGTRAN:
+		      case PeDefs.PE_TYPE_VERTTRAN:
+		      case PeDefs.PE_TYPE_ANGUNIT:
+		      case PeDefs.PE_TYPE_LINUNIT:
+		      case PeDefs.PE_TYPE_AREAUNIT:
+		      case PeDefs.PE_TYPE_PRIMEM:
+		      case PeDefs.PE_TYPE_SPHEROID:
 		         obj = PeDBbuiltinObject.search(objtype, key, keytype);
 		         break;
              
-		      case PeDBtype.PE_DBTYPE_DEFSTRING:
+		      case PeDefs.PE_TYPE_DEFSTRING:
 		         obj = PeDBbuiltinDefstring.search(key, keytype);
 		         break;
 		      
-		      case PeDBtype.PE_DBTYPE_METAD:
+		      case PeDefs.PE_TYPE_METADATA:
 		         obj = PeDBbuiltinMetadata.search(key, keytype);
 		         break;
 		      }
 		   
-		      if (obj != null) obj.mHdr.setStatus(PeHeader.PE_HDR_BUILTIN);
+		      if (obj != null) obj.mHdr.setStatus(PeDefs.PE_STATUS_CODE);
 		      break;
 		   }
 		   }

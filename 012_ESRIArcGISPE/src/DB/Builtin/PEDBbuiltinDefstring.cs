@@ -2,7 +2,6 @@ using System;
 
 using ESRI.ArcGIS.PE;
 
-using ESRI.ArcGIS.PE.DB.Builtin.Definitions;
 
 namespace ESRI.ArcGIS.PE.DB.Builtin
 {
@@ -18,25 +17,25 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		/// </summary>
 		private static PeDBbuiltinDefTableEntry[] list = new PeDBbuiltinDefTableEntry[]
 		{ 
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_GCS,   "PE_GCS_",     PeDBbuiltinGeogcsDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_PCS,   "PE_PCS_",     PeDBbuiltinProjcsDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_VCS,   "PE_VCS_",     PeDBbuiltinVertcsDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_GEOXYZ,"PE_XYZ_",     PeDBbuiltinGeoxyzcsDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_HVC,   "PE_HVC_",     PeDBbuiltinHVCoordsysDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_HD,    "PE_D_",       PeDBbuiltinDatumDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_VD,    "PE_VERTD_",   PeDBbuiltinVDatumDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_GT,    "PE_GT_",      PeDBbuiltinGeogtranDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_VT,    "PE_VT_",      PeDBbuiltinVerttranDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_ANGU,  "PE_U_",       PeDBbuiltinAngunitDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_LINU,  "PE_U_",       PeDBbuiltinLinunitDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_AREAU, "PE_AU_",      PeDBbuiltinAreaunitDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_PM,    "PE_PM_",      PeDBbuiltinPrimemDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_SPH,   "PE_S_",       PeDBbuiltinSpheroidDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_GPROJM,"PE_MTH_",     PeDBbuiltinMethodDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_HTRNM, "PE_HTMTH_",   PeDBbuiltinHTMethodDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_VTRNM, "PE_VTMTH_",   PeDBbuiltinVTMethodDef.getList()),
-			new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_PROJ,  "PE_PRJ_",     PeDBbuiltinProjectionDef.getList()),
-		    new PeDBbuiltinDefTableEntry(PeDBtype.PE_DBTYPE_PARA,  "PE_PAR_",     PeDBbuiltinParameterDef.getList())
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_GEOGCS,   "PE_GCS_",     PeDBbuiltinGeogcsDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_PROJCS,   "PE_PCS_",     PeDBbuiltinProjcsDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_VERTCS,   "PE_VCS_",     PeDBbuiltinVertcsDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_GEOXYZCS,"PE_XYZ_",     PeDBbuiltinGeoxyzcsDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_HVCOORDSYS,   "PE_HVC_",     PeDBbuiltinHVCoordsysDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_DATUM,    "PE_D_",       PeDBbuiltinDatumDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_VDATUM,    "PE_VERTD_",   PeDBbuiltinVDatumDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_GEOGTRAN,    "PE_GT_",      PeDBbuiltinGeogtranDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_VERTTRAN,    "PE_VT_",      PeDBbuiltinVerttranDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_ANGUNIT,  "PE_U_",       PeDBbuiltinAngunitDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_LINUNIT,  "PE_U_",       PeDBbuiltinLinunitDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_AREAUNIT, "PE_AU_",      PeDBbuiltinAreaunitDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_PRIMEM,    "PE_PM_",      PeDBbuiltinPrimemDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_SPHEROID,   "PE_S_",       PeDBbuiltinSpheroidDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_METHOD,"PE_MTH_",     PeDBbuiltinMethodDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_HTMETHOD, "PE_HTMTH_",   PeDBbuiltinHTMethodDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_VTMETHOD, "PE_VTMTH_",   PeDBbuiltinVTMethodDef.getList()),
+			new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_PROJECTION,  "PE_PRJ_",     PeDBbuiltinProjectionDef.getList()),
+		    new PeDBbuiltinDefTableEntry(PeDefs.PE_TYPE_PARAMETER,  "PE_PAR_",     PeDBbuiltinParameterDef.getList())
 		};
 		
 		/// <summary>
@@ -118,12 +117,12 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		/// </summary>
 		internal static PeFactoryObjDefstring search(PeDatabaseKey key, int keytype)
 		{
-		   if (keytype == PeDatabase.PE_DBKEY_TYPE_CODE)
+		   if (keytype == PeDatabase.DB_KEY_TYPECODE)
 		   {
 		      PeDatabaseKeyTypeCode tcodekey = (PeDatabaseKeyTypeCode)key;
 		      return search(tcodekey.type, tcodekey.code);
 		   }
-		   if (keytype == PeDatabase.PE_DBKEY_NAME)
+		   if (keytype == PeDatabase.DB_KEY_NAME)
 		   {
 		      PeDatabaseKeyName tnamekey = (PeDatabaseKeyName)key;
 		      return search(tnamekey.name);

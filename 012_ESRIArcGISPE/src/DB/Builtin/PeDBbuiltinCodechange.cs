@@ -25,33 +25,33 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
     {
       switch (type)
       {
-        case PeType.GEOGCS:
+        case PeDefs.PE_TYPE_GEOGCS:
           return PeDBbuiltinGeogcsChg.getList();
-        case PeType.PROJCS:
+        case PeDefs.PE_TYPE_PROJCS:
           return PeDBbuiltinProjcsChg.getList();
-        case PeType.VERTCS:
+        case PeDefs.PE_TYPE_VERTCS:
           return PeDBbuiltinVertcsChg.getList();
-        case PeType.GEOXYZCS:
+        case PeDefs.PE_TYPE_GEOXYZCS:
           return PeDBbuiltinGeoxyzcsChg.getList();
-        case PeType.HVCOORDSYS:
+        case PeDefs.PE_TYPE_HVCOORDSYS:
           return PeDBbuiltinHVCoordsysChg.getList();
-        case PeType.DATUM:
+        case PeDefs.PE_TYPE_DATUM:
           return PeDBbuiltinDatumChg.getList();
-        case PeType.VDATUM:
+        case PeDefs.PE_TYPE_VDATUM:
           return PeDBbuiltinVDatumChg.getList();
-        case PeType.GEOGTRAN:
+        case PeDefs.PE_TYPE_GEOGTRAN:
           return PeDBbuiltinGeogtranChg.getList();
-        case PeType.VERTTRAN:
+        case PeDefs.PE_TYPE_VERTTRAN:
           return PeDBbuiltinVerttranChg.getList();
-        case PeType.ANGUNIT:
+        case PeDefs.PE_TYPE_ANGUNIT:
           return PeDBbuiltinAngunitChg.getList();
-        case PeType.LINUNIT:
+        case PeDefs.PE_TYPE_LINUNIT:
           return PeDBbuiltinLinunitChg.getList();
-        case PeType.AREAUNIT:
+        case PeDefs.PE_TYPE_AREAUNIT:
           return PeDBbuiltinAreaunitChg.getList();
-        case PeType.PRIMEM:
+        case PeDefs.PE_TYPE_PRIMEM:
           return PeDBbuiltinPrimemChg.getList();
-        case PeType.SPHEROID:
+        case PeDefs.PE_TYPE_SPHEROID:
           return PeDBbuiltinSpheroidChg.getList();
         default:
           return null;
@@ -95,7 +95,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
         return null;
 
       // Old-code lookup uses binary search, so each change table must be sorted by old code.
-      if (keytype == PeFactory.PE_IS_CODECHANGED_OBS)
+      if (keytype == PeDatabase.DB_KEY_CODE_OLD)
       {
         // The second value in the key is ignored, because the comparer reads only index 0.
         int[] key = new int[] { code, 0 };
@@ -103,7 +103,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
         if (index >= 0)
           codechange = new PeFactoryObjCodechange(type, list[index][0], list[index][1]);
       }
-      else if (keytype == PeFactory.PE_IS_CODECHANGED_NEW)
+      else if (keytype == PeDatabase.DB_KEY_CODE_NEW)
         for (int i = 0; i < list.Length; i++)
         {
           if (list[i][1] == code)

@@ -31,7 +31,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
       PeFactoryObjGeogcs obj = new PeFactoryObjGeogcs();
       
       // Authority name and version come from the code range that holds this code.
-      PeFactoryCodeRangeEntry range = PeFactoryCodeRanges.getRange(PeType.GEOGCS, this.mCode);
+      PeFactoryCodeRangeEntry range = PeFactoryCodeRanges.getRange(PeDefs.PE_TYPE_GEOGCS, this.mCode);
 
       obj.mHdr.setName(mName);
       obj.mHdr.setCode(mCode, range.getAuthName(), range.getAuthVersion());

@@ -14,8 +14,8 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
         /// Each entry pairs a built-in ID with its text name, so either form can be looked up.
         /// </summary>
         private static PeDBbuiltinDefEntry[] list = new PeDBbuiltinDefEntry[] { 
-                new PeDBbuiltinDefEntry(PeDBbuiltinDef.PeDBbuiltinID.PEBIID_HTMTH_2D_PROJECTIVE_PARAMETRIC, "PE_HTMTH_2D_PROJECTIVE_PARAMETRIC"),
-			    new PeDBbuiltinDefEntry(PeDBbuiltinDef.PeDBbuiltinID.PEBIID_HTMTH_AFFINE_PARAMETRIC, "PE_HTMTH_AFFINE_PARAMETRIC"),
+                new PeDBbuiltinDefEntry(PeHTMethodDefs.PE_HTMTH_2D_PROJECTIVE_PARAMETRIC, "PE_HTMTH_2D_PROJECTIVE_PARAMETRIC"),
+			    new PeDBbuiltinDefEntry(PeHTMethodDefs.PE_HTMTH_AFFINE_PARAMETRIC, "PE_HTMTH_AFFINE_PARAMETRIC"),
             };
     }
 }

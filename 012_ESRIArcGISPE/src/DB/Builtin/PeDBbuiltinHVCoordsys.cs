@@ -29,7 +29,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 			
 			// The authority name and version come from the code range that holds mCode, not from
 			// the row itself.
-			PeFactoryCodeRangeEntry rp = PeFactoryCodeRanges.getRange(ESRI.ArcGIS.PE.PeFactoryObj.HVCOORDSYS, mCode);
+			PeFactoryCodeRangeEntry rp = PeFactoryCodeRanges.getRange(PeDefs.PE_TYPE_HVCOORDSYS, mCode);
 			
 			obj.mHdr.setName(mName);
 			obj.mHdr.setCode(mCode, rp.getAuthName(), rp.getAuthVersion());

@@ -32,7 +32,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 			// The authority name and version come from the code range that holds mCode, not from
 			// the record itself.
 			range = PeFactoryCodeRanges.getRange(
-							PeFactoryCodeRanges.ELINUNIT,mCode);
+							PeDefs.PE_TYPE_LINUNIT,mCode);
 
 			obj.mHdr.setName(mName);
 			obj.mHdr.setCode(mCode,range.getAuthName(),range.getAuthVersion());

@@ -46,33 +46,33 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
     {
       switch (type)
       {
-        case PeType.GEOGCS:
+        case PeDefs.PE_TYPE_GEOGCS:
           return PeDBbuiltinGeogcsDat.getList();
-        case PeType.PROJCS:
+        case PeDefs.PE_TYPE_PROJCS:
           return PeDBbuiltinProjcsDat.getList();
-        case PeType.VERTCS:
+        case PeDefs.PE_TYPE_VERTCS:
           return PeDBbuiltinVertcsDat.getList();
-        case PeType.GEOXYZCS:
+        case PeDefs.PE_TYPE_GEOXYZCS:
           return PeDBbuiltinGeoxyzcsDat.getList();
-        case PeType.HVCOORDSYS:
+        case PeDefs.PE_TYPE_HVCOORDSYS:
           return PeDBbuiltinHVCoordsysDat.getList();
-        case PeType.DATUM:
+        case PeDefs.PE_TYPE_DATUM:
           return PeDBbuiltinDatumDat.getList();
-        case PeType.VDATUM:
+        case PeDefs.PE_TYPE_VDATUM:
           return PeDBbuiltinVDatumDat.getList();
-        case PeType.GEOGTRAN:
+        case PeDefs.PE_TYPE_GEOGTRAN:
           return PeDBbuiltinGeogtranDat.getList();
-        case PeType.VERTTRAN:
+        case PeDefs.PE_TYPE_VERTTRAN:
           return PeDBbuiltinVerttranDat.getList();
-        case PeType.ANGUNIT:
+        case PeDefs.PE_TYPE_ANGUNIT:
           return PeDBbuiltinAngunitDat.getList();
-        case PeType.LINUNIT:
+        case PeDefs.PE_TYPE_LINUNIT:
           return PeDBbuiltinLinunitDat.getList();
-        case PeType.AREAUNIT:
+        case PeDefs.PE_TYPE_AREAUNIT:
           return PeDBbuiltinAreaunitDat.getList();
-        case PeType.PRIMEM:
+        case PeDefs.PE_TYPE_PRIMEM:
           return PeDBbuiltinPrimemDat.getList();
-        case PeType.SPHEROID:
+        case PeDefs.PE_TYPE_SPHEROID:
           return PeDBbuiltinSpheroidDat.getList();
         default:
           return null;
@@ -158,14 +158,14 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
     /// </summary>
     internal static PeFactoryObj search(int objtype, PeDatabaseKey key, int keytype)
     {
-      if (keytype == PeDatabase.PE_SEARCH_BY_CODE)
+      if (keytype == PeDatabase.DB_KEY_CODE)
       {
         PeDatabaseKeyCode kcode = (PeDatabaseKeyCode)key;
         PeDBbuiltinObject found = search(objtype, kcode.code);
         if (found != null)
           return found.toObj();
       }
-      else if (keytype == PeDatabase.PE_SEARCH_BY_NAME)
+      else if (keytype == PeDatabase.DB_KEY_NAME)
       {
         PeDatabaseKeyName kname = (PeDatabaseKeyName)key;
         PeDBbuiltinObject found = search(objtype, kname.name);

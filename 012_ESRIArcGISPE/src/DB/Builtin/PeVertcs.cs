@@ -1,3 +1,4 @@
+using System;
 namespace ESRI.ArcGIS.PE.DB.Builtin
 {
     internal class PeDBbuiltinDatum : PeDBbuiltinObject

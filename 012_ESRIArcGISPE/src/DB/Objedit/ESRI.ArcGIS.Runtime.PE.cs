@@ -7,14 +7,14 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	  /// wrong field count, an unknown type, or a code that does not fit the type. The column order
 	  /// must match save.
 	  /// </summary>
-	  internal static ESRI.ArcGIS.PE.PeFactoryObj load( ESRI.ArcGIS.PE.DB.Definition.PeDatabaseInfo db, string line)
+	  internal static ESRI.ArcGIS.PE.PeFactoryObj load( ESRI.ArcGIS.PE.PeDatabaseInfo db, string line)
 	  {
-	   string[] args = ESRI.ArcGIS.GS.PeString.parseLine(line, ",");
+	   string[] args = PeString.parseLine(line, ",");
 	   // The leading keyword is optional. offset is 1 when the first field is the keyword and 0
 	   // when the line starts directly with the code macro. Every later index adds offset so both
 	   // forms parse the same way.
 	   int offset = 1;
-	   if (!ESRI.ArcGIS.GS.PeString.equals(args[0], "metadata"))
+	   if (!PeString.equals(args[0], "metadata"))
 	   {
 	    offset = 0;
 	   }
@@ -27,7 +27,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	    return null;
 	   }
 
-	   int type = ESRI.ArcGIS.PE.DB.Definition.PeUtils.nameToType(args[(1 + offset)]);
+	   int type = ESRI.ArcGIS.PE.PeUtils.nameToType(args[(1 + offset)]);
 	   // A type name that nameToType does not recognise yields 0, and the line is rejected.
 	   if (type == 0)
 	   {
@@ -48,22 +48,22 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   obj.mHdr.setName(name);
 	   // The code is stored only after all checks pass, so a rejected line never assigns a code in
 	   // db.
-	   ESRI.ArcGIS.PE.DB.Definition.PeDBobjeditUtils.setCode(db, type, obj, code);
+	   ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.setCode(db, type, obj, code);
 	   // The object takes the status of the database it is being loaded into, not a value from the
 	   // line.
 	   obj.mHdr.setStatus(db.dbStatus);
 	   obj.mType = type;
-	   obj.mLlon = ESRI.ArcGIS.GS.PeConvert.atod(args[(3 + offset)]);
-	   obj.mSlat = ESRI.ArcGIS.GS.PeConvert.atod(args[(4 + offset)]);
-	   obj.mRlon = ESRI.ArcGIS.GS.PeConvert.atod(args[(5 + offset)]);
-	   obj.mNlat = ESRI.ArcGIS.GS.PeConvert.atod(args[(6 + offset)]);
-	   obj.mPrimem = ESRI.ArcGIS.GS.PeConvert.atod(args[(7 + offset)]);
+	   obj.mLlon = PeConvert.atod(args[(3 + offset)]);
+	   obj.mSlat = PeConvert.atod(args[(4 + offset)]);
+	   obj.mRlon = PeConvert.atod(args[(5 + offset)]);
+	   obj.mNlat = PeConvert.atod(args[(6 + offset)]);
+	   obj.mPrimem = PeConvert.atod(args[(7 + offset)]);
 
-	   obj.mFactor = ESRI.ArcGIS.GS.PeConvert.atod(args[(8 + offset)]);
-	   obj.mAccuracy = ESRI.ArcGIS.GS.PeConvert.atod(args[(9 + offset)]);
+	   obj.mFactor = PeConvert.atod(args[(8 + offset)]);
+	   obj.mAccuracy = PeConvert.atod(args[(9 + offset)]);
 	   // The area code is the last column and is read as an integer. Every column before it is
 	   // read as a double.
-	   obj.mAreacode = ESRI.ArcGIS.GS.PeConvert.atoi(args[(10 + offset)]);
+	   obj.mAreacode = PeConvert.atoi(args[(10 + offset)]);
 	   return obj;
 	  }
 
@@ -100,22 +100,22 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   // The name is wrapped in quotes and written as it is. A name containing a quote or a comma
 	   // is written into the line unchanged.
 	   s = s
-	   + ESRI.ArcGIS.PE.DB.Definition.PeDBobjeditUtils.toMacro(meta.mHdr.getType(),
+	   + ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.toMacro(meta.mHdr.getType(),
 		meta.mHdr.getCode(),
 		opts) + sep
 
-	   + ESRI.ArcGIS.PE.DB.Definition.PeUtils.typeToName(meta.mType) + sep
+	   + ESRI.ArcGIS.PE.PeUtils.typeToName(meta.mType) + sep
 
 	   + "\"" + meta.mHdr.getName() + "\"" + sep
 
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mLlon) + sep
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mSlat) + sep
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mRlon) + sep
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mNlat) + sep
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mPrimem) + sep
+	   + PeConvert.dtoa(meta.mLlon) + sep
+	   + PeConvert.dtoa(meta.mSlat) + sep
+	   + PeConvert.dtoa(meta.mRlon) + sep
+	   + PeConvert.dtoa(meta.mNlat) + sep
+	   + PeConvert.dtoa(meta.mPrimem) + sep
 
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mFactor) + sep
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(meta.mAccuracy) + sep
+	   + PeConvert.dtoa(meta.mFactor) + sep
+	   + PeConvert.dtoa(meta.mAccuracy) + sep
 	   + meta.mAreacode + eol;
 	   return s;
 	  }
@@ -128,16 +128,16 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	  /// (macro, name, scale) or 7 fields (those plus display, plural, abbreviation and reference
 	  /// code). Any other count returns null.
 	  /// </summary>
-	  internal static ESRI.ArcGIS.PE.PeFactoryObj load(ESRI.ArcGIS.PE.DB.Definition.PeDatabaseInfo db, string line)
+	  internal static ESRI.ArcGIS.PE.PeFactoryObj load(ESRI.ArcGIS.PE.PeDatabaseInfo db, string line)
 	  {
-	   string[] args = ESRI.ArcGIS.GS.PeString.parseLine(line, ",");
+	   string[] args = PeString.parseLine(line, ",");
 	   string display = null;
 	   string plural = null;
 	   string abbr = null;
 	   string scale;
 	   int refcode = 0;
 	   int offset = 1;
-	   if (ESRI.ArcGIS.GS.PeString.equals(args[0], "linunit") == false)
+	   if (PeString.equals(args[0], "linunit") == false)
 	   {
 	    offset = 0;
 	   }
@@ -153,7 +153,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	    display = args[offset + 3];
 	    plural = args[offset + 4];
 	    abbr = args[offset + 5];
-	    refcode = ESRI.ArcGIS.GS.PeConvert.atoi(args[offset + 6]);
+	    refcode = PeConvert.atoi(args[offset + 6]);
 	   }
 	   else
 	   {
@@ -170,7 +170,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   }
 
 	   string name = args[(1 + offset)];
-	   double scale_val = ESRI.ArcGIS.GS.PeConvert.atod(scale);
+	   double scale_val = PeConvert.atod(scale);
 	   // The scale is a factor to a base length. Zero or a negative value is rejected because a
 	   // unit of that size cannot be used to convert lengths. Text that atod cannot parse also
 	   // ends here if it yields 0.
@@ -182,7 +182,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   ESRI.ArcGIS.PE.PeFactoryObjLinunit obj = new ESRI.ArcGIS.PE.PeFactoryObjLinunit();
 	   obj.mHdr.setName(name);
 	   // The code is set only after the scale check, so a failed line leaves db untouched.
-	   ESRI.ArcGIS.PE.DB.Definition.PeDBobjeditUtils.setCode(db, 256, obj, code);
+	   ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.setCode(db, 256, obj, code);
 	   obj.mHdr.setStatus(db.dbStatus);
 	   obj.mDisplay = display;
 	   obj.mPlural = plural;
@@ -223,13 +223,13 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   }
 
 	   s = s
-	   + ESRI.ArcGIS.PE.DB.Definition.PeDBobjeditUtils.toMacro(256,
+	   + ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.toMacro(256,
 		unit.mHdr.getCode(),
 		opts) + sep
 
 	   + "\"" + unit.mHdr.getName() + "\"" + sep
 
-	   + ESRI.ArcGIS.GS.PeConvert.dtoa(unit.mFactor) + sep
+	   + PeConvert.dtoa(unit.mFactor) + sep
 	   + "\"" + unit.mDisplay + "\"" + sep
 
 	   + "\"" + unit.mPlural + "\"" + sep
@@ -249,7 +249,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 	  /// Returns the shared static array itself, not a copy. Any change a caller makes to it is
 	  /// seen by every later lookup.
 	  /// </summary>
-	  internal static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran[] getList()
+	  internal static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran[] getList()
 	  {
 	   return list;
 	  }
@@ -277,141 +277,141 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 	  /// highest range, entry 110083, is 218 plus 5, so index 222 is the last one used. A new entry
 	  /// must append its values and point at the new range.
 	  /// </summary>
-	  private static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran[] list = new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran[] { new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4441, "NZVD2009_To_One_Tree_Point_1", 0, 
+	  private static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran[] list = new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran[] { new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4441, "NZVD2009_To_One_Tree_Point_1", 0, 
 
-		4440, 5767, 129616, null, 0, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4442, "NZVD2009_To_Auckland_1", 0, 4440, 5759, 
+		4440, 5767, 129616, null, 0, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4442, "NZVD2009_To_Auckland_1", 0, 4440, 5759, 
 
-		129616, null, 1, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4443, "NZVD2009_To_Moturiki_1", 0, 4440, 5764, 
+		129616, null, 1, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4443, "NZVD2009_To_Moturiki_1", 0, 4440, 5764, 
 
-		129616, null, 2, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4444, "NZVD2009_To_Nelson_1", 0, 4440, 5766, 
+		129616, null, 2, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4444, "NZVD2009_To_Nelson_1", 0, 4440, 5766, 
 
-		129616, null, 3, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4445, "NZVD2009_To_Gisborne_1", 0, 4440, 5762, 
+		129616, null, 3, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4445, "NZVD2009_To_Gisborne_1", 0, 4440, 5762, 
 
-		129616, null, 4, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4446, "NZVD2009_To_Napier_1", 0, 4440, 5765, 
+		129616, null, 4, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4446, "NZVD2009_To_Napier_1", 0, 4440, 5765, 
 
-		129616, null, 5, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4447, "NZVD2009_To_Taranaki_1", 0, 4440, 5769, 
+		129616, null, 5, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4447, "NZVD2009_To_Taranaki_1", 0, 4440, 5769, 
 
-		129616, null, 6, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4448, "NZVD2009_To_Wellington_1", 0, 4440, 5770, 
+		129616, null, 6, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4448, "NZVD2009_To_Wellington_1", 0, 4440, 5770, 
 
-		129616, null, 7, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4449, "NZVD2009_To_Lyttleton_1", 0, 4440, 5763, 
+		129616, null, 7, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4449, "NZVD2009_To_Lyttleton_1", 0, 4440, 5763, 
 
-		129616, null, 8, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4450, "NZVD2009_To_Dunedin_1", 0, 4440, 5761, 
+		129616, null, 8, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4450, "NZVD2009_To_Dunedin_1", 0, 4440, 5761, 
 
-		129616, null, 9, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4451, "NZVD2009_To_Bluff_1", 0, 4440, 5760, 
+		129616, null, 9, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4451, "NZVD2009_To_Bluff_1", 0, 4440, 5760, 
 
-		129616, null, 10, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4452, "NZVD2009_To_Stewart_Island_1", 0, 
+		129616, null, 10, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4452, "NZVD2009_To_Stewart_Island_1", 0, 
 
-		4440, 5772, 129616, null, 11, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(4453, "NZVD2009_To_Dunedin_Bluff_1960_1", 
+		4440, 5772, 129616, null, 11, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(4453, "NZVD2009_To_Dunedin_Bluff_1960_1", 
 
-		0, 4440, 4458, 129616, null, 12, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5196, "HVRS_1971_Height_To_EVRS_2000_Height_1", 
+		0, 4440, 4458, 129616, null, 12, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5196, "HVRS_1971_Height_To_EVRS_2000_Height_1", 
 
-		4258, 5610, 5730, 129657, null, 13, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5197, "HVRS_1971_Height_To_EVRF_2007_Height_1", 
+		4258, 5610, 5730, 129657, null, 13, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5197, "HVRS_1971_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5610, 5621, 129657, null, 18, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5198, "Oostende_Height_To_EVRS_2000_Height_1", 
+		4258, 5610, 5621, 129657, null, 18, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5198, "Oostende_Height_To_EVRS_2000_Height_1", 
 
-		4258, 5710, 5730, 129657, null, 23, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5199, "Oostende_Height_To_EVRF_2007_Height_1", 
+		4258, 5710, 5730, 129657, null, 23, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5199, "Oostende_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5710, 5621, 129657, null, 28, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5200, "Baltic_1982_Height_To_EVRF_2007_Height_1", 
+		4258, 5710, 5621, 129657, null, 28, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5200, "Baltic_1982_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5786, 5621, 129657, null, 33, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5201, "Baltic_Height_To_EVRS_2000_Height_4", 
+		4258, 5786, 5621, 129657, null, 33, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5201, "Baltic_Height_To_EVRS_2000_Height_4", 
 
-		4258, 5705, 5730, 129657, null, 38, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5202, "Baltic_Height_To_EVRF_2007_Height_1", 
+		4258, 5705, 5730, 129657, null, 38, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5202, "Baltic_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5705, 5621, 129657, null, 43, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5203, "Baltic_Height_To_EVRF_2007_Height_2", 
+		4258, 5705, 5621, 129657, null, 43, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5203, "Baltic_Height_To_EVRF_2007_Height_2", 
 
-		4258, 5705, 5621, 129657, null, 48, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5204, "Baltic_Height_To_EVRF_2007_Height_3", 
+		4258, 5705, 5621, 129657, null, 48, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5204, "Baltic_Height_To_EVRF_2007_Height_3", 
 
-		4258, 5705, 5621, 129657, null, 53, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5205, "Constanta_Height_To_EVRS_2000_Height_1", 
+		4258, 5705, 5621, 129657, null, 53, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5205, "Constanta_Height_To_EVRS_2000_Height_1", 
 
-		4258, 5781, 5730, 129657, null, 58, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5206, "Constanta_Height_To_EVRF_2007_Height_1", 
+		4258, 5781, 5730, 129657, null, 58, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5206, "Constanta_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5781, 5621, 129657, null, 63, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5207, "LN_1902_Height_To_EVRF_2007_Height_1", 
+		4258, 5781, 5621, 129657, null, 63, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5207, "LN_1902_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5728, 5621, 129657, null, 68, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5208, "RH2000_Height_To_EVRF_2007_Height_1", 
+		4258, 5728, 5621, 129657, null, 68, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5208, "RH2000_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5613, 5621, 129657, null, 73, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5209, "Baltic_Height_To_EVRS_2000_Height_5", 
+		4258, 5613, 5621, 129657, null, 73, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5209, "Baltic_Height_To_EVRS_2000_Height_5", 
 
-		4258, 5705, 5730, 129657, null, 78, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5210, "Baltic_Height_To_EVRF_2007_Height_4", 
+		4258, 5705, 5730, 129657, null, 78, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5210, "Baltic_Height_To_EVRF_2007_Height_4", 
 
-		4258, 5705, 5621, 129657, null, 83, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5211, "DHHN92_Height_To_EVRF_2007_Height_1", 
+		4258, 5705, 5621, 129657, null, 83, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5211, "DHHN92_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5783, 5621, 129657, null, 88, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5212, "DHHN85_Height_To_EVRF_2007_Height_1", 
+		4258, 5783, 5621, 129657, null, 88, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5212, "DHHN85_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5784, 5621, 129657, null, 93, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5213, "Genoa_Height_To_EVRS_2000_Height_1", 
+		4258, 5784, 5621, 129657, null, 93, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5213, "Genoa_Height_To_EVRS_2000_Height_1", 
 
-		4258, 5214, 5730, 129657, null, 98, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5215, "Genoa_Height_To_EVRF_2007_Height_1", 
+		4258, 5214, 5730, 129657, null, 98, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5215, "Genoa_Height_To_EVRF_2007_Height_1", 
 
-		4258, 5214, 5621, 129657, null, 103, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5216, "Genoa_Height_To_EVRS_2000_Height_2", 
+		4258, 5214, 5621, 129657, null, 103, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5216, "Genoa_Height_To_EVRS_2000_Height_2", 
 
-		4258, 5214, 5730, 129657, null, 108, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5217, "Genoa_Height_To_EVRF_2007_Height_2", 
+		4258, 5214, 5730, 129657, null, 108, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5217, "Genoa_Height_To_EVRF_2007_Height_2", 
 
-		4258, 5214, 5621, 129657, null, 113, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5400, "Baltic_To_Caspian_1", 0, 5705, 
+		4258, 5214, 5621, 129657, null, 113, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5400, "Baltic_To_Caspian_1", 0, 5705, 
 
-		5706, 129616, null, 118, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5402, "Baltic_To_AIOC95_Depth_1", 0, 5705, 5734, 
+		5706, 129616, null, 118, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5402, "Baltic_To_AIOC95_Depth_1", 0, 5705, 5734, 
 
-		129616, null, 119, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5403, "AIOC95_Depth_To_Caspian_1", 0, 5734, 5706, 
+		129616, null, 119, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5403, "AIOC95_Depth_To_Caspian_1", 0, 5734, 5706, 
 
-		129616, null, 120, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5404, "Baltic_To_Black_Sea_1", 0, 5705, 5735, 
+		129616, null, 120, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5404, "Baltic_To_Black_Sea_1", 0, 5705, 5735, 
 
-		129616, null, 121, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5405, "Hong_Kong_Principal_Height_To_Hong_Kong_Chart_Depth_1", 
+		129616, null, 121, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5405, "Hong_Kong_Principal_Height_To_Hong_Kong_Chart_Depth_1", 
 
-		0, 5738, 5739, 129616, null, 122, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5406, "Belfast_To_Malin_Head_1", 0, 
+		0, 5738, 5739, 129616, null, 122, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5406, "Belfast_To_Malin_Head_1", 0, 
 
-		5732, 5731, 129616, null, 123, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5407, "Poolbeg_To_Malin_Head_1", 0, 
+		5732, 5731, 129616, null, 123, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5407, "Poolbeg_To_Malin_Head_1", 0, 
 
-		5754, 5731, 129616, null, 124, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5408, "Poolbeg_To_Belfast_1", 0, 5754, 
+		5754, 5731, 129616, null, 124, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5408, "Poolbeg_To_Belfast_1", 0, 5754, 
 
-		5732, 129616, null, 125, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5409, "NGVD29_To_NAVD88_NAD27_1_West", 4267, 
+		5732, 129616, null, 125, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5409, "NGVD29_To_NAVD88_NAD27_1_West", 4267, 
 
-		5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5410, "NGVD29_To_NAVD88_NAD27_2_Central", 
+		5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5410, "NGVD29_To_NAVD88_NAD27_2_Central", 
 
-		4267, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5411, "NGVD29_To_NAVD88_NAD27_3_East", 
+		4267, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5411, "NGVD29_To_NAVD88_NAD27_3_East", 
 
-		4267, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5412, "KOC_CD_To_Kuwait_PWD_1", 0, 
+		4267, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5412, "KOC_CD_To_Kuwait_PWD_1", 0, 
 
-		5790, 5788, 129616, null, 126, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5413, "KOC_CD_To_KOC_WD_1", 0, 5790, 5789, 
+		5790, 5788, 129616, null, 126, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5413, "KOC_CD_To_KOC_WD_1", 0, 5790, 5789, 
 
-		129616, null, 127, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5414, "KOC_WD_To_Kuwait_PWD_1", 0, 5789, 5788, 
+		129616, null, 127, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5414, "KOC_WD_To_Kuwait_PWD_1", 0, 5789, 5788, 
 
-		129616, null, 128, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5415, "GHA_To_EVRS_2000_1", 4258, 5778, 5730, 129657, null, 
+		129616, null, 128, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5415, "GHA_To_EVRS_2000_1", 4258, 5778, 5730, 129657, null, 
 
-		129, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5416, "Baltic_1982_To_EVRS_2000_1", 4258, 5786, 5730, 129657, null, 134, 
+		129, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5416, "Baltic_1982_To_EVRS_2000_1", 4258, 5786, 5730, 129657, null, 134, 
 
-		5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5417, "DNN_To_EVRS_2000_1", 4258, 5733, 5730, 129657, null, 139, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5418, "Baltic_To_EVRS_2000_1", 4258, 5705, 5730, 129657, null, 144, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5419, "NGF_IGN69_To_EVRS_2000_1", 0, 5720, 5730, 129616, null, 149, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5420, "DHHN92_To_EVRS_2000_1", 4258, 5783, 5730, 129657, null, 150, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5421, "DHHN85_To_EVRS_2000_1", 4258, 5784, 5730, 129657, null, 155, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5422, "SNN76_To_EVRS_2000_1", 4258, 5785, 5730, 129657, null, 160, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5424, "EOMA_1980_To_EVRS_2000_1", 4258, 5787, 5730, 129657, null, 165, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5425, "NAP_To_EVRS_2000_1", 0, 5709, 5730, 129616, null, 170, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5426, "NN54_To_EVRS_2000_1", 4258, 5776, 5730, 129657, null, 171, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5427, "Cascais_To_EVRS_2000_1", 0, 5780, 5730, 129616, null, 176, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5428, "NVN99_To_EVRS_2000_1", 4258, 5779, 5730, 129657, null, 177, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5429, "Alicante_To_EVRS_2000_1", 4258, 5782, 5730, 129657, null, 182, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5430, "RH70_To_EVRS_2000_1", 4258, 5718, 5730, 129657, null, 187, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5431, "LN02_To_EVRS_2000_1", 4258, 5728, 5730, 129657, null, 192, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5432, "N60_To_EVRS_2000_1", 0, 5717, 5730, 129616, null, 197, 1), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5433, "Newlyn_To_EVRS_2000_1_incorrect_values", 
+		5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5417, "DNN_To_EVRS_2000_1", 4258, 5733, 5730, 129657, null, 139, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5418, "Baltic_To_EVRS_2000_1", 4258, 5705, 5730, 129657, null, 144, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5419, "NGF_IGN69_To_EVRS_2000_1", 0, 5720, 5730, 129616, null, 149, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5420, "DHHN92_To_EVRS_2000_1", 4258, 5783, 5730, 129657, null, 150, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5421, "DHHN85_To_EVRS_2000_1", 4258, 5784, 5730, 129657, null, 155, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5422, "SNN76_To_EVRS_2000_1", 4258, 5785, 5730, 129657, null, 160, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5424, "EOMA_1980_To_EVRS_2000_1", 4258, 5787, 5730, 129657, null, 165, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5425, "NAP_To_EVRS_2000_1", 0, 5709, 5730, 129616, null, 170, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5426, "NN54_To_EVRS_2000_1", 4258, 5776, 5730, 129657, null, 171, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5427, "Cascais_To_EVRS_2000_1", 0, 5780, 5730, 129616, null, 176, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5428, "NVN99_To_EVRS_2000_1", 4258, 5779, 5730, 129657, null, 177, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5429, "Alicante_To_EVRS_2000_1", 4258, 5782, 5730, 129657, null, 182, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5430, "RH70_To_EVRS_2000_1", 4258, 5718, 5730, 129657, null, 187, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5431, "LN02_To_EVRS_2000_1", 4258, 5728, 5730, 129657, null, 192, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5432, "N60_To_EVRS_2000_1", 0, 5717, 5730, 129616, null, 197, 1), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5433, "Newlyn_To_EVRS_2000_1_incorrect_values", 
 
-		4258, 5701, 5730, 129657, null, 198, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5435, "Baltic_To_EVRS_2000_3", 4258, 
+		4258, 5701, 5730, 129657, null, 198, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5435, "Baltic_To_EVRS_2000_3", 4258, 
 
-		5705, 5730, 129657, null, 203, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5436, "Baltic_Height_To_EVRS_2000_Height_1", 
+		5705, 5730, 129657, null, 203, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5436, "Baltic_Height_To_EVRS_2000_Height_1", 
 
-		4258, 5705, 5730, 129657, null, 208, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(5437, "Baltic_To_EVRS_2000_2", 4258, 
+		4258, 5705, 5730, 129657, null, 208, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(5437, "Baltic_To_EVRS_2000_2", 4258, 
 
-		5705, 5730, 129657, null, 213, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(10084, "WGS_1984_To_EGM_1996_Geoid_1", 
+		5705, 5730, 129657, null, 213, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(10084, "WGS_1984_To_EGM_1996_Geoid_1", 
 
-		4326, 115700, 5773, 129661, "Dataset_egm96.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(15781, "WGS_1984_To_EGM_1984_Geoid_1", 
+		4326, 115700, 5773, 129661, "Dataset_egm96.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(15781, "WGS_1984_To_EGM_1984_Geoid_1", 
 
-		4326, 115700, 5798, 129861, "Dataset_egm84.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110009, "NGVD29_To_NAVD88_NAD27_ECW", 
+		4326, 115700, 5798, 129861, "Dataset_egm84.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110009, "NGVD29_To_NAVD88_NAD27_ECW", 
 
-		4267, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110010, "NGVD29_To_NAVD88_NAD83_East", 
+		4267, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110010, "NGVD29_To_NAVD88_NAD83_East", 
 
-		4269, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110011, "NGVD29_To_NAVD88_NAD83_ECW", 
+		4269, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110011, "NGVD29_To_NAVD88_NAD83_ECW", 
 
-		4269, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110012, "NGVD29_To_NAVD88_NAD83_Central", 
+		4269, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110012, "NGVD29_To_NAVD88_NAD83_Central", 
 
-		4269, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110013, "NGVD29_To_NAVD88_NAD83_West", 
+		4269, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110013, "NGVD29_To_NAVD88_NAD83_West", 
 
-		4269, 5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110014, "NGVD29_To_NAVD88_HARN_East", 
+		4269, 5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110014, "NGVD29_To_NAVD88_HARN_East", 
 
-		4152, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110015, "NGVD29_To_NAVD88_HARN_ECW", 
+		4152, 5702, 5703, 129658, "Dataset_vertcone.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110015, "NGVD29_To_NAVD88_HARN_ECW", 
 
-		4152, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110016, "NGVD29_To_NAVD88_HARN_Central", 
+		4152, 5702, 5703, 129658, "Dataset_vertconecw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110016, "NGVD29_To_NAVD88_HARN_Central", 
 
-		4152, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110017, "NGVD29_To_NAVD88_HARN_West", 
+		4152, 5702, 5703, 129658, "Dataset_vertconc.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110017, "NGVD29_To_NAVD88_HARN_West", 
 
-		4152, 5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110083, "Newlyn_To_EVRS_2000_1", 
+		4152, 5702, 5703, 129658, "Dataset_vertconw.94", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110083, "Newlyn_To_EVRS_2000_1", 
 
-		4258, 5701, 5730, 129657, null, 218, 5), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110084, "WGS_1984_To_EGM_1996_Geoid_2", 
+		4258, 5701, 5730, 129657, null, 218, 5), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110084, "WGS_1984_To_EGM_1996_Geoid_2", 
 
-		4326, 115700, 5773, 129761, "Dataset_egm96.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinVerttran(110085, "WGS_1984_To_EGM_1984_Geoid_2", 
+		4326, 115700, 5773, 129761, "Dataset_egm96.grd", 0, 0), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinVerttran(110085, "WGS_1984_To_EGM_1984_Geoid_2", 
 
 		4326, 115700, 5798, 129961, "Dataset_egm84.grd", 0, 0)};
 	  
@@ -438,12 +438,12 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 	  /// <summary>
 	  /// Returns the shared static array, not a copy.
 	  /// </summary>
-	  internal static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys[] getList()
+	  internal static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys[] getList()
 	  {
 	   return list;
 	  }
 
-	  private static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys[] list = new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys[] { new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(5554, "HVC_ETRS_1989_UTM_Zone_31N_and_DHHN92_Height", 25831, 5783), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(5555, "HVC_ETRS_1989_UTM_Zone_32N_and_DHHN92_Height", 25832, 5783), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(5556, "HVC_ETRS_1989_UTM_Zone_33N_and_DHHN92_Height", 25833, 5783), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7400, "HVC_NTF_Paris_and_NGF_IGN69_Height", 4807, 5720), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7404, "HVC_RT90_and_RH70_Height", 4124, 5718), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7405, "HVC_OSGB36_British_National_Grid_and_ODN_Height", 27700, 5701), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7406, "HVC_NAD27_and_NGVD29_Height", 4267, 5702), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7407, "HVC_NAD27_Texas_North_and_NGVD29_Height", 32037, 5702), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7409, "HVC_ETRF89_and_EVRF2000_Height", 4258, 5730), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7410, "HVC_PSD93_and_PHD93", 4134, 5724), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7411, "HVC_NTF_Paris_Lambert_Zone_II_and_NGF_Lallemand_Height", 27572, 5719), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7414, "HVC_Tokyo_and_JSLD_Height", 4301, 5723), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7415, "HVC_Amersfoort_RD_New_and_NAP_Height", 28992, 5709), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7416, "HVC_ETRF89_UTM_Zone_32N_and_DVR90_Height", 25832, 5799), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7417, "HVC_ETRF89_UTM_Zone_33N_and_DVR90_Height", 25833, 5799), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7418, "HVC_ETRF89_KP2000_Jutland_and_DVR90_Height", 2196, 5799), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7419, "HVC_ETRF89_KP2000_Zealand_and_DVR90_Height", 2197, 5799), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7420, "HVC_ETRF89_KP2000_Bornholm_and_DVR90_Height", 2198, 5799), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7421, "HVC_NTF_Paris_Lambert_Zone_II_and_NGF_IGN69_Height", 27572, 5720), new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinHVCoordsys(7422, "HVC_NTF_Paris_Lambert_Zone_III_and_NGF_IGN69_Height", 27573, 5720)};
+	  private static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys[] list = new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys[] { new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(5554, "HVC_ETRS_1989_UTM_Zone_31N_and_DHHN92_Height", 25831, 5783), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(5555, "HVC_ETRS_1989_UTM_Zone_32N_and_DHHN92_Height", 25832, 5783), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(5556, "HVC_ETRS_1989_UTM_Zone_33N_and_DHHN92_Height", 25833, 5783), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7400, "HVC_NTF_Paris_and_NGF_IGN69_Height", 4807, 5720), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7404, "HVC_RT90_and_RH70_Height", 4124, 5718), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7405, "HVC_OSGB36_British_National_Grid_and_ODN_Height", 27700, 5701), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7406, "HVC_NAD27_and_NGVD29_Height", 4267, 5702), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7407, "HVC_NAD27_Texas_North_and_NGVD29_Height", 32037, 5702), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7409, "HVC_ETRF89_and_EVRF2000_Height", 4258, 5730), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7410, "HVC_PSD93_and_PHD93", 4134, 5724), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7411, "HVC_NTF_Paris_Lambert_Zone_II_and_NGF_Lallemand_Height", 27572, 5719), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7414, "HVC_Tokyo_and_JSLD_Height", 4301, 5723), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7415, "HVC_Amersfoort_RD_New_and_NAP_Height", 28992, 5709), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7416, "HVC_ETRF89_UTM_Zone_32N_and_DVR90_Height", 25832, 5799), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7417, "HVC_ETRF89_UTM_Zone_33N_and_DVR90_Height", 25833, 5799), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7418, "HVC_ETRF89_KP2000_Jutland_and_DVR90_Height", 2196, 5799), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7419, "HVC_ETRF89_KP2000_Zealand_and_DVR90_Height", 2197, 5799), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7420, "HVC_ETRF89_KP2000_Bornholm_and_DVR90_Height", 2198, 5799), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7421, "HVC_NTF_Paris_Lambert_Zone_II_and_NGF_IGN69_Height", 27572, 5720), new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinHVCoordsys(7422, "HVC_NTF_Paris_Lambert_Zone_III_and_NGF_IGN69_Height", 27573, 5720)};
 	 }
 
 	 /// <summary>
@@ -452,11 +452,11 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 	 /// </summary>
 	 internal class PeDBbuiltinGeoxyzcsDef
 	 {
-	  internal static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinDefEntry[] getList()
+	  internal static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinDefEntry[] getList()
 	  {
 	   return list;
 	  }
 
-	  private static ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinDefEntry[] list = new ESRI.ArcGIS.PE.DB.Definition.PeDBbuiltinDefEntry[0];
+	  private static ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinDefEntry[] list = new ESRI.ArcGIS.PE.DB.Builtin.PeDBbuiltinDefEntry[0];
 	 }
 }

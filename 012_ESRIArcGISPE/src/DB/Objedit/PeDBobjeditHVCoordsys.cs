@@ -12,26 +12,26 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 			string [] subline = PeString.parseLine (line, ",");
 
 			int argv = 1;
-			if (!PeString.equals (subline [0], TNPOConst.akpe_HVCOORDSYS))
+			if (!PeString.equals (subline [0], PeDefs.PE_NAME_HVCOORDSYS))
 				argv = 0;
 
-			if (subline.Length != TNPOConst.pe_DEFLINE_nArgvs[TNPOConst.peTYPE_HVCOORDSYS] + argv)
+			if (subline.Length != 4 + argv)
 				return null;
 			PeInteger code = new PeInteger ();
-			int macro_code = PeFactoryDefstring.macroToCode (code, subline [argv + TNPOConst.pe_DEFLINE_code]);
-			if ((code.val & TNPOConst.pe_FactoryTerm_fHVCS) == 0)
+			int macro_code = PeFactoryDefstring.macroToCode (code, subline [argv + 0]);
+			if ((code.val & PeDefs.PE_TYPE_HVCOORDSYS) == 0)
 				return null;
-			string name = subline [argv + TNPOConst.pe_DEFLINE_name];
-			int macro_coordsys = PeFactoryDefstring.macroToCode (code, subline [argv + TNPOConst.pe_DEFLINE_coordsys]);
-			if (macro_coordsys > 0 && (code.val & (TNPOConst.pe_FactoryTerm_fGCS | TNPOConst.pe_FactoryTerm_fPCS)) == 0)
+			string name = subline [argv + 1];
+			int macro_coordsys = PeFactoryDefstring.macroToCode (code, subline [argv + 2]);
+			if (macro_coordsys > 0 && (code.val & (PeDefs.PE_TYPE_GEOGCS | PeDefs.PE_TYPE_PROJCS)) == 0)
 				return null;
-			int macro_vertcs = PeFactoryDefstring.macroToCode (code, subline [argv + TNPOConst.pe_DEFLINE_vertcs]);
-			if (macro_vertcs > 0 && (code.val & TNPOConst.pe_FactoryTerm_fVCS) == 0)
+			int macro_vertcs = PeFactoryDefstring.macroToCode (code, subline [argv + 3]);
+			if (macro_vertcs > 0 && (code.val & PeDefs.PE_TYPE_VERTCS) == 0)
 				return null;
 
 			PeFactoryObjHVCoordsys obj = new PeFactoryObjHVCoordsys ();
 			obj.mHdr.setName (name);
-			PeDBobjeditUtils.setCode (db, TNPOConst.pe_FactoryTerm_fHVCS, obj, macro_code);
+			PeDBobjeditUtils.setCode (db, PeDefs.PE_TYPE_HVCOORDSYS, obj, macro_code);
 			obj.mHdr.setStatus (db.dbStatus);
 			obj.mMacroCoordsys = macro_coordsys;
 			obj.mMacroVertcs = macro_vertcs;
@@ -51,14 +51,14 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 				eol = "\n\n";
 			}
 			if ((opts & 4) == 0) {
-				string cmd_str = TNPOConst.akpe_HVCOORDSYS.ToUpper ();
+				string cmd_str = PeDefs.PE_NAME_HVCOORDSYS.ToUpper ();
 				str += cmd_str + ", ";
 			}
 			str +=
-				PeDBobjeditUtils.toMacro (TNPOConst.pe_FactoryTerm_fHVCS, t_obj.mHdr.getCode (), opts) + delim + 
+				PeDBobjeditUtils.toMacro (PeDefs.PE_TYPE_HVCOORDSYS, t_obj.mHdr.getCode (), opts) + delim + 
 				"\"" + t_obj.mHdr.getName () + "\"" + delim + 
-				PeDBobjeditUtils.toMacro (TNPOConst.pe_FactoryTerm_fGCS | TNPOConst.pe_FactoryTerm_fPCS, t_obj.mMacroCoordsys, opts) + delim + 
-				PeDBobjeditUtils.toMacro (TNPOConst.pe_FactoryTerm_fVCS, t_obj.mMacroVertcs, opts) + eol;
+				PeDBobjeditUtils.toMacro (PeDefs.PE_TYPE_GEOGCS | PeDefs.PE_TYPE_PROJCS, t_obj.mMacroCoordsys, opts) + delim + 
+				PeDBobjeditUtils.toMacro (PeDefs.PE_TYPE_VERTCS, t_obj.mMacroVertcs, opts) + eol;
 
 			return str;
 		}

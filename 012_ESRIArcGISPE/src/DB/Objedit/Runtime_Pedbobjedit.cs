@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using ESRI.ArcGIS.PE.DB;
 using ESRI.ArcGIS.PE.DB.Objedit;
-using ESRI.ArcGIS.PE.DB.Edit;
 using System.IO;
 
 namespace ESRI.ArcGIS.PE.DB.Objedit
@@ -21,61 +20,51 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         {
             List<PeDBobjeditData> dbData = new List<PeDBobjeditData>();
 
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_GEOGCS,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_GEOGCS,
                    new PeDBobjeditLoadRtn(PeDBobjeditGeogcs.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditGeogcs.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_PROJCS,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_PROJCS,
                     new PeDBobjeditLoadRtn(PeDBobjeditProjcs.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditProjcs.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_VERTCS,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_VERTCS,
                     new PeDBobjeditLoadRtn(PeDBobjeditVertcs.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditVertcs.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_GEOXYZCS,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_GEOXYZCS,
                     new PeDBobjeditLoadRtn(PeDBobjeditGeoxyzcs.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditGeoxyzcs.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_HVCOORDSYS,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_HVCOORDSYS,
                     new PeDBobjeditLoadRtn(PeDBobjeditHVCoordsys.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditHVCoordsys.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_DATUM,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_DATUM,
                     new PeDBobjeditLoadRtn(PeDBobjeditDatum.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditDatum.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_VDATUM,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_VDATUM,
                     new PeDBobjeditLoadRtn(PeDBobjeditVDatum.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditVDatum.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_GEOGTRAN,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_GEOGTRAN,
                     new PeDBobjeditLoadRtn(PeDBobjeditGeogtran.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditGeogtran.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_VERTTRAN,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_VERTTRAN,
                     new PeDBobjeditLoadRtn(PeDBobjeditVerttran.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditVerttran.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_ANGUNIT,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_ANGUNIT,
                     new PeDBobjeditLoadRtn(PeDBobjeditAngunit.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditAngunit.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_LINUNIT,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_LINUNIT,
                     new PeDBobjeditLoadRtn(PeDBobjeditLinunit.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditLinunit.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_AREAUNIT,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_AREAUNIT,
                 new PeDBobjeditLoadRtn(PeDBobjeditAreaunit.load),
                                   new PeDBobjeditSaveRtn(PeDBobjeditAreaunit.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_PRIMEM,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_PRIMEM,
                     new PeDBobjeditLoadRtn(PeDBobjeditPrimem.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditPrimem.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_SPHEROID,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_SPHEROID,
                     new PeDBobjeditLoadRtn(PeDBobjeditSpheroid.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditSpheroid.save)));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_METADATA,
+            dbData.Add(new PeDBobjeditData(PeDefs.PE_TYPE_METADATA,
                     new PeDBobjeditLoadRtn(PeDBobjeditMetadata.load),
                                       new PeDBobjeditSaveRtn(PeDBobjeditMetadata.save)));
-            /* Coordinate Transformation is read-only and there is
-             * no support for saving and loading.
-             */
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_CONCATTRAN, null, null));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_PATH, null, null));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_PARAMTRAN, null, null));
-            /* Coordinate system transform is also read-only.
-             */
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_HVTRANSFORM, null, null));
-            dbData.Add(new PeDBobjeditData(DB.PeDatabase.PE_OBJTYPE_VTRANSFORM, null, null));
             db.dbData = dbData;
         }
 
@@ -83,7 +72,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         {
             // objectedit check dir exists.
             if (!System.IO.Directory.Exists(db.dbName) &&
-                (db.dbMode & DB.PeDatabase.PE_DBOPEN_WRITE) != 0)
+                (db.dbMode & PeDatabase.DB_MODE_WRITE) != 0)
             {
                 System.IO.Directory.CreateDirectory(db.dbName);
             }
@@ -97,7 +86,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             initData(db);
             PeDBobjeditLoad.loadObjs(db);
             // if database mask is 0 and write not set the return -1
-            if (db.dbMask == 0 && (db.dbMode & DB.PeDatabase.PE_DBOPEN_WRITE) == 0)
+            if (db.dbMask == 0 && (db.dbMode & PeDatabase.DB_MODE_WRITE) == 0)
             {
                 db.dbData = null;
                 return -1;
@@ -108,20 +97,20 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             // not parsed.
             if (db.dbUopt != null && db.dbUopt.Length > 1)
             {
-                string[] line = DB.String.PeString.parseLine(db.dbUopt, "|");
+                string[] line = PeString.parseLine(db.dbUopt, "|");
                 int i;
                 int opt = 0;
                 for (i = 0; i < line.Length; i++)
                 {
-                    if (DB.String.PeString.equals(line[i], "macro"))
+                    if (PeString.equals(line[i], "macro"))
                     {
                         opt |= OBJEDIT_OPT_MACRO;
                     }
-                    else if (DB.String.PeString.equals(line[i], "ml"))
+                    else if (PeString.equals(line[i], "ml"))
                     {
                         opt |= OBJEDIT_OPT_ML;
                     }
-                    else if (DB.String.PeString.equals(line[i], "noname"))
+                    else if (PeString.equals(line[i], "noname"))
                     {
                         opt |= OBJEDIT_OPT_NONAME;
                     }
@@ -129,15 +118,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 // The parsed options are kept in dbReservedInt for the load and save routines.
                 db.dbReservedInt = opt;
             }
-            // Create and truncate apply only at open time; clearing them keeps later saves from
-            // treating the store as new.
-            db.dbMode &= ~DB.PeDatabase.PE_DBOPEN_CREATE;
-            db.dbMode &= ~DB.PeDatabase.PE_DBOPEN_TRUNCATE;
             db.dbVerMajor = 10;
             db.dbVerMinor = 1;
             db.dbVerRelease = 0;
 
-            return DB.PeDatabase.PE_NO_ERROR;
+            return PeExceptionDefs.PE_ERR_NO_ERROR;
         }
 
         internal static void Close(PeDatabaseInfo db)
@@ -164,7 +149,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     if (data.vec_data == null)
                     {
                         // Creating an existing list is a no-op apart from setting the mask bit, so
@@ -174,11 +159,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                     // dbMask holds one bit per object type that has records, and is what Mask
                     // reports and what Open checks.
                     db.dbMask |= objtype;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_CHG:
                     // Metadata has only data records; code changes, deprecations and synonyms are
                     // refused for it.
-                    if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                    if (objtype == PeDefs.PE_TYPE_METADATA)
                     {
                         return -1;
                     }
@@ -187,9 +172,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         data.vec_chgs = new List<PeFactoryObjCodechange>();
                     }
                     db.dbMask |= objtype;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
-                    if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_DEP:
+                    if (objtype == PeDefs.PE_TYPE_METADATA)
                     {
                         return -1;
                     }
@@ -198,9 +183,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         data.vec_deps = new List<PeFactoryObjDeprecated>();
                     }
                     db.dbMask |= objtype;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
-                    if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_SYN:
+                    if (objtype == PeDefs.PE_TYPE_METADATA)
                     {
                         return -1;
                     }
@@ -209,7 +194,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         data.vec_syns = new List<PeFactoryObjSynonym>();
                     }
                     db.dbMask |= objtype;
-                    return DB.PeDatabase.PE_NO_ERROR;
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
                 default:
                     return -1;
             }
@@ -226,24 +211,24 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     // Dropping the whole list and marking it dirty lets the next save write this
                     // record type as empty; dbMask is left unchanged.
                     data.vec_data = null;
                     data.dirty_data = true;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_CHG:
                     data.vec_chgs = null;
                     data.dirty_chgs = true;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_DEP:
                     data.vec_deps = null;
                     data.dirty_deps = true;
-                    return DB.PeDatabase.PE_NO_ERROR;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
+                case PeDatabase.DB_REC_SYN:
                     data.vec_syns = null;
                     data.dirty_syns = true;
-                    return DB.PeDatabase.PE_NO_ERROR;
+                    return PeExceptionDefs.PE_ERR_NO_ERROR;
                 default:
                     return -1;
             }
@@ -253,7 +238,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         {
             // The save result is not checked, so Flush always reports success.
             PeDBobjeditSave.saveObjs(db, objtype, rectype);
-            return DB.PeDatabase.PE_NO_ERROR;
+            return PeExceptionDefs.PE_ERR_NO_ERROR;
         }
 
         internal static int Addrec(PeDatabaseInfo db, int objtype,
@@ -267,7 +252,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     {
                         // Create allocates the missing list and sets this object type's bit in
                         // dbMask, so a first add also marks the type as present.
@@ -277,7 +262,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
 
                         int i;
-                        if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                        if (objtype == PeDefs.PE_TYPE_METADATA)
                         {
                             // List.BinarySearch needs vec_data already ordered by the same
                             // comparer; the Sort after each insert keeps that true. Metadata
@@ -299,7 +284,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             // without a full sort.
                             data.vec_data.Add(obj);
                             data.dirty_data = true;
-                            if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                            if (objtype == PeDefs.PE_TYPE_METADATA)
                             {
                                 data.vec_data.Sort(new PeDBobjeditCompareTypeCode());
                             }
@@ -307,11 +292,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             {
                                 data.vec_data.Sort(new PeDBobjeditCompareCode());
                             }
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     {
                         if (data.vec_chgs == null)
                         {
@@ -328,11 +313,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_chgs.Add((PeFactoryObjCodechange)obj);
                             data.dirty_chgs = true;
                             data.vec_chgs.Sort(new PeDBobjeditCompareCodechange());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     {
                         if (data.vec_deps == null)
                         {
@@ -346,11 +331,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_deps.Add((PeFactoryObjDeprecated)obj);
                             data.dirty_deps = true;
                             data.vec_deps.Sort(new PeDBobjeditCompareDeprecated());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     {
                         if (data.vec_syns == null)
                         {
@@ -363,7 +348,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_syns.Add((PeFactoryObjSynonym)obj);
                             data.dirty_syns = true;
                             data.vec_syns.Sort(new PeDBobjeditCompareSynonymS());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                     }
                     break;
@@ -381,7 +366,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     {
                         if (data.vec_data == null)
                         {
@@ -389,7 +374,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
 
                         int i;
-                        if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                        if (objtype == PeDefs.PE_TYPE_METADATA)
                         {
                             i = data.vec_data.BinarySearch(obj, new PeDBobjeditCompareTypeCode());
                         }
@@ -403,7 +388,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         {
                             data.vec_data.Add(obj);
                             data.dirty_data = true;
-                            if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                            if (objtype == PeDefs.PE_TYPE_METADATA)
                             {
                                 data.vec_data.Sort(new PeDBobjeditCompareTypeCode());
                             }
@@ -411,7 +396,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             {
                                 data.vec_data.Sort(new PeDBobjeditCompareCode());
                             }
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                         // An existing key is replaced in place; the key is unchanged, so the order
                         // needed by BinarySearch still holds without a re-sort.
@@ -419,7 +404,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         data.dirty_data = true;
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     {
                         if (data.vec_chgs == null)
                         {
@@ -432,13 +417,13 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_chgs.Add((PeFactoryObjCodechange)obj);
                             data.dirty_chgs = true;
                             data.vec_chgs.Sort(new PeDBobjeditCompareCodechange());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                         data.vec_chgs[i] = (PeFactoryObjCodechange)obj;
                         data.dirty_chgs = true;
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     {
                         if (data.vec_deps == null)
                         {
@@ -451,13 +436,13 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_deps.Add((PeFactoryObjDeprecated)obj);
                             data.dirty_deps = true;
                             data.vec_deps.Sort(new PeDBobjeditCompareDeprecated());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                         data.vec_deps[i] = (PeFactoryObjDeprecated)obj;
                         data.dirty_deps = true;
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     {
                         if (data.vec_syns == null)
                         {
@@ -470,7 +455,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             data.vec_syns.Add((PeFactoryObjSynonym)obj);
                             data.dirty_syns = true;
                             data.vec_syns.Sort(new PeDBobjeditCompareSynonymS());
-                            return DB.PeDatabase.PE_NO_ERROR;
+                            return PeExceptionDefs.PE_ERR_NO_ERROR;
                         }
                         data.vec_syns[i] = (PeFactoryObjSynonym)obj;
                         data.dirty_syns = true;
@@ -495,12 +480,12 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     {
                         if (data.vec_data != null)
                         {
                             int i;
-                            if (objtype == DB.PeDatabase.PE_OBJTYPE_METADATA)
+                            if (objtype == PeDefs.PE_TYPE_METADATA)
                             {
                                 // The key object must be a type-and-code key for metadata and a
                                 // plain code key otherwise, or the cast throws.
@@ -528,9 +513,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                         // Deleting a key that is absent, or from a list never loaded, still
                         // reports success.
-                        return DB.PeDatabase.PE_NO_ERROR;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     {
                         /* cannot del data out of memory.
                          */
@@ -548,9 +533,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                 data.dirty_chgs = true;
                             }
                         }
-                        return DB.PeDatabase.PE_NO_ERROR;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     {
                         /* cannot del data out of memory.
                          */
@@ -567,9 +552,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                 data.dirty_deps = true;
                             }
                         }
-                        return DB.PeDatabase.PE_NO_ERROR;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     {
                         /* cannot del data out of memory.
                          */
@@ -589,7 +574,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                 data.dirty_syns = true;
                             }
                         }
-                        return DB.PeDatabase.PE_NO_ERROR;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
             }
 
@@ -609,25 +594,25 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     if (data.vec_data != null)
                     {
                         return data.vec_data.Count;
                     }
                     return 0;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     if (data.vec_chgs != null)
                     {
                         return data.vec_chgs.Count;
                     }
                     return 0;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     if (data.vec_deps != null)
                     {
                         return data.vec_deps.Count;
                     }
                     return 0;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     if (data.vec_syns != null)
                     {
                         return data.vec_syns.Count;
@@ -653,7 +638,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     {
                         if (data.vec_data != null)
                         {
@@ -664,7 +649,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     {
                         if (data.vec_chgs != null)
                         {
@@ -675,7 +660,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     {
                         if (data.vec_deps != null)
                         {
@@ -686,7 +671,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     {
                         if (data.vec_syns != null)
                         {
@@ -722,13 +707,13 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             switch (rectype)
             {
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DATA:
+                case PeDatabase.DB_REC_OBJ:
                     {
                         if (data.vec_data != null)
                         {
                             switch (keytype)
                             {
-                                case DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_CODE:
+                                case PeDatabase.DB_KEY_CODE:
                                     {
                                         PeDatabaseKeyCode kdata = (PeDatabaseKeyCode)key;
                                         PeFactoryObj t =
@@ -741,7 +726,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                         }
                                     }
                                     break;
-                                case DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_NAME:
+                                case PeDatabase.DB_KEY_NAME:
                                     {
                                         PeDatabaseKeyName kdata = (PeDatabaseKeyName)key;
                                         int i;
@@ -749,7 +734,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                         // code, not name; the first match in code order wins.
                                         for (i = 0; i < data.vec_data.Count; i++)
                                         {
-                                            if (DB.String.PeString.equals(kdata.name, data.vec_data[i].mHdr.getName()))
+                                            if (PeString.equals(kdata.name, data.vec_data[i].mHdr.getName()))
                                             {
                                                 obj = data.vec_data[i];
                                                 break;
@@ -759,7 +744,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                     break;
                                 // A type-and-code key is binary-searched with the metadata
                                 // comparer, so it gives correct results only on the metadata list.
-                                case DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_TYPECODE:
+                                case PeDatabase.DB_KEY_TYPECODE:
                                     {
                                         PeDatabaseKeyTypeCode kdata = (PeDatabaseKeyTypeCode)key;
                                         PeFactoryObjMetadata t = new PeFactoryObjMetadata();
@@ -776,7 +761,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_CODECHANGE:
+                case PeDatabase.DB_REC_CHG:
                     {
                         if (data.vec_chgs != null)
                         {
@@ -785,7 +770,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                             int code = ((PeDatabaseKeyCode)key).code;
                             switch (keytype)
                             {
-                                case DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_OLDCODE:
+                                case PeDatabase.DB_KEY_CODE_OLD:
                                     {
                                         PeFactoryObjCodechange t =
                                             new PeFactoryObjCodechange(0, code, 0);
@@ -796,7 +781,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                                         }
                                     }
                                     break;
-                                case DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_NEWCODE:
+                                case PeDatabase.DB_KEY_CODE_NEW:
                                     {
                                         int i;
                                         // The list is not ordered by new code, so this scans and
@@ -815,11 +800,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DEPRECATED:
+                case PeDatabase.DB_REC_DEP:
                     {
                         if (data.vec_deps != null)
                         {
-                            if (keytype == DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_CODE)
+                            if (keytype == PeDatabase.DB_KEY_CODE)
                             {
                                 int code = ((PeDatabaseKeyCode)key).code;
                                 PeFactoryObjDeprecated t =
@@ -833,17 +818,17 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                     }
                     break;
-                case DB.Edit.PeDatabaseEdit.PE_DBRECORD_DESCRIPTOR:
+                case PeDatabase.DB_REC_SYN:
                     {
                         if (data.vec_syns != null)
                         {
-                            if (keytype == DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_SYNONYM_S ||
-                                keytype == DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_SYNONYM_D)
+                            if (keytype == PeDatabase.DB_KEY_SYNONYM_S ||
+                                keytype == PeDatabase.DB_KEY_SYNONYM_A)
                             {
                                 string name = ((PeDatabaseKeySynonym)key).name;
                                 string auth = ((PeDatabaseKeySynonym)key).auth;
                                 int i = -1;
-                                if (keytype == DB.Edit.PeDatabaseEdit.PE_DBKEYMODE_SYNONYM_S)
+                                if (keytype == PeDatabase.DB_KEY_SYNONYM_S)
                                 {
                                     PeFactoryObjSynonym t =
                                         new PeFactoryObjSynonym(objtype, name,
