@@ -190,8 +190,8 @@ namespace ESRI.ArcGIS.PE
             dbName = ( name == null ) ? "" : name;
             dbUopt = ( uopt == null ) ? "" : uopt;
             dbLang = ( lang == null ) ? "" : lang;
-            // A mask of 0 means "all defstring tables".
-            dbMask = ( mask == 0 ) ? ( int ) PeDefs.PE_TYPE_DEFSTRING : mask;
+            // A mask of 0 means "all tables".
+            dbMask = ( mask == 0 ) ? ( int ) PeDefs.PE_TYPE_ALL : mask;
             dbMode = mode;
             dbStatus = status;
             dbAuthName = authname;
@@ -255,7 +255,7 @@ namespace ESRI.ArcGIS.PE
                 string s = scratch.ToString();
                 if ( PeString.equals( s, "all" ) )
                 {
-                    mask = ( int ) PeDefs.PE_TYPE_DEFSTRING;
+                    mask = ( int ) PeDefs.PE_TYPE_ALL;
                 }
                 else
                 {

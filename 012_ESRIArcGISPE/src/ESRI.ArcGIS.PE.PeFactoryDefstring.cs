@@ -34,7 +34,7 @@ namespace ESRI.ArcGIS.PE
 				if ( commonMacro > 0 && rtype != null )
 				{
 					rtype.val = PeFactoryCodeRanges.getMask( ( int )
-							PeDefs.PE_TYPE_DEFSTRING,
+							PeDefs.PE_TYPE_ALL,
 							commonMacro );
 				}
 				return commonMacro;
