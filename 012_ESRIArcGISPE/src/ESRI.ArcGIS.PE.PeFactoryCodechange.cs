@@ -77,23 +77,23 @@ namespace ESRI.ArcGIS.PE
                     PeFactoryObj obj = null;
                     switch ( keytype )
                     {
-                        case ( int ) PeDatabase.DB_KEY_CODE_NEW: // 6
-                        case ( int ) PeDatabase.DB_KEY_CODE_OLD: // 7
+                        case ( int ) PeDatabase.DB_KEY_CODE_OLD: // 6
+                        case ( int ) PeDatabase.DB_KEY_CODE_NEW: // 7
                             obj = PeDatabase.Search( 0, null, rtype.val, 
                                 ( int )PeDatabase.DB_REC_CHG, 
                                 key, keytype );
                             break;
-                        // A plain code is first looked up as a new code, then as an old one, so a
-                        // code present on both sides resolves to the record where it is new.
+                        // A plain code is first looked up as an old code, then as a new one, so a
+                        // code present on both sides resolves to the record where it is old.
                         case ( int ) PeDatabase.DB_KEY_CODE: // 1
                             obj = PeDatabase.Search( 0, null, rtype.val, 
                                 ( int )PeDatabase.DB_REC_CHG, key,
-                                ( int )PeDatabase.DB_KEY_CODE_NEW );
+                                ( int )PeDatabase.DB_KEY_CODE_OLD );
                             if ( obj == null )
                             {
                                 obj = PeDatabase.Search( 0, null, rtype.val, 
                                     ( int )PeDatabase.DB_REC_CHG, key,
-                                    ( int )PeDatabase.DB_KEY_CODE_OLD );
+                                    ( int )PeDatabase.DB_KEY_CODE_NEW );
                             } 
                             break;
                     } // switch
@@ -147,7 +147,7 @@ namespace ESRI.ArcGIS.PE
                                       PeFactoryCodechange oldCode, PeFactoryCodechange newCode )
         {
             PeInteger rtype = new PeInteger();
-            int keytype = ( int )PeDatabase.DB_KEY_CODE_OLD; // 7
+            int keytype = ( int )PeDatabase.DB_KEY_CODE_NEW; // 7
             if ( !lookup( type, code, keytype, oldCode, newCode, rtype ) )
             {
                 return -1;
@@ -162,7 +162,7 @@ namespace ESRI.ArcGIS.PE
                                       PeFactoryCodechange oldCode, PeFactoryCodechange newCode )
         {
             PeInteger rtype = new PeInteger();
-            int keytype = ( int )PeDatabase.DB_KEY_CODE_NEW; // 6
+            int keytype = ( int )PeDatabase.DB_KEY_CODE_OLD; // 6
             if ( !lookup( type, code, keytype, oldCode, newCode, rtype ) )
             {
                 return -1;

@@ -47,10 +47,10 @@ namespace ESRI.ArcGIS.PE
 					break;
 				default:
 					PeDatabaseKeyCode key = new PeDatabaseKeyCode( code );
-					// Searches the new-code side of the code-change table; a hit means the code
+					// Searches the old-code side of the code-change table; a hit means the code
 					// was renumbered.
 					obj = PeDatabase.Search( dbid, null, objtype, ( int )PeDatabase.DB_REC_CHG,
-						key, ( int )PeDatabase.DB_KEY_CODE_NEW );
+						key, ( int )PeDatabase.DB_KEY_CODE_OLD );
                     break;
             } //switch
 			return ( PeFactoryObjCodechange ) obj;			
