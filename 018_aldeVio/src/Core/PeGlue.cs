@@ -4,19 +4,23 @@ using ESRI.ArcGIS.PE;
 namespace aldeVio
 {
     /// <summary>
-    /// An n-by-2 coordinate array in the projection engine's layout.
+    /// The projection engine's coordinate array, filled from and read back as the engine's
+    /// points.
     /// </summary>
-    internal class PeCoordinateArray
+    internal class PeCoordinateArray : ESRI.ArcGIS.PE.PeCoordinateArray
     {
-        public double[,] m_coords;
-
         public PeCoordinateArray(int count)
+            : base(count)
         {
-            m_coords = new double[count, 2];
+        }
+
+        public PeCoordinateArray(double[,] coords, int count)
+            : base(coords, count)
+        {
         }
 
         public PeCoordinateArray(Point2D[] points)
-            : this(points.Length)
+            : base(points.Length)
         {
             for (int i = 0; i < points.Length; i++)
             {
@@ -25,65 +29,12 @@ namespace aldeVio
             }
         }
 
-        public PeCoordinateArray(double[,] coords, int count)
-            : this(count)
-        {
-            for (int i = 0; i < count; i++)
-            {
-                m_coords[i, 0] = coords[i, 0];
-                m_coords[i, 1] = coords[i, 1];
-            }
-        }
-
-        public double Get(int index, int ordinate)
-        {
-            return m_coords[index, ordinate];
-        }
-
-        public void Set(int index, int ordinate, double value)
-        {
-            m_coords[index, ordinate] = value;
-        }
-
-        public double[,] op_Implicit()
-        {
-            return m_coords;
-        }
-
         public Point2D[] ToArray()
         {
-            Point2D[] pts = new Point2D[m_coords.GetLength(0)];
+            Point2D[] pts = new Point2D[Count()];
             for (int i = 0; i < pts.Length; i++)
                 pts[i] = new Point2D(m_coords[i, 0], m_coords[i, 1]);
             return pts;
-        }
-    }
-
-    /// <summary>
-    /// A string array handed to and filled by the projection engine's notation calls.
-    /// </summary>
-    internal class PeStringArray
-    {
-        string[] m_strings;
-
-        public PeStringArray(int count, int unused)
-        {
-            m_strings = new string[count];
-        }
-
-        public PeStringArray(string[] strings)
-        {
-            m_strings = (string[])strings.Clone();
-        }
-
-        public string[] GetPEArray()
-        {
-            return m_strings;
-        }
-
-        public string[] ToArray()
-        {
-            return (string[])m_strings.Clone();
         }
     }
 
