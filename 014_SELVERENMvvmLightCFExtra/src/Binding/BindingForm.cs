@@ -151,6 +151,22 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
             return form.RegisterPropertyBinding(target, propertyOwner, property);
         }
 
+        // The control extensions call BindToForm on the form itself.
+        public void BindToForm(CommandBinding commandBinding, string property)
+        {
+            BindToForm(this, commandBinding, property);
+        }
+
+        public PropertyBinding<T> BindToForm<T>(PropertyBindingTarget<T> target, string property)
+        {
+            return BindToForm(this, target, property);
+        }
+
+        public PropertyBinding<T> BindToForm<T>(PropertyBindingTarget<T> target, object propertyOwner, string property)
+        {
+            return BindToForm(this, target, propertyOwner, property);
+        }
+
         /// <summary>
         /// Returns a new <see cref="WaitCursor"/> for displaying the sheep/wait cursor.
         /// </summary>

@@ -94,10 +94,11 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
                 return;
             }
 
-            if (BindingForm != null)
+            // Off the form's thread, Invoke blocks until the form's thread has applied the value,
+            // so the control is updated when this returns. On the form's thread (or before its
+            // handle exists, when Invoke would throw) the value is applied directly.
+            if (BindingForm != null && BindingForm.InvokeRequired)
             {
-                // Invoke blocks until the form's thread has applied the value, so the control is
-                // updated when this returns.
                 BindingForm.Invoke(new Action(() => SyncTargetValue(value)));
             }
             else
