@@ -17,6 +17,7 @@ namespace SELVEREN.Common
     [Flags]
     internal enum InternetConnectionState
     {
+        Unknown = 0x00,
         INTERNET_CONNECTION_MODEM = 0x01,
         INTERNET_CONNECTION_LAN = 0x02,
         INTERNET_CONNECTION_PROXY = 0x04,
@@ -28,6 +29,16 @@ namespace SELVEREN.Common
     /// <summary>
     /// Sized as a byte to fit the AlphaFormat field of BlendFunction.
     /// </summary>
+    internal enum DevicePowerState
+    {
+        Unspecified = -1,
+        D0 = 0,
+        D1,
+        D2,
+        D3,
+        D4,
+    }
+
     internal enum AlphaFormat : byte
     {
         AC_SRC_ALPHA = 0x01

@@ -44,6 +44,12 @@ namespace SELVEREN.Common
         /// The options struct is passed by reference, so dwSize must be set to its size before the
         /// call.
         /// </summary>
+        [DllImport("coredll.dll", CharSet = CharSet.Unicode, SetLastError = true)]
+        internal static extern int GetDeviceUniqueID(
+            byte[] applicationSalt, int applicationSaltSize, int idVersion, 
+            // Pointer to data buffer
+            [In, Out] byte[] id, out UInt32 idSize);
+
         [DllImport("coredll.dll")]
         internal static extern IntPtr CreateMsgQueue(string name, ref MsgQOptions options);
 

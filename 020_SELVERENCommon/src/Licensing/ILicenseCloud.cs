@@ -19,6 +19,7 @@ namespace SELVEREN.Common.Licensing
         /// </summary>
         Error = -1,
         NoError = 0,
+        Success = NoError,
         NoSerialNumber,
         SerialNumberToBig,
         SerialNumberInvalid,

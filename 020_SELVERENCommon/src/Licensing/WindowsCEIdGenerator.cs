@@ -11,12 +11,6 @@ namespace SELVEREN.Common.Licensing {
     public class WindowsCEIdGenerator {
         private const int IdLength = 12;
 
-        [DllImport("coredll.dll", CharSet = CharSet.Unicode, SetLastError = true)]
-        private static extern int GetDeviceUniqueID(
-            byte[] applicationSalt, int applicationSaltSize, int idVersion, 
-            // Pointer to data buffer
-            [In, Out] byte[] id, out UInt32 idSize);
-
         public string GetUniqueId(string salt) {
             var idStringForHashing = new StringBuilder();
             var unicodeEncoder = new UnicodeEncoding();
@@ -37,7 +31,7 @@ namespace SELVEREN.Common.Licensing {
 
             try {
                 size = (uint) deviceId.Length;
-                GetDeviceUniqueID(appSalt, appSalt.Length, 1, deviceId, out size);
+                NativeMethods.GetDeviceUniqueID(appSalt, appSalt.Length, 1, deviceId, out size);
             }
             catch (Win32Exception) {
                 throw;

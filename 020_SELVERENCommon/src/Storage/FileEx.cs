@@ -54,6 +54,11 @@ namespace SELVEREN.Common.Storage
             return File.Exists(path);
         }
 
+        public FileAttributes GetAttributes(string path)
+        {
+            return File.GetAttributes(path);
+        }
+
         public System.DateTime GetCreationTime(string path)
         {
             return File.GetCreationTime(path);

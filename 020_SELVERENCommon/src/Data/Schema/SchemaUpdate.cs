@@ -36,7 +36,7 @@ namespace SELVEREN.Common.Data.Schema {
         }
 
 
-        public SchemaUpdate(SchemaVersion preUpdateVersion, SchemaVersion postUpdateVersion, string schema) : this(preUpdateVersion, postUpdateVersion, schema, null) {
+        public SchemaUpdate(SchemaVersion preUpdateVersion, SchemaVersion postUpdateVersion, string schema) : this(preUpdateVersion, postUpdateVersion, schema, (IPostSchemaUpdateFinalizer)null) {
         }
 
         public SchemaVersion PostUpdateVersion { get; set; }

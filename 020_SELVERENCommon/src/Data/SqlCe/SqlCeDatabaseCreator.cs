@@ -1,6 +1,6 @@
 using System.Collections.Generic;
 using System.Data.SqlServerCe;
-using Activator2 = SELVEREN.Common.Reflection.Activator2;
+using Activator2 = SELVEREN.Common.Activator2;
 
 namespace SELVEREN.Common.Data.SqlCe
 {
