@@ -1,4 +1,5 @@
 using System;
+using System.Configuration;
 using System.IO;
 using System.Net;
 using System.Text;
@@ -10,8 +11,10 @@ namespace SELVEREN.Common.Licensing
     public class LicenseServer : ILicenseCloud
     {
         // Web Services
-        public static readonly Uri ActivateUrl = new Uri(@"http://licensing.example/UnlockSoftware/register");
-        public static readonly Uri CheckUrl = new Uri(@"http://licensing.example/UnlockSoftware/update");
+        // The server's address is the "LicenseServer" application setting; without one, this machine.
+        private static readonly Uri ServerUri = new Uri(ConfigurationManager.AppSettings["LicenseServer"] ?? @"http://localhost:8642/");
+        public static readonly Uri ActivateUrl = new Uri(ServerUri, @"UnlockSoftware/register");
+        public static readonly Uri CheckUrl = new Uri(ServerUri, @"UnlockSoftware/update");
         public static readonly NetworkCredential FtpCredentials = new NetworkCredential(@"<FTP_USER>", @"<FTP_PASSWORD>");
 
         private readonly IHttpServer _httpServer;

@@ -11,10 +11,16 @@ namespace SELVEREN.Common.Data.Schema {
     [XmlRoot(ElementName = "SchemaUpdate", Namespace = "http://schemas.vendor.example/schemaupdate", IsNullable = false)]
     public class SchemaUpdate {
         private const string SchemaFileExtension = ".txt";
-        private readonly string _schemaPrefix;
-        private readonly string _schemaUpdaterPrefix;
+        private string _schemaPrefix;
+        private string _schemaUpdaterPrefix;
         private IList<string> _schema;
         private IPostSchemaUpdateFinalizer _finalizer;
+
+        /// <summary>
+        /// For reading an update list from XML, which sets the versions and prefixes below.
+        /// </summary>
+        public SchemaUpdate() {
+        }
 
         public SchemaUpdate(SchemaVersion preUpdateVersion, SchemaVersion postUpdateVersion, string schemaPrefix, string schemaUpdaterPrefix) {
             _schemaPrefix = schemaPrefix;
@@ -37,6 +43,22 @@ namespace SELVEREN.Common.Data.Schema {
 
 
         public SchemaUpdate(SchemaVersion preUpdateVersion, SchemaVersion postUpdateVersion, string schema) : this(preUpdateVersion, postUpdateVersion, schema, (IPostSchemaUpdateFinalizer)null) {
+        }
+
+        /// <summary>
+        /// Start of the resource names of this update's SQL script in this assembly.
+        /// </summary>
+        public string SchemaPrefix {
+            get { return _schemaPrefix; }
+            set { _schemaPrefix = value; }
+        }
+
+        /// <summary>
+        /// Namespace of the update's finalizer class (Update&lt;major&gt;_&lt;minor&gt;).
+        /// </summary>
+        public string SchemaUpdaterPrefix {
+            get { return _schemaUpdaterPrefix; }
+            set { _schemaUpdaterPrefix = value; }
         }
 
         public SchemaVersion PostUpdateVersion { get; set; }
@@ -88,10 +110,11 @@ namespace SELVEREN.Common.Data.Schema {
                 return _finalizer;
             }
 
-            // Looks for a type such as "<prefix>.Update2_1" for version 2.1; Type.GetType without
-            // an assembly name searches only the calling assembly and the core library.
+            // Looks for a type such as "<prefix>.Update2_1" for version 2.1, in this assembly and
+            // then in the loaded assemblies (the database classes that own the finalizers).
             string updaterTypeName = _schemaUpdaterPrefix + ".Update" + PostUpdateVersion.Major + "_" + PostUpdateVersion.Minor;
-            var t = Type.GetType(updaterTypeName);
+            var t = Type.GetType(updaterTypeName) ?? AppDomain.CurrentDomain.GetAssemblies()
+                .Select(assembly => assembly.GetType(updaterTypeName)).FirstOrDefault(type => type != null);
             if (t != null) {
                 // A found type that does not implement IPostSchemaUpdateFinalizer yields null, not
                 // an exception.
