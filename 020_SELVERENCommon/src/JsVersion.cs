@@ -47,6 +47,15 @@ namespace SELVEREN.Common
             }
         }
 
+        /// <summary>
+        /// The version in the assembly's file version attribute, or its assembly version without one.
+        /// </summary>
+        public static JsVersion FromFileVersion(System.Reflection.Assembly assembly)
+        {
+            var attribute = (System.Reflection.AssemblyFileVersionAttribute)Attribute.GetCustomAttribute(assembly, typeof(System.Reflection.AssemblyFileVersionAttribute));
+            return FromAssemblyVersion(attribute != null ? new Version(attribute.Version) : assembly.GetName().Version);
+        }
+
         public static JsVersion FromAssemblyVersion(Version version)
         {
             return new JsVersion(version.Major, version.Minor, version.Build, GetBuildType(version.Revision), GetBuildNumber(version.Revision));

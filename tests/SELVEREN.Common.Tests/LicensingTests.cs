@@ -70,7 +70,8 @@ namespace SELVEREN.Common.Tests
                 provider.SaveLicense(new TestLicense { SerialNumber = "1234-5678", UnlockCode = "0123456789ABCDEF" });
                 Assert.Equal(LicenseState.NotLicensed, provider.GetStoredLicenseProvision(true).LicenseState);
                 Assert.Equal(string.Empty, provider.GetStoredLicense().UnlockCode);
-                Assert.True(server.RequestCount >= 5);
+                Assert.Throws<WebServerUnavailableException>(() => provider.GetAvailableSoftwareUpdate(new Version(1, 0, 0, 0), SELVEREN.Common.Updates.AllowedUpgradeLevel.Major, LicenseSource.None));
+                Assert.True(server.RequestCount >= 6);
             }
         }
     }

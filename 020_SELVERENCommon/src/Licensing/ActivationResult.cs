@@ -11,6 +11,14 @@ namespace SELVEREN.Common.Licensing
         Error,
         InvalidUnlockCode,
         Expired,
+
+        // Names the callers also use for the same results.
+        Ok = Success,
+        Activated = Success,
+        AlreadyActivated = MultipleActivations,
+        Unnecessary = MultipleActivations,
+        Failed = Error,
+        UnregisteredVersion = Error,
     }
 
     public enum LicenseState
@@ -18,6 +26,17 @@ namespace SELVEREN.Common.Licensing
         Active = 0,
         NotLicensed,
         Expired,
-        InvalidSerialNumber
+        InvalidSerialNumber,
+
+        // Names the callers also use for the same states.
+        Ok = Active,
+        Valid = Active,
+        Licensed = Active,
+        Success = Active,
+        ValidSerialNumber = Active,
+        Unlicensed = NotLicensed,
+        NotActivated = NotLicensed,
+        ExpiredLicense = Expired,
+        InvalidSerial = InvalidSerialNumber,
     }
 }

@@ -12,6 +12,8 @@ namespace SELVEREN.Common.Licensing
     public enum LicenseSource
     {
         Production = 0,
-        Development
+        Development,
+        // The name the preferences use for no choice made: the production server.
+        None = Production,
     }
 }

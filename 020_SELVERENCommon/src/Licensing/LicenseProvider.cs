@@ -1,5 +1,8 @@
 using System;
+using System.Text;
+using System.Xml;
 using SELVEREN.Common.Serialization;
+using SELVEREN.Common.Updates;
 using SELVEREN.Common.Web;
 
 namespace SELVEREN.Common.Licensing
@@ -212,6 +215,44 @@ namespace SELVEREN.Common.Licensing
             }
 
             return new LicenseProvision<T>(license, LicenseState.Active, registrationNumber, response);
+        }
+
+        /// <summary>
+        /// Asks the licence server for the newest version this licence may move up to; null when
+        /// there is none newer than <paramref name="version"/>.
+        /// </summary>
+        /// <exception cref="WebServerUnavailableException">The server could not be reached.</exception>
+        public DownloadableSoftwareUpdate GetAvailableSoftwareUpdate(Version version, AllowedUpgradeLevel allowedUpgradeLevel, LicenseSource licenseSource)
+        {
+            var query = "version=" + version + (licenseSource == LicenseSource.Development ? "&devmode=1" : string.Empty);
+            string response;
+            try
+            {
+                response = new HttpServer().PostData(LicenseServer.SoftwareUpdateUrl, Encoding.UTF8.GetBytes(query), 5000, "application/x-www-form-urlencoded");
+            }
+            catch (Exception exception)
+            {
+                throw new WebServerUnavailableException("The update server is unavailable.", exception);
+            }
+
+            if (string.IsNullOrEmpty(response))
+            {
+                return null;
+            }
+            var document = new XmlDocument { XmlResolver = null };
+            document.LoadXml(response);
+            var versionNode = document.SelectSingleNode("update/version");
+            var urlNode = document.SelectSingleNode("update/url");
+            if (versionNode == null || urlNode == null)
+            {
+                return null;
+            }
+
+            var available = new Version(versionNode.InnerText.Trim());
+            var allowed = available > version &&
+                          (allowedUpgradeLevel == AllowedUpgradeLevel.Major ||
+                           (available.Major == version.Major && (allowedUpgradeLevel == AllowedUpgradeLevel.Minor || available.Minor == version.Minor)));
+            return allowed ? new DownloadableSoftwareUpdate(available, new Uri(urlNode.InnerText.Trim())) : null;
         }
 
         public abstract T GetStoredLicense();

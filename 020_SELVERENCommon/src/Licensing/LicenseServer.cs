@@ -15,6 +15,7 @@ namespace SELVEREN.Common.Licensing
         private static readonly Uri ServerUri = new Uri(ConfigurationManager.AppSettings["LicenseServer"] ?? @"http://localhost:8642/");
         public static readonly Uri ActivateUrl = new Uri(ServerUri, @"UnlockSoftware/register");
         public static readonly Uri CheckUrl = new Uri(ServerUri, @"UnlockSoftware/update");
+        public static readonly Uri SoftwareUpdateUrl = new Uri(ServerUri, @"UnlockSoftware/version");
         public static readonly NetworkCredential FtpCredentials = new NetworkCredential(@"<FTP_USER>", @"<FTP_PASSWORD>");
 
         private readonly IHttpServer _httpServer;

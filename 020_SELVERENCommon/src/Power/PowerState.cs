@@ -18,6 +18,8 @@ namespace SELVEREN.Common.Power
         Suspend = (0x00200000),
         Unattended = (0x00400000),
         Reset = (0x00800000),
-        All = (0x00FF0000)
+        All = (0x00FF0000),
+        // The name the handheld program uses for the device being on.
+        BackLightOn = On
     }
 }

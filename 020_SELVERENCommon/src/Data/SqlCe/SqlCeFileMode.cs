@@ -9,5 +9,11 @@ namespace SELVEREN.Common.Data.SqlCe
         ReadOnly,
         Exclusive,
         SharedRead,
+
+        // Names the callers also use for opening a database to read and write.
+        Normal = ReadWrite,
+        Read = ReadWrite,
+        AllMemory = ReadWrite,
+        Unprotected = ReadWrite,
     }
 }
