@@ -279,7 +279,7 @@ Public Class MachineFileConverter
     ''' <summary>
     ''' Takes a .gsflogdb or a .geogsf file and convert it to shapefile.
     ''' </summary>
-    Public Shared Async Sub ConvertToShapefile(inputPath As String, epsg As Integer, outputPath As String)
+    Public Shared Async Function ConvertToShapefile(inputPath As String, epsg As Integer, outputPath As String) As Task
         ' The extension match is case-insensitive. Any other extension throws
         ' NotSupportedException carrying the extension.
         Dim ext As String = Path.GetExtension(inputPath).ToLower
@@ -298,6 +298,6 @@ Public Class MachineFileConverter
         Using shpWriter = GetShapefileWriter(outputPath, epsg)
             ExportEntriesToShapefile(entries, TimeZoneInfo.Local, shpWriter)
         End Using
-    End Sub
+    End Function
 
 End Class

@@ -57,7 +57,7 @@ Public Module MainModule
                     Console.Error.WriteLine("invalid epsg format, expected format is 32198, 32187, etc...")
                 End If
                 Dim outputFile As String = Environment.GetCommandLineArgs()(4).Trim()
-                MachineFileConverter.ConvertToShapefile(inputFile, inputEpsg, outputFile)
+                MachineFileConverter.ConvertToShapefile(inputFile, inputEpsg, outputFile).Wait()
             ElseIf task = EXPORT_LAYER_TO_POSTGIS Then
                 GdalConfiguration.ConfigureGdal()
                 GdalConfiguration.ConfigureOgr()
@@ -353,7 +353,7 @@ Finished:
                     Return 1
                 End Function, vrtPath)
                 Dim options As New GDALTranslateOptions(New String() _
-                        {"of MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
+                        {"-of", "MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
                 Dim tmpMbtilesPath = File.GetUniqueTempFile(".mbtiles")
                 Using mbtilesDataset = Gdal.wrapper_GDALTranslate(tmpMbtilesPath, vrtDataset, options,
                     Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
@@ -392,7 +392,7 @@ Finished:
             If String.IsNullOrEmpty(pdfDataset.GetProjection()) Then
                 Throw New Exception("File is not georeferenced")
             Else
-                Dim translateOptions As New GDALTranslateOptions(New String() {"of MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
+                Dim translateOptions As New GDALTranslateOptions(New String() {"-of", "MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
                 Dim tmpMBTilesPath As String = File.GetUniqueTempFile(".mbtiles")
                 Using mbtilesDataset As Dataset = Gdal.wrapper_GDALTranslate(tmpMBTilesPath, pdfDataset, translateOptions, _
                         Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
