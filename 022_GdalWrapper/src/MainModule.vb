@@ -66,7 +66,7 @@ Public Module MainModule
                 Dim openOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(4).Trim())
                 Dim translateOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(5).Trim())
                 Using inDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(inputFilePath, 0, Nothing, Nothing, Nothing)
-                    Using outDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(connectionString, 1, Nothing, openOptions,
+                    Using outDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(connectionString, GdalConst.OF_VECTOR Or GdalConst.OF_UPDATE, Nothing, openOptions,
                                                                                Nothing)
                         Dim options As New GDALVectorTranslateOptions(translateOptions)
                         Gdal.wrapper_GDALVectorTranslateDestDS(outDs, inDs, options,

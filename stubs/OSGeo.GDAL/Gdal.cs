@@ -11,6 +11,13 @@ namespace OSGeo.GDAL
         GA_Update = 1
     }
 
+    /// <summary>GDAL_OF_* open flags of GDALOpenEx.</summary>
+    public static class GdalConst
+    {
+        public const int OF_UPDATE = 0x01;
+        public const int OF_VECTOR = 0x04;
+    }
+
     public static class Gdal
     {
         /// <summary>GDALProgressFunc: return 1 to go on, 0 to stop.</summary>

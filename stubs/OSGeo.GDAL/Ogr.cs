@@ -1,6 +1,7 @@
 // Stand-in for GDAL's C# bindings (namespace OSGeo.OGR): vector data sources, drivers and layers, handing on
 // to GDAL's C API in Debian's libgdal (libgdal32).
 using System;
+using OSGeo.GDAL;
 
 namespace OSGeo.OGR
 {
@@ -12,8 +13,8 @@ namespace OSGeo.OGR
         public static DataSource Open(string utf8_path, int update)
         {
             Native.CPLErrorReset();
-            const uint vector = 0x04;
-            IntPtr handle = Native.GDALOpenEx(Native.Utf8(utf8_path), vector | (update != 0 ? 1u : 0u), IntPtr.Zero, IntPtr.Zero, IntPtr.Zero);
+            uint flags = (uint)(GdalConst.OF_VECTOR | (update != 0 ? GdalConst.OF_UPDATE : 0));
+            IntPtr handle = Native.GDALOpenEx(Native.Utf8(utf8_path), flags, IntPtr.Zero, IntPtr.Zero, IntPtr.Zero);
             if (handle == IntPtr.Zero) throw Native.Error("cannot open " + utf8_path);
             return new DataSource(handle);
         }
