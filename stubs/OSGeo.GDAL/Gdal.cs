@@ -148,63 +148,46 @@ namespace OSGeo.GDAL
         public int GetOverviewCount() => Native.GDALGetOverviewCount(_handle);
     }
 
-    /// <summary>Options of gdalbuildvrt, given as its command-line arguments.</summary>
-    public class GDALBuildVRTOptions : IDisposable
+    /// <summary>Options of one of GDAL's utilities, given as its command-line arguments, parsed by GDAL.</summary>
+    public abstract class GDALUtilityOptions : IDisposable
     {
+        private readonly Action<IntPtr> _free;
         internal IntPtr Handle { get; private set; }
 
+        internal GDALUtilityOptions(string[] options, Func<IntPtr, IntPtr, IntPtr> create, Action<IntPtr> free)
+        {
+            _free = free;
+            using (var argv = new NativeStringList(options)) Handle = create(argv.Handle, IntPtr.Zero);
+            if (Handle == IntPtr.Zero) throw Native.Error("invalid options: " + string.Join(" ", options ?? new string[0]));
+        }
+
+        ~GDALUtilityOptions() => Dispose();
+
+        public void Dispose()
+        {
+            if (Handle != IntPtr.Zero) _free(Handle);
+            Handle = IntPtr.Zero;
+        }
+    }
+
+    /// <summary>Options of gdalbuildvrt.</summary>
+    public class GDALBuildVRTOptions : GDALUtilityOptions
+    {
         public GDALBuildVRTOptions(string[] options)
-        {
-            using (var argv = new NativeStringList(options)) Handle = Native.GDALBuildVRTOptionsNew(argv.Handle, IntPtr.Zero);
-            if (Handle == IntPtr.Zero) throw Native.Error("invalid BuildVRT options");
-        }
-
-        ~GDALBuildVRTOptions() => Dispose();
-
-        public void Dispose()
-        {
-            if (Handle != IntPtr.Zero) Native.GDALBuildVRTOptionsFree(Handle);
-            Handle = IntPtr.Zero;
-        }
+            : base(options, Native.GDALBuildVRTOptionsNew, Native.GDALBuildVRTOptionsFree) { }
     }
 
-    /// <summary>Options of gdal_translate, given as its command-line arguments.</summary>
-    public class GDALTranslateOptions : IDisposable
+    /// <summary>Options of gdal_translate.</summary>
+    public class GDALTranslateOptions : GDALUtilityOptions
     {
-        internal IntPtr Handle { get; private set; }
-
         public GDALTranslateOptions(string[] options)
-        {
-            using (var argv = new NativeStringList(options)) Handle = Native.GDALTranslateOptionsNew(argv.Handle, IntPtr.Zero);
-            if (Handle == IntPtr.Zero) throw Native.Error("invalid Translate options");
-        }
-
-        ~GDALTranslateOptions() => Dispose();
-
-        public void Dispose()
-        {
-            if (Handle != IntPtr.Zero) Native.GDALTranslateOptionsFree(Handle);
-            Handle = IntPtr.Zero;
-        }
+            : base(options, Native.GDALTranslateOptionsNew, Native.GDALTranslateOptionsFree) { }
     }
 
-    /// <summary>Options of ogr2ogr, given as its command-line arguments.</summary>
-    public class GDALVectorTranslateOptions : IDisposable
+    /// <summary>Options of ogr2ogr.</summary>
+    public class GDALVectorTranslateOptions : GDALUtilityOptions
     {
-        internal IntPtr Handle { get; private set; }
-
         public GDALVectorTranslateOptions(string[] options)
-        {
-            using (var argv = new NativeStringList(options)) Handle = Native.GDALVectorTranslateOptionsNew(argv.Handle, IntPtr.Zero);
-            if (Handle == IntPtr.Zero) throw Native.Error("invalid VectorTranslate options");
-        }
-
-        ~GDALVectorTranslateOptions() => Dispose();
-
-        public void Dispose()
-        {
-            if (Handle != IntPtr.Zero) Native.GDALVectorTranslateOptionsFree(Handle);
-            Handle = IntPtr.Zero;
-        }
+            : base(options, Native.GDALVectorTranslateOptionsNew, Native.GDALVectorTranslateOptionsFree) { }
     }
 }

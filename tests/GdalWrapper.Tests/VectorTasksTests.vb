@@ -95,7 +95,7 @@ Public Class VectorTasksTests
 
     <Fact>
     Public Sub BadArguments_UnknownTaskDoesNothingAndBadEpsgFails()
-        Dim input As String = _wrapper.InFolder("empty.gsflogdb")
+        Dim input As String = _wrapper.InFolder("args.gsflogdb")
         CreateTable(input, "CREATE TABLE Shakes (MachineID TEXT, MachineName TEXT, TimeStamp DATETIME, Longitude REAL, Latitude REAL, Operator TEXT)",
                     "INSERT INTO Shakes VALUES ('M1', 'Abatteuse', '2024-05-01 10:00:00', -75.0, 45.0, 'Paul')")
         Dim output As String = _wrapper.InFolder("bad.shp")
