@@ -68,6 +68,21 @@ Public Class RasterTasksTests
         AssertColourAt(output, 9, -7897500, 5697500, Color.FromArgb(20, 220, 20))
     End Sub
 
+    <Fact>
+    Public Sub BuildTiles_SinglePdf_IsRenderedAt300DpiStraightIntoThePackage()
+        Dim raster As String = _wrapper.GeoTiff("map.tif", 600, 220, 20, 20, -8000000, 5700000, -7990000, 5690000)
+        Dim pdf As String = _wrapper.InFolder("map.pdf")
+        _wrapper.Tool("gdal_translate", "-q", "-of", "PDF", raster, pdf)
+        Dim output As String = _wrapper.InFolder("map.mbtiles")
+
+        Dim result As RunResult = _wrapper.Run("buildTiles", pdf, output)
+
+        Assert.True(result.ExitCode = 0, result.Errors)
+        ' At GDAL's default 150 dpi the page would stop at level 14.
+        Assert.Equal("15", Wrapper.Sql(output, "SELECT value FROM metadata WHERE name='maxzoom'").Single())
+        Assert.Equal(Enumerable.Range(0, 16), Wrapper.Sql(output, "SELECT DISTINCT zoom_level FROM tiles ORDER BY 1").Select(Function(z) CInt(z)))
+    End Sub
+
     ''' <summary>Reads the pixel at a Web Mercator point from the package's tile at that level (TMS rows).</summary>
     Private Shared Sub AssertColourAt(mbtiles As String, zoom As Integer, x As Double, y As Double, expected As Color)
         Dim tileSize As Double = 2 * WebMercatorHalf / (1 << zoom)
