@@ -78,7 +78,7 @@ Public Class RasterTasksTests
         Dim result As RunResult = _wrapper.Run("buildTiles", pdf, output)
 
         Assert.True(result.ExitCode = 0, result.Errors)
-        ' At GDAL's default 150 dpi the page would stop at level 14.
+        ' At GDAL's default 150 dpi the page would stop at level 13.
         Assert.Equal("15", Wrapper.Sql(output, "SELECT value FROM metadata WHERE name='maxzoom'").Single())
         Assert.Equal(Enumerable.Range(0, 16), Wrapper.Sql(output, "SELECT DISTINCT zoom_level FROM tiles ORDER BY 1").Select(Function(z) CInt(z)))
     End Sub
