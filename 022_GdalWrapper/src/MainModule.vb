@@ -57,7 +57,7 @@ Public Module MainModule
                     Console.Error.WriteLine("invalid epsg format, expected format is 32198, 32187, etc...")
                 End If
                 Dim outputFile As String = Environment.GetCommandLineArgs()(4).Trim()
-                MachineFileConverter.ConvertToShapefile(inputFile, inputEpsg, outputFile)
+                MachineFileConverter.ConvertToShapefile(inputFile, inputEpsg, outputFile).Wait()
             ElseIf task = EXPORT_LAYER_TO_POSTGIS Then
                 GdalConfiguration.ConfigureGdal()
                 GdalConfiguration.ConfigureOgr()
@@ -66,7 +66,7 @@ Public Module MainModule
                 Dim openOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(4).Trim())
                 Dim translateOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(5).Trim())
                 Using inDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(inputFilePath, 0, Nothing, Nothing, Nothing)
-                    Using outDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(connectionString, 1, Nothing, openOptions,
+                    Using outDs As OSGeo.GDAL.Dataset = OSGeo.GDAL.Gdal.OpenEx(connectionString, GdalConst.OF_VECTOR Or GdalConst.OF_UPDATE, Nothing, openOptions,
                                                                                Nothing)
                         Dim options As New GDALVectorTranslateOptions(translateOptions)
                         Gdal.wrapper_GDALVectorTranslateDestDS(outDs, inDs, options,
@@ -353,7 +353,7 @@ Finished:
                     Return 1
                 End Function, vrtPath)
                 Dim options As New GDALTranslateOptions(New String() _
-                        {"of MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
+                        {"-of", "MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
                 Dim tmpMbtilesPath = File.GetUniqueTempFile(".mbtiles")
                 Using mbtilesDataset = Gdal.wrapper_GDALTranslate(tmpMbtilesPath, vrtDataset, options,
                     Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
@@ -392,7 +392,7 @@ Finished:
             If String.IsNullOrEmpty(pdfDataset.GetProjection()) Then
                 Throw New Exception("File is not georeferenced")
             Else
-                Dim translateOptions As New GDALTranslateOptions(New String() {"of MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
+                Dim translateOptions As New GDALTranslateOptions(New String() {"-of", "MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
                 Dim tmpMBTilesPath As String = File.GetUniqueTempFile(".mbtiles")
                 Using mbtilesDataset As Dataset = Gdal.wrapper_GDALTranslate(tmpMBTilesPath, pdfDataset, translateOptions, _
                         Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
