@@ -367,26 +367,12 @@ namespace System.Data.SqlServerCe
 
         public long GetBytes(int i, long fieldOffset, byte[] buffer, int bufferoffset, int length)
         {
-            var data = (byte[])SqlCeTable.ToClr(NotNull(i), typeof(byte[]));
-            if (buffer == null)
-            {
-                return data.Length;
-            }
-            var count = (int)Math.Max(0, Math.Min(length, data.Length - fieldOffset));
-            Array.Copy(data, fieldOffset, buffer, bufferoffset, count);
-            return count;
+            return SqlCeTable.CopyPart((byte[])SqlCeTable.ToClr(NotNull(i), typeof(byte[])), fieldOffset, buffer, bufferoffset, length);
         }
 
         public long GetChars(int i, long fieldoffset, char[] buffer, int bufferoffset, int length)
         {
-            var data = GetString(i);
-            if (buffer == null)
-            {
-                return data.Length;
-            }
-            var count = (int)Math.Max(0, Math.Min(length, data.Length - fieldoffset));
-            data.CopyTo((int)fieldoffset, buffer, bufferoffset, count);
-            return count;
+            return SqlCeTable.CopyPart(GetString(i).ToCharArray(), fieldoffset, buffer, bufferoffset, length);
         }
 
         public IDataReader GetData(int i)

@@ -403,26 +403,12 @@ namespace System.Data.SqlServerCe
 
         public long GetBytes(int i, long fieldOffset, byte[] buffer, int bufferoffset, int length)
         {
-            var data = _values[i] as byte[] ?? new byte[0];
-            if (buffer == null)
-            {
-                return data.Length;
-            }
-            var count = (int)Math.Max(0, Math.Min(length, data.Length - fieldOffset));
-            Array.Copy(data, fieldOffset, buffer, bufferoffset, count);
-            return count;
+            return SqlCeTable.CopyPart(_values[i] as byte[] ?? new byte[0], fieldOffset, buffer, bufferoffset, length);
         }
 
         public long GetChars(int i, long fieldoffset, char[] buffer, int bufferoffset, int length)
         {
-            var data = GetString(i) ?? string.Empty;
-            if (buffer == null)
-            {
-                return data.Length;
-            }
-            var count = (int)Math.Max(0, Math.Min(length, data.Length - fieldoffset));
-            data.CopyTo((int)fieldoffset, buffer, bufferoffset, count);
-            return count;
+            return SqlCeTable.CopyPart((GetString(i) ?? string.Empty).ToCharArray(), fieldoffset, buffer, bufferoffset, length);
         }
 
         public IDataReader GetData(int i)

@@ -232,6 +232,21 @@ namespace System.Data.SqlServerCe
         }
 
         /// <summary>
+        /// Copies part of a binary or text value as IDataRecord.GetBytes and GetChars do; without
+        /// a buffer, gives the whole length.
+        /// </summary>
+        public static long CopyPart<T>(T[] data, long offset, T[] buffer, int bufferOffset, int length)
+        {
+            if (buffer == null)
+            {
+                return data.Length;
+            }
+            var count = (int)Math.Max(0, Math.Min(length, data.Length - offset));
+            Array.Copy(data, offset, buffer, bufferOffset, count);
+            return count;
+        }
+
+        /// <summary>
         /// Turns a value into one that SQLite binds the way this stand-in reads it back.
         /// </summary>
         public static object ToStorage(object value)
