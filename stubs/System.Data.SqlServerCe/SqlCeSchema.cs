@@ -255,6 +255,10 @@ namespace System.Data.SqlServerCe
             {
                 return DBNull.Value;
             }
+            if (value is Enum)
+            {
+                return Convert.ChangeType(value, Enum.GetUnderlyingType(value.GetType()), CultureInfo.InvariantCulture);
+            }
             if (value is char)
             {
                 return value.ToString();
