@@ -211,7 +211,9 @@ Friend Class ComputeAttributesTask
         ' ROW_INDEX is added unconditionally, and Columns.Add throws if the table already has that
         ' column.
         Dim rowIndex = 0
-        For Each row As DataRow In _dataTable.Select()
+        ' Numbered in the time order Execute reads the rows in, so an entry's Index is its row's
+        ' ROW_INDEX.
+        For Each row As DataRow In _dataTable.Select("", "Time_ ASC")
             row("ROW_INDEX") = rowIndex
             rowIndex += 1
         Next
