@@ -40,7 +40,8 @@ namespace C1.WPF.Core
         public static Binding From<T, TV>(Binding binding, T source, Expression<Func<T, TV>> property, IValueConverter converter)
         {
             var names = new List<string>();
-            for (var member = property.Body as MemberExpression; member != null; member = member.Expression as MemberExpression)
+            var body = property.Body is UnaryExpression conversion ? conversion.Operand : property.Body;
+            for (var member = body as MemberExpression; member != null; member = member.Expression as MemberExpression)
             {
                 names.Insert(0, member.Member.Name);
             }
@@ -49,10 +50,7 @@ namespace C1.WPF.Core
             binding.Converter = converter;
             return binding;
         }
-    }
 
-    public static class FrameworkElementEx
-    {
         /// <summary>Binds a property of the element to a property of a source object.</summary>
         public static BindingExpressionBase SetBinding(this FrameworkElement element, DependencyProperty property, object source, string path,
             BindingMode mode = BindingMode.Default, IValueConverter converter = null, bool notifyOnTargetUpdated = false)
@@ -65,7 +63,10 @@ namespace C1.WPF.Core
                 NotifyOnTargetUpdated = notifyOnTargetUpdated
             });
         }
+    }
 
+    public static class FrameworkElementEx
+    {
         /// <summary>Takes the element out of the panel, content or items that hold it.</summary>
         public static void RemoveFromParent(FrameworkElement element)
         {
