@@ -159,6 +159,20 @@ namespace C1.WPF.Core
     /// <summary>A border with padding, as a control so that it can be styled.</summary>
     public class C1Border : ContentControl
     {
+        static C1Border()
+        {
+            var border = new FrameworkElementFactory(typeof(Border));
+            border.SetValue(Border.BackgroundProperty, new TemplateBindingExtension(BackgroundProperty));
+            border.SetValue(Border.BorderBrushProperty, new TemplateBindingExtension(BorderBrushProperty));
+            border.SetValue(Border.BorderThicknessProperty, new TemplateBindingExtension(BorderThicknessProperty));
+            border.SetValue(Border.PaddingProperty, new TemplateBindingExtension(PaddingProperty));
+            border.AppendChild(new FrameworkElementFactory(typeof(ContentPresenter)));
+            var template = new ControlTemplate(typeof(C1Border)) { VisualTree = border };
+            template.Seal();
+            // Its own style key, so that no content control style replaces this template.
+            DefaultStyleKeyProperty.OverrideMetadata(typeof(C1Border), new FrameworkPropertyMetadata(typeof(C1Border)));
+            TemplateProperty.OverrideMetadata(typeof(C1Border), new FrameworkPropertyMetadata(template));
+        }
     }
 
     /// <summary>A vector icon: a geometry drawn in a square of the given size.</summary>
