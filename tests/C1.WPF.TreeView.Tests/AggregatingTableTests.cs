@@ -1,9 +1,47 @@
+using System;
+using System.Collections.Generic;
 using System.Linq;
-using C1.WPF.TreeView;
+using System.Reflection;
 using Xunit;
 
 namespace C1.WPF.TreeView.Tests
 {
+    /// <summary>
+    /// The panels' internal AggregatingTable&lt;double, DoubleSumAggregator&gt;, reached by reflection:
+    /// the assembly's theme attribute names WPF, which Mono cannot load to read an
+    /// InternalsVisibleTo attribute beside it.
+    /// </summary>
+    internal class Table
+    {
+        private static readonly Assembly TreeView = Assembly.Load("C1.WPF.TreeView");
+        private static readonly Type TableType = TreeView.GetType("C1.WPF.TreeView.AggregatingTable`2")
+            .MakeGenericType(typeof(double), TreeView.GetType("C1.WPF.TreeView.DoubleSumAggregator"));
+        private readonly object _table;
+
+        public Table(IEnumerable<double> lengths)
+        {
+            _table = Activator.CreateInstance(TableType, lengths);
+        }
+
+        private object Call(string name, params object[] args)
+        {
+            return TableType.GetMethods().Single(m => m.Name == name && m.GetParameters().Length == args.Length).Invoke(_table, args);
+        }
+
+        private static (int Index, double Offset) Read(object indexOffset)
+        {
+            var type = indexOffset.GetType();
+            return ((int)type.GetField("Index").GetValue(indexOffset), (double)type.GetField("Offset").GetValue(indexOffset));
+        }
+
+        public int Count => (int)TableType.GetProperty("Count").GetValue(_table);
+        public double TotalLength() => (double)Call("TotalLength");
+        public double GetLength(int index) => (double)Call("GetLength", index);
+        public (int Index, double Offset) FindByIndex(int index) => Read(Call("FindByIndex", index));
+        public (int Index, double Offset) FindByLength(double length) => Read(Call("FindByLength", length));
+        public void Update(int index, double length) => Call("Update", index, length);
+    }
+
     /// <summary>
     /// The row-height table of the tree view's panels: offsets of rows, the row at a position, and
     /// updates when a row's height changes. The table groups rows by ten on each level.
@@ -27,7 +65,7 @@ namespace C1.WPF.TreeView.Tests
             foreach (var count in new[] { 1, 10, 11, 101, 250 })
             {
                 var heights = Heights(count);
-                var table = new AggregatingTable<double, DoubleSumAggregator>(heights);
+                var table = new Table(heights);
                 Assert.Equal(count, table.Count);
                 Assert.Equal(heights.Sum(), table.TotalLength());
                 for (var i = 0; i < count; i++)
@@ -42,7 +80,7 @@ namespace C1.WPF.TreeView.Tests
         public void PositionFindsTheRowThatHoldsIt()
         {
             // Rows of 20: the 150 rows end at 3000.
-            var table = new AggregatingTable<double, DoubleSumAggregator>(Enumerable.Repeat(20.0, 150));
+            var table = new Table(Enumerable.Repeat(20.0, 150));
             var inside = table.FindByLength(1234);
             Assert.Equal(61, inside.Index);
             Assert.Equal(1220, inside.Offset);
@@ -54,7 +92,7 @@ namespace C1.WPF.TreeView.Tests
             Assert.Equal(150, past.Index);
             Assert.Equal(3000, past.Offset);
 
-            var empty = new AggregatingTable<double, DoubleSumAggregator>(new double[0]);
+            var empty = new Table(new double[0]);
             Assert.Equal(0, empty.TotalLength());
             Assert.Equal(0, empty.FindByLength(10).Index);
         }
@@ -63,7 +101,7 @@ namespace C1.WPF.TreeView.Tests
         public void UpdatedRowMovesTheRowsAfterIt()
         {
             var heights = Heights(250);
-            var table = new AggregatingTable<double, DoubleSumAggregator>(heights);
+            var table = new Table(heights);
             // An item of row 37 expands to 140; the last row, alone in its group, shrinks.
             foreach (var (index, height) in new[] { (37, 140.0), (249, 3.0), (0, 0.0) })
             {
