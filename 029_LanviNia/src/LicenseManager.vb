@@ -18,6 +18,12 @@ Imports Support
 Namespace LanviNia
 
 Public Class LicenseManager
+    ''' <summary>Kind of licence the registration window offers: online key or product number (offline).</summary>
+    Public Enum LicenseType
+        Online
+        ProductNumber
+    End Enum
+
     Private Shared instances As New Dictionary(Of String, LicenseManager)
 
     Private ReadOnly LicenseServiceApiToken As String = "YOUR_LICENSESPRING_API_TOKEN"

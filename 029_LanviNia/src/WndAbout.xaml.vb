@@ -10,7 +10,7 @@ Public Class WndAbout
     Private ReadOnly pProductName As String
     Private pLicenseManager As LicenseManager
 
-    Public Sub New(productName As String, version As String, productDate As Date, logo As ImageSource, licenseManager As LicenseManager, Optional cultureInfoOverride As Globalization.CultureInfo = Nothing)
+    Public Sub New(productName As String, version As String, productDate As Date, logo As ImageSource, licenseManager As LicenseManager, Optional cultureInfoOverride As System.Globalization.CultureInfo = Nothing)
         MyBase.New
         pProductName = productName
         pLicenseManager = licenseManager
@@ -22,7 +22,7 @@ Public Class WndAbout
         lblVersion.Content = version
 
 
-        Dim printCurrentCulture As Globalization.CultureInfo = If(cultureInfoOverride, Globalization.CultureInfo.CurrentCulture)
+        Dim printCurrentCulture As System.Globalization.CultureInfo = If(cultureInfoOverride, System.Globalization.CultureInfo.CurrentCulture)
 
         ' Uses the culture's first long-date ("D") pattern that contains neither excluded
         ' substring, or "dddd dd MMMM yyyy" when none qualifies; formatting with the same culture
