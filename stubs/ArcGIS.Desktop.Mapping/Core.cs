@@ -1,0 +1,276 @@
+// Stand-in for the desktop GIS host SDK's project, items, geoprocessing and editing
+// (ArcGIS.Desktop.Core, .Core.Geoprocessing, .Editing, .Catalog): a project holding its items and
+// maps, geoprocessing tools that a host registers (results hold what the tool returns), and edit
+// operations that create features in the stand-in's feature classes.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using ArcGIS.Core.Data;
+using ArcGIS.Core.Geometry;
+using ArcGIS.Desktop.Framework.Threading.Tasks;
+using ArcGIS.Desktop.Mapping;
+
+namespace ESRI.ArcGIS.ItemIndex
+{
+    public class ItemInfoValue
+    {
+        public string name { get; set; }
+        public string path { get; set; }
+        public string catalogPath { get; set; }
+        public string typeID { get; set; }
+        public string browseDialogOnly { get; set; } = "TRUE";
+        public string isContainer { get; set; } = "FALSE";
+    }
+}
+
+namespace ArcGIS.Desktop.Core
+{
+    using ESRI.ArcGIS.ItemIndex;
+
+    public class Item
+    {
+        protected Item() { }
+        public Item(string name, string path, string type) { Name = name; Path = path; Type = type; }
+        public string Name { get; protected set; }
+        public string Path { get; protected set; }
+        public string Type { get; protected set; }
+        public string TypeID { get; protected set; }
+        public virtual System.Windows.Media.ImageSource LargeImage => null;
+        public virtual Task<System.Windows.Media.ImageSource> SmallImage => Task.FromResult<System.Windows.Media.ImageSource>(null);
+    }
+
+    public class ProjectItemInfo
+    {
+        public string Name { get; set; }
+        public string Path { get; set; }
+        public string Type { get; set; }
+    }
+
+    public abstract class CustomProjectItemBase : Item
+    {
+        protected CustomProjectItemBase() { }
+        protected CustomProjectItemBase(ItemInfoValue iiv) : base(iiv.name, iiv.path, iiv.typeID) { ItemInfoValue = iiv; }
+        protected CustomProjectItemBase(string name, string catalogPath, string typeID, string containerTypeID) : base(name, catalogPath, typeID) { TypeID = typeID; }
+        public ItemInfoValue ItemInfoValue { get; }
+        public virtual ProjectItemInfo OnGetInfo() => new ProjectItemInfo { Name = Name, Path = Path, Type = Type };
+    }
+
+    public class ClipboardItem
+    {
+        public string CatalogPath { get; set; }
+        public ItemInfoValue ItemInfoValue { get; set; }
+    }
+
+    public interface IProjectWindow
+    {
+        IEnumerable<Item> SelectedItems { get; }
+    }
+
+    internal class CatalogPane : IProjectWindow
+    {
+        public List<Item> Selection { get; } = new List<Item>();
+        public IEnumerable<Item> SelectedItems => Selection;
+    }
+
+    public class Project
+    {
+        private static readonly List<string> Recent = new List<string>();
+        private static readonly CatalogPane Pane = new CatalogPane();
+        private readonly List<Item> _items = new List<Item>();
+
+        private Project(string path) { Path = path; Name = System.IO.Path.GetFileNameWithoutExtension(path); }
+
+        public static Project Current { get; private set; }
+        public string Path { get; private set; }
+        public string Name { get; private set; }
+        public string HomeFolderPath => System.IO.Path.GetDirectoryName(Path);
+        public string DefaultGeodatabasePath => System.IO.Path.Combine(HomeFolderPath ?? "", Name + ".gdb");
+        public bool IsDirty { get; private set; }
+        public bool HasEdits { get; private set; }
+
+        /// <summary>Host's part: makes a project at this path the current one (empty, or with the given maps).</summary>
+        public static Project Create(string path, params Map[] maps)
+        {
+            var p = new Project(path);
+            foreach (var m in maps) p._items.Add(new MapProjectItem(m));
+            Current = p;
+            lock (Recent) { Recent.Remove(path); Recent.Insert(0, path); }
+            return p;
+        }
+
+        /// <summary>Opens a project created before under this path (the stand-in keeps them for the process).</summary>
+        public static Task<Project> OpenAsync(string path)
+        {
+            if (Current != null && string.Equals(Current.Path, path, StringComparison.OrdinalIgnoreCase)) return Task.FromResult(Current);
+            if (!System.IO.File.Exists(path)) return Task.FromResult<Project>(null);
+            return Task.FromResult(Create(path));
+        }
+
+        public static IReadOnlyList<string> GetRecentProjects() { lock (Recent) return Recent.ToList(); }
+        public static void RemoveRecentProject(string path) { lock (Recent) Recent.Remove(path); }
+        public static IProjectWindow GetCatalogPane(bool createIfNecessary = true) => Pane;
+
+        public IEnumerable<T> GetItems<T>() where T : Item => _items.OfType<T>();
+        public bool AddItem(Item item) { if (_items.Contains(item)) return false; _items.Add(item); IsDirty = true; return true; }
+        public bool RemoveItem(Item item) => _items.Remove(item);
+        public void SetDirty(bool dirty = true) => IsDirty = dirty;
+        public Task<bool> SaveEditsAsync() { HasEdits = false; return Task.FromResult(true); }
+        public Task<bool> DiscardEditsAsync() { HasEdits = false; return Task.FromResult(true); }
+        public Task<bool> SaveAsync() { IsDirty = false; return Task.FromResult(true); }
+        public Task<bool> SaveAsAsync(string path, bool overwrite = false)
+        {
+            Path = path; Name = System.IO.Path.GetFileNameWithoutExtension(path); IsDirty = false;
+            return Task.FromResult(true);
+        }
+        internal void MarkEdited() => HasEdits = true;
+    }
+
+    public class ItemFactory
+    {
+        public static ItemFactory Instance { get; } = new ItemFactory();
+        public Item Create(string path, ItemType type = ItemType.PathItem) => new Item(System.IO.Path.GetFileName(path), path, type.ToString());
+        public enum ItemType { PathItem, ProjectItem }
+    }
+}
+
+namespace ArcGIS.Desktop.Core.Geoprocessing
+{
+    [Flags]
+    public enum GPExecuteToolFlags { None = 0, AddOutputsToMap = 1, AddToHistory = 2, RefreshProjectItems = 4, GPThread = 8, InheritGPOptions = 16, Default = AddOutputsToMap | AddToHistory | RefreshProjectItems }
+
+    public enum GPMessageType { Informative, Warning, Error, Abort, Empty, Process }
+
+    public class GPMessage
+    {
+        public GPMessage(GPMessageType type, string text, int errorCode = 0) { Type = type; Text = text; ErrorCode = errorCode; }
+        public GPMessageType Type { get; }
+        public string Text { get; }
+        public int ErrorCode { get; }
+    }
+
+    public interface IGPResult
+    {
+        bool IsFailed { get; }
+        bool IsCanceled { get; }
+        int ErrorCode { get; }
+        string ReturnValue { get; }
+        IReadOnlyList<string> Values { get; }
+        IEnumerable<GPMessage> Messages { get; }
+        IEnumerable<GPMessage> ErrorMessages { get; }
+    }
+
+    /// <summary>A tool's result: the values and messages the tool gave.</summary>
+    public class GPResult : IGPResult
+    {
+        public GPResult(IEnumerable<string> values, IEnumerable<GPMessage> messages = null, bool isCanceled = false)
+        {
+            Values = (values ?? Enumerable.Empty<string>()).ToList();
+            Messages = (messages ?? Enumerable.Empty<GPMessage>()).ToList();
+            IsCanceled = isCanceled;
+        }
+        public bool IsFailed => ErrorMessages.Any() || IsCanceled;
+        public bool IsCanceled { get; }
+        public int ErrorCode => ErrorMessages.Select(m => m.ErrorCode).FirstOrDefault();
+        public string ReturnValue => Values.FirstOrDefault() ?? "";
+        public IReadOnlyList<string> Values { get; }
+        public IEnumerable<GPMessage> Messages { get; }
+        public IEnumerable<GPMessage> ErrorMessages => Messages.Where(m => m.Type == GPMessageType.Error || m.Type == GPMessageType.Abort);
+    }
+
+    public static class Geoprocessing
+    {
+        /// <summary>Host's part: the tools this host can run, by name ("toolbox.Tool" or "Tool_toolbox"), given their value array and environments.</summary>
+        public static IDictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>> Tools { get; }
+            = new Dictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>>(StringComparer.OrdinalIgnoreCase);
+
+        public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();
+
+        private static string ValueText(object a)
+        {
+            switch (a)
+            {
+                case null: return "";
+                case string s: return s;
+                case Layer l: return l.Name;
+                case SpatialReference sr: return sr.Wkid.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                case ArcGIS.Core.Geometry.Geometry g: return g.ToJson();
+                case System.Collections.IEnumerable e: return string.Join(";", e.Cast<object>().Select(ValueText));
+                case IFormattable f: return f.ToString(null, System.Globalization.CultureInfo.InvariantCulture);
+                default: return a.ToString();
+            }
+        }
+
+        public static IReadOnlyList<KeyValuePair<string, string>> MakeEnvironmentArray(object outputCoordinateSystem = null, object extent = null, object workspace = null,
+            object overwriteoutput = null, object scratchWorkspace = null, object cellSize = null, object compression = null, object pyramid = null, object rasterStatistics = null,
+            object resamplingMethod = null, object tileSize = null, object nodata = null, object geographicTransformations = null, object outputZFlag = null, object outputMFlag = null)
+        {
+            var env = new List<KeyValuePair<string, string>>();
+            void Add(string k, object v) { if (v != null) env.Add(new KeyValuePair<string, string>(k, ValueText(v))); }
+            Add("outputCoordinateSystem", outputCoordinateSystem); Add("extent", extent); Add("workspace", workspace); Add("overwriteoutput", overwriteoutput);
+            Add("scratchWorkspace", scratchWorkspace); Add("cellSize", cellSize); Add("compression", compression); Add("pyramid", pyramid);
+            Add("rasterStatistics", rasterStatistics); Add("resamplingMethod", resamplingMethod); Add("tileSize", tileSize); Add("nodata", nodata);
+            Add("geographicTransformations", geographicTransformations); Add("outputZFlag", outputZFlag); Add("outputMFlag", outputMFlag);
+            return env;
+        }
+
+        public static Task<IGPResult> ExecuteToolAsync(string toolPath, IEnumerable<string> values, IEnumerable<KeyValuePair<string, string>> environments = null,
+            CancelableProgressor progressor = null, GPExecuteToolFlags flags = GPExecuteToolFlags.Default)
+        {
+            var args = (values ?? Enumerable.Empty<string>()).ToList();
+            var env = (environments ?? Enumerable.Empty<KeyValuePair<string, string>>()).ToList();
+            if (!Tools.TryGetValue(toolPath, out var tool))
+                return Task.FromResult<IGPResult>(new GPResult(null, new[] { new GPMessage(GPMessageType.Error, "Tool not available in this host: " + toolPath, 999999) }));
+            return Task.Run(() => tool(args, env));
+        }
+
+        /// <summary>The host would show the tool's dialog; the stand-in has none.</summary>
+        public static void OpenToolDialog(string toolPath, IEnumerable<string> values, IEnumerable<KeyValuePair<string, string>> environments = null, bool newTab = false, object callback = null) { }
+    }
+}
+
+namespace ArcGIS.Desktop.Editing
+{
+    using ArcGIS.Desktop.Core;
+
+    /// <summary>Edits queued and then applied together: creates features in a layer's feature class.</summary>
+    public class EditOperation
+    {
+        private readonly List<Action> _edits = new List<Action>();
+        public string Name { get; set; }
+        public bool ShowModalMessageAfterFailure { get; set; } = true;
+        public bool ShowProgressor { get; set; }
+        public string ErrorMessage { get; private set; } = "";
+        public bool IsEmpty => _edits.Count == 0;
+        public bool IsSucceeded { get; private set; }
+
+        public void Create(MapMember layer, ArcGIS.Core.Geometry.Geometry geometry, IDictionary<string, object> attributes = null)
+            => _edits.Add(() => ((FeatureLayer)layer).GetFeatureClass().CreateFeature(geometry, attributes));
+
+        public void Create(MapMember layer, IDictionary<string, object> attributes)
+            => Create(layer, attributes.Where(a => a.Value is ArcGIS.Core.Geometry.Geometry).Select(a => (ArcGIS.Core.Geometry.Geometry)a.Value).FirstOrDefault(),
+                      attributes.Where(a => !(a.Value is ArcGIS.Core.Geometry.Geometry)).ToDictionary(a => a.Key, a => a.Value));
+
+        public void Modify(Row row, string fieldName, object value) => _edits.Add(() => row[fieldName] = value);
+        public void Delete(MapMember layer, long oid) => _edits.Add(() => ((FeatureLayer)layer).GetFeatureClass().Search(new QueryFilter { ObjectIDs = new[] { oid } }).Let(c => { while (c.MoveNext()) c.Current.Delete(); }));
+
+        public bool Execute()
+        {
+            try { foreach (var e in _edits) e(); IsSucceeded = true; Project.Current?.MarkEdited(); }
+            catch (Exception ex) { ErrorMessage = ex.Message; IsSucceeded = false; }
+            _edits.Clear();
+            return IsSucceeded;
+        }
+
+        public Task<bool> ExecuteAsync() => QueuedTask.Run(() => Execute());
+    }
+
+    internal static class Extensions
+    {
+        public static void Let<T>(this T value, Action<T> action) => action(value);
+    }
+}
+
+namespace ArcGIS.Desktop.Catalog { internal static class CatalogNamespace { } }
+namespace ArcGIS.Desktop.Internal.CatalogControls { internal static class InternalCatalogControls { } }
