@@ -32,7 +32,7 @@ Imports ArcGISPro_MeldeRio.WMS
 Imports MessageBox = ArcGIS.Desktop.Framework.Dialogs.MessageBox
 
 Friend Class ModuleMeldeRio
-    Inherits [Module]
+    Inherits ArcGIS.Desktop.Framework.Contracts.Module
     Implements IExtensionConfig
 
     ''' <summary>

@@ -185,7 +185,7 @@ Public Class GpxImportTask
         Return resultQueue
     End Function
 
-    Protected Async Function AddGPXDataToLayerAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Protected Async Function AddGPXDataToLayerAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         TaskProgress.Status = My.Resources.ImportationDesDonnéesGPX
 
 
@@ -210,7 +210,7 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function ImportActiveTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Private Async Function ImportActiveTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
@@ -232,7 +232,7 @@ Public Class GpxImportTask
         Return resultCollection
     End Function
 
-    Private Async Function ImportTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Private Async Function ImportTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
@@ -251,7 +251,7 @@ Public Class GpxImportTask
         Return resultCollection
     End Function
 
-    Private Async Function ImportWaypoints() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Private Async Function ImportWaypoints() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
@@ -277,7 +277,7 @@ Public Class GpxImportTask
         Return resultCollection
     End Function
 
-    Private Async Function ImportAndroidGpxAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Private Async Function ImportAndroidGpxAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
 
         'Get lists of gpx elements
@@ -320,7 +320,7 @@ Public Class GpxImportTask
     ''' Every feature comes from one track: a point per track point, or one line or polygon per
     ''' track.
     ''' </summary>
-    Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
 
         For Each gpxTrack In listOfTracks
@@ -377,7 +377,7 @@ Public Class GpxImportTask
     End Function
 
 
-    Private Async Function GetListOfPointFeaturesFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of Dictionary(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetListOfPointFeaturesFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
 
@@ -424,7 +424,7 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function GetPolylineFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetPolylineFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         ' Only the first point supplies the attributes of the whole line. First throws on an empty
         ' list, so every track or file turned into a line needs at least one point.
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
@@ -435,7 +435,7 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function GetPolygonFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetPolygonFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         ' Same rule as for lines: attributes come from the first point, and an empty list makes
         ' First throw.
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
@@ -461,7 +461,7 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function AddFeaturesToOutputFeatureLayer(listOfNewFeatures As List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))) As Task
+    Private Async Function AddFeaturesToOutputFeatureLayer(listOfNewFeatures As List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))) As Task
         TaskProgress.Status = My.Resources.AjoutDesEntités & _outputName
         TaskProgress.SetIndeterminate()
 

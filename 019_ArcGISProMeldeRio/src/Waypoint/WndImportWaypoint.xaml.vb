@@ -83,7 +83,7 @@ Public Class WndImportWaypoint
     ''' Walks the folder tree recursively and returns only checked files, never folders. With no
     ''' argument it starts from CloudEntries.
     ''' </summary>
-    Default Public ReadOnly Property SelectedCloudEntries(Optional entries As List(Of FtpEntry) = Nothing) As List(Of FtpEntry)
+    Public ReadOnly Property SelectedCloudEntries(Optional entries As List(Of FtpEntry) = Nothing) As List(Of FtpEntry)
         Get
             If entries Is Nothing Then entries = CloudEntries
 

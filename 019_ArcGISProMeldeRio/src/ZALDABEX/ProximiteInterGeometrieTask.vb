@@ -53,7 +53,7 @@ Public Class ProximiteInterGeometrieTask
         If _featureLayer Is Nothing Then Throw New ArgumentNullException("featureLayer")
     End Sub
 
-    Private Function IsPolygonValid(geometry As Geometry) As Boolean
+    Private Function IsPolygonValid(geometry As ArcGIS.Core.Geometry.Geometry) As Boolean
         ' The area is divided by 10000 before the comparison, so polygons use a threshold on a
         ' scale 10000 times larger than polylines. For example, an area of 25000 gives 2.5, which
         ' passes a threshold of 2.
@@ -61,7 +61,7 @@ Public Class ProximiteInterGeometrieTask
         Return areaGeometry >= Me._smallGeometryThreshold
     End Function
 
-    Private Function IsPolylineValid(geometry As Geometry) As Boolean
+    Private Function IsPolylineValid(geometry As ArcGIS.Core.Geometry.Geometry) As Boolean
         ' Polylines compare their raw length against the same threshold value that polygons use.
         Dim lengthGeometry As Double = GeometryEngine.Instance.Length(geometry)
         Return lengthGeometry >= Me._smallGeometryThreshold

@@ -12,7 +12,7 @@ Imports ArcGISPro_MeldeRio.Processing
 Namespace ZALDABEX
 Public Class ProximiteIntraGeometrieTask
     Inherits ProcessingTask
-    Implements ZALDABEX.IRATFTask
+    Implements IRATFTask
 
     Private ReadOnly _featureLayer As FeatureLayer
     Private ReadOnly _distance As Double
@@ -48,7 +48,7 @@ Public Class ProximiteIntraGeometrieTask
         End If
     End Sub
 
-    Private Function IsPolygonValid(ByVal shape As Geometry) As Boolean
+    Private Function IsPolygonValid(ByVal shape As ArcGIS.Core.Geometry.Geometry) As Boolean
         ' The area is divided by 10,000 to turn square map units into hectares, assuming the units
         ' are meters. For example, 25,000 m² gives 2.5 ha.
         Dim areaInHectares = GeometryEngine.Instance.Area(shape) / 10000
@@ -57,7 +57,7 @@ Public Class ProximiteIntraGeometrieTask
         Return areaInHectares >= _smallGeometryThreshold
     End Function
 
-    Private Function IsPolylineValid(ByVal shape As Geometry) As Boolean
+    Private Function IsPolylineValid(ByVal shape As ArcGIS.Core.Geometry.Geometry) As Boolean
         Dim lengthInMeters = GeometryEngine.Instance.Length(shape)
         Return lengthInMeters >= _smallGeometryThreshold
     End Function

@@ -20,7 +20,7 @@ Public Class AndroidMtpTransferTask
         End Get
     End Property
 
-    Public Sub New(mtpDrive As MtpDrive, mtpFolderName As String, files As IEnumerable(Of String), callerWindow As Windows.Window, Optional previousTask As ProcessingTask = Nothing)
+    Public Sub New(mtpDrive As MtpDrive, mtpFolderName As String, files As IEnumerable(Of String), callerWindow As System.Windows.Window, Optional previousTask As ProcessingTask = Nothing)
         MyBase.New(callerWindow, False)
         _mtpDrive = mtpDrive
         _mtpFolderName = mtpFolderName
