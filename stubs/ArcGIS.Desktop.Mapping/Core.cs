@@ -89,6 +89,8 @@ namespace ArcGIS.Desktop.Core
         public string DefaultGeodatabasePath => System.IO.Path.Combine(HomeFolderPath ?? "", Name + ".gdb");
         public bool IsDirty { get; private set; }
         public bool HasEdits { get; private set; }
+        public bool IsEditingEnabled { get; private set; } = true;
+        public Task<bool> SetIsEditingEnabledAsync(bool enabled) { IsEditingEnabled = enabled; return Task.FromResult(true); }
 
         /// <summary>Host's part: makes a project at this path the current one (empty, or with the given maps).</summary>
         public static Project Create(string path, params Map[] maps)
