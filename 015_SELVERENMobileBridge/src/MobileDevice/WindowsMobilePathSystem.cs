@@ -55,6 +55,24 @@ namespace SELVEREN.MobileBridge.MobileDevice
             return index == 0 ? Separator.ToString() : path.Substring(0, index);
         }
 
+        public string GetFileName(string path)
+        {
+            if (path == null)
+                return null;
+
+            return path.Substring(path.LastIndexOf(Separator) + 1);
+        }
+
+        public string GetFileNameWithoutExtension(string path)
+        {
+            string fileName = GetFileName(path);
+            if (fileName == null)
+                return null;
+
+            int dot = fileName.LastIndexOf('.');
+            return dot < 0 ? fileName : fileName.Substring(0, dot);
+        }
+
         public string GetRandomFileName()
         {
             return System.IO.Path.GetRandomFileName();
