@@ -1,0 +1,68 @@
+namespace ESRI.ArcGIS.PE.DB.Builtin
+{
+    /// <summary>
+    /// Built-in spheroid table: code, name, semi-major axis (metres) and flattening.
+    /// </summary>
+    internal class PeDBbuiltinSpheroidDat
+    {
+        private static PeDBbuiltinSpheroid[] list =
+        {
+new PeDBbuiltinSpheroid(1024, "CGCS2000", 6378137, 0.003352810681182319),
+new PeDBbuiltinSpheroid(7001, "Airy_1830", 6377563.396, 0.0033408506414970775),
+new PeDBbuiltinSpheroid(7002, "AIRY_MOD", 6377340.189, 0.0033408506414970775),
+new PeDBbuiltinSpheroid(7003, "AUSTRALIAN", 6378160, 0.003352891869237217),
+new PeDBbuiltinSpheroid(7004, "Bessel_1841", 6377397.155, 0.003342773182174806),
+new PeDBbuiltinSpheroid(7005, "BESSEL_MOD", 6377492.018, 0.003342773182174806),
+new PeDBbuiltinSpheroid(7006, "Bessel_Namibia", 6377483.865, 0.003342773182174806),
+new PeDBbuiltinSpheroid(7007, "Clarke_1858", 6378293.645208759, 0.0033983473848375745),
+new PeDBbuiltinSpheroid(7008, "Clarke_1866", 6378206.4, 0.0033900753039287634),
+new PeDBbuiltinSpheroid(7009, "CLARKE_1866_MICH", 6378450.047548896, 0.0033900753159871178),
+new PeDBbuiltinSpheroid(7010, "Clarke_1880_(Benoit)", 6378300.789, 0.0034075461034204224),
+new PeDBbuiltinSpheroid(7011, "Clarke_1880_(IGN)", 6378249.2, 0.0034075495200156514),
+new PeDBbuiltinSpheroid(7012, "Clarke_1880_(RGS)", 6378249.145, 0.003407561378699334),
+new PeDBbuiltinSpheroid(7013, "Clarke_1880_(Arc)", 6378249.145, 0.003407546194441727),
+new PeDBbuiltinSpheroid(7014, "CLARKE_1880_SGA", 6378249.2, 0.003407549999492275),
+new PeDBbuiltinSpheroid(7015, "EVEREST_ADJ_1937", 6377276.345, 0.003324449296662885),
+new PeDBbuiltinSpheroid(7016, "EVEREST_DEF_1967", 6377298.556, 0.003324449296662885),
+new PeDBbuiltinSpheroid(7018, "EVEREST_MOD", 6377304.063, 0.003324449296662885),
+new PeDBbuiltinSpheroid(7019, "GRS_1980", 6378137, 0.003352810681182319),
+new PeDBbuiltinSpheroid(7020, "Helmert_1906", 6378200, 0.003352329869259135),
+new PeDBbuiltinSpheroid(7021, "INDONESIAN", 6378160, 0.003352925595228116),
+new PeDBbuiltinSpheroid(7022, "International_1924", 6378388, 0.003367003367003367),
+new PeDBbuiltinSpheroid(7024, "KRASOVSKY_1940", 6378245, 0.003352329869259135),
+new PeDBbuiltinSpheroid(7025, "NWL_9D", 6378145, 0.003352891869237217),
+new PeDBbuiltinSpheroid(7027, "Plessis_1817", 6376523, 0.0032400207361327114),
+new PeDBbuiltinSpheroid(7028, "Struve_1860", 6378298.3, 0.003392935907440708),
+new PeDBbuiltinSpheroid(7029, "War_Office", 6378300, 0.0033783783783783786),
+new PeDBbuiltinSpheroid(7030, "WGS_1984", 6378137, 0.0033528106647474805),
+new PeDBbuiltinSpheroid(7031, "GEM_10C", 6378137, 0.0033528106647474805),
+new PeDBbuiltinSpheroid(7032, "OSU_86F", 6378136.2, 0.0033528106647474805),
+new PeDBbuiltinSpheroid(7033, "OSU_91A", 6378136.3, 0.0033528106647474805),
+new PeDBbuiltinSpheroid(7034, "Clarke_1880", 6378249.144808011, 0.0034075461949568675),
+new PeDBbuiltinSpheroid(7035, "Sphere", 6371000, 0.0),
+new PeDBbuiltinSpheroid(7036, "GRS_1967", 6378160, 0.003352923712996414),
+new PeDBbuiltinSpheroid(7041, "ATS_1977", 6378135, 0.0033528131778969143),
+new PeDBbuiltinSpheroid(7042, "EVEREST_1830", 6377299.36559538, 0.003324449014358688),
+new PeDBbuiltinSpheroid(7043, "WGS_1972", 6378135, 0.003352779454167505),
+new PeDBbuiltinSpheroid(7044, "EVEREST_DEF_1962", 6377301.243, 0.003324449014837849),
+new PeDBbuiltinSpheroid(7045, "EVEREST_DEF_1975", 6377299.151, 0.003324449014837849),
+new PeDBbuiltinSpheroid(7046, "BESSEL_NAMIBIA_GLM", 6377483.865280419, 0.003342773182174806),
+new PeDBbuiltinSpheroid(7048, "SPHERE_GRS_1980_AUTHALIC", 6371007, 0.0),
+new PeDBbuiltinSpheroid(7049, "XIAN_1980", 6378140, 0.0033528131778969143),
+new PeDBbuiltinSpheroid(7050, "GRS_1967_TRUNC", 6378160, 0.003352891869237217),
+new PeDBbuiltinSpheroid(7051, "Danish_1876", 6377019.27, 0.0033333333333333335),
+new PeDBbuiltinSpheroid(7052, "SPHERE_CLARKE_1866_AUTHALIC", 6370997, 0.0),
+new PeDBbuiltinSpheroid(7053, "Hough_1960", 6378270, 0.003367003367003367),
+new PeDBbuiltinSpheroid(7054, "PZ_1990", 6378136, 0.0033528037430194764),
+new PeDBbuiltinSpheroid(7055, "CLARKE_1880_IFT", 6378306.3696, 0.0034075461949568675),
+new PeDBbuiltinSpheroid(7056, "EVEREST_MOD_1969", 6377295.664, 0.003324449296662885),
+new PeDBbuiltinSpheroid(7057, "SPHERE_INTL_1924_AUTHALIC", 6371228, 0.0),
+new PeDBbuiltinSpheroid(7058, "Hughes_1980", 6378273, 0.0033525612654083936),
+        };
+
+        internal static PeDBbuiltinSpheroid[] getList()
+        {
+            return list;
+        }
+    }
+}
