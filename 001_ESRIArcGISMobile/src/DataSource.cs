@@ -32,6 +32,11 @@ namespace ESRI.ArcGIS.Mobile
         public abstract Envelope GetExtent();
         public abstract Envelope GetInitialExtent();
 
+        Envelope IBoundable.Extent
+        {
+            get { return GetExtent(); }
+        }
+
         /// <summary>
         /// The maximum extent of a data source is its full extent.
         /// </summary>

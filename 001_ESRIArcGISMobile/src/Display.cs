@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Native;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 using Envelope = ESRI.ArcGIS.Mobile.Geometries.Envelope;
 using Point = System.Drawing.Point;
@@ -181,7 +182,7 @@ namespace ESRI.ArcGIS.Mobile
     #endregion
 
     #region NativeMap related
-    private NativeMap NativeMap
+    private NativeMapHandle NativeMap
     {
       get
       {

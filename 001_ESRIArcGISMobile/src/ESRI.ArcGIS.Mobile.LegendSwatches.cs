@@ -1,7 +1,5 @@
 using System.Drawing;
 using ESRI.ArcGIS.Mobile.MobileServices;
-using ESRI.ArcGIS.Mobile.MobileServices.Work;
-using ESRI.ArcGIS.Mobile.Base64;
 
 namespace ESRI.ArcGIS.Mobile {
 	#region LegendSwatch

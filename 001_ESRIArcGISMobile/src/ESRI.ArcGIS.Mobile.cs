@@ -6,6 +6,7 @@ namespace ESRI.ArcGIS.Mobile
     using ESRI.ArcGIS.Mobile.Geometries;
     using ESRI.ArcGIS.Mobile.SpatialReferences;
     using ESRI.ArcGIS.Mobile.FeatureCaching;
+    using ESRI.ArcGIS.Mobile.Sketch;
 
 	public interface IMapEvents
 	{

@@ -1,4 +1,3 @@
-using ESRI.ArcGIS.Mobile.Display;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 

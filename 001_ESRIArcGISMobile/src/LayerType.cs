@@ -1,7 +1,5 @@
 using System.Xml.Serialization;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Shared;
-using ESRI.ArcGIS.Mobile.Network;
 using System.Data.SqlClient;
 
 namespace ESRI.ArcGIS.Mobile

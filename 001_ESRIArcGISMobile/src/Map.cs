@@ -12,6 +12,8 @@ using ESRI.ArcGIS.Mobile.SpatialReferences;
 using ESRI.ArcGIS.Mobile.Sketch;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Native;
+using ESRI.ArcGIS.Mobile.CoreApi;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile
 {
@@ -159,7 +161,7 @@ namespace ESRI.ArcGIS.Mobile
 
         #region IIMap Methods
 
-        bool IIMap.InitializeAndValidate(ISpatialData2 spatialData)
+        bool IIMap.InitializeAndValidate(MapLayer spatialData)
         {
             // A map already set up keeps its spatial reference; further data must match it and
             // only widens the maximum extent.
@@ -294,7 +296,7 @@ namespace ESRI.ArcGIS.Mobile
 
         #region IIMap Properties
 
-        NativeMap IIMap.NativeMap
+        NativeMapHandle IIMap.NativeMap
         {
             get { return _nativeMap; }
         }
@@ -1150,6 +1152,31 @@ namespace ESRI.ArcGIS.Mobile
             NativeMethods.Map_QueryRotatedExtent(_nativeMap.Handle, rotatedExtent);
 
             return rotatedExtent;
+        }
+
+        Envelope IMap.Extent
+        {
+            get { return GetExtent(); }
+            set { SetExtent(value); }
+        }
+
+        Envelope IMap.FullExtent
+        {
+            get { return GetFullExtent(); }
+            set { SetFullExtent(value); }
+        }
+
+        Envelope IMap.RotatedExtent
+        {
+            get { return GetRotatedExtent(); }
+        }
+
+        /// <summary>
+        /// This map repaints its whole client area from the offscreen image.
+        /// </summary>
+        Rectangle[] IMap.GetRedrawRectangles()
+        {
+            return new Rectangle[] { ClientRectangle };
         }
 
         #endregion

@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 
 namespace ESRI.ArcGIS.Mobile

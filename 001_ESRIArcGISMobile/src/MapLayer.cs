@@ -30,7 +30,7 @@ namespace ESRI.ArcGIS.Mobile
     /// <seealso cref="T:ESRI.ArcGIS.Mobile.DataProducts.RasterData.RasterFileMapLayer">ImageMapLayer Class</seealso> 
     /// <seealso cref="T:ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileMapLayer">TileMapLayer Class</seealso>
     /// <since>9.3.1</since>
-    public abstract class MapLayer : IDisposable, INotifyPropertyChanged
+    public abstract class MapLayer : IDisposable, INotifyPropertyChanged, ISpatialData2
     {
         #region Events
 
@@ -577,6 +577,21 @@ namespace ESRI.ArcGIS.Mobile
         {
             // By default a layer opens at its full extent.
             get { return FullExtent; }
+        }
+
+        Envelope IBoundable.Extent
+        {
+            get { return FullExtent; }
+        }
+
+        Envelope ISpatialData2.GetInitialExtent()
+        {
+            return InitialExtent;
+        }
+
+        Envelope ISpatialData2.GetMaximumExtent()
+        {
+            return FullExtent;
         }
 
         #endregion

@@ -15,7 +15,6 @@ using System.Collections.ObjectModel;
 using ESRI.ArcGIS.Mobile.Geometries;
 using System.Globalization;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
-using ESRI.ArcGIS.Mobile.ServiceAgents;
 
 #endregion
 

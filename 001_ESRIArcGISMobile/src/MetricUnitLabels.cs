@@ -1,7 +1,6 @@
 using System;
 using System.Diagnostics.CodeAnalysis;
 using System.ComponentModel;
-using ESRI.ArcGIS.Mobile.Editor;
 using ESRI.ArcGIS.Mobile.Properties;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 

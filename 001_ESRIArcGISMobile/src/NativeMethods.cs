@@ -9,10 +9,11 @@ namespace ESRI.ArcGIS.Mobile {
 	using ESRI.ArcGIS.Mobile.MobileServices;
 	using ESRI.ArcGIS.Mobile.SpatialReferences;
 	using ESRI.ArcGIS.Mobile.Native;
+	using ESRI.ArcGIS.Mobile.CoreApi;
 
 	using Point = System.Drawing.Point;
 
-	internal static class NativeMethods {
+	internal static partial class NativeMethods {
 
 		internal const string c_mobileCoreDllName = "ESRIMobileCore.dll";
 

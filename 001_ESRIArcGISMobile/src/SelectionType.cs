@@ -1,12 +1,9 @@
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-using ESRI.ArcGIS.Mobile.SystemFramework;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.MobileServices;
-using ESRI.ArcGIS.Mobile.Symbols;
 using ESRI.ArcGIS.Mobile.Sketch;
-using ESRI.ArcGIS.Mobile.Renderers;
 
 
 namespace ESRI.ArcGIS.Mobile

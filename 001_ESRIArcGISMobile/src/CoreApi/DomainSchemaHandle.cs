@@ -2,6 +2,7 @@ using System;
 using System.Runtime.ConstrainedExecution;
 using System.Security;
 using System.Security.Permissions;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.CoreApi
 {

@@ -1,7 +1,5 @@
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Projections;
-using ESRI.ArcGIS.Mobile.Reflection;
 using ESRI.ArcGIS.Mobile.Exceptions;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching

@@ -14,6 +14,7 @@ using ESRI.ArcGIS.Mobile.SpatialReferences;
 using System.Data.SqlTypes;
 using System;
 using System.Linq;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Drawing;
-using ESRI.ArcGIS.Mobile.FileGeodatabase;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -4,6 +4,7 @@ using System.ComponentModel;
 using System.Data;
 using ESRI.ArcGIS.Mobile.CoreApi;
 using ESRI.ArcGIS.Mobile.Properties;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -9,6 +9,7 @@ using System.Xml.Serialization;
 using aldeVio;
 using ESRI.ArcGIS.Mobile.Properties;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
+using SpatialReference = ESRI.ArcGIS.Mobile.SpatialReferences.SpatialReference;
 
 namespace ESRI.ArcGIS.Mobile.Geometries
 {
@@ -978,7 +979,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
                 // The envelope is built from the extent of the shape's parts.
                 case GeometryType.Envelope:
                     aldeVio.Envelope _envelope = new aldeVio.Envelope();
-                    ESRI.ArcGIS.Mobile.Geometries.Envelope env = (this as Polygon).Extent;
+                    ESRI.ArcGIS.Mobile.Geometries.Envelope env = Extent;
                     _envelope.SetCoords(env.XMin, env.YMin, env.XMax, env.YMax);
                     return (aldeVio.Geometry)_envelope;
             }

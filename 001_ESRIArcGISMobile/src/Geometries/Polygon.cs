@@ -10,8 +10,6 @@ namespace ESRI.ArcGIS.Mobile.Geometries
   using System.Xml.Schema;
   using System.Xml.Serialization;
   using ESRI.ArcGIS.Mobile;
-  using ESRI.ArcGIS.Mobile.Geom;
-  using ESRI.ArcGIS.Mobile.Swig.Geometry;
   using ESRI.ArcGIS.Mobile.Properties;
 
   public sealed class Polygon : Geometry

@@ -5,6 +5,7 @@ using System.Threading;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MapActions
 {

@@ -1,7 +1,6 @@
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
-using ESRI.ArcGIS.Mobile.SystemFramework;
 
 
 namespace ESRI.ArcGIS.Mobile.MapActions

@@ -3,8 +3,8 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using ESRI.ArcGIS.Mobile.HelperControls;
 using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MapActions
 {

@@ -1,15 +1,7 @@
 using System;
 using System.ComponentModel;
 using ESRI.ArcGIS.Mobile;
-using ESRI.ArcGIS.Mobile.Analysis;
-using ESRI.ArcGIS.Mobile.Data;
-using ESRI.ArcGIS.Mobile.Extensions;
-using ESRI.ArcGIS.Mobile.Mxd;
-using ESRI.ArcGIS.Mobile.Privileged;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Renderers;
-using ESRI.ArcGIS.Mobile.Symbols;
-using ESRI.ArcGIS.Mobile.MobileServices.Resources;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -2,6 +2,7 @@ using System.Collections.ObjectModel;
 
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Native;
 namespace ESRI.ArcGIS.Mobile.MobileServices {
 	/// <summary>
 	/// Provides access to renderers that can have as many classifications as there are class breaks.

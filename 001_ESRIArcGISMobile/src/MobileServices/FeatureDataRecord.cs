@@ -4,8 +4,9 @@ using System.Text;
 using System.Globalization;
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Extensibility;
 using System.ComponentModel;
+using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -5,7 +5,6 @@ using System.ComponentModel;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
 using ESRI.ArcGIS.Mobile.Properties;
-using ESRI.ArcGIS.Mobile.Geometries.Serialization;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

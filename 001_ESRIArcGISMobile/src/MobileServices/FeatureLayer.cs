@@ -4,10 +4,11 @@ using System.ComponentModel;
 using System.Data;
 using System.IO;
 using System.Runtime.InteropServices;
-using ESRI.ArcGIS.Mobile.Common;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
 using ESRI.ArcGIS.Mobile.Properties;
+using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices {
 	/// <summary>

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Collections.ObjectModel;
-using ESRI.ArcGIS.Mobile.Geodatabase;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -5,8 +5,6 @@ using Res = ESRI.ArcGIS.Mobile.Properties.Resources;
 using ESRI.ArcGIS.Mobile.Geometries;
 using System.IO;
 using System.Security;
-using ESRI.ArcGIS.Mobile.SysUtils;
-using ESRI.ArcGIS.Mobile.Mapping;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

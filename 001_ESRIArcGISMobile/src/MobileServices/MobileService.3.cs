@@ -10,7 +10,6 @@ using System.Threading;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.CatalogServices;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
-using ESRI.ArcGIS.Mobile.Mapping;
 using ESRI.ArcGIS.Mobile.Properties;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices

@@ -1,14 +1,7 @@
 using System;
-using ESRI.ArcGIS.Mobile.Extensions;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Geometries.Converters;
-using ESRI.ArcGIS.Mobile.Geometries.Converters.GeneralTransformations;
 using ESRI.ArcGIS.Mobile.MobileServices;
-using ESRI.ArcGIS.Mobile.MobileServices.Filters;
-using ESRI.ArcGIS.Mobile.Schemas;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
-using ESRI.ArcGIS.Mobile.Analysis;
-using ESRI.ArcGIS.Mobile.Privileged;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 using Point = System.Drawing.Point;
 using Size = System.Drawing.Size;

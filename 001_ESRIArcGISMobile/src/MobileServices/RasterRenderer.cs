@@ -1,7 +1,6 @@
 using ESRI.ArcGIS.Mobile.Geometries;
 using System;
 using System.Drawing.Drawing2D;
-using ESRI.ArcGIS.Mobile.Display;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -1,5 +1,4 @@
 using System;
-using ESRI.ArcGIS.Mobile.Drawing;
 using ESRI.ArcGIS.Mobile.Geometries;
 using System.Drawing;
 

@@ -1,10 +1,6 @@
 using System;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Graphics;
 using System.Windows.Forms;
-using ESRI.ArcGIS.Mobile.Symbols;
-using ESRI.ArcGIS.Mobile.SystemFramework;
-using ESRI.ArcGIS.Mobile.CoreExtensions;
 
 namespace ESRI.ArcGIS.Mobile.Sketch
 {

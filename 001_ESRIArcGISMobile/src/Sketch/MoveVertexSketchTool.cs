@@ -1,7 +1,5 @@
 using System;
 using System.Windows.Forms;
-using ESRI.ArcGIS.Mobile.Drawing;
-using ESRI.ArcGIS.Mobile.GeoMap;
 using ESRI.ArcGIS.Mobile.Geometries;
 using NetCF = System.Windows.Forms;
 using System.Drawing;

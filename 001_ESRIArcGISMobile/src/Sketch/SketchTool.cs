@@ -7,7 +7,7 @@ namespace ESRI.ArcGIS.Mobile.Sketch
     using ESRI.ArcGIS.Mobile.Geometries;
     using ESRI.ArcGIS.Mobile.MapActions;
 
-    using TextAlignment = ESRI.ArcGIS.Mobile.Sketch.TextAlignment;
+    using TextAlignment = ESRI.ArcGIS.Mobile.TextAlignment;
     using Point = System.Drawing.Point;
     using Rectangle = System.Drawing.Rectangle;
     using Size = System.Drawing.Size;

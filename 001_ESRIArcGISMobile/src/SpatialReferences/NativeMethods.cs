@@ -2,6 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using System.Text;
 using ESRI.ArcGIS.Mobile.Native;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 namespace ESRI.ArcGIS.Mobile.SpatialReferences
 {

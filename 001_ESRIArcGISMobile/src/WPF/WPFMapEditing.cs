@@ -11,6 +11,7 @@ namespace ESRI.ArcGIS.Mobile.WPF
 
     using ESRI.ArcGIS.Mobile.Geometries;
     using Geometry = ESRI.ArcGIS.Mobile.Geometries.Geometry;
+    using Point = System.Windows.Point;
 
     /// <summary>
     /// Insert a vertex on an edge of a geometry.

@@ -20,7 +20,9 @@ namespace ESRI.ArcGIS.Mobile.WPF
     using System.Windows.Media.Animation;
     using System.Windows.Media.Imaging;
     using System.Windows.Shapes;
+    using ESRI.ArcGIS.Mobile.Sketch;
     using Point = System.Windows.Point;
+    using NativeMethods = ESRI.ArcGIS.Mobile.NativeMethods;
 
     public partial class Map : UserControl, IIMap, IMap, IMapEvents, IDisposable, INotifyPropertyChanged
     {

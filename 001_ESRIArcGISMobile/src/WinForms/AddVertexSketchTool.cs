@@ -2,10 +2,9 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile;
-using ESRI.ArcGIS.Mobile.Symbols;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.CoreApi;
-using ESRI.ArcGIS.Mobile.Utilities.Drawing;
+using Point = System.Drawing.Point;
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
     /// <summary>

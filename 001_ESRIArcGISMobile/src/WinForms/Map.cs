@@ -14,6 +14,8 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 using ESRI.ArcGIS.Mobile.Properties;
 using System.Threading;
+using ESRI.ArcGIS.Mobile.Sketch;
+using Point = System.Drawing.Point;
 
 
 namespace ESRI.ArcGIS.Mobile.WinForms

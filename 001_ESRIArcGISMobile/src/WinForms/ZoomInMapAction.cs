@@ -2,6 +2,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {

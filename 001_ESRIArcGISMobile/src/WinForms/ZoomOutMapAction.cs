@@ -6,6 +6,7 @@ using System.Drawing;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using ESRI.ArcGIS.Geometry;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {

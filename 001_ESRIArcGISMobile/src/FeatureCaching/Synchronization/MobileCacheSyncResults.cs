@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using ESRI.ArcGIS.Mobile.Sync;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {

@@ -5,8 +5,6 @@ using System.IO;
 
 using ESRI.ArcGIS.Mobile.CoreApi;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Separated.Schemas;
-using ESRI.ArcGIS.Mobile.Separated.Synchronization;
 
 #endregion
 

@@ -1,6 +1,5 @@
 using System;
 
-using ESRI.ArcGIS.Mobile.DiscriptorModel;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.CoreApi;

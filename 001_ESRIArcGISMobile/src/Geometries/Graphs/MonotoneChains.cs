@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries.Algorithms;
-using ESRI.ArcGIS.Mobile.Geometries.Indexing;
 
 namespace ESRI.ArcGIS.Mobile.Geometries.Graphs
 {

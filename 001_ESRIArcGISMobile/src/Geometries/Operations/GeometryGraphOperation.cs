@@ -1,4 +1,3 @@
-using ESRI.ArcGIS.Mobile.Geometries.Primitives;
 
 namespace ESRI.ArcGIS.Mobile.Geometries.Operations
 {

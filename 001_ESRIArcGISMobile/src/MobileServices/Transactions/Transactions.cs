@@ -3,8 +3,8 @@ using System.Data;
 using System.Diagnostics.CodeAnalysis;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
-using ESRI.ArcGIS.Mobile.MobileServices.Workspace;
 using ESRI.ArcGIS.Mobile.Properties;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net;
-using ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileEngine;
 using System.Threading;
 using System.IO;
 using ESRI.ArcGIS.Mobile.JsonSerializer;

@@ -1,5 +1,4 @@
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Localization;
 
 namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.Locators
 {

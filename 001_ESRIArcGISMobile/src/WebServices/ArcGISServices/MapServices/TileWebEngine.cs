@@ -5,7 +5,6 @@ using System.Text;
 using ESRI.ArcGIS.Mobile.CatalogServices;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.MapServices;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 
 using System.IO;

@@ -1,0 +1,100 @@
+using System;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.IO;
+using System.Runtime.InteropServices;
+
+namespace ESRI.ArcGIS.Mobile.Native
+{
+  /// <summary>
+  /// The few Win32 calls the map controls and native bindings make.
+  /// </summary>
+  internal static class WindowsApi
+  {
+    private const string User32 = "user32.dll";
+    private const string Gdi32 = "gdi32.dll";
+    private const string Kernel32 = "kernel32.dll";
+
+    internal enum TernaryRasterOperations : uint
+    {
+      SRCCOPY = 0x00CC0020,
+      SRCPAINT = 0x00EE0086,
+      SRCAND = 0x008800C6,
+      SRCINVERT = 0x00660046,
+    }
+
+    [StructLayout(LayoutKind.Sequential)]
+    internal class POINT
+    {
+      public int x;
+      public int y;
+    }
+
+    [DllImport(User32)]
+    internal static extern IntPtr GetDC(IntPtr hWnd);
+
+    [DllImport(User32)]
+    internal static extern int ReleaseDC(IntPtr hWnd, IntPtr hdc);
+
+    [DllImport(Gdi32)]
+    [return: MarshalAs(UnmanagedType.Bool)]
+    internal static extern bool BitBlt(IntPtr hdc, int nXDest, int nYDest, int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, uint dwRop);
+
+    [DllImport(User32)]
+    [return: MarshalAs(UnmanagedType.Bool)]
+    internal static extern bool ClientToScreen(IntPtr hWnd, [In, Out] POINT lpPoint);
+
+    [DllImport(Kernel32, CharSet = CharSet.Unicode, SetLastError = true)]
+    private static extern IntPtr LoadLibrary(string fileName);
+
+    /// <summary>
+    /// Loads a native library from the folder of this assembly, so that the P/Invoke calls that
+    /// follow find it there. Elsewhere than on Windows the runtime's own library mapping finds it.
+    /// </summary>
+    internal static void LoadCore(string dllName)
+    {
+      if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+      {
+        return;
+      }
+      string folder = Path.GetDirectoryName(typeof(WindowsApi).Assembly.Location);
+      string path = Path.Combine(folder ?? string.Empty, dllName);
+      if (File.Exists(path))
+      {
+        LoadLibrary(path);
+      }
+    }
+
+    /// <summary>
+    /// A name that stays the same for this machine; replicas registered from it are told apart by it.
+    /// </summary>
+    internal static string GetDeviceID()
+    {
+      return Environment.MachineName;
+    }
+
+    /// <summary>
+    /// Removable storage cards of a handheld. A desktop machine has none.
+    /// </summary>
+    internal static IList<string> GetStorageCardNames()
+    {
+      return new List<string>();
+    }
+  }
+
+  internal static class WindowsExceptionHelper
+  {
+    internal static void ThrowWin32ErrorCode(int errorCode)
+    {
+      throw new Win32Exception(errorCode);
+    }
+  }
+
+  /// <summary>
+  /// Marks a handle class whose native functions return zero for "no object".
+  /// </summary>
+  [AttributeUsage(AttributeTargets.Class | AttributeTargets.Struct, Inherited = false)]
+  internal sealed class NullZeroStylePInvokeAttribute : Attribute
+  {
+  }
+}
