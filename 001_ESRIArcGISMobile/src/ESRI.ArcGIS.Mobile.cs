@@ -1167,6 +1167,10 @@ namespace ESRI.ArcGIS.Mobile.Gps {
         Invalid = 0,
         //
         // Summary:
+        //     The GPS receiver has no position fix; the same value as Invalid.
+        NoFix = Invalid,
+        //
+        // Summary:
         //     The GPS receiver has a valid GPS position fix.
         GpsFix = 1,
         //

@@ -13,6 +13,7 @@ using ESRI.ArcGIS.Mobile.Sketch;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Native;
 using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.WinForms;
 using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile

@@ -16,6 +16,7 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 	using ESRI.ArcGIS.Mobile.FeatureCaching;
 	using ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization;
 	using ESRI.ArcGIS.Mobile.SpatialReferences;	
+	using ESRI.ArcGIS.Mobile.MobileServices;
 	/// <summary>
 	/// This class represents the server catalog. It provides information on services published by an ArcGIS Server instance
 	/// </summary>

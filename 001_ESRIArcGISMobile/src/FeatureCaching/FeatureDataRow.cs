@@ -1,6 +1,7 @@
 using System;
 using System.Data;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

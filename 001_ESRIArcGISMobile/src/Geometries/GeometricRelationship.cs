@@ -1,4 +1,5 @@
 using System;
+using ESRI.ArcGIS.Mobile.Geometries.Graphs;
 
 namespace ESRI.ArcGIS.Mobile.Geometries
 {

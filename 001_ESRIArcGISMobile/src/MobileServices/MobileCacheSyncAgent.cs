@@ -1,6 +1,7 @@
 using System;
 using ESRI.ArcGIS.Mobile.MobileServices;
 using System.Collections.ObjectModel;
+using ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -5,6 +5,7 @@ using System.Threading;
 using System.Net.NetworkInformation;
 
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization;
 
 
 namespace ESRI.ArcGIS.Mobile.MobileServices

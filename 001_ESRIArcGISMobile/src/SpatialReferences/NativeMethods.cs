@@ -3,6 +3,7 @@ using System.Runtime.InteropServices;
 using System.Text;
 using ESRI.ArcGIS.Mobile.Native;
 using ESRI.ArcGIS.Mobile.CoreApi;
+using System.Collections.Generic;
 
 namespace ESRI.ArcGIS.Mobile.SpatialReferences
 {

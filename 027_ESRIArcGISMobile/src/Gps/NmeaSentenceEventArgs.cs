@@ -3,13 +3,15 @@ using System;
 namespace ESRI.ArcGIS.Mobile.Gps
 {
     /// <summary>
-    /// Event data for SentenceReceived; it exposes one NMEA sentence as a string.
+    /// Carries one NMEA sentence as the receiver sent it.
     /// </summary>
     public class NmeaSentenceEventArgs : EventArgs
     {
-        public string Sentence
+        public NmeaSentenceEventArgs(string sentence)
         {
-            get { return null; }
+            Sentence = sentence;
         }
+
+        public string Sentence { get; private set; }
     }
 }

@@ -1,10 +1,15 @@
+using ESRI.ArcGIS.PE;
+
 namespace ESRI.ArcGIS.Mobile.SpatialReferences
 {
 	/// <summary>
-	/// Represents a projected spatial reference.
+	/// A spatial reference whose coordinates are projected onto a plane.
 	/// </summary>
 	public class ProjectedCoordinateSystem : SpatialReference
 	{
-        public ProjectedCoordinateSystem() : base() { }
+        internal ProjectedCoordinateSystem(PeCoordsys coordsys)
+            : base(coordsys)
+        {
+        }
     }
 }

@@ -1,25 +1,63 @@
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.Data;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {
   /// <summary>
-  /// Sealed, so callers cannot subclass it to change how columns are looked up.
+  /// The columns of a feature layer, readable by index or by name (names compare without regard
+  /// to case); the list cannot be changed through it.
   /// </summary>
-  public sealed class ReadOnlyColumnCollection
+  public sealed class ReadOnlyColumnCollection : ReadOnlyCollection<DataColumn>
   {
+    internal ReadOnlyColumnCollection(IList<DataColumn> columns)
+      : base(columns)
+    {
+    }
+
     /// <summary>
-    /// Columns can be looked up by name here or by position through the int indexer.
+    /// Null when no column has the name.
     /// </summary>
-    public DataColumn this[string columnName] { get { return null; } }
-    public bool IsReadOnly { get;}
-    /// <summary>
-    /// The int indexer has only a setter, so reading a column by position is not possible through
-    /// it.
-    /// </summary>
-    public DataColumn this[int index] { set { } }
-    public int Count { get;}
-    public bool IsSynchronized { get;}
-    public object SyncRoot { get;}
-    public void CopyTo(DataColumn[] array, int index) { }
+    public DataColumn this[string columnName]
+    {
+      get
+      {
+        int index = IndexOf(columnName);
+        return index < 0 ? null : this[index];
+      }
+    }
+
+    public bool IsReadOnly
+    {
+      get { return true; }
+    }
+
+    public bool IsSynchronized
+    {
+      get { return false; }
+    }
+
+    public object SyncRoot
+    {
+      get { return ((System.Collections.ICollection)this).SyncRoot; }
+    }
+
+    public bool Contains(string columnName)
+    {
+      return IndexOf(columnName) >= 0;
+    }
+
+    public int IndexOf(string columnName)
+    {
+      for (int i = 0; i < Count; i++)
+      {
+        if (string.Equals(this[i].ColumnName, columnName, StringComparison.OrdinalIgnoreCase))
+        {
+          return i;
+        }
+      }
+      return -1;
+    }
   }
 }

@@ -339,7 +339,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
                             int level = reader.ReadElementContentAsInt();
                             double res = reader.ReadElementContentAsDouble();
                             double scale = reader.ReadElementContentAsDouble();
-                            _cacheInfo.TileInfo.Lods.Add(new LevelOfDetail(level, res, scale));
+                            _cacheInfo.TileInfo.Lods.Add(new LevelOfDetail(level, scale, res));
                             break;
                         case "CacheTileFormat":
                             _cacheInfo.TileInfo.Format = reader.ReadElementContentAsString();

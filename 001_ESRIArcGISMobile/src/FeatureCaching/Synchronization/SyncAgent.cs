@@ -1,5 +1,6 @@
 using System;
 using System.Threading;
+using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {

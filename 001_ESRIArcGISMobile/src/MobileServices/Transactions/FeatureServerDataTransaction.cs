@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using ESRI.ArcGIS.Mobile.FeatureCaching.Transactions;
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
     /// <summary>

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.FeatureCaching.Transactions;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {

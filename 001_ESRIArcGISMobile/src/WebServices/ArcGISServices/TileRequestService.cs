@@ -6,6 +6,7 @@ using System.Threading;
 using System.IO;
 using ESRI.ArcGIS.Mobile.JsonSerializer;
 using ESRI.ArcGIS.Mobile.Exceptions;
+using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 
 namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
 {

@@ -1,36 +1,24 @@
 namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 {
     /// <summary>
-    /// Represents the level of detail of the tiled display.
+    /// One zoom level of a tile cache: its number, its map scale and the ground size of one pixel
+    /// in map units.
     /// </summary>
     public class LevelOfDetail
     {
         public LevelOfDetail() { }
 
-        public LevelOfDetail(int level, double scale, double resolution){}
+        public LevelOfDetail(int level, double scale, double resolution)
+        {
+            Level = level;
+            Scale = scale;
+            Resolution = resolution;
+        }
 
-		/// <summary>
-		/// The zoom level (LOD) of this detail.
-		/// </summary>
-		public int Level
-		{
-            set { ;}
-		}
+		public int Level { get; set; }
 
-		/// <summary>
-		/// The scale of this detail.
-		/// </summary>
-		public double Scale
-		{
-            set { ;}
-		}
+		public double Scale { get; set; }
 
-		/// <summary>
-		/// The resolution of this detail.
-		/// </summary>
-		public double Resolution
-		{
-            set { ;}
-		}
+		public double Resolution { get; set; }
     }
 }

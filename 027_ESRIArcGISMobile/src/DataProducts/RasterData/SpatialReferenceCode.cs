@@ -1,20 +1,15 @@
 namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 {
     /// <summary>
-    /// Spatial reference given as a factory code and as a coordinate system string.
+    /// How a tile cache or service names its spatial reference: a factory code (well-known id),
+    /// or the coordinate system text when it has no code.
     /// </summary>
     public class SpatialReferenceCode
     {
         public SpatialReferenceCode(){}
 
-        public int FactoryCode
-        {
-            set { ; }
-        }
+        public int FactoryCode { get; set; }
 
-        public string CoordinateSystemString
-        {
-            set { ; }
-        }
+        public string CoordinateSystemString { get; set; }
     }
 }

@@ -3,33 +3,29 @@ using System;
 namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 {
 	/// <summary>
-	/// Provides information about arguments associated with request errors to a TileMapLayer.
+	/// Tells a tile layer's listeners that opening the cache or requesting a tile failed.
 	/// </summary>
 	public class TileMapLayerErrorEventArgs : EventArgs
 	{
-		/// <summary>
-		/// The TileIndex of the tile that was requested.
-		/// </summary>
-		public TileIndex TileIndex
+		public TileMapLayerErrorEventArgs(ExceptionType exceptionType, Exception exception)
 		{
-            set { ;}
+			ExceptionType = exceptionType;
+			TileRequestException = exception;
 		}
 
 		/// <summary>
-		/// The Exception of the request error.
+		/// A failed request for one tile.
 		/// </summary>
-		public Exception TileRequestException
+		public TileMapLayerErrorEventArgs(Exception exception, TileIndex tileIndex)
+			: this(ExceptionType.Request, exception)
 		{
-            set { ; }
+			TileIndex = tileIndex;
 		}
 
-		/// <summary>
-		/// The type of the error, that is TimeOut or TileDoesNotExist.
-		/// </summary>
-		public ExceptionType ExceptionType
-		{
-            set { ; }
-		}
+		public TileIndex TileIndex { get; private set; }
 
+		public Exception TileRequestException { get; private set; }
+
+		public ExceptionType ExceptionType { get; private set; }
 	}
 }
