@@ -15,7 +15,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
    /// <summary>
    /// Provides an interface to read or edit the values of the current record from <see cref="FeatureDataReader"/>.
    /// </summary>
-   public sealed class FeatureDataRecord : IFeatureDataRecordEdit
+   public sealed class FeatureDataRecord : IFeatureDataRecordEdit, IDisposable
    {
       private bool _updated = false;
       private object[] _values;

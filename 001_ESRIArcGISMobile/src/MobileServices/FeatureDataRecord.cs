@@ -13,7 +13,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
     /// <summary>
     /// Represents a single record in a table.
     /// </summary>
-    public sealed class FeatureDataRecord : IFeatureDataRecordEdit
+    public sealed class FeatureDataRecord : IFeatureDataRecordEdit, IFeatureDataRecord
     {
         #region private fields
 
