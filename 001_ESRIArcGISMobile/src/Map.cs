@@ -13,7 +13,7 @@ using ESRI.ArcGIS.Mobile.Sketch;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Native;
 using ESRI.ArcGIS.Mobile.CoreApi;
-using ESRI.ArcGIS.Mobile.WinForms;
+using GeometryFlasher = ESRI.ArcGIS.Mobile.WinForms.GeometryFlasher;
 using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile

@@ -17,7 +17,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             Name = NativeMethods.LabelGroupSchema_GetName(labelGroupSchemaHandle);
         }
 
-        public FeatureSourceSchema Schema { get; private set; }
+        internal FeatureSourceSchema Schema { get; private set; }
 
         public string Name { get; private set; }
     }

@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Sketch;
+using SnappingResult = ESRI.ArcGIS.Mobile.Sketch.SnappingResult;
 using Coordinate = ESRI.ArcGIS.Mobile.Geometries.Coordinate;
 using Envelope = ESRI.ArcGIS.Mobile.Geometries.Envelope;
 using Geometry = ESRI.ArcGIS.Mobile.Geometries.Geometry;

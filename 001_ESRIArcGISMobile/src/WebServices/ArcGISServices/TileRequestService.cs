@@ -7,6 +7,7 @@ using System.IO;
 using ESRI.ArcGIS.Mobile.JsonSerializer;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
+using static ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileEngine;
 
 namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
 {
