@@ -207,7 +207,7 @@ namespace ESRI.ArcGIS.Mobile
       {
         // This goes through the owner map, while GetExtent goes straight to the native map; both
         // read the map's current view.
-        return OwnerMap.GetExtent();
+        return OwnerMap.Extent;
       }
     }
        
@@ -1125,8 +1125,8 @@ namespace ESRI.ArcGIS.Mobile
       TextSize mapSize = TextSize.Empty;
       // Width and height are converted separately with the same distance conversion, so the map's
       // x and y units are taken to be the same scale.
-      NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, ref mapSize.Width, size.Width);
-      NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, ref mapSize.Height, size.Height);
+      mapSize.Width = NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, size.Width);
+      mapSize.Height = NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, size.Height);
 
       return mapSize;        
     }

@@ -401,6 +401,29 @@ namespace ESRI.ArcGIS.Mobile
 			return -1;
 		}
 
+		/// <summary>
+		/// Adds a map layer for each layer of a data source of the older cache model (a mobile
+		/// cache or mobile service), in the data source's layer order.
+		/// </summary>
+		internal void Add(MobileServices.MobileCache mobileCache)
+		{
+			AddRange(mobileCache);
+		}
+
+		/// <summary>
+		/// Adds a map layer for each layer of a data source of the older cache model.
+		/// </summary>
+		internal void AddRange(MobileServices.MobileCache mobileCache)
+		{
+			if (mobileCache == null)
+				throw new ArgumentNullException("mobileCache");
+
+			List<MapLayer> layers = new List<MapLayer>();
+			foreach (Layer layer in mobileCache.Layers)
+				layers.Add(layer.MakeMapLayer());
+			AddRange(layers);
+		}
+
 		public void AddRange(ICollection<MapLayer> layers)
 		{
 			if (layers == null || layers.Count == 0)

@@ -17,6 +17,7 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 	using ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization;
 	using ESRI.ArcGIS.Mobile.SpatialReferences;	
 	using ESRI.ArcGIS.Mobile.MobileServices;
+	using WebClientProtocolType = ESRI.ArcGIS.Mobile.MobileServices.WebClientProtocolType;
 	/// <summary>
 	/// This class represents the server catalog. It provides information on services published by an ArcGIS Server instance
 	/// </summary>

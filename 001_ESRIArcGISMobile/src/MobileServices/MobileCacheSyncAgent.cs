@@ -1,7 +1,6 @@
 using System;
 using ESRI.ArcGIS.Mobile.MobileServices;
 using System.Collections.ObjectModel;
-using ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

@@ -69,9 +69,9 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 
         private void OnRequestError(TileMapLayerErrorEventArgs e)
         {
-            // Only DataRetrievalError is counted, and the fourth one (count above 3) hides the
+            // Only failed tile requests are counted, and the fourth one (count above 3) hides the
             // layer. Every error, counted or not, is still forwarded to TileRequestError.
-            if (e.ExceptionType == TileMapLayerExceptionType.DataRetrievalError)
+            if (e.ExceptionType == ExceptionType.Request)
             {
                 _errorcount++;
                 if (_errorcount > 3)

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using ESRI.ArcGIS.Mobile.FeatureCaching.Transactions;
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
     /// <summary>

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.FeatureCaching.Transactions;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
