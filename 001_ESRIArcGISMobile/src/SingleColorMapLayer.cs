@@ -3,6 +3,7 @@ using System.Drawing;
 using ESRI.ArcGIS.Mobile.CoreApi;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
+using CoreColor = ESRI.ArcGIS.Mobile.NativeMethods.CoreColor;
 namespace ESRI.ArcGIS.Mobile
 {
     /// <summary>

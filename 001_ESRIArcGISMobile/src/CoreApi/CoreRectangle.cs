@@ -6,12 +6,16 @@ namespace ESRI.ArcGIS.Mobile.CoreApi
   /// A rectangle in device pixels as origin and size, as the 10.x renderer reports redraw areas.
   /// </summary>
   [StructLayout(LayoutKind.Sequential)]
-  internal struct CoreRectangle
+  internal class CoreRectangle
   {
     public int XOrigin;
     public int YOrigin;
     public int Width;
     public int Height;
+
+    public CoreRectangle()
+    {
+    }
 
     public CoreRectangle(CoreRectangle other)
     {

@@ -1,7 +1,6 @@
 using System;
 using System.Data;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -15,7 +15,6 @@ using System.Data.SqlTypes;
 using System;
 using System.Linq;
 using ESRI.ArcGIS.Mobile.Native;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -6,7 +6,6 @@ using System.Data;
 using System.IO;
 using ESRI.ArcGIS.Mobile.CoreApi;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -21,6 +21,7 @@ namespace ESRI.ArcGIS.Mobile.WPF
     using System.Windows.Media.Imaging;
     using System.Windows.Shapes;
     using ESRI.ArcGIS.Mobile.Sketch;
+    using CoreColor = ESRI.ArcGIS.Mobile.NativeMethods.CoreColor;
     using Point = System.Windows.Point;
     using NativeMethods = ESRI.ArcGIS.Mobile.NativeMethods;
 
@@ -1343,7 +1344,7 @@ namespace ESRI.ArcGIS.Mobile.WPF
                 {
                     return;
                 }
-                NativeMethods.Map_SetAntialiasingFactor(_nativeMap, _antialiased ? AntiAliasingOption.Both : AntiAliasingOption.NoAntialising);
+                NativeMethods.Map_SetAntialiasingFactor(_nativeMap, _antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None);
             }
         }
 
@@ -1547,7 +1548,7 @@ namespace ESRI.ArcGIS.Mobile.WPF
                 NativeMethods.Map_SetRotationAngle(this._nativeMap, ref this._rotationAngle);
                 NativeMethods.Map_SetRefreshEnabled(this._nativeMap, this._refreshOnDataChange);
                 NativeMethods.Map_SetBackgroundColor(this._nativeMap, new CoreColor(global::System.Drawing.Color.White), false);
-                NativeMethods.Map_SetAntialiasingFactor(this._nativeMap, this._antialiased ? AntiAliasingOption.Both : AntiAliasingOption.NoAntialising);
+                NativeMethods.Map_SetAntialiasingFactor(this._nativeMap, this._antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None);
             }
             // The DPI is read before SetMapSize, which uses it to convert the size to pixels.
             _dpi = NativeMethods.GetDPI();

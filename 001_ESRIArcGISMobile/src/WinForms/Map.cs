@@ -15,6 +15,7 @@ using ESRI.ArcGIS.Mobile.SpatialReferences;
 using ESRI.ArcGIS.Mobile.Properties;
 using System.Threading;
 using ESRI.ArcGIS.Mobile.Sketch;
+using CoreColor = ESRI.ArcGIS.Mobile.NativeMethods.CoreColor;
 using Point = System.Drawing.Point;
 
 
@@ -799,7 +800,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                 if (NativeMapHandle.IsInvalid)
                     return;
                 NativeMethods.Map_SetAntialiasingFactor(NativeMapHandle,
-                                                     _antialiased ? AntiAliasingOption.Antialiased : AntiAliasingOption.Aliased);
+                                                     _antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None);
                 Refresh();
             }
         }
@@ -925,7 +926,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                 NativeMethods.Map_SetDrawingEnabled(NativeMapHandle, true);
                 NativeMethods.Map_SetRotationAngle(NativeMapHandle, ref _rotationAngle);
                 NativeMethods.Map_SetBackgroundColor(NativeMapHandle, new CoreColor(BackColor), false);
-                var antialiasing = _antialiased ? AntiAliasingOption.Antialiased : AntiAliasingOption.Aliased;
+                var antialiasing = _antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None;
                 NativeMethods.Map_SetAntialiasingFactor(NativeMapHandle, antialiasing);
                 Size size = ClientSize;
                 NativeMethods.Map_SetSize(NativeMapHandle, ref size);

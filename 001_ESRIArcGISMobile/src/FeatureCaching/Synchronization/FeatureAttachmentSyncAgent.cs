@@ -4,7 +4,6 @@ using System.IO;
 using System.Net;
 using System.Runtime.InteropServices;
 using ESRI.ArcGIS.Mobile.CoreApi;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {

@@ -10,7 +10,6 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using System.Diagnostics;
 using ESRI.ArcGIS.Mobile.FeatureCaching.Transactions;
 using System.Collections.ObjectModel;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Threading;
-using ESRI.ArcGIS.Mobile.MobileServices;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 {
