@@ -370,7 +370,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         /// </summary>
         Version930 = CoreApi.SchemaVersion.Version930,
         Version100 = CoreApi.SchemaVersion.Version100,
-        Version101 = CoreApi.SchemaVersion.Version101
+        Version101 = CoreApi.SchemaVersion.Version101,
+
+        // Other names the sync and request code compares schema versions under.
+        Version920 = 5,
+        v105 = Version920,
+        Version1000 = CoreApi.SchemaVersion.Version100,
+        V1_2_0 = CoreApi.SchemaVersion.Version930,
+        V1_3_0 = CoreApi.SchemaVersion.Version100,
+        V1_4_0 = CoreApi.SchemaVersion.Version101
     }
     /// <summary>
     /// UnknownError is -1 and NoError is 0. Each positive code names a single kind of column
@@ -420,6 +428,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         Editable = 1,
         GeometryEditable = 2,
         VersionEditing = 16,
+        // The flags as the schema code reads them: attribute and geometry editing.
+        Attributes = Editable,
+        Geometry = GeometryEditable,
     }
     public enum FeaturesChangedType {
         None,

@@ -117,7 +117,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
                 // The native version number is cast straight to the CacheVersion enum, so the two
                 // numberings must match.
-                return (ESRI.ArcGIS.Mobile.CacheVersion)NativeMethods.MobileCacheSchema_GetVersion(this.NativeHandle);
+                return (CacheVersion)NativeMethods.MobileCacheSchema_GetVersion(this.NativeHandle);
             }
         }
 

@@ -23,10 +23,23 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
     public enum CacheVersion
     {
         None = 0,
+        Version920 = 5,
+        Version921 = 6,
         Version930 = 7,
+        Version931 = 8,
         Version100Beta1 = 12,
         Version100Beta2 = 13,
-        Version100 = 14
+        Version100 = 14,
+
+        // Other names the same versions are compared under: 9.2 and 9.3 schemas, the 9.2 beta
+        // that caches report as 7, and schema numbers 12, 13 and 14 with their minor revisions.
+        Version_9_2 = Version920,
+        Version9_3 = Version930,
+        Version_9_3 = Version930,
+        Version920Beta1KnownToTheWorldAsCacheVersion7 = 7,
+        Version12_3 = Version100Beta1,
+        Version13_0 = Version100Beta2,
+        Version14_5 = Version100
     }
 
     #endregion
@@ -73,7 +86,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         NonEditable = 0,
         Editable = 1,
         GeometryEditable = 2,
-        VersionEditing = 16
+        VersionEditing = 16,
+        // The flags as the schema code reads them: attribute and geometry editing.
+        Attributes = Editable,
+        Geometry = GeometryEditable,
     }
 
     #endregion
