@@ -21,6 +21,20 @@ namespace ESRI.ArcGIS.Mobile
     /// <summary>
     /// The extent that was changed.
     /// </summary>
+    /// <summary>
+    /// A change within one level of detail of a tiled layer.
+    /// </summary>
+    public DataChangedEventArgs(Envelope extent, int level)
+      : this(extent)
+    {
+      Level = level;
+    }
+
     public Envelope Extent { get; private set; }
+
+    /// <summary>
+    /// The level of detail the change is in, for a tiled layer; otherwise 0.
+    /// </summary>
+    public int Level { get; private set; }
   }
 }

@@ -806,7 +806,16 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         // Summary:
         //     The interior and boundary of the first geometry must not intersect anywhere
         //     with the interior and boundary of the other geometry.
-        Disjoint = 10
+        Disjoint = 10,
+        //
+        // Summary:
+        //     The envelopes of the geometries intersect.
+        Envelop = 2,
+        //
+        // Summary:
+        //     A relationship given as a 9-intersection model pattern.
+        Custom = 9,
+        Relation = Custom
     }
 	//
 	// Summary:

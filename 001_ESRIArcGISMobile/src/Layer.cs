@@ -174,7 +174,7 @@ namespace ESRI.ArcGIS.Mobile
       }
 
       // Changes with a null or empty envelope are dropped without raising DataChanged.
-      if (args.Envelope == null || args.Envelope.IsEmpty)
+      if (args.Extent == null || args.Extent.IsEmpty)
       {
         return;
       }

@@ -250,7 +250,7 @@ namespace ESRI.ArcGIS.Mobile
                 return;
 
             // Changes outside the visible rotated extent need no redraw.
-            if (!visibleExtent.Intersects(args.Envelope))
+            if (!visibleExtent.Intersects(args.Extent))
                 return;
 
             MapLayer layer = sender as MapLayer;
@@ -368,13 +368,13 @@ namespace ESRI.ArcGIS.Mobile
             if (visibleExtent == null)
                 return;
 
-            if (!visibleExtent.Intersects(args.Envelope))
+            if (!visibleExtent.Intersects(args.Extent))
                 return;
 
             if (_nativeMap.Handle != IntPtr.Zero)
             {
                 // Only the screen rectangle covering the changed envelope is redrawn.
-                NativeMethods.Map_Redraw(_nativeMap.Handle, RenderStatus.Layers, IntPtr.Zero, new CoreEnvelope(ToClient(args.Envelope)));
+                NativeMethods.Map_Redraw(_nativeMap.Handle, RenderStatus.Layers, IntPtr.Zero, new CoreEnvelope(ToClient(args.Extent)));
             }
         }
 

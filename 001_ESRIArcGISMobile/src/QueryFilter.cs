@@ -96,7 +96,7 @@ namespace ESRI.ArcGIS.Mobile
 					return false;
 				// A geometry whose extent is empty counts as no spatial constraint, whatever the
 				// relation.
-				if (m_geometry.GetExtent().IsEmpty)
+				if (m_geometry.Extent.IsEmpty)
 					return false;
 				if (m_spatialRel == GeometricRelationshipType.Any)
 					return false;
@@ -173,7 +173,7 @@ namespace ESRI.ArcGIS.Mobile
 			if (m_geometry == null)
 				return null;
 			else
-				return m_geometry.GetExtent();
+				return m_geometry.Extent;
 		}
 
 		/// <summary>
@@ -184,7 +184,7 @@ namespace ESRI.ArcGIS.Mobile
 			if (m_geometry == null)
 				return null;
 			else
-				return m_geometry.GetExtent();
+				return m_geometry.Extent;
 		}
 
 		/// <summary>
@@ -303,7 +303,7 @@ namespace ESRI.ArcGIS.Mobile
 					bw.Write(geomBytes.Length);
 					bw.Write(geomBytes);
 				}
-				extent = Geometry.GetExtent();
+				extent = Geometry.Extent;
             }
 
 			// This condition must stay the same as the tag-0 test above. The relation byte is

@@ -6,6 +6,7 @@ using System.Data;
 using System.IO;
 using ESRI.ArcGIS.Mobile.CoreApi;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -104,6 +104,17 @@ namespace ESRI.ArcGIS.Mobile.Geometries
             return dx * dx + dy * dy;
         }
 
+        /// <summary>
+        /// Moves the coordinate by the distance along the bearing, in degrees clockwise from north
+        /// (0 moves it up, 90 to the right), in the coordinate's own units.
+        /// </summary>
+        public void Offset(double distance, double bearing)
+        {
+            double radians = bearing * Math.PI / 180;
+            _x += distance * Math.Sin(radians);
+            _y += distance * Math.Cos(radians);
+        }
+
         public double Distance(Coordinate other)
         {
             return Math.Sqrt(SquareDistance(other));

@@ -569,6 +569,21 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         }
 
         /// <summary>
+        /// Writes the bounds to a server request: minimum X and Y, then maximum X and Y.
+        /// </summary>
+        internal void WriteBinary(BinaryWriter writer)
+        {
+            if (writer == null)
+            {
+                throw new ArgumentNullException("writer");
+            }
+            writer.Write(_xMin);
+            writer.Write(_yMin);
+            writer.Write(_xMax);
+            writer.Write(_yMax);
+        }
+
+        /// <summary>
         /// Exported as the polygon of its ring.
         /// </summary>
         public override byte[] ExportToEsriShape()

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.ComponentModel;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Native;
 using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MapActions

@@ -4,6 +4,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Native;
 using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MapActions

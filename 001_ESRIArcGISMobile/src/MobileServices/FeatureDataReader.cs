@@ -7,6 +7,7 @@ using System.Drawing;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.MobileServices.Transactions;
 using ESRI.ArcGIS.Mobile.Properties;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 
 namespace ESRI.ArcGIS.Mobile.MobileServices

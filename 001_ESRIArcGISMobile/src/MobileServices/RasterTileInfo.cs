@@ -1,6 +1,7 @@
 using System;
 using ESRI.ArcGIS.Mobile.Geometries;
 using System.Drawing;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {

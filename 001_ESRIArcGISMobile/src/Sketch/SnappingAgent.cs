@@ -126,8 +126,8 @@ namespace ESRI.ArcGIS.Mobile.Sketch
 
             if (MapLayer == null ||
                 !MapLayer.Visible || 
-                MapLayer.OwnerMap == null ||
-                (!((IIMap)MapLayer.OwnerMap).IsInitialized))
+                MapLayer.Map == null ||
+                (!((IIMap)MapLayer.Map).IsInitialized))
             {
                 return null;
             }
@@ -135,9 +135,9 @@ namespace ESRI.ArcGIS.Mobile.Sketch
             FeatureLayer featureLayer = ((IDataSourceMapLayer)MapLayer).Layer as FeatureLayer;
 
             // Pixel tolerance is rounded to whole pixels before conversion to map units.
-            if (toleranceUnits == SnapToleranceUnits.PixelUnits)
+            if (toleranceUnits == SnapToleranceUnits.Pixel)
             {
-                tolerance = MapLayer.OwnerMap.ToMap(Convert.ToInt32(tolerance));
+                tolerance = MapLayer.Map.ToMap(Convert.ToInt32(tolerance));
             }
 
             // Distances are compared squared to avoid square roots; a tolerance of 3 gives a limit

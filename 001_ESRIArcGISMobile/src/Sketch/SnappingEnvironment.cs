@@ -42,7 +42,7 @@ namespace ESRI.ArcGIS.Mobile.Sketch
       {
         // Pixel tolerances are already client units; anything else is converted through the map
         // first.
-        if (ToleranceUnits == UnitType.Pixels)
+        if (ToleranceUnits == SnapToleranceUnits.Pixel)
           return Convert.ToInt16(Tolerance);
 
         return Convert.ToInt16(_map.ToClient(Tolerance));
@@ -60,7 +60,7 @@ namespace ESRI.ArcGIS.Mobile.Sketch
         if (_map == null || !((IIMap)_map).IsInitialized)
           return -1;
 
-        if (ToleranceUnits != UnitType.Pixels) return Tolerance;
+        if (ToleranceUnits != SnapToleranceUnits.Pixel) return Tolerance;
         // Pixel tolerance is rounded to whole pixels before it is turned into map units.
         return _map.ToMap(Convert.ToInt32(Tolerance));
       }

@@ -79,7 +79,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         protected override void OnMapMouseDown(MapMouseEventArgs e)
         {
             if (!IsValid || SketchGraphicLayer.Geometry == null) return;
-            if (e.Button != MapMouseButtons.Left) return;
+            if (e.Button != System.Windows.Forms.MouseButtons.Left) return;
             _isMouseDown = true;
             FeedbackCoordinate = e.MapCoordinate;
         }
@@ -98,7 +98,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         protected override void OnMapMouseUp(MapMouseEventArgs e)
         {
             if (!IsValid || SketchGraphicLayer.Geometry == null) return;
-            if (!_isMouseDown || e.Button != MapMouseButtons.Left) return;
+            if (!_isMouseDown || e.Button != System.Windows.Forms.MouseButtons.Left) return;
             OnEnterOrClick();
 
             _isMouseDown = false; // reset so we don't accept another click until mouse down

@@ -47,7 +47,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         /// <summary>
         /// Built-in Navigation Map action maintained only when this map does not have not have a user defined map action.
         /// </summary>
-        private MapAction _builtInMapAction = new BuiltInMapAction();
+        private MapAction _builtInMapAction = new PanMapAction();
 
         /// <summary>
         /// Indicates whether we should use threads to draw layers or do it sequentially.
@@ -859,6 +859,15 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         }
 
         /// <summary>
+        /// Whether the map has a spatial reference and a native map, as the map actions and
+        /// sketch tools check before they act.
+        /// </summary>
+        internal bool IsInitialized
+        {
+            get { return ((IIMap)this).IsInitialized; }
+        }
+
+        /// <summary>
         /// Gets the width of the control.
         /// </summary>
         int IIMap.ControlWidth
@@ -1554,7 +1563,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                         MapLayers.Clear();
                         foreach (var disposableLayer in disposableLayers)
                         {
-                            disposableLayer.Dispose();
+                            ((IDisposable)disposableLayer).Dispose();
                         }
                     }
                 }

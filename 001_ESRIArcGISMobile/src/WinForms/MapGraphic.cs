@@ -3,6 +3,7 @@ using ESRI.ArcGIS.Mobile.FeatureCaching;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Represents a graphic drawn on map surface.
     /// </summary>

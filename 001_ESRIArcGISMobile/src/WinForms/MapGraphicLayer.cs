@@ -7,6 +7,7 @@ using ESRI.ArcGIS.Mobile.Geometries;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
   /// <summary>
   /// A <see cref="MapGraphicLayer"/> object allows the user to create a group of in memory <see cref="MapGraphic"/> objects
   /// and display them within a <see cref="MobileCacheMapLayer"/>'s list of <see cref="MobileCacheMapLayerDefinition"/> objects.

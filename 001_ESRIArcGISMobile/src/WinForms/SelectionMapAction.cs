@@ -7,6 +7,8 @@ using ESRI.ArcGIS.Mobile.Properties;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using QueryFilter = ESRI.ArcGIS.Mobile.FeatureCaching.QueryFilter;
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
   /// <summary>
   /// Provides a mechanism for selection actions, such as interactions with a cartography. 
   /// </summary>

@@ -5,6 +5,7 @@ using ESRI.ArcGIS.Mobile.Geometries;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Represents a <see cref="MapGraphicLayer"/> for storing sketch graphics that are used for editing.
     /// </summary>

@@ -15,6 +15,7 @@ using Math = System.Math;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Provides abstract implementation of base sketching tool. 
     /// </summary>
@@ -730,9 +731,9 @@ namespace ESRI.ArcGIS.Mobile.WinForms
             _snappingTip = string.Empty;
             if (_snappingResult == null) return null;
 
-            // Falls back to the feature source name when the agent has no name of its own.
+            // Falls back to the map layer name when the agent has no name of its own.
             _snappingTip = string.IsNullOrEmpty(_snappingResult.SnappingAgent.Name)
-                                     ? _snappingResult.SnappingAgent.FeatureSource.Name
+                                     ? _snappingResult.SnappingAgent.MapLayer.Name
                                      : _snappingResult.SnappingAgent.Name;
 
             double tolerance = SnappingEnvironment.ToleranceInMapUnits;

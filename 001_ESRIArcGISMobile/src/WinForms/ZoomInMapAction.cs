@@ -6,6 +6,7 @@ using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     public class ZoomInMapAction : MapAction
     {
         /// <summary>

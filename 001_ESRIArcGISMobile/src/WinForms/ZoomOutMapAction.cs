@@ -10,6 +10,7 @@ using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Provides zoom-out capability over a map; the map is zoomed-out 
     /// so as to locate the current extent inside the original one.

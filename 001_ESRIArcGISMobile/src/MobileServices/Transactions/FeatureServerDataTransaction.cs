@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.Geometries;
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
     /// <summary>

@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {

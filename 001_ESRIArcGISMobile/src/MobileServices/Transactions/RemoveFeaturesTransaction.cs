@@ -1,5 +1,6 @@
 using System;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
