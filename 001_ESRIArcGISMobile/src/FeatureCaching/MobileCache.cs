@@ -997,7 +997,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 						// schema.
 						Close();
 						if(Schema != null)
-							Schema.Dispose();
+							((IDisposable)Schema).Dispose();
 						Schema = null;
 						if(_transactionManagerMutex != null)
 							_transactionManagerMutex.Close();

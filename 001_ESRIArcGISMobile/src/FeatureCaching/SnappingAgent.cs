@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Sketch;
 using Geometry=ESRI.ArcGIS.Mobile.Geometries.Geometry;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching

@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Sketch;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

@@ -119,28 +119,28 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
     }
 
     /// <summary>
-    /// Expects the first paint operation to be a stroke or polyline; the assert only checks this in
+    /// Expects the first paint operation to be a stroke or line marker; the assert only checks this in
     /// debug builds.
     /// </summary>
     private static Symbol CreateLineSymbol(string label, IntPtr symbolHandle)
     {
       IntPtr paintOpHandle = NativeMethods.SymbolSchema_GetPaintOpSchema(symbolHandle, 0);
       PaintOpType type = NativeMethods.PaintOpSchema_GetType(paintOpHandle);
-      Debug.Assert(type == PaintOpType.Stroke || type == PaintOpType.Polyline);
+      Debug.Assert(type == PaintOpType.Stroke || type == PaintOpType.LineMarker);
       Symbol symbol = new LineSymbol(paintOpHandle);
       symbol.Label = label;
       return symbol;
     }
 
     /// <summary>
-    /// Expects the first paint operation to be a picture marker or picture; the assert only checks
+    /// Expects the first paint operation to be an image marker; the assert only checks
     /// this in debug builds.
     /// </summary>
     private static Symbol CreatePictureMarkerSymbol(string label, IntPtr symbolHandle)
     {
       IntPtr paintOpHandle = NativeMethods.SymbolSchema_GetPaintOpSchema(symbolHandle, 0);
       PaintOpType type = NativeMethods.PaintOpSchema_GetType(paintOpHandle);
-      Debug.Assert(type == PaintOpType.PictureMarker || type == PaintOpType.Picture);
+      Debug.Assert(type == PaintOpType.ImageMarker);
       Symbol symbol = new PictureMarkerSymbol(paintOpHandle);
       symbol.Label = label;
       return symbol;

@@ -72,6 +72,12 @@ namespace ESRI.ArcGIS.Mobile.Geometries
             _y = coordinate._y;
         }
 
+        public void Assign(double x, double y)
+        {
+            _x = x;
+            _y = y;
+        }
+
         public Coordinate Clone()
         {
             return new Coordinate(_x, _y);

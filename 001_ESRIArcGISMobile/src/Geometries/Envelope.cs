@@ -52,6 +52,14 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         }
 
         /// <summary>
+        /// The bounding box of the coordinates.
+        /// </summary>
+        public Envelope(CoordinateCollection coordinates)
+        {
+            Initialize(coordinates);
+        }
+
+        /// <summary>
         /// The bounding box of all coordinates of the parts.
         /// </summary>
         internal Envelope(IEnumerable<CoordinateCollection> parts)

@@ -214,9 +214,9 @@ namespace ESRI.ArcGIS.Mobile.MapActions
                 // full map.
                 using (MapImage scaledImage = m_imageNormal.Scale(width, height))
                 {
-                    display.DrawMapImage(m_imageDark, 0, 0);
+                    display.DrawMapImage(m_imageDark, 0, 0, 0);
                     if (scaledImage != null)
-                        display.DrawMapImage(scaledImage, dest.Left, dest.Top);
+                        display.DrawMapImage(scaledImage, dest.Left, dest.Top, 0);
                 }
             }
 

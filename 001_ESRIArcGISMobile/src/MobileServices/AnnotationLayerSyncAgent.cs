@@ -51,9 +51,9 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             get { return this.FeatureLayer as AnnotationLayer; }
             set
             {
-                // The layer can only be swapped while the agent is in the Default state. Changing
+                // The layer can only be swapped while the agent is in the Ready state. Changing
                 // it once synchronization has started throws.
-                if (this.State != SyncAgentStates.Default)
+                if (this.State != SyncState.Ready)
                 {
                     throw new InvalidOperationException();
                 }

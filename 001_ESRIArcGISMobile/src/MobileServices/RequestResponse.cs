@@ -68,7 +68,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             }
             
             RequestErrorCode errorCode = (RequestErrorCode)ReadInt32();
-            if (errorCode != RequestErrorCode.Succeeded)
+            if (errorCode != RequestErrorCode.NoError)
             {
                 throw new RequestException(errorCode);
             }

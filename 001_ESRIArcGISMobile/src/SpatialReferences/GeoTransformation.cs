@@ -133,6 +133,23 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
             return geogcs != null && m_geoTransformation.getGeogcs1().isEqual(geogcs);
         }
 
+        /// <summary>
+        /// True when this transformation joins the same two geographic coordinate systems as the
+        /// other one (in either direction), so it can take the other's place.
+        /// </summary>
+        internal bool Validate(GeoTransformation other)
+        {
+            if (other == null || other.m_geoTransformation == null || m_geoTransformation == null)
+            {
+                return false;
+            }
+            PeGeogcs a1 = m_geoTransformation.getGeogcs1();
+            PeGeogcs a2 = m_geoTransformation.getGeogcs2();
+            PeGeogcs b1 = other.m_geoTransformation.getGeogcs1();
+            PeGeogcs b2 = other.m_geoTransformation.getGeogcs2();
+            return (a1.isEqual(b1) && a2.isEqual(b2)) || (a1.isEqual(b2) && a2.isEqual(b1));
+        }
+
         private static PeGeogcs Wgs84Geogcs()
         {
             return (PeGeogcs)PeFactory.coordsys(SpatialReference.Wgs84Code);

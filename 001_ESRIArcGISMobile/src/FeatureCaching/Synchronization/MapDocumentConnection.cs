@@ -108,7 +108,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
             }
             if (filter == null)
             {
-                filter = new QueryFilter(featureSource.GetExtent(), GeometricRelationshipType.Intersect, null);
+                filter = new QueryFilter(featureSource.FullExtent, GeometricRelationshipType.Intersect, null);
             }
 
             MobileCacheSchema schema = featureSource.MobileCache.Schema;

@@ -143,7 +143,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
         }
 
         TransactionErrors tres = SaveNewFeature(featureRow, writer, modifiedExtent);
-        if (tres == TransactionErrors.TRANSACTION_SUCCESS)
+        if (tres == TransactionErrors.NoError)
         {
           // all successful, accept the changes
           row.AcceptChanges();
@@ -170,7 +170,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
         FeatureDataRow featureRow = row as FeatureDataRow;
 
         TransactionErrors tres = SaveModifedFeature(featureRow, writer, modifiedExtent);
-        if (tres == TransactionErrors.TRANSACTION_SUCCESS)
+        if (tres == TransactionErrors.NoError)
         {
           // all successful, accept the changes
           row.AcceptChanges();
