@@ -1131,5 +1131,17 @@ namespace ESRI.ArcGIS.Mobile.Properties {
                 return ResourceManager.GetString("WebException_InvalidResponse", resourceCulture);
             }
         }
+    
+        internal static string ArgumentException_FeatureLayerDataTableMismatch {
+            get {
+                return ResourceManager.GetString("ArgumentException_FeatureLayerDataTableMismatch", resourceCulture);
+            }
+        }
+        
+        internal static string InvalidOperationException_FeatureLayerNonEditable {
+            get {
+                return ResourceManager.GetString("InvalidOperationException_FeatureLayerNonEditable", resourceCulture);
+            }
+        }
     }
 }
