@@ -141,7 +141,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         /// <summary>
         /// The current attachments of the features; all features when fids is null.
         /// </summary>
-        public IList<Attachment> GetAttachments(int[] fids)
+        public IList<Attachment> GetAttachments(IList<int> fids)
         {
             return GetAttachments(fids, EditState.Current);
         }
@@ -149,14 +149,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         /// <summary>
         /// The attachments of the features in the edit state; all features when fids is null.
         /// </summary>
-        public IList<Attachment> GetAttachments(int[] fids, EditState editState)
+        public IList<Attachment> GetAttachments(IList<int> fids, EditState editState)
         {
             List<Attachment> attachments = new List<Attachment>();
             if (!HasAttachments)
             {
                 return attachments;
             }
-            IntPtr reader = NativeMethods.FeatureSource_CreateAttachmentReader(FeatureSource.NativeHandle, (int)editState, fids, fids == null ? 0 : fids.Length);
+            int[] fidArray = fids == null ? null : new List<int>(fids).ToArray();
+            IntPtr reader = NativeMethods.FeatureSource_CreateAttachmentReader(FeatureSource.NativeHandle, (int)editState, fidArray, fidArray == null ? 0 : fidArray.Length);
             if (reader == IntPtr.Zero)
             {
                 return attachments;

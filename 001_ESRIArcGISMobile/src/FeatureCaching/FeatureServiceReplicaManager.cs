@@ -19,6 +19,7 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.JsonSerializer;
 using ESRI.ArcGIS.Mobile.Native;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
+using System.Linq;
 
 namespace ESRI.ArcGIS.Mobile.FeatureCaching
 {

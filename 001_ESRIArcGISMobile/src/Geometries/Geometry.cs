@@ -189,6 +189,14 @@ namespace ESRI.ArcGIS.Mobile.Geometries
             get { return new Envelope(_parts); }
         }
 
+        /// <summary>
+        /// The extent, in the form the older cache and map code asks for it.
+        /// </summary>
+        public Envelope GetExtent()
+        {
+            return Extent;
+        }
+
         public abstract override string ToString();
 
         public abstract bool EquivalentTo(IGeometry other);

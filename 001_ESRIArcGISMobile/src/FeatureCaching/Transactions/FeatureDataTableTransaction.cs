@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
           int[] modifiedOids = null;
           int[] deletedOids = null;
           // write the features back to the cache
-          NativeMethods.FeatureWriter_ApplyChanges(featureWriter, out newOids, out modifiedOids, out deletedOids,
+          NativeMethods.FeatureWriter_ApplyChanges(featureWriter, ref newOids, ref modifiedOids, ref deletedOids,
               modifiedExtent);
 
           newFids = newOids;

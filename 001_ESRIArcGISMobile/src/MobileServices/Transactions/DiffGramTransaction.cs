@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 {
@@ -43,13 +44,13 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
       if (rows.Length == 0)
         return 0;
 
-      Dictionary<ESRI.ArcGIS.Mobile.MobileGeodatabases.GlobalId, int> globalIdToFidLookup = 
-        new Dictionary<ESRI.ArcGIS.Mobile.MobileGeodatabases.GlobalId, int>();
+      Dictionary<GlobalId, int> globalIdToFidLookup = 
+        new Dictionary<GlobalId, int>();
 
       // Features already stored as added keep their FIDs when matched by GlobalId, so replaying
       // the same table does not create duplicates.
       using (FeatureDataReader reader = 
-          new FeatureDataReader(this.FeatureLayer, null, ESRI.ArcGIS.Mobile.MobileGeodatabases.EditState.Added, 
+          new FeatureDataReader(this.FeatureLayer, null, EditState.Added, 
           new string[] { this.FeatureLayer.GlobalIdColumnName }))
       {
         while (reader.Read())
@@ -94,7 +95,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
       if (fids.Count > 0)
       {
         // Additions are reported as FeaturesModified, not as a separate added type.
-        this.OnFeaturesChanged(Transaction.FeaturesChangedType.FeaturesModified, fids);
+        this.OnFeaturesChanged(FeaturesChangedType.FeaturesModified, fids);
       }
 
       return fids.Count;
@@ -162,7 +163,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 
       if (fids.Count > 0)
       {
-        this.OnFeaturesChanged(Transaction.FeaturesChangedType.FeaturesModified, fids);
+        this.OnFeaturesChanged(FeaturesChangedType.FeaturesModified, fids);
       }
 
       return fids.Count;
@@ -222,7 +223,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 
       if (fids.Count > 0)
       {
-        this.OnFeaturesChanged(Transaction.FeaturesChangedType.FeaturesDeleted, fids);
+        this.OnFeaturesChanged(FeaturesChangedType.FeaturesDeleted, fids);
       }
 
       return fids.Count;
@@ -234,8 +235,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 
       int fid = Convert.ToInt32(feature[this.m_dataTable.FidColumnIndex, DataRowVersion.Original]);
 
-      using (ESRI.ArcGIS.Mobile.MobileGeodatabases.FeatureHandle handle =
-          ESRI.ArcGIS.Mobile.MobileGeodatabases.NativeMethods.MutableFeature_Create(this.FeatureLayer.NativeHandle, fid))
+      using (FeatureHandle handle =
+          NativeMethods.MutableFeature_Create(this.FeatureLayer.NativeHandle, fid))
       {
         this.FeatureLayer.UpdateMutableFeatureValues(handle, feature, DataRowVersion.Original);
 
