@@ -13,7 +13,6 @@ using ESRI.ArcGIS.Mobile.Sketch;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Native;
 using ESRI.ArcGIS.Mobile.CoreApi;
-using GeometryFlasher = ESRI.ArcGIS.Mobile.WinForms.GeometryFlasher;
 using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile
@@ -1079,7 +1078,7 @@ namespace ESRI.ArcGIS.Mobile
             if (MapLayers == null)
                 return null;
 
-            return MapLayers.GetFullExtent();
+            return MapLayers.FullExtent;
         }
 
         public void SetFullExtent(Envelope extent)

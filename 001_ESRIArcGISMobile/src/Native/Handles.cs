@@ -1,6 +1,7 @@
 // Handle wrappers of the native core objects the map and cache code holds.
 using System;
 using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.Geometries;
 
 namespace ESRI.ArcGIS.Mobile.Native
 {
@@ -314,6 +315,21 @@ namespace ESRI.ArcGIS.Mobile.Native
     internal ExtentListHandle()
       : base(IntPtr.Zero)
     {
+    }
+
+    /// <summary>
+    /// The extents in the list.
+    /// </summary>
+    internal Envelope[] GetRects()
+    {
+      int count = NativeMethods.ExtentList_GetCount(handle);
+      Envelope[] extents = new Envelope[count];
+      for (int i = 0; i < count; i++)
+      {
+        extents[i] = new Envelope();
+        NativeMethods.ExtentList_QueryExtent(handle, i, extents[i]);
+      }
+      return extents;
     }
 
     protected override bool ReleaseHandle()
