@@ -163,7 +163,7 @@ namespace ESRI.ArcGIS.Mobile
         internal static extern void FeatureSource_CancelEditsAndRemoveFeatures(IntPtr nativeHandle, [In, Out] Envelope updatedExtent, int[] featuresToDelete, int featuresToDeleteCount);
 
         [DllImport(c_mobileCoreDllName)]
-        internal static extern void FeatureSource_CancelFeatureUpdates(IntPtr nativeHandle, [In, Out] Envelope envelope, int[] fid, int p3);
+        internal static extern FidListHandle FeatureSource_CancelFeatureUpdates(IntPtr nativeHandle, [In, Out] Envelope envelope, int[] fids, int fidCount);
 
         [DllImport(c_mobileCoreDllName)]
         [return: MarshalAs(UnmanagedType.U1)]
@@ -256,7 +256,7 @@ namespace ESRI.ArcGIS.Mobile
         internal static extern bool FeatureSource_RemoveAttachments(IntPtr nativeHandle, int[] deleteAidArray, int numberOfDeleteEdits);
 
         [DllImport(c_mobileCoreDllName, CharSet = CharSet.Unicode)]
-        internal static extern IntPtr FeatureSource_RemoveOriginalFeatures(IntPtr nativeHandle, [In, Out] Envelope extent, [MarshalAs(UnmanagedType.LPWStr)] string whereClause, int[] fids, int numFids, [MarshalAs(UnmanagedType.U1)] bool p5);
+        internal static extern FidListHandle FeatureSource_RemoveOriginalFeatures(IntPtr nativeHandle, [In, Out] Envelope extent, [MarshalAs(UnmanagedType.LPWStr)] string whereClause, int[] fids, int numFids, [MarshalAs(UnmanagedType.U1)] bool intersectingFeatures);
 
         [DllImport(c_mobileCoreDllName)]
         internal static extern TransactionErrors FeatureSource_SaveModifiedFeature(IntPtr nativeHandle, IntPtr modifiedFeatureHandle);
@@ -929,6 +929,41 @@ namespace ESRI.ArcGIS.Mobile
             return buffer;
         }
 
+
+        #region Callbacks of the feature service import
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        internal delegate void FromBase64DecoderCallback(IntPtr featureSourceSyncHandle, [MarshalAs(UnmanagedType.LPWStr)] string base64Data, ref long attributeKey);
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl)]
+        internal delegate void UtcToDateTimeCallback(long utcValue, ref double convertedValue);
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        internal delegate void BitmapDecoderCallback(IntPtr paintOpSchemaHandle, [MarshalAs(UnmanagedType.LPWStr)] string base64Data);
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        internal delegate void AttachmentAddedCallback([MarshalAs(UnmanagedType.LPWStr)] string attachmentUrl, [MarshalAs(UnmanagedType.LPWStr)] string attachmentGlobalId, int attachmentId, [MarshalAs(UnmanagedType.LPWStr)] string featureSourceName, int featureId, [MarshalAs(UnmanagedType.LPWStr)] string name);
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        internal delegate void ReplicaInfoChangedCallback([MarshalAs(UnmanagedType.LPWStr)] string replicaData);
+
+        [UnmanagedFunctionPointer(CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        internal delegate void ImportProgressCallback(int featureSourceId, int featureId, int operationType, int syncDirection, int errorCode, [MarshalAs(UnmanagedType.LPWStr)] string error, [MarshalAs(UnmanagedType.U1)] bool isAttachment);
+
+        /// <summary>
+        /// Creates the schema of a cache from the layer descriptions of a feature service.
+        /// </summary>
+        [DllImport(c_mobileCoreDllName, CharSet = CharSet.Unicode)]
+        internal static extern void MobileCache_CreateSchema([MarshalAs(UnmanagedType.LPWStr)] string storagePath, [In, Out] Envelope extent, [In, Out] Envelope maximumExtent, [MarshalAs(UnmanagedType.LPWStr)] string layersFile, [MarshalAs(UnmanagedType.LPWStr)] string coordinateSystem, int unitFactoryCode, int[] layerIds, int layerCount, FromBase64DecoderCallback fromBase64Decoder, UtcToDateTimeCallback utcToDateTime, BitmapDecoderCallback bitmapDecoder, ImportProgressCallback importProgress);
+
+        /// <summary>
+        /// Imports the features of a feature service's JSON answer into the cache.
+        /// </summary>
+        [DllImport(c_mobileCoreDllName, CharSet = CharSet.Unicode)]
+        [return: MarshalAs(UnmanagedType.U1)]
+        internal static extern bool MobileCache_ImportFromJson(IntPtr mobileCacheHandle, [MarshalAs(UnmanagedType.LPWStr)] string importFile, int[] layerIds, int layerCount, FromBase64DecoderCallback fromBase64Decoder, UtcToDateTimeCallback utcToDateTime, AttachmentAddedCallback attachmentAdded, ReplicaInfoChangedCallback replicaInfoChanged, ImportProgressCallback importProgress);
+
+        #endregion
         #endregion
     }
 }
