@@ -42,12 +42,12 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                 if (factoryCode <= 9000)
                 {
                     unit = new PeUnit("Unknown", 1);
-                    if (unit.getType() == peType.peTypeAngunit)
+                    if (unit.getType() == PeType.PE_TYPE_ANGUNIT)
                         IsAngular = true;
                     else
                         IsAngular = false;
 
-                    if (unit.getType() == peType.peTypeAreaunit)
+                    if (unit.getType() == PeType.PE_TYPE_AREAUNIT)
                         IsArea = true;
                     else
                         IsArea = false;
@@ -61,12 +61,12 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                     unit = PeFactory.unit(factoryCode);
                     if (unit != null)
                     {
-                        if (unit.getType() == peType.peTypeAngunit)
+                        if (unit.getType() == PeType.PE_TYPE_ANGUNIT)
                             IsAngular = true;
                         else
                             IsAngular = false;
 
-                        if (unit.getType() == peType.peTypeAreaunit)
+                        if (unit.getType() == PeType.PE_TYPE_AREAUNIT)
                             IsArea = true;
                         else
                             IsArea = false;
@@ -84,7 +84,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                         if (areaUnit != null)
                         {
                             IsAngular = false;
-                            if (areaUnit.getType() == peType.peTypeAreaunit)
+                            if (areaUnit.getType() == PeType.PE_TYPE_AREAUNIT)
                                 IsArea = true;
                             else
                                 IsArea = false;
@@ -418,7 +418,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
             PeUnit unit;
             // A geographic coordinate system takes its unit from the geographic unit. Every other
             // type is treated as projected, and its linear unit is used.
-            if (coordsys.getType() == peType.peTypeGeogcs)
+            if (coordsys.getType() == PeType.PE_TYPE_GEOGCS)
             {
                 unit = (coordsys as PeGeogcs).getUnit();
                 FactoryCode = Convert.ToInt32(PeFactory.getCode(unit));
