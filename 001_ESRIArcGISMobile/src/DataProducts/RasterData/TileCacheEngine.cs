@@ -126,22 +126,28 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
         /// <summary>
         /// Gets the map tiles.
         /// </summary>
-        /// <param name="mapSurface">The map surface.</param>
+        /// <param name="extent">The map extent.</param>
+        /// <param name="rotatedExtent">The extent of the rotated map.</param>
+        /// <param name="clientWidth">The width of the surface in pixels.</param>
+        /// <param name="clientHeight">The height of the surface in pixels.</param>
         /// <returns></returns>
-        internal override MapTiles GetMapTiles(MapSurface mapSurface)
+        internal override MapTiles GetMapTiles(Envelope extent, Envelope rotatedExtent, double clientWidth, double clientHeight)
         {
             // _isCompact is set from the StorageFormat element of conf.xml during Open.
-            return _isCompact ? GetCompactMapTiles(mapSurface) : GetNonCompactMapTiles(mapSurface);
+            return _isCompact ? GetCompactMapTiles(extent, rotatedExtent, clientWidth, clientHeight) : GetNonCompactMapTiles(extent, rotatedExtent, clientWidth, clientHeight);
         }
 
         /// <summary>
         /// Gets the non compact map tiles.
         /// </summary>
-        /// <param name="mapSurface">The map surface.</param>
+        /// <param name="extent">The map extent.</param>
+        /// <param name="rotatedExtent">The extent of the rotated map.</param>
+        /// <param name="clientWidth">The width of the surface in pixels.</param>
+        /// <param name="clientHeight">The height of the surface in pixels.</param>
         /// <returns></returns>
-        private MapTiles GetNonCompactMapTiles(MapSurface mapSurface)
+        private MapTiles GetNonCompactMapTiles(Envelope extent, Envelope rotatedExtent, double clientWidth, double clientHeight)
         {
-            MapTiles mapTiles = base.GetMapTiles(mapSurface);
+            MapTiles mapTiles = base.GetMapTiles(extent, rotatedExtent, clientWidth, clientHeight);
             Byte[] fileBytes;
             string folderLOD;
             string folderRow;
@@ -215,11 +221,14 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
         /// <summary>
         /// Gets the compact map tiles.
         /// </summary>
-        /// <param name="mapSurface">The map surface.</param>
+        /// <param name="extent">The map extent.</param>
+        /// <param name="rotatedExtent">The extent of the rotated map.</param>
+        /// <param name="clientWidth">The width of the surface in pixels.</param>
+        /// <param name="clientHeight">The height of the surface in pixels.</param>
         /// <returns></returns>
-        private MapTiles GetCompactMapTiles(MapSurface mapSurface)
+        private MapTiles GetCompactMapTiles(Envelope extent, Envelope rotatedExtent, double clientWidth, double clientHeight)
         {
-            MapTiles mapTiles = base.GetMapTiles(mapSurface);
+            MapTiles mapTiles = base.GetMapTiles(extent, rotatedExtent, clientWidth, clientHeight);
 
             // tile bytes read from the bundle file
             byte[] parr;
@@ -334,12 +343,12 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
                             break;
                         case "LevelID":
                             // Each call consumes one element and moves to the next, so this relies
-                            // on LevelID being followed directly by the resolution element and
-                            // then the scale element.
+                            // on LevelID being followed directly by the Scale element and then
+                            // the Resolution element, as conf.xml lists them.
                             int level = reader.ReadElementContentAsInt();
-                            double res = reader.ReadElementContentAsDouble();
                             double scale = reader.ReadElementContentAsDouble();
-                            _cacheInfo.TileInfo.Lods.Add(new LevelOfDetail(level, scale, res));
+                            double resolution = reader.ReadElementContentAsDouble();
+                            _cacheInfo.TileInfo.Lods.Add(new LevelOfDetail(level, scale, resolution));
                             break;
                         case "CacheTileFormat":
                             _cacheInfo.TileInfo.Format = reader.ReadElementContentAsString();
@@ -376,7 +385,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
             Stream cdiconfigStream = null;
             if (!_isTilePackage)
             {
-                string filepath = CacheStoragePath + "\\" + CdiFileName;
+                string filepath = Path.Combine(CacheStoragePath, CdiFileName);
                 if (!File.Exists(filepath))
                 {
                     // A missing conf.cdi is not an error here; Open then fails if no extent was

@@ -35,7 +35,8 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
         if (tilePackage == null)
         {
           // build the path to the caches in the phone file system
-          string rcPath = string.Format("{0}\\_alllayers\\L{1:d2}\\R{2:x4}C{3:x4}", basePath, level, bundleRow, bundleColumn);
+          string rcPath = Path.Combine(Path.Combine(Path.Combine(basePath, "_alllayers"), string.Format("L{0:d2}", level)),
+            string.Format("R{0:x4}C{1:x4}", bundleRow, bundleColumn));
           indexPath = string.Format("{0}.bundlx", rcPath);
           dataPath = string.Format("{0}.bundle", rcPath);
 

@@ -186,17 +186,22 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
       return lods[maxResolutionIndex];
     }
 
-    internal virtual MapTiles GetMapTiles(MapSurface mapSurface)
+    internal MapTiles GetMapTiles(MapSurface mapSurface)
     {
-      Envelope extent = mapSurface.Map.RotatedExtent;
-      Envelope oriExtent = mapSurface.Map.Extent;
+      return GetMapTiles(mapSurface.Map.Extent, mapSurface.Map.RotatedExtent,
+        mapSurface.ClientRectangle.Width, mapSurface.ClientRectangle.Height);
+    }
 
+    /// <summary>
+    /// The tiles that cover a view: the map's extent, its rotated extent and the size in pixels of
+    /// the surface drawn on.
+    /// </summary>
+    internal virtual MapTiles GetMapTiles(Envelope oriExtent, Envelope extent, double clientWidth, double clientHeight)
+    {
       double oriWidth = oriExtent.Width;
       double oriHeight = oriExtent.Height;
 
       double res = 0d;
-      double clientWidth = mapSurface.ClientRectangle.Width;
-      double clientHeight = mapSurface.ClientRectangle.Height;
 
       // The resolution in map units per pixel is taken along the longer side of the client area,
       // using the unrotated extent.

@@ -313,7 +313,7 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices
       string level = levelKey + tileIndex.LevelOfDetail.ToString("d2");
       // The "R" folder is named from the column and the "C" file from the row, each as eight hex
       // digits. For example, level 3, column 26, row 5 gives L03\R0000001a\C00000005.
-      string tilePath = CacheStoragePath + "\\" + level + "\\R" + tileIndex.Column.ToString("x8") + "\\C" + tileIndex.Row.ToString("x8");
+      string tilePath = Path.Combine(Path.Combine(Path.Combine(CacheStoragePath, level), "R" + tileIndex.Column.ToString("x8")), "C" + tileIndex.Row.ToString("x8"));
       return tilePath;
     }
 
@@ -505,12 +505,12 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices
       }
     }
 
-    internal override MapTiles GetMapTiles(MapSurface mapSurface)
+    internal override MapTiles GetMapTiles(Envelope extent, Envelope rotatedExtent, double clientWidth, double clientHeight)
     {
       // Requests for the previous view are dropped before the new view's missing tiles are queued.
       _tileRequestService.CancelPendingRequests();
 
-      MapTiles result = base.GetMapTiles(mapSurface);
+      MapTiles result = base.GetMapTiles(extent, rotatedExtent, clientWidth, clientHeight);
 
       // Close waits on this event, so resetting it keeps the cache folder from being deleted while
       // tiles are being read.
