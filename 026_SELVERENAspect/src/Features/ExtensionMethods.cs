@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using SELVEREN.Aspect.DataStorage;
-using SELVEREN.Aspect.ESRIWrapper.Converters;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Symbology;
 

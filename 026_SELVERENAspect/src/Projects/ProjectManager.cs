@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Linq;
 using SELVEREN.Common.Data;
 using SELVEREN.Common.Storage;
-using SELVEREN.Aspect.Utility;
 
 namespace SELVEREN.Aspect.Projects
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 using SELVEREN.Aspect.DataStorage;
-using SELVEREN.Aspect.DataStorage.Validation;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Symbology;

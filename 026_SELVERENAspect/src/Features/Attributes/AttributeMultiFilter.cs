@@ -67,12 +67,12 @@ namespace SELVEREN.Aspect.Features.Attributes
 
         public string SerializeToString()
         {
-            return GetSerializableFilter().SerializeToString();
+            return SerializationHelpers.SerializeToString(GetSerializableFilter());
         }
 
         public static AttributeMultiFilter Deserialize(string serializedString, IProjectStorage storage)
         {
-            var serializableMultiFilter = serializedString.Deserialize<SerializableMultiFilter>();
+            var serializableMultiFilter = SerializationHelpers.Deserialize<SerializableMultiFilter>(serializedString);
             return serializableMultiFilter.GetAttributeMultiFilter(storage);
         }
 

@@ -6,7 +6,6 @@ using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common;
 using SELVEREN.Aspect.Properties;
-using SELVEREN.Aspect.UI;
 
 namespace SELVEREN.Aspect.Features.Catalog
 {

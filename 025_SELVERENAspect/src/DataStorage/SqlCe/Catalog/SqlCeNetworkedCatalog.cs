@@ -11,7 +11,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
         private readonly string _networkDirectory;
 
         public SqlCeNetworkedCatalog(string localPath, string networkDirectory, LockFile lockFile) 
-            : this(localPath, networkDirectory, lockFile, SqlCeFileMode.Read) {}
+            : this(localPath, networkDirectory, lockFile, SqlCeFileMode.ReadOnly) {}
 
         public SqlCeNetworkedCatalog(
             string projectPath, string networkDirectory, LockFile lockFile, SqlCeFileMode sqlCeFileMode)

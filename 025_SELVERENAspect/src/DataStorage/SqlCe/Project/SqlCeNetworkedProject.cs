@@ -10,7 +10,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         private readonly string _localDirectory;
 
         public SqlCeNetworkedProject(string localPath, string networkDirectory, LockFile lockFile)
-            : this(localPath, networkDirectory, lockFile, SqlCeFileMode.Read)
+            : this(localPath, networkDirectory, lockFile, SqlCeFileMode.ReadOnly)
         {
         }
 

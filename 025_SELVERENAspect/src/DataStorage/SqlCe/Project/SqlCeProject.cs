@@ -25,7 +25,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         /// </summary>
         /// <param name="projectPath"> The path </param>
         /// <param name="lockFile"> The lock file. </param>
-        public SqlCeProject(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.AllMemory) { }
+        public SqlCeProject(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite) { }
 
 
         /// <summary>

@@ -66,7 +66,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
             InnerStorage.Update();
         }
 
-        public SqlCeCatalog(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.Normal)
+        public SqlCeCatalog(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite)
         {
         }
 

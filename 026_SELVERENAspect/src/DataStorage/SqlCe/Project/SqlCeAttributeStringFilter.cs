@@ -4,7 +4,6 @@ using System.Data.SqlServerCe;
 using System.Text;
 
 using SELVEREN.Aspect.Features.Attributes;
-using SELVEREN.Aspect.Features.Attributes.Parts;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Data;
 

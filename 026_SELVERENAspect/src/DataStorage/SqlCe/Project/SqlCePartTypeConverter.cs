@@ -1,7 +1,6 @@
 using System.Data.SqlServerCe;
 using SELVEREN.Aspect.ArcGIS.Geodatabase;
 using SELVEREN.Aspect.DataStorage;
-using SELVEREN.Aspect.ESRIWrapper.Converters;
 using SELVEREN.Aspect.Features;
 using ESRI.ArcGIS.Mobile.Geometries;
 using System;

@@ -24,7 +24,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         /// The lock file.
         /// </param>
         public SqlCeProject(string projectPath, LockFile lockFile)
-            : this(projectPath, lockFile, SqlCeFileMode.Unprotected)
+            : this(projectPath, lockFile, SqlCeFileMode.ReadWrite)
         {
         }
 
