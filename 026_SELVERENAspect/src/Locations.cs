@@ -20,7 +20,7 @@ namespace SELVEREN.Aspect
 		/// <summary>
 		/// The executing assembly directory
 		/// </summary>
-		public static readonly String RunningDirectory = Path.GetDirectoryName( Assembly.GetExecutingAssembly( ).GetName( ).CodeBase ).Replace( @"file:\", string.Empty );
+		public static readonly String RunningDirectory = Path.GetDirectoryName( new Uri( Assembly.GetExecutingAssembly( ).GetName( ).CodeBase ).LocalPath );
 
 		public static readonly String ApplicationData = Environment.GetFolderPath( Environment.SpecialFolder.ApplicationData ); //AppData\Roaming
 
@@ -70,6 +70,10 @@ namespace SELVEREN.Aspect
 		public static readonly String MobileGpsSettings = Path.Combine( MobileSettings, GpsSettingsFileName );
 		public static readonly String MobileCollectionSettings = Path.Combine( MobileSettings, CollectionSettingsFileName );
 		public static readonly String PreferencesPath = Path.Combine( Settings, PreferenceSettingsFileName );
+		public static String DesktopProjects = Path.Combine( Path.Combine( UserDocuments, FullProductPath ), "Projects" );
+		public static readonly String DesktopCatalogs = Path.Combine( Path.Combine( UserDocuments, FullProductPath ), "Catalogs" );
+		public static readonly String DesktopErrorLog = Path.Combine( Settings, LogsFolderName );
+		public static readonly String DesktopManual = Path.Combine( Path.Combine( RunningDirectory, "Help" ), "Aspect-Manual.pdf" );
 		/// <summary>
 		/// The icon pack zip and its extracted folders live beside the running assembly, so
 		/// extraction needs write access there.

@@ -12,6 +12,7 @@ namespace SELVEREN.Common.Licensing
     public enum LicenseSource
     {
         Production = 0,
-        Development
+        Development,
+        None
     }
 }

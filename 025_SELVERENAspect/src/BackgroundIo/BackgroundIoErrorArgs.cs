@@ -14,6 +14,15 @@ namespace SELVEREN.Aspect.BackgroundIo
       public const int GENERIC_ERROR = 4;
       public const int BUSY = 5;
       public const int EXPORT_ERROR = 6;
+
+      /// <summary>
+      /// Error codes by how bad the error is.
+      /// </summary>
+      public static class ErrorLevel
+      {
+          public const int Fatal = EXPORT_ERROR;
+      }
+
       private readonly string _stackTrace;
       private readonly string _msg;
       private readonly Exception _exception;

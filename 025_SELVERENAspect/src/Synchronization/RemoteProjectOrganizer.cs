@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
 using SELVEREN.Common.Data.SqlCe;
-using SELVEREN.Common.Process;
 using SELVEREN.MobileBridge.MobileDevice;
 using SELVEREN.Common.Serialization;
 using SELVEREN.Aspect.Projects;

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using SELVEREN.Common.Data.SqlCe;
-using SELVEREN.Common.Process;
 using SELVEREN.MobileBridge.MobileDevice;
 using SELVEREN.Common.Storage;
 

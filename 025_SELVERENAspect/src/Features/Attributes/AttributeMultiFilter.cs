@@ -158,10 +158,10 @@ namespace SELVEREN.Aspect.Features.Attributes
                     // after the first filter.
                     switch ( CombinationType )
                     {
-                        case FilterCombinationType.Intersect:
+                        case FilterCombinationType.And:
                             keys = keys.Intersect( filter.GetMatchingObjectKeys(layerKey) ).Distinct();
                             break;
-                        case FilterCombinationType.Union:
+                        case FilterCombinationType.Or:
                             keys = keys.Union( filter.GetMatchingObjectKeys(layerKey) ).Distinct();
                             break;
                     }
@@ -184,10 +184,10 @@ namespace SELVEREN.Aspect.Features.Attributes
                 {
                     switch ( CombinationType )
                     {
-                        case FilterCombinationType.Intersect:
+                        case FilterCombinationType.And:
                             result = result.Value && filter.IsObjectIncluded(objectKey);
                             break;
-                        case FilterCombinationType.Union:
+                        case FilterCombinationType.Or:
                             result = result.Value || filter.IsObjectIncluded(objectKey);
                             break;
                     }

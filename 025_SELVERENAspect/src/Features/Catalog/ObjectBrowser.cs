@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Properties;
-using SELVEREN.Common.Extensions;
 
 namespace SELVEREN.Aspect.Features.Catalog
 {

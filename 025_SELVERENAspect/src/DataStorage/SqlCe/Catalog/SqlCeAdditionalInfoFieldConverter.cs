@@ -2,7 +2,6 @@ using System;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
 using System.Data.SqlServerCe;
-using SELVEREN.MobileBridge.DataStorage.SqlCe;
 
 namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
 {

@@ -4,7 +4,6 @@ using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Data;
 using SELVEREN.Common.Data.SqlCe;
-using SELVEREN.Common.Diagnostics;
 
 namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
 {
@@ -17,6 +16,13 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
         private readonly SqlCeFileMode _sqlCeFileMode;
         private LockFile _lockFile;
         private readonly CatalogStorage _storage;
+
+        /// <summary>
+        /// A catalog opened without a lock file.
+        /// </summary>
+        public SqlCeCatalog(string projectPath) : this(projectPath, (LockFile)null)
+        {
+        }
 
         public SqlCeCatalog(string projectPath, LockFile lockFile)
             : this(projectPath, lockFile, SqlCeFileMode.ReadWrite)

@@ -5,7 +5,6 @@ using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Data.SqlCe;
 using SELVEREN.Common.Data.SqlCe.Exceptions;
-using SELVEREN.Common.Exceptions;
 using SELVEREN.Common.Logging;
 using SELVEREN.Common.Storage;
 

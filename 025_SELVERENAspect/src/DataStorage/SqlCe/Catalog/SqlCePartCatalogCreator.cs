@@ -8,7 +8,6 @@ using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Data;
 using SELVEREN.Common.Data.SqlCe;
-using SELVEREN.Common.Diagnostics;
 using SELVEREN.Common.Storage;
 
 namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog

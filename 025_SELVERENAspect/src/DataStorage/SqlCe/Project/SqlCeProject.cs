@@ -25,6 +25,11 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         /// </summary>
         /// <param name="projectPath"> The path </param>
         /// <param name="lockFile"> The lock file. </param>
+        /// <summary>
+        /// A project opened without a lock file.
+        /// </summary>
+        public SqlCeProject(string projectPath) : this(projectPath, null) { }
+
         public SqlCeProject(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite) { }
 
 

@@ -6,7 +6,6 @@ using System.Text.RegularExpressions;
 using ESRI.ArcGIS.Mobile.Geometries;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features.Attributes;
-using SELVEREN.Aspect.Features.Catalog.Attributes;
 using SELVEREN.Aspect.Symbology;
 
 namespace SELVEREN.Aspect.Features.Catalog.Csv

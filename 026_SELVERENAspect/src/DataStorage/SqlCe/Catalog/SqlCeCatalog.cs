@@ -66,6 +66,13 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
             InnerStorage.Update();
         }
 
+        /// <summary>
+        /// A catalog opened without a lock file.
+        /// </summary>
+        public SqlCeCatalog(string projectPath) : this(projectPath, (LockFile)null)
+        {
+        }
+
         public SqlCeCatalog(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite)
         {
         }

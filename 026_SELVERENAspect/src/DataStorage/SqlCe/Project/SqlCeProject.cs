@@ -15,6 +15,13 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         private ProjectStorage _storage;
 
         /// <summary>
+        /// A project opened without a lock file.
+        /// </summary>
+        public SqlCeProject(string projectPath) : this(projectPath, null)
+        {
+        }
+
+        /// <summary>
         /// Initializes a new instance of the <see cref="SELVEREN.Aspect.DataStorage.SqlCe.Project.SqlCeProject"/> class.
         /// </summary>
         /// <param name="projectPath">

@@ -29,6 +29,8 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
 		/// </summary>
 		public const string DataTagsTableName = "DataTags";
 
+		public const string STRING_OBJECT_TABLE_NAME = "StringDataTags";
+
 		/// <summary>
 		/// Name of the Label table.
 		/// </summary>
