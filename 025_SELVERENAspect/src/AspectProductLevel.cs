@@ -28,6 +28,24 @@ namespace SELVEREN.Aspect
         /// <summary>
         /// A trial of the "Professional" version.
         /// </summary>
-        Demo
+        Demo,
+
+        // One level model: the names the programs gate features by stand for the levels a part number
+        // gives above. The last ones no part number gives, so what they unlock stays locked.
+        Unset = None,
+        DesktopMobile = Standard,
+        Desktop = Professional,
+        ProPlus = Professional,
+        Premium = Professional,
+        ISO = Professional,
+        Core = Free,
+        Advanced = Free,
+        TimeLimitedFree = Demo,
+        Volume = Demo,
+        Enterprise = 5,
+        ProClient = 6,
+        ServerPublished = 7,
+        ArcGISDirect = 8,
+        ArcGISRDTAOO = 9,
     }
 }

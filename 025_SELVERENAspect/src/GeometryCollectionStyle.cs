@@ -18,6 +18,9 @@ namespace SELVEREN.Aspect
         /// <summary>
         /// Vertices will not be collected automatically.
         /// </summary>
-        Manual
+        Manual,
+
+        // Names the programs use.
+        Continuous = Manual,
     }
 }

@@ -6,6 +6,13 @@ namespace SELVEREN.Aspect
     public enum MeasureUnit
     {
         Feet,
-        Meters
+        Meters,
+
+        // Names the programs use.
+        Foot = Feet,
+        English = Feet,
+        Imperial = Feet,
+        FeetAndInches = Feet,
+        Meter = Meters,
     }
 }

@@ -8,6 +8,9 @@ namespace SELVEREN.Aspect
         Bmp,
         Gif,
         Jpeg,
-        Png
+        Png,
+
+        // Names the programs use.
+        Jpg = Jpeg,
     }
 }

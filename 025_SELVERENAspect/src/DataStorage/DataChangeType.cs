@@ -7,6 +7,14 @@ namespace SELVEREN.Aspect.DataStorage
     {
         Add,
         Modify,
-        Delete
+        Delete,
+
+        // Names the programs use; a rename has no change of its own in storage.
+        Added = Add,
+        Insert = Add,
+        Modified = Modify,
+        Update = Modify,
+        Deleted = Delete,
+        Rename = 3,
     }
 }

@@ -2,6 +2,16 @@ namespace SELVEREN.Aspect.DataStorage {
 	/// <summary>
 	/// The different types of data changes (add, modify, delete).
 	/// </summary>
-	public enum DataChangeType { Add, Modify, Delete }
+	public enum DataChangeType {
+		Add, Modify, Delete,
+
+		// Names the programs use; a rename has no change of its own in storage.
+		Added = Add,
+		Insert = Add,
+		Modified = Modify,
+		Update = Modify,
+		Deleted = Delete,
+		Rename = 3,
+	}
 
 }

@@ -23,6 +23,21 @@ namespace SELVEREN.Aspect.Features.Attributes
         /// <summary>
         /// The "UserSelected" in-field attribute type.
         /// </summary>
-        UserSelected
+        UserSelected,
+
+        // Names the programs use for the kinds above; a photo is kept apart from typed values.
+        Catalog = Category,
+        Relation = Category,
+        ReadOnlyString = Descriptive,
+        Guid = Descriptive,
+        Required = UserEntered,
+        EditableString = UserEntered,
+        EditableNumeric = UserEntered,
+        Field = UserEntered,
+        Standard = UserEntered,
+        Comments = UserEntered,
+        Selectable = UserSelected,
+        DiscreetPickList = UserSelected,
+        Photo = 4,
     }
 }

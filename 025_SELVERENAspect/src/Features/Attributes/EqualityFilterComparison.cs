@@ -13,6 +13,13 @@ namespace SELVEREN.Aspect.Features.Attributes
         GreaterThan,
         LessThan,
         GreaterThanOrEqual,
-        LessThanOrEqual
+        LessThanOrEqual,
+
+        // Names the programs use.
+        Equals = Equal,
+        IsGreaterThan = GreaterThan,
+        IsLessThan = LessThan,
+        IsGreaterThanOrEqualTo = GreaterThanOrEqual,
+        IsLessThanOrEqualTo = LessThanOrEqual,
     }
 }

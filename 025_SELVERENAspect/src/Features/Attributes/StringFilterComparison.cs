@@ -14,6 +14,13 @@ namespace SELVEREN.Aspect.Features.Attributes
         DoesNotContain,
         IsNotNullOrEmpty,
         IsNullOrEmpty,
-        IsNot
+        IsNot,
+
+        // Names the programs use; EndsWith matches the end of the value.
+        Equals = IsExactly,
+        NotEquals = IsNot,
+        IsEmpty = IsNullOrEmpty,
+        IsNotEmpty = IsNotNullOrEmpty,
+        EndsWith = 6,
     }
 }

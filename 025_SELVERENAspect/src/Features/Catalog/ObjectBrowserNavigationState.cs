@@ -6,6 +6,10 @@ namespace SELVEREN.Aspect.Features.Catalog
     public enum ObjectBrowserNavigationState
     {
         None,
-        Back
+        Back,
+
+        // Names the programs use: the browser is in a subset (category) it can go back from.
+        Category = Back,
+        Subset = Back,
     }
 }

@@ -9,6 +9,10 @@ namespace SELVEREN.Aspect.Features.Catalog
         CategoryMode,
         CategoryValueMode,
         ObjectMode,
-        DatabaseSelectionMode
+        DatabaseSelectionMode,
+
+        // Names the programs use.
+        Nothing = ObjectTypeMode,
+        CatalogList = DatabaseSelectionMode,
     }
 }

@@ -41,7 +41,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                 // Only the Contains and DoesNotContain queries use LIKE, so only they get the
                 // value wrapped in percent signs; "abc" becomes "%abc%". The null and empty
                 // comparisons never read @value.
-                cmd.Parameters.AddWithValue("@value", Comparison == StringFilterComparison.IsExactly || Comparison == StringFilterComparison.IsNot ? ComparisonValue : string.Format("%{0}%", ComparisonValue));
+                cmd.Parameters.AddWithValue("@value", Comparison == StringFilterComparison.IsExactly || Comparison == StringFilterComparison.IsNot ? ComparisonValue : string.Format(Comparison == StringFilterComparison.EndsWith ? "%{0}" : "%{0}%", ComparisonValue));
                 // Layer name and catalog id together pick out one layer, matching PartTypeName and
                 // PartTypeCatalogId in the query.
                 cmd.Parameters.AddWithValue("@layerName", layerKey.LayerName);
@@ -78,6 +78,9 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     // Exact matching here is case sensitive and treats null and empty as different
                     // values.
                     return Equals(attribute.Value, ComparisonValue);
+
+                case StringFilterComparison.EndsWith:
+                    return !String.IsNullOrEmpty(attribute.Value) && attribute.Value.EndsWith(ComparisonValue ?? String.Empty, StringComparison.OrdinalIgnoreCase);
 
                 case StringFilterComparison.Contains:
                 {
@@ -162,6 +165,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     sb.Append("=@value);");
                     break;
                 case StringFilterComparison.Contains:
+                case StringFilterComparison.EndsWith:
                     sb.AppendFormat(" LIKE @value);");
                     break;
 

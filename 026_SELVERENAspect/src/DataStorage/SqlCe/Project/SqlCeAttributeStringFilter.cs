@@ -40,7 +40,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                 // For example, "oak" becomes "%oak%". Exact and IsNot pass the value as is. The
                 // null-or-empty checks have no @value in their SQL, so this parameter goes unused
                 // for them.
-                cmd.Parameters.AddWithValue("@value", Comparison == StringFilterComparison.IsExactly || Comparison == StringFilterComparison.IsNot ? ComparisonValue : string.Format("%{0}%", ComparisonValue));
+                cmd.Parameters.AddWithValue("@value", Comparison == StringFilterComparison.IsExactly || Comparison == StringFilterComparison.IsNot ? ComparisonValue : string.Format(Comparison == StringFilterComparison.EndsWith ? "%{0}" : "%{0}%", ComparisonValue));
                 cmd.Parameters.AddWithValue("@layerName", layerKey.LayerName);
                 cmd.Parameters.AddWithValue("@catalogId", layerKey.CatalogId);
                 cmd.Parameters.AddWithValue("@name", AttributeName);
@@ -74,6 +74,8 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     // Exact and IsNot use ordinal, case-sensitive equality. Contains and
                     // DoesNotContain ignore case.
                     return Equals(attribute.Value, ComparisonValue);
+                case (StringFilterComparison.EndsWith):
+                    return !string.IsNullOrEmpty(attribute.Value) && attribute.Value.EndsWith(ComparisonValue ?? string.Empty, StringComparison.OrdinalIgnoreCase);
                 case (StringFilterComparison.Contains):
                     bool valueIsEmpty = string.IsNullOrEmpty(attribute.Value);
                     bool containsValueIsEmpty = string.IsNullOrEmpty(ComparisonValue);
@@ -134,6 +136,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     builder.Append("=@value);");
                     break;
                 case (StringFilterComparison.Contains):
+                case (StringFilterComparison.EndsWith):
                     builder.AppendFormat(" LIKE @value);");
                     break;
                 case (StringFilterComparison.DoesNotContain):
