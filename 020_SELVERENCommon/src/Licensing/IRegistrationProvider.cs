@@ -13,6 +13,7 @@ namespace SELVEREN.Common.Licensing
     {
         Production = 0,
         Development,
-        None
+        // The name the preferences use for no choice made: the production server.
+        None = Production,
     }
 }
