@@ -6,9 +6,11 @@ using System.Drawing;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Provides zoom-out capability over a map; the map is zoomed-out 
     /// so as to locate the current extent inside the original one.

@@ -2,11 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net;
-using ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileEngine;
 using System.Threading;
 using System.IO;
 using ESRI.ArcGIS.Mobile.JsonSerializer;
 using ESRI.ArcGIS.Mobile.Exceptions;
+using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
+using static ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileEngine;
 
 namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
 {
