@@ -35,7 +35,7 @@ namespace SELVEREN.Aspect
                 // A new instance is built on every call, so callers may change the result without
                 // affecting later defaults.
                 return new GpsConnectionSettings
-                           {BaudRate = GpsBaudRate.Baud4800, PortName = "COM2"};
+                           {BaudRate = GpsBaudRate.BaudRate4800, PortName = "COM2"};
             }
         }
 

@@ -59,7 +59,7 @@ namespace SELVEREN.Aspect.Features.Catalog
             _catalogStorage.Add(pointCatalogFeatureType);
 
             var lineCatalogFeatureType =
-                new CatalogFeatureType("Lines", GeometryType.Line, ReservedGuids.HandheldPartsCatalog) { BrowserCategory1 = "Description" };
+                new CatalogFeatureType("Lines", GeometryType.Polyline, ReservedGuids.HandheldPartsCatalog) { BrowserCategory1 = "Description" };
             var lineSymbolSettings = new SymbolSettings { Fill = "#FF0000", BorderColor = "#FF0000", BorderThickness = 2, IconIndex = 63 };
             _catalogStorage.Add(lineSymbolSettings);
             lineCatalogFeatureType.SymbolSettingsKey = lineSymbolSettings.Key; 

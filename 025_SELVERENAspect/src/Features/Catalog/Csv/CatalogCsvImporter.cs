@@ -355,7 +355,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             }
 
             CatalogFeatureType currentFeatureType = StringToPartType(row[0], row[1]);
-            if (currentFeatureType.GeometryType == GeometryType.Unknown)
+            if (currentFeatureType.GeometryType == GeometryType.Null)
             {
                 ReportError(new BackgroundIoErrorArgs("Line " + lineNumber + ": Could not determine Geometry Type", (int)BackgroundIoErrorIdentifiers.GeneralError));
                 return;
@@ -813,7 +813,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     }
                 default:
                     {
-                        return new CatalogFeatureType(partType, GeometryType.Unknown, catalogId);
+                        return new CatalogFeatureType(partType, GeometryType.Null, catalogId);
                     }
             }
         }
@@ -830,7 +830,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             }
 
             var currentFeatureType = StringToPartType(row[0], row[1]);
-            if (currentFeatureType.GeometryType == GeometryType.Unknown)
+            if (currentFeatureType.GeometryType == GeometryType.Null)
             {
                 ReportError(new BackgroundIoErrorArgs("Could not determine Geometry Type for " + currentFeatureType.Name, (int) BackgroundIoErrorIdentifiers.GeneralError));
                 return false;

@@ -289,7 +289,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
         #region Private Methods
 
         /// <summary>
-        /// An unknown geometry word becomes GeometryType.None, which the caller treats as a row
+        /// An unknown geometry word becomes GeometryType.Null, which the caller treats as a row
         /// error.
         /// </summary>
         private CatalogFeatureType StringToPartType(string partType, string geometry)
@@ -312,7 +312,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     break;
 
                 default:
-                    type = new CatalogFeatureType(partType, GeometryType.None, currentCatalog);
+                    type = new CatalogFeatureType(partType, GeometryType.Null, currentCatalog);
                     break;
             }
 
@@ -326,7 +326,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
         private bool AddPartToCatalog(List<string> row, List<string> headerColumns)
         {
             var currentPartType = StringToPartType(row[0], row[1]);
-            if (currentPartType.GeometryType == GeometryType.None)
+            if (currentPartType.GeometryType == GeometryType.Null)
             {
                 return false;
             }
