@@ -158,6 +158,9 @@ namespace aldeVio
             // Same datum and spheroid as the input GCS but with radian units, so the projection
             // parameters and PE calls below all work in radians.
             AutoPECoordSys newGeogcs = new AutoPECoordSys(pv_m_peCoordSys.cloneAlterUnits(angUnit));
+            // The radian copy is no longer the coded system; with the code kept it would replace
+            // that code's entry in the spatial reference cache.
+            newGeogcs.op_Implicit().setCode(0, null, null);
             equalAreaPcs = SpatialReferenceImpl.CreateImpl(
                 newGeogcs.op_Implicit(),
                 (PeVertcs)null,

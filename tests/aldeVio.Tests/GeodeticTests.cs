@@ -5,35 +5,38 @@ namespace aldeVio.Tests
 {
     /// <summary>
     /// Geodetic measures on WGS 84 (4326) against published values: one degree of longitude on
-    /// the equator is 111319.49 m, one degree of latitude from the equator 110574.39 m; the
-    /// one-degree cell north-east of (0, 0) has 12308463894 m² between its parallels (the
-    /// ellipsoid's zone formula), its geodesic top edge adds a few parts in a hundred thousand.
+    /// the equator is 111319.49 m, one degree of latitude from the equator 110574.39 m. The
+    /// 10-degree box north-east of (0, 0) with geodesic edges has a perimeter of 4421256.13 m and
+    /// an area of 1227877191610 m² (GeographicLib's geodesic polygon); its geodesic top edge
+    /// bulges north, so the area exceeds that between the parallels by a quarter percent.
     /// </summary>
     public class GeodeticTests
     {
-        static Polygon Cell()
+        static Polygon Box()
         {
             Polygon p = new Polygon();
-            p.AddEnvelope(new Envelope(0, 0, 1, 1), false);
+            p.AddEnvelope(new Envelope(0, 0, 10, 10), false);
             return p;
         }
 
         [Fact]
-        public void LengthOfOneDegreeOnEquator()
+        public void LengthOfEquatorDegreeAndBoxPerimeter()
         {
             Polyline line = new Polyline();
             line.StartPath(0, 0);
             line.LineTo(1, 0);
+            SpatialReference wgs84 = SpatialReference.Create(4326);
             OperatorGeodeticLength op = (OperatorGeodeticLength)OperatorFactoryLocal.GetInstance().GetOperator(Operator.OperatorType.GeodeticLength);
-            Assert.Equal(111319.49, op.Execute(line, SpatialReference.Create(4326), GeodeticCurve.Type.TYPE_GEODESIC, null), 1);
+            Assert.Equal(111319.49, op.Execute(line, wgs84, GeodeticCurve.Type.TYPE_GEODESIC, null), 1);
+            Assert.Equal(4421256.13, op.Execute(Box(), wgs84, GeodeticCurve.Type.TYPE_GEODESIC, null), 1);
         }
 
         [Fact]
-        public void AreaOfOneDegreeCell()
+        public void AreaOfBoxWithGeodesicEdges()
         {
             OperatorGeodeticArea op = (OperatorGeodeticArea)OperatorFactoryLocal.GetInstance().GetOperator(Operator.OperatorType.GeodeticArea);
-            double area = op.Execute(Cell(), SpatialReference.Create(4326), GeodeticCurve.Type.TYPE_GEODESIC, null);
-            Assert.InRange(area, 12308463894 * 0.9999, 12308463894 * 1.0001);
+            double area = op.Execute(Box(), SpatialReference.Create(4326), GeodeticCurve.Type.TYPE_GEODESIC, null);
+            Assert.InRange(area, 1227877191610 * (1 - 1e-7), 1227877191610 * (1 + 1e-7));
         }
 
         [Fact]

@@ -28,8 +28,8 @@ namespace aldeVio
         }
 
         /// <summary>
-        /// Signed distance of this point from the line through p1 and p2, positive to the left
-        /// of the direction p1 to p2.
+        /// Signed distance of this point from the line through p1 and p2, positive to the right
+        /// of the direction p1 to p2 (the inner side of a clockwise ring).
         /// </summary>
         public double Offset(Point2D p1, Point2D p2)
         {
@@ -37,7 +37,7 @@ namespace aldeVio
             double cross = (p2.x - p1.x) * (y - p1.y) - (p2.y - p1.y) * (x - p1.x);
             if (len == 0)
                 return Distance(this, p1);
-            return cross / len;
+            return -cross / len;
         }
 
         public double Length()
