@@ -22,7 +22,9 @@ namespace aldeVio.Tests
         [Fact]
         public void PointAndPathsImport()
         {
-            Point p = (Point)Importer.Execute(0, Geometry.GeometryType.Point, "{\"x\":1.5,\"y\":-2}", null).GetGeometry();
+            MapGeometry map = Importer.Execute(0, Geometry.GeometryType.Point, "{\"x\":1.5,\"y\":-2,\"spatialReference\":{\"wkid\":102100}}", null);
+            Assert.Equal(3857, map.GetSpatialReference().GetID());
+            Point p = (Point)map.GetGeometry();
             Assert.Equal(1.5, p.GetX());
             Assert.Equal(-2, p.GetY());
 
