@@ -23,7 +23,8 @@ namespace aldeVio.Tests
         public void PointAndPathsImport()
         {
             MapGeometry map = Importer.Execute(0, Geometry.GeometryType.Point, "{\"x\":1.5,\"y\":-2,\"spatialReference\":{\"wkid\":102100}}", null);
-            Assert.Equal(3857, map.GetSpatialReference().GetID());
+            Assert.Equal(102100, map.GetSpatialReference().GetID());
+            Assert.Equal(3857, map.GetSpatialReference().GetLatestID());
             Point p = (Point)map.GetGeometry();
             Assert.Equal(1.5, p.GetX());
             Assert.Equal(-2, p.GetY());
