@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Configuration;
 using System.Linq;
 using System.Threading;
 using ESRI.ArcGIS.Client.Geometry;
@@ -20,7 +21,12 @@ namespace SELVEREN.Aspect.Location
     public class ArcGISOnlineAddressFinder : IAddressFinder
     {
         private const string ERROR_MESSAGE = "An error occurred while finding the address.";
-        private const string TASK_URL = @"http://geocode.arcgis.com/arcgis/rest/services/World/GeocodeServer";
+        /// <summary>
+        /// The geocode service, from the GeocodeServer setting; by default a service on this machine.
+        /// </summary>
+        public static readonly string GeocodeServer = ConfigurationManager.AppSettings["GeocodeServer"] ?? @"http://localhost:8643/arcgis/rest/services/World/GeocodeServer";
+
+        private static readonly string TASK_URL = GeocodeServer;
 
         /// <summary>
         /// Finds the address specified and returns the result

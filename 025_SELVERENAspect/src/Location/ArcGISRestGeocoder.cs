@@ -18,7 +18,7 @@ namespace SELVEREN.Aspect.Location
         /// <summary>
         /// This is the default endpoint, used by the constructors that take no address.
         /// </summary>
-        public static readonly Uri DefaultGeocodeAddress = new Uri("http://geocode.arcgis.com/arcgis/rest/services/World/GeocodeServer/find");
+        public static readonly Uri DefaultGeocodeAddress = new Uri(ArcGISOnlineAddressFinder.GeocodeServer + "/find");
 
         public ArcGISRestGeocoder() :
             this(new WebClientFactory(), DefaultGeocodeAddress)
@@ -162,8 +162,7 @@ namespace SELVEREN.Aspect.Location
                         location.Extent.XMax,
                         location.Extent.YMax);
 
-                    // The point is built with Y passed first and X second.
-                    returnValue.Add(new AddressResult(location.Name, new MapPoint(location.Feature.Geometry.Y, location.Feature.Geometry.X), env)
+                    returnValue.Add(new AddressResult(location.Name, new MapPoint(location.Feature.Geometry.X, location.Feature.Geometry.Y), env)
                         { 
                             SubName = subName 
                         });

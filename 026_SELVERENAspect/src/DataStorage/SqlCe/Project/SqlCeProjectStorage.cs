@@ -1065,7 +1065,7 @@ AND Parts.PartTypeCatalogId = PartTypes.CatalogId
 LEFT JOIN DeletedFeatures
 ON Parts.Id = DeletedFeatures.Id 
 AND Parts.ClientId = DeletedFeatures.ClientId
-WHERE Parts.PartTypeName = @partTypeName AND Parts.PartTypeCatalogId = @catalogID AND DeletedFeatures.Id IS NULL;";
+WHERE Parts.PartTypeName = @partTypeName AND Parts.PartTypeCatalogId = @catalogId AND DeletedFeatures.Id IS NULL;";
 				command.Parameters.Add("@partTypeName", layerKey.LayerName);
 				command.Parameters.Add("@catalogId", layerKey.CatalogId);
 
