@@ -337,6 +337,10 @@ namespace Microsoft.Synchronization.Data.SqlServerCe
                 {
                     Write(change, ReadRow(change.Table, change.Keys).Rows.Count > 0);
                 }
+                else
+                {
+                    context.ReportChangeSkipped();
+                }
             }
         }
 

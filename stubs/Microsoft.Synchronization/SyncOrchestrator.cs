@@ -66,6 +66,11 @@ namespace Microsoft.Synchronization
         public int DownloadChangesApplied { get; internal set; }
 
         public int ConflictsReported { get; internal set; }
+
+        /// <summary>
+        /// Changes that could not be applied and were left out.
+        /// </summary>
+        public int ChangesSkipped { get; internal set; }
     }
 
     public abstract class SyncProvider
@@ -120,6 +125,8 @@ namespace Microsoft.Synchronization
 
         public int ConflictsReported { get; private set; }
 
+        public int ChangesSkipped { get; private set; }
+
         public void ReportChangeProcessed()
         {
             ChangesApplied++;
@@ -129,6 +136,14 @@ namespace Microsoft.Synchronization
         public void ReportConflict()
         {
             ConflictsReported++;
+        }
+
+        /// <summary>
+        /// A change that could not be applied was left out; the replicas then differ.
+        /// </summary>
+        public void ReportChangeSkipped()
+        {
+            ChangesSkipped++;
         }
     }
 
@@ -237,6 +252,7 @@ namespace Microsoft.Synchronization
                 source.CommitChangeBatch(batch, destination.ReplicaId);
                 workDone += (uint)batch.Changes.Count;
                 statistics.ConflictsReported += context.ConflictsReported;
+                statistics.ChangesSkipped += context.ChangesSkipped;
                 if (upload)
                 {
                     statistics.UploadChangesApplied += context.ChangesApplied;
@@ -247,7 +263,8 @@ namespace Microsoft.Synchronization
                 }
             }
 
-            State = statistics.ConflictsReported > 0 ? SyncOrchestratorState.CompletedWithConflicts : SyncOrchestratorState.Completed;
+            // Conflicts resolved by the handlers leave both replicas alike; a change left out does not.
+            State = statistics.ChangesSkipped > 0 ? SyncOrchestratorState.CompletedWithConflicts : SyncOrchestratorState.Completed;
             return statistics;
         }
 
