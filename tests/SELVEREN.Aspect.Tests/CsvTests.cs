@@ -83,7 +83,7 @@ namespace SELVEREN.Aspect.Tests
                 var storage = project.Storage;
                 var layer = TestProject.AddLayer(storage, "Valve");
                 // Web Mercator of longitude -117.1956, latitude 34.0564.
-                var feature = new SpatialFeature(layer, DataStorage.Key.Empty, new Point(-13046164.5, 4036457.9));
+                var feature = new SpatialFeature(layer, DataStorage.Key.Empty, new Point(-13046154.5, 4036377.7));
                 storage.Add(feature);
                 storage.Add(feature, new StringAttribute("State", "Open"));
                 storage.Add(feature, new FeatureLabel { Text = "V1", Color = "#000000", FontSize = 8 });
