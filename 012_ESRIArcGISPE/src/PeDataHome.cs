@@ -43,8 +43,8 @@ namespace ESRI.ArcGIS.PE
         internal static String getPath(String dir, String sub_dir,
                   String dataset_name, String ext)
         {
-            // Backslash separators are always used, which suits Windows paths.
-            String sep = "\\";
+            // Forward slashes work as separators on every platform.
+            String sep = "/";
             String path = "";
             String fname = "";
 
@@ -67,15 +67,8 @@ namespace ESRI.ArcGIS.PE
                 fname = dataset_name;
             }
 
-            int ipos = fname.LastIndexOf("/");
-            // Only the last slash is converted. If the slash is at position 0, nothing is
-            // converted. Earlier slashes stay as they are, so "a/b/c" becomes "a/b\c".
-            if (ipos > 0)
-            {
-                String dname = fname.Substring(0, ipos);
-                String j = fname.Substring(ipos + 1);
-                fname = dname + sep + j;
-            }
+            // A backslash in the dataset name is taken as a separator too.
+            fname = fname.Replace("\\", sep);
 
             path = datahome;
             if (dir != null && dir.Length > 0)

@@ -10,12 +10,11 @@ namespace ESRI.ArcGIS.PE
     {
 
         /// <summary>
-        /// This always returns null, so getenv returns null for every name.
+        /// Reads the variable from the process environment.
         /// </summary>
         private static string getenvImpl(string name)
         {
-            // Not applicable in managed code.
-            return null;
+            return Environment.GetEnvironmentVariable(name);
         }
 
         /// <summary>

@@ -93,13 +93,11 @@ class PeTokenList {
 	at = PeString.IndexOf(str, name);
 	if (at >= 0)  {
 	  int after = at+name.Length;
-	  // Scanning past whitespace after the name has no end check, so a name at the end of the
-	  // string runs past its last index.
-	  while (Char.IsWhiteSpace(str[after]))
+	  while ((after < str.Length) && Char.IsWhiteSpace(str[after]))
 		  {
 		  after++;
 		  }
-	  if ((str[after] == '[')||(str[after] == '('))  {
+	  if ((after < str.Length) && ((str[after] == '[')||(str[after] == '(')))  {
 		str = str.Substring(at);
 		break;
 	      }
@@ -238,6 +236,13 @@ class PeTokenList {
     if (q_flag)  {
 	clear();
 	mErrCode = 469;
+	return (-1);
+    }
+
+    /* an unclosed bracket leaves no end for the second pass */
+    if (nest_count != 0)  {
+	clear();
+	mErrCode = 463;
 	return (-1);
     }
 
