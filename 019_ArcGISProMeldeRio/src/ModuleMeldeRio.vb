@@ -323,7 +323,7 @@ Friend Class ModuleMeldeRio
         imageSource.Freeze()
 
         'Shows the window
-        Dim myWndAbout = New WndAbout(My.Resources.ProductName, Version, buildDate, imageSource, LicenseManager.Instance("MeldeRioPro"), Nothing)
+        Dim myWndAbout = New LanviNia.WndAbout(My.Resources.ProductName, Version, buildDate, imageSource, LicenseManager.Instance("MeldeRioPro"), Nothing)
         myWndAbout.ShowDialog()
 
     End Sub
@@ -378,7 +378,7 @@ Friend Class ModuleMeldeRio
         ' Exceptions on the UI thread are shown in a dialog and marked handled, so Pro keeps
         ' running instead of closing.
         AddHandler Application.Current.Dispatcher.UnhandledException, Sub(s As Object, eventArgs As DispatcherUnhandledExceptionEventArgs)
-                                                                          WndUnexpectedException.Show(eventArgs.Exception, Application.Current.MainWindow, s)
+                                                                          Exceptions.WndUnexpectedException.Show(eventArgs.Exception, Application.Current.MainWindow, s)
                                                                           eventArgs.Handled = True
                                                                       End Sub
 

@@ -274,5 +274,39 @@ namespace ArcGIS.Desktop.Editing
     }
 }
 
-namespace ArcGIS.Desktop.Catalog { internal static class CatalogNamespace { } }
+namespace ArcGIS.Desktop.Catalog
+{
+    using ArcGIS.Desktop.Core;
+
+    /// <summary>Filter ids of the host's browse dialogs.</summary>
+    public static class ItemFilters
+    {
+        public const string Folders = "esri_browseDialogFilters_folders";
+        public const string Workspaces = "esri_browseDialogFilters_workspaces_all";
+        public const string Geodatabases = "esri_browseDialogFilters_geodatabases";
+    }
+
+    /// <summary>The host's browse dialog. The stand-in has no user to browse: it shows nothing and returns no choice.</summary>
+    public class OpenItemDialog
+    {
+        public string Title { get; set; }
+        public string InitialLocation { get; set; }
+        public bool MultiSelect { get; set; }
+        public string Filter { get; set; }
+        public IEnumerable<Item> Items { get; private set; } = new List<Item>();
+        public bool? ShowDialog() => false;
+    }
+
+    /// <summary>The host's save dialog; like the browse dialog, it returns no choice.</summary>
+    public class SaveItemDialog
+    {
+        public string Title { get; set; }
+        public string InitialLocation { get; set; }
+        public string DefaultExt { get; set; }
+        public string Filter { get; set; }
+        public bool OverwritePrompt { get; set; }
+        public string FilePath { get; set; }
+        public bool? ShowDialog() => false;
+    }
+}
 namespace ArcGIS.Desktop.Internal.CatalogControls { internal static class InternalCatalogControls { } }

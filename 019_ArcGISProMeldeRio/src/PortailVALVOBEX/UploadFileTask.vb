@@ -1,4 +1,3 @@
-Imports LanviNia = ArcGISPro_MeldeRio.License.LicenseManager
 Imports System.Threading
 Imports System.Windows
 

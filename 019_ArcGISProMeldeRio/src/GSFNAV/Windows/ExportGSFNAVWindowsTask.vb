@@ -59,7 +59,7 @@ Namespace GSFNAV.Windows
             ' ReadOnly. Closing the picker cancels the task.
             If Not GSFNAVWindows.IsSpatialReferenceValid(_outputSpatialReference.Wkid) Then
                 MessageBox.Show(CallerWindow, Resources.VeuillezChoisirLaProjectionPourLeRésultat, TaskDisplayName, MessageBoxButton.OK, MessageBoxImage.Information)
-                Dim wndSpatialReference As New SpatialReferences.WndSpatialReferencePicker(GSFNAVWindows.ValidWkids)
+                Dim wndSpatialReference As New WpfHelpers.WndSpatialReferencePicker(GSFNAVWindows.ValidWkids)
                 If (wndSpatialReference.ShowDialog().GetValueOrDefault()) Then
                     _outputSpatialReference = wndSpatialReference.SelectedSpatialReference
                 Else

@@ -1,0 +1,7 @@
+Namespace Waypoint
+''' <summary>Where the waypoint files come from (kept in the lastTypeGPSImport setting): local files or the cloud.</summary>
+Public Enum TypeWaypointImport
+    Local
+    Cloud
+End Enum
+End Namespace
