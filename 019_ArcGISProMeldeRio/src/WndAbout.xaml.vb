@@ -15,7 +15,7 @@ Public Class WndAbout
         InitializeComponent()
 
         ' Ajoutez une initialisation quelconque après l'appel InitializeComponent().
-        lblVersion.Content = Version
+        lblVersion.Content = ModuleMeldeRio.Version
 
         ' Parse the build date using the InvariantCulture.
         Dim compiledOn As DateTime
@@ -94,7 +94,7 @@ Public Class WndAbout
             Windows.MessageBox.Show(Me, ex.Message, Me.Title,
                                     MessageBoxButton.OK, MessageBoxImage.Information)
         Catch ex As Exception
-            WndUnexpectedException.Show(ex, Me)
+            Exceptions.WndUnexpectedException.Show(ex, Me)
         Finally
             Mouse.OverrideCursor = Nothing
         End Try

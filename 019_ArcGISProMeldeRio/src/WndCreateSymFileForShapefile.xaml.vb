@@ -108,7 +108,7 @@ Public Class WndCreateSymFileForShapefile
     Private Function Validate() As Task
 
         'Check that there are layer to export
-        If Not Me.ListOfLayers.Any(Of AndroidLayer)(Function(Shapefile) Shapefile.IsExported = True) Then
+        If Not Me.ListOfLayers.Any(Function(Shapefile) Shapefile.IsExported = True) Then
             Throw New ApplicationException("Vous devez spécifier au moins une couche à exporter.")
         End If
 

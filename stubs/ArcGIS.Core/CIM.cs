@@ -40,7 +40,7 @@ namespace ArcGIS.Core.CIM
     public class CIMPointSymbol : CIMMultiLayerSymbol { }
     public class CIMLineSymbol : CIMMultiLayerSymbol { }
     public class CIMPolygonSymbol : CIMMultiLayerSymbol { }
-    public class CIMTextSymbol : CIMSymbol { public double Height { get; set; } public CIMPolygonSymbol Symbol { get; set; } }
+    public class CIMTextSymbol : CIMSymbol { public double Height { get; set; } public CIMPolygonSymbol Symbol { get; set; } public double OffsetX { get; set; } public double OffsetY { get; set; } }
 
     public class CIMSymbolReference : CIMObject
     {
@@ -84,12 +84,15 @@ namespace ArcGIS.Core.CIM
     {
         public CIMSymbolReference Symbol { get; set; }
         public int Transparency { get; set; }
+        public IDictionary<string, object> Attributes { get; set; }
     }
 
     public class CIMPointGraphic : CIMGraphic { public MapPoint Location { get; set; } }
     public class CIMLineGraphic : CIMGraphic { public Polyline Line { get; set; } }
     public class CIMPolygonGraphic : CIMGraphic { public Polygon Polygon { get; set; } }
     public class CIMTextGraphic : CIMGraphic { public string Text { get; set; } public Geometry.Geometry Shape { get; set; } }
+
+    public enum LabelExpressionEngine { VBScript, JScript, Python, Arcade }
 
     public class CIMLabelClass : CIMObject
     {

@@ -266,6 +266,8 @@ namespace ArcGIS.Core.Data
         private readonly SpatialReference _sr;
         public FeatureDataset(string name, SpatialReference sr) : base(name) { _sr = sr; }
         public FeatureDatasetDefinition GetDefinition() => new FeatureDatasetDefinition(Name, _sr);
+        /// <summary>A dataset of the geodatabase this feature dataset belongs to (the stand-in does not nest them).</summary>
+        public T OpenDataset<T>(string name) where T : Dataset => ((Geodatabase)Datastore).OpenDataset<T>(name);
     }
 
     /// <summary>A geodatabase of the stand-in: the datasets registered under one path, kept for the process.</summary>
@@ -293,6 +295,9 @@ namespace ArcGIS.Core.Data
             return ds;
         }
 
+        /// <summary>A query table over the query's table (the stand-in reads the one table named in Tables; no join or where clause).</summary>
+        public Table OpenQueryTable(QueryTableDescription description) => OpenDataset<Table>(description.QueryDef.Tables.Split(',')[0].Trim());
+
         public IReadOnlyList<T> GetDefinitions<T>() where T : Definition
         {
             var defs = new List<Definition>();
@@ -304,6 +309,20 @@ namespace ArcGIS.Core.Data
             }
             return defs.OfType<T>().ToList();
         }
+    }
+
+    public class QueryDef
+    {
+        public string Tables { get; set; } = "";
+        public string SubFields { get; set; } = "*";
+        public string WhereClause { get; set; } = "";
+    }
+
+    public class QueryTableDescription
+    {
+        public QueryTableDescription(QueryDef queryDef) { QueryDef = queryDef; }
+        public QueryDef QueryDef { get; }
+        public string Name { get; set; }
     }
 
     public class GeodatabaseException : Exception { public GeodatabaseException(string message) : base(message) { } }

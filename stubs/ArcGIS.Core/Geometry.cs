@@ -264,8 +264,13 @@ namespace ArcGIS.Core.Geometry
         }
     }
 
-    public static class MapPointBuilderEx
+    public class MapPointBuilderEx
     {
+        private readonly MapPoint _point;
+        /// <summary>A builder holding one point (x, y, optional z, m and id).</summary>
+        public MapPointBuilderEx(double x, double y, bool hasZ, double z, bool hasM, double m, bool hasID, int id, SpatialReference sr = null)
+        { _point = CreateMapPoint(x, y, hasZ, z, hasM, m, sr); }
+        public MapPoint ToGeometry() => _point;
         public static MapPoint CreateMapPoint(double x, double y, SpatialReference sr = null) => new MapPoint(x, y, sr);
         public static MapPoint CreateMapPoint(double x, double y, double z, SpatialReference sr = null) => new MapPoint(x, y, sr, z);
         public static MapPoint CreateMapPoint(double x, double y, bool hasZ, double z, bool hasM, double m, SpatialReference sr = null)
@@ -315,6 +320,17 @@ namespace ArcGIS.Core.Geometry
         public static Polygon CreatePolygon(Envelope e, SpatialReference sr = null)
             => CreatePolygon(new[] { new MapPoint(e.XMin, e.YMin, null), new MapPoint(e.XMin, e.YMax, null), new MapPoint(e.XMax, e.YMax, null), new MapPoint(e.XMax, e.YMin, null) }, sr ?? e.SpatialReference);
         public static Polygon CreatePolygon(IEnumerable<IEnumerable<MapPoint>> rings, SpatialReference sr = null) => new Polygon(rings, sr);
+    }
+
+    /// <summary>The older builder names, kept by the host for add-ins written against them.</summary>
+    public static class PolylineBuilder
+    {
+        public static Polyline CreatePolyline(IEnumerable<MapPoint> points, SpatialReference sr = null) => PolylineBuilderEx.CreatePolyline(points, sr);
+    }
+
+    public static class PolygonBuilder
+    {
+        public static Polygon CreatePolygon(IEnumerable<MapPoint> points, SpatialReference sr = null) => PolygonBuilderEx.CreatePolygon(points, sr);
     }
 
     public static class MultipointBuilderEx
@@ -530,5 +546,10 @@ namespace ArcGIS.Core.Geometry.Exceptions
     public class GeometryObjectException : Exception
     {
         public GeometryObjectException(string message) : base(message) { }
+    }
+
+    public class GeometryException : Exception
+    {
+        public GeometryException(string message) : base(message) { }
     }
 }

@@ -7,5 +7,9 @@ namespace ArcGIS.Desktop.Framework.Controls
     {
         /// <summary>When set, the host would remember the window's position between sessions.</summary>
         public bool SaveWindowPosition { get; set; } = true;
+        /// <summary>Buttons of the host's title bar (the stand-in draws none).</summary>
+        public bool ShowMaxRestoreButton { get; set; } = true;
+        public bool ShowMinButton { get; set; } = true;
+        public bool ShowCloseButton { get; set; } = true;
     }
 }

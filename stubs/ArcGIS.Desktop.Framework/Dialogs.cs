@@ -16,7 +16,7 @@ namespace ArcGIS.Desktop.Framework.Dialogs
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button) => System.Windows.MessageBox.Show(text, caption, button);
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult = MessageBoxResult.None)
             => System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult);
-        public static MessageBoxResult Show(Window owner, string text, string caption, MessageBoxButton button = MessageBoxButton.OK, MessageBoxImage icon = MessageBoxImage.None, MessageBoxResult defaultResult = MessageBoxResult.None)
+        public static MessageBoxResult Show(Window owner, string text, string caption = "", MessageBoxButton button = MessageBoxButton.OK, MessageBoxImage icon = MessageBoxImage.None, MessageBoxResult defaultResult = MessageBoxResult.None)
             => owner == null ? System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult) : System.Windows.MessageBox.Show(owner, text, caption, button, icon, defaultResult);
     }
 }

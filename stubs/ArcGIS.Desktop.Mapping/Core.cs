@@ -206,7 +206,11 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
 
         public static IReadOnlyList<KeyValuePair<string, string>> MakeEnvironmentArray(object outputCoordinateSystem = null, object extent = null, object workspace = null,
             object overwriteoutput = null, object scratchWorkspace = null, object cellSize = null, object compression = null, object pyramid = null, object rasterStatistics = null,
-            object resamplingMethod = null, object tileSize = null, object nodata = null, object geographicTransformations = null, object outputZFlag = null, object outputMFlag = null)
+            object resamplingMethod = null, object tileSize = null, object nodata = null, object geographicTransformations = null, object outputZFlag = null, object outputMFlag = null,
+            object environment16 = null, object environment17 = null, object environment18 = null, object environment19 = null, object environment20 = null,
+            object environment21 = null, object environment22 = null, object environment23 = null, object environment24 = null, object environment25 = null,
+            object environment26 = null, object environment27 = null, object environment28 = null, object environment29 = null, object environment30 = null,
+            object environment31 = null, object environment32 = null, object environment33 = null, object environment34 = null)
         {
             var env = new List<KeyValuePair<string, string>>();
             void Add(string k, object v) { if (v != null) env.Add(new KeyValuePair<string, string>(k, ValueText(v))); }
@@ -214,6 +218,10 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             Add("scratchWorkspace", scratchWorkspace); Add("cellSize", cellSize); Add("compression", compression); Add("pyramid", pyramid);
             Add("rasterStatistics", rasterStatistics); Add("resamplingMethod", resamplingMethod); Add("tileSize", tileSize); Add("nodata", nodata);
             Add("geographicTransformations", geographicTransformations); Add("outputZFlag", outputZFlag); Add("outputMFlag", outputMFlag);
+            // Environments past these are kept under their position, which is all the stand-in knows of them.
+            var more = new[] { environment16, environment17, environment18, environment19, environment20, environment21, environment22, environment23, environment24, environment25,
+                               environment26, environment27, environment28, environment29, environment30, environment31, environment32, environment33, environment34 };
+            for (int i = 0; i < more.Length; i++) Add("environment" + (i + 16), more[i]);
             return env;
         }
 

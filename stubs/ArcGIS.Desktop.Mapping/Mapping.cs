@@ -73,6 +73,8 @@ namespace ArcGIS.Desktop.Mapping
         public bool Visibility { get; private set; }
         public void SetVisibility(bool visible) => Visibility = visible;
         public void SetExpression(string expression) => Expression = expression;
+        public LabelExpressionEngine ExpressionEngine { get; private set; } = LabelExpressionEngine.Arcade;
+        public void SetExpressionEngine(LabelExpressionEngine engine) => ExpressionEngine = engine;
     }
 
     public abstract class BasicFeatureLayer : Layer
@@ -152,7 +154,10 @@ namespace ArcGIS.Desktop.Mapping
     public class RasterLayer : Layer
     {
         private readonly ArcGIS.Core.Data.Raster.Raster _raster;
-        public RasterLayer(string name, ArcGIS.Core.Data.Raster.Raster raster) : base(name) { _raster = raster; }
+        private readonly Uri _path;
+        public RasterLayer(string name, ArcGIS.Core.Data.Raster.Raster raster, Uri path = null) : base(name) { _raster = raster; _path = path; }
+        /// <summary>The raster's file (the host's part gives it when it adds the layer).</summary>
+        public Uri GetPath() => _path;
         public ArcGIS.Core.Data.Raster.Raster GetRaster() => _raster;
         public override SpatialReference GetSpatialReference() => _raster?.GetSpatialReference();
         public override Envelope QueryExtent(bool includeSelected = false) => _raster?.GetExtent();
@@ -173,6 +178,21 @@ namespace ArcGIS.Desktop.Mapping
         public IReadOnlyList<GraphicElement> GetElements() => _elements.ToList();
         public GraphicElement AddElement(CIMGraphic graphic) { var e = new GraphicElement(graphic); _elements.Add(e); return e; }
         public IReadOnlyList<GraphicElement> AddElements(IEnumerable<CIMGraphic> graphics) => graphics.Select(AddElement).ToList();
+        /// <summary>A graphic of the geometry, with the symbol given or a default one for its kind.</summary>
+        public GraphicElement AddElement(ArcGIS.Core.Geometry.Geometry geometry, CIMSymbol symbol = null, string elementName = null)
+        {
+            var reference = (symbol ?? SymbolFactory.Instance.DefaultSymbolFor(geometry.GeometryType)).MakeSymbolReference();
+            CIMGraphic graphic = geometry is MapPoint p ? new CIMPointGraphic { Location = p, Symbol = reference }
+                : geometry is Polyline l ? new CIMLineGraphic { Line = l, Symbol = reference }
+                : (CIMGraphic)new CIMPolygonGraphic { Polygon = geometry as Polygon ?? PolygonBuilderEx.CreatePolygon(geometry.Extent), Symbol = reference };
+            var e = AddElement(graphic); e.Name = elementName; return e;
+        }
+        /// <summary>A text graphic at the point.</summary>
+        public GraphicElement AddElement(MapPoint location, string text, CIMTextSymbol textSymbol = null, string elementName = null)
+        {
+            var e = AddElement(new CIMTextGraphic { Shape = location, Text = text, Symbol = (textSymbol ?? SymbolFactory.Instance.ConstructTextSymbol(ColorFactory.Instance.BlackRGB, 10)).MakeSymbolReference() });
+            e.Name = elementName; return e;
+        }
         public void RemoveElements(IEnumerable<GraphicElement> elements) { foreach (var e in elements.ToList()) _elements.Remove(e); }
         public void RemoveElement(GraphicElement element) => _elements.Remove(element);
         public void ClearSelection() { }
@@ -234,6 +254,7 @@ namespace ArcGIS.Desktop.Mapping
             if (!LayerList.Remove(layer)) return;
             LayerList.Insert(Math.Max(0, Math.Min(index, LayerList.Count)), layer);
         }
+        public void ClearSelection() { foreach (var l in GetLayersAsFlattenedList().OfType<BasicFeatureLayer>()) l.ClearSelection(); }
         public Envelope CalculateFullExtent()
         {
             var e = LayerList.Select(l => l.QueryExtent()).Where(x => x != null).ToList();

@@ -15,7 +15,7 @@ Public Class FTPDownloadTask
     Private ReadOnly _entries As List(Of FtpEntry)
     Private ReadOnly _outputFolder As String
 
-    Public ReadOnly Property DownloadErrors As New Dictionary(Of String, String)
+    Public ReadOnly Property DownloadErrors As New Dictionary(Of String, Exception)
     Public ReadOnly Property OutputPaths As New Dictionary(Of String, String)
 
     Public Sub New(pwd As String, entries As List(Of FtpEntry), outputFolder As String, callerWindow As Window)
@@ -45,7 +45,7 @@ Public Class FTPDownloadTask
                 Await FTPManager.DownloadFileFromFTP(_pwd, entry, localPath, If(TaskProgress.CancellationTokenSource?.Token, Nothing))
                 OutputPaths(entry.FileName) = localPath
             Catch ex As Exception When Not TypeOf ex Is OperationCanceledException
-                DownloadErrors(entry.FileName) = ex.Message
+                DownloadErrors(entry.FileName) = ex
             End Try
             TaskProgress.PerformStep()
         Next

@@ -26,7 +26,7 @@ Public Class FeatureClassFieldPairing
     ''' fieldPrecision is -1 when omitted; OutputFieldName stays Nothing until SetOutputFieldName is
     ''' called.
     ''' </summary>
-    Public Sub New(fieldType As FieldType, fieldName As String, fieldLength As Integer, Optional fieldPrecision As Integer = -1)
+    Public Sub New(fieldType As FieldType, fieldName As String, Optional fieldLength As Integer = 0, Optional fieldPrecision As Integer = -1)
 
         Me.FieldType = fieldType
         Me.InputFieldName = fieldName

@@ -10,13 +10,13 @@ Namespace FeatureClassHelper
 ''' Names and fields of feature classes: valid names (letters, digits and underscores, starting
 ''' with a letter), the output names of copied fields, and fields added to an output layer.
 ''' </summary>
-Public Class FeatureClassHelper
+Public Module FeatureClassHelper
 
     ''' <summary>
     ''' Letters, digits and underscores are kept, anything else becomes an underscore; a name not
     ''' starting with a letter gets an "F" in front. "2e coupe" becomes "F2e_coupe".
     ''' </summary>
-    Public Shared Function GetValidFieldName(name As String) As String
+    Public Function GetValidFieldName(name As String) As String
         Dim result As New StringBuilder()
         For Each c In If(name, "")
             result.Append(If(Char.IsLetterOrDigit(c) OrElse c = "_"c, c, "_"c))
@@ -29,7 +29,7 @@ Public Class FeatureClassHelper
     ''' Same rule as field names; with removeAccents, accented letters lose their accent ("é" gives
     ''' "e"), for readers that take plain ASCII names only.
     ''' </summary>
-    Public Shared Function GetValidFeatureClassName(name As String, removeAccents As Boolean) As String
+    Public Function GetValidFeatureClassName(name As String, removeAccents As Boolean) As String
         If removeAccents Then
             Dim plain As New StringBuilder()
             For Each c In If(name, "").Normalize(NormalizationForm.FormD)
@@ -45,7 +45,7 @@ Public Class FeatureClassHelper
     ''' already has a field of that name and type (the values go there), else made unique with a
     ''' number ("Ident_1"). A field named twice is kept once.
     ''' </summary>
-    Public Shared Function ValidateOutputFieldNames(fields As IEnumerable(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As List(Of FeatureClassFieldPairing)
+    Public Function ValidateOutputFieldNames(fields As IEnumerable(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As List(Of FeatureClassFieldPairing)
         Dim existing = outputLayer.GetTable().GetDefinition().GetFields()
         Dim result As New List(Of FeatureClassFieldPairing)
         For Each field In If(fields, Enumerable.Empty(Of FeatureClassFieldPairing)).Distinct(New FeatureClassFieldPairingComparer)
@@ -64,13 +64,13 @@ Public Class FeatureClassHelper
     End Function
 
     ''' <summary>The validated fields the output layer holds (and can write).</summary>
-    Public Shared Function GetFieldsToWrite(validatedFields As List(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As List(Of FeatureClassFieldPairing)
+    Public Function GetFieldsToWrite(validatedFields As List(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As List(Of FeatureClassFieldPairing)
         Dim outputFields = outputLayer.GetTable().GetDefinition().GetFields()
         Return If(validatedFields, New List(Of FeatureClassFieldPairing)).Where(Function(v) outputFields.Any(Function(f) f.IsEditable AndAlso String.Equals(f.Name, v.OutputFieldName, StringComparison.OrdinalIgnoreCase))).ToList()
     End Function
 
     ''' <summary>Adds to the layer's feature class (geoprocessing tool AddField) the fields it lacks.</summary>
-    Public Shared Async Function AddFieldsToFeatureClass(fields As List(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As Task
+    Public Async Function AddFieldsToFeatureClass(fields As List(Of FeatureClassFieldPairing), outputLayer As FeatureLayer) As Task
         For Each field In fields
             Dim exists = Await QueuedTask.Run(Function() outputLayer.GetTable().GetDefinition().FindField(field.OutputFieldName) >= 0)
             If exists Then Continue For
@@ -85,7 +85,7 @@ Public Class FeatureClassHelper
         Next
     End Function
 
-    Private Shared Function GetFieldTypeName(fieldType As FieldType) As String
+    Private Function GetFieldTypeName(fieldType As FieldType) As String
         Select Case fieldType
             Case FieldType.SmallInteger : Return "SHORT"
             Case FieldType.Integer : Return "LONG"
@@ -102,7 +102,7 @@ Public Class FeatureClassHelper
     ''' Turns the layer's label expressions written with bracketed fields ("[NOM] &amp; [NO]") into
     ''' the expression language the mobile map reads ("$feature.NOM + $feature.NO").
     ''' </summary>
-    Public Shared Async Function ConvertLabelExpressionAsync(featureLayer As FeatureLayer) As Task
+    Public Async Function ConvertLabelExpressionAsync(featureLayer As FeatureLayer) As Task
         Await QueuedTask.Run(Sub()
                                  For Each labelClass In featureLayer.LabelClasses
                                      Dim expression = If(labelClass.Expression, "")
@@ -113,7 +113,7 @@ Public Class FeatureClassHelper
                              End Sub)
     End Function
 
-End Class
+End Module
 
 ''' <summary>Two pairings are the same field when their input names match, whatever the case.</summary>
 Public Class FeatureClassFieldPairingComparer

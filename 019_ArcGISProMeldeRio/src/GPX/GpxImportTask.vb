@@ -211,7 +211,7 @@ Public Class GpxImportTask
     End Function
 
     Private Async Function ImportActiveTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
             Dim iFilePath = Await iFile.GetPath
@@ -224,7 +224,7 @@ Public Class GpxImportTask
 
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
 
         Next
@@ -233,7 +233,7 @@ Public Class GpxImportTask
     End Function
 
     Private Async Function ImportTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
 
@@ -245,14 +245,14 @@ Public Class GpxImportTask
             Dim result = Await ImportTracksAsync(listOfTracks)
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
         Next
         Return resultCollection
     End Function
 
     Private Async Function ImportWaypoints() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
             Dim iFilePath = Await iFile.GetPath
@@ -263,22 +263,22 @@ Public Class GpxImportTask
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(listOfWaypoints)
                 For Each keyValuePair In result
-                    resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                    resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
                 Next
 
             ElseIf GeometryType = ArcGIS.Core.Geometry.GeometryType.Polyline Then
                 Dim result = Await GetPolylineFeatureFromListOfGpxPointsAsync(listOfWaypoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             Else
                 Dim result = Await GetPolygonFeatureFromListOfGpxPointsAsync(listOfWaypoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             End If
         Next
         Return resultCollection
     End Function
 
     Private Async Function ImportAndroidGpxAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         'Get lists of gpx elements
         Dim listOfTracks = Await GetListOfTracks()
@@ -292,7 +292,7 @@ Public Class GpxImportTask
             Dim result = Await ImportTracksAsync(listOfTracks)
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
 
         ElseIf listOfPoints.Any Then
@@ -300,15 +300,15 @@ Public Class GpxImportTask
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(listOfPoints)
                 For Each keyValuePair In result
-                    resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                    resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
                 Next
 
             ElseIf GeometryType = ArcGIS.Core.Geometry.GeometryType.Polyline Then
                 Dim result = Await GetPolylineFeatureFromListOfGpxPointsAsync(listOfPoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             Else
                 Dim result = Await GetPolygonFeatureFromListOfGpxPointsAsync(listOfPoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             End If
 
         End If
@@ -321,7 +321,7 @@ Public Class GpxImportTask
     ''' track.
     ''' </summary>
     Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
-        Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
+        Dim resultCollection As New Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))
 
         For Each gpxTrack In listOfTracks
             ' The progress bar restarts for each track and takes its step count from that track's
@@ -379,7 +379,7 @@ Public Class GpxImportTask
 
     Private Async Function GetListOfPointFeaturesFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
-        Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
+        Dim resultCollection As New Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))
 
         For Each gpxPoint In listOfGpxPoints
 
@@ -430,7 +430,7 @@ Public Class GpxImportTask
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolyline = PolylineBuilderEx.CreatePolyline(listOfMapPoints)
-        Dim result = New KeyValuePair(Of Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
+        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
         Return result
 
     End Function
@@ -441,7 +441,7 @@ Public Class GpxImportTask
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolygon = PolygonBuilderEx.CreatePolygon(listOfMapPoints)
-        Dim result = New KeyValuePair(Of Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
+        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
         Return result
 
     End Function

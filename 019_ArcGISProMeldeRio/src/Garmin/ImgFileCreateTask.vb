@@ -72,7 +72,7 @@ Public Class ImgFileCreateTask
 
         Dim id As Long = procGFM.Id 'We store the process ID
         'We create a new thread that looks whether user wants to cancel the process
-        Dim cancelThread As New Threading.Thread(Sub()
+        Dim cancelThread As New System.Threading.Thread(Sub()
                                                      Try
                                                          Dim p As Process = Process.GetProcessById(id)
                                                          While Not p.HasExited

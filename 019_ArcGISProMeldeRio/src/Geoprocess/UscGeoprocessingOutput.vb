@@ -34,9 +34,9 @@ Public Class UscGeoprocessingOutput
         AddHandler _newLayerName.TextChanged, Sub() _newLayer.LayerName = _newLayerName.Text
     End Sub
 
-    Public ReadOnly Property SelectedProcessingOutput As ProcessingOutput
+    Public ReadOnly Property SelectedProcessingOutput As Object
         Get
-            Return TryCast(_outputs.SelectedItem, ProcessingOutput)
+            Return _outputs.SelectedItem
         End Get
     End Property
 

@@ -1,17 +1,11 @@
 Imports System.Runtime.CompilerServices
-Imports ArcGIS.Core.CIM
 Imports ArcGIS.Core.Geometry
-Imports ArcGIS.Desktop.Mapping
 
 Namespace Helpers
 ''' <summary>
-''' Passing geometries between the host and the geometry checks (GeometriesZALDABEX), and adding
-''' graphics to a graphics layer.
+''' Passing geometries between the host and the geometry checks (GeometriesZALDABEX).
 ''' </summary>
 Public Module GeometryExtensions
-
-    ''' <summary>Most elements one call adds to a graphics layer; larger lists are added in batches.</summary>
-    Public Const GRAPHICS_LIMIT As Integer = 1000
 
     ''' <summary>
     ''' Each part's vertices become a part of the check geometry; a ring's closing vertex is dropped,
@@ -38,14 +32,6 @@ Public Module GeometryExtensions
     Public Function ToMapPoint(point As GeometriesZALDABEX.Geometry.Point, spatialReference As SpatialReference) As MapPoint
         Return MapPointBuilderEx.CreateMapPoint(point.X, point.Y, spatialReference)
     End Function
-
-    <Extension>
-    Public Sub AddElementsWithLimitCheck(Of T As CIMGraphic)(graphicsLayer As GraphicsLayer, graphics As IEnumerable(Of T))
-        Dim list = graphics.Cast(Of CIMGraphic).ToList()
-        For index = 0 To list.Count - 1 Step GRAPHICS_LIMIT
-            graphicsLayer.AddElements(list.Skip(index).Take(GRAPHICS_LIMIT))
-        Next
-    End Sub
 
 End Module
 End Namespace

@@ -153,8 +153,8 @@ Public Class PortailVALVOBEXManager
     Public Shared Function DecryptStringToPlain(encryptedData As String) As String
         Try
             Dim binaryData() As Byte =
-                Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(encryptedData), _entropy,
-                                                             Security.Cryptography.DataProtectionScope.CurrentUser)
+                System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(encryptedData), _entropy,
+                                                             System.Security.Cryptography.DataProtectionScope.CurrentUser)
             ' UTF-16 decoding must match the encoding used when the text was protected. Otherwise
             ' the characters come out garbled and no error is raised.
             Return Text.Encoding.Unicode.GetString(binaryData)

@@ -77,7 +77,7 @@ Namespace Processing
             ElseIf Not Application.Current.Dispatcher.CheckAccess() Then
                 ' Off the UI thread, the whole call is re-run on the dispatcher and its task
                 ' awaited, so the windowed path always runs on the UI thread.
-                Await Application.Current.Dispatcher.Invoke(Of Task)(Async Function() Await Execute())
+                Await Application.Current.Dispatcher.Invoke(Of Task)(Function() Execute())
             Else
                 Try
                     ' The caller cannot be closed while the job runs; the main window is never
@@ -92,7 +92,7 @@ Namespace Processing
                     BuildAndShowProgressWindow()
 
                     Await Initialize()
-                    Await QueuedTask.Run(Async Function() Await ExecuteProcessAsync())
+                    Await QueuedTask.Run(Function() ExecuteProcessAsync())
                     ' Reached only if the job did not throw.
                     Await Project.Current.SaveEditsAsync()
                 Catch ex As Exception
@@ -116,7 +116,7 @@ Namespace Processing
 
                 Await Initialize()
                 ' Unlike the windowed path, no progress window is shown and edits are not saved.
-                Await QueuedTask.Run(Async Function() Await ExecuteProcessAsync())
+                Await QueuedTask.Run(Function() ExecuteProcessAsync())
             Catch ex As Exception
                 CleanUpAfterException()
                 ExceptionDispatchInfo.Capture(ex).Throw()

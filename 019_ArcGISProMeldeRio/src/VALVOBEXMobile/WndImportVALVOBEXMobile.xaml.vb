@@ -263,7 +263,7 @@ Public Class WndImportVALVOBEXMobile : Inherits CustomProWindow : Implements INo
                 selectedEntries = LayerEntries.Where(Function(l) l.IsChecked).ToList
             End If
 
-            For Each l In selectedEntries
+            For Each l As MobileFileEntry In selectedEntries
                 Dim p As String = Await l.File.GetPath()
 
                 Dim parameters As ImportAndroidTaskParameters

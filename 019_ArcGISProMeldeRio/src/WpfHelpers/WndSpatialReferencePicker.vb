@@ -18,7 +18,7 @@ Public Class WndSpatialReferencePicker
         Title = My.Resources.VeuillezChoisirLaProjectionPourLeRésultat
         SizeToContent = SizeToContent.WidthAndHeight
         _list.ItemsSource = wkids.Select(Function(w) SpatialReferenceBuilder.CreateSpatialReference(w)).ToList()
-        Dim ok As New Button() With {.Content = My.Resources.Ok, .Width = 60, .Margin = New Thickness(5), .IsDefault = True}
+        Dim ok As New Button() With {.Content = My.Resources.OK, .Width = 60, .Margin = New Thickness(5), .IsDefault = True}
         Dim cancel As New Button() With {.Content = My.Resources.Annuler, .Width = 60, .Margin = New Thickness(5), .IsCancel = True}
         AddHandler ok.Click, Sub()
                                  _SelectedSpatialReference = TryCast(_list.SelectedItem, SpatialReference)

@@ -178,7 +178,7 @@ Public Class ProximiteInterGeometrieTask
                                                  ' Cancellation is checked once per row, so a long
                                                  ' scan can stop part way through.
                                                  cancelToken.ThrowIfCancellationRequested()
-                                                 Dim geom As Geometry = Row.GetShape()
+                                                 Dim geom As ArcGIS.Core.Geometry.Geometry = Row.GetShape()
 
                                                  ' Features below the size threshold are dropped here
                                                  ' and never take part in the proximity check.

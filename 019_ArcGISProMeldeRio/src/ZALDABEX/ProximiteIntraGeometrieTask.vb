@@ -157,7 +157,7 @@ Public Class ProximiteIntraGeometrieTask
                         ' Cancellation is checked once per feature, before its geometry is read.
                         cancelToken.ThrowIfCancellationRequested()
 
-                        Dim currentGeometry As Geometry = currentFeature.GetShape
+                        Dim currentGeometry As ArcGIS.Core.Geometry.Geometry = currentFeature.GetShape
                         areasInHectares.Add(GeometryEngine.Instance.Area(currentGeometry) / 10000)
 
                         If Not IsGeometryValid(currentGeometry) Then

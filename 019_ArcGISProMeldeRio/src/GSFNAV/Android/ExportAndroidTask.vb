@@ -49,10 +49,10 @@ Public Class ExportAndroidTask
     End Sub
     Private Sub SetRuntimeGeodatabaseEditable(geoFile As String)
         'Exemple connectionString: "Data source=C:\Data\tempandroid.geodatabase"
-        Using coreConnection As New SQLite.SQLiteConnection($"Data source={geoFile}")
+        Using coreConnection As New System.Data.SQLite.SQLiteConnection($"Data source={geoFile}")
             coreConnection.Open()
             'Update GeoPackage property to make it editable
-            Using cmd As New SQLite.SQLiteCommand("UPDATE GDB_ServiceItems SET ItemInfo = REPLACE(ItemInfo, """"""capabilities"""":""""Query"""""", """"""capabilities"""":""""Create,Delete,Query,Update,Editing,Sync"""""");")
+            Using cmd As New System.Data.SQLite.SQLiteCommand("UPDATE GDB_ServiceItems SET ItemInfo = REPLACE(ItemInfo, """"""capabilities"""":""""Query"""""", """"""capabilities"""":""""Create,Delete,Query,Update,Editing,Sync"""""");")
                 cmd.Connection = coreConnection
                 cmd.ExecuteNonQuery()
             End Using

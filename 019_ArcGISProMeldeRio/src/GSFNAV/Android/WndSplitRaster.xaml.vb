@@ -164,11 +164,11 @@ Public Class WndSplitRaster
             Dim s As New SplitRasterTask(inputLayer, outputFolder, height, width, outputExtent, outputSR, Me, False)
             Await s.Execute()
 
-            MessageBox.Show(My.Resources.OpérationTerminée, Title)
+            ArcGIS.Desktop.Framework.Dialogs.MessageBox.Show(My.Resources.OpérationTerminée, Title)
         Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
+            ArcGIS.Desktop.Framework.Dialogs.MessageBox.Show(Me, ex.Message, Title)
         Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
+            ArcGIS.Desktop.Framework.Dialogs.MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
         Catch ex As Exception
             Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
         Finally

@@ -132,7 +132,7 @@ Namespace GSFNAV.Windows
 
                 ' One transaction covers every layer, so if any layer throws, nothing is committed
                 ' to temp.sqlite.
-                Using transaction = Await conn.BeginTransactionAsync()
+                Using transaction = conn.BeginTransaction()
                     For Each entry In _featureLayerEntries
                         Dim invalidGeometryCount As Integer = 0
 
@@ -168,7 +168,7 @@ Namespace GSFNAV.Windows
 
                                 'Get the geometry and reproject it to the requested spatial reference
                                 Dim currentFeature As Feature = CType(searchCursor.Current, Feature)
-                                Dim featureGeometry As Geometry = currentFeature.GetShape()
+                                Dim featureGeometry As ArcGIS.Core.Geometry.Geometry = currentFeature.GetShape()
                                 ' Projection runs only when the WKIDs differ. Features already in
                                 ' the output WKID are written unchanged.
                                 If featureGeometry.SpatialReference.Wkid <> _outputSpatialReference.Wkid Then featureGeometry = GeometryEngine.Instance.Project(featureGeometry, _outputSpatialReference)
@@ -240,7 +240,7 @@ Namespace GSFNAV.Windows
                         End If
                     Next
 
-                    Await transaction.CommitAsync()
+                    transaction.Commit()
                 End Using
             End Using
 
