@@ -58,7 +58,7 @@ Friend Class Img : Inherits CustomProjectItemBase
 
 End Class
 
-Friend Class AddToImg : Inherits System.Windows.Controls.Button
+Friend Class AddToImg : Inherits ArcGIS.Desktop.Framework.Contracts.Button
     Protected Overrides Sub OnClick()
         Dim currentItem As Img = Nothing
         Dim containerWindow As IProjectWindow = Project.GetCatalogPane(True)

@@ -68,9 +68,31 @@ namespace ArcGIS.Desktop.Framework
         /// <summary>Host's part: creates the gallery or button declared under this id.</summary>
         public static PlugIn CreatePlugIn(string id)
         {
-            var plugIn = (PlugIn)Activator.CreateInstance(_addIn.GetType(PlugIns[id], true), true);
+            var name = PlugIns[id];
+            var type = _addIn.GetType(name, false);
+            PlugIn plugIn;
+            if (type != null) plugIn = (PlugIn)Activator.CreateInstance(type, true);
+            else
+            {
+                // A button may name a static method of the add-in ("Namespace.Class.Method") instead of a class.
+                var owner = _addIn.GetType(name.Substring(0, name.LastIndexOf('.')), true);
+                var method = owner.GetMethod(name.Substring(name.LastIndexOf('.') + 1), System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static, null, Type.EmptyTypes, null)
+                             ?? throw new MissingMethodException(name);
+                plugIn = new MethodButton(method);
+            }
             plugIn.ID = id;
             return plugIn;
+        }
+
+        private sealed class MethodButton : Button
+        {
+            private readonly System.Reflection.MethodInfo _method;
+            public MethodButton(System.Reflection.MethodInfo method) { _method = method; }
+            protected internal override void OnClick()
+            {
+                try { _method.Invoke(null, null); }
+                catch (System.Reflection.TargetInvocationException ex) { System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw(); }
+            }
         }
 
         /// <summary>Host's part: opens a gallery's drop-down (it fills its items) and returns its items.</summary>
