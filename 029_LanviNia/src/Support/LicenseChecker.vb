@@ -29,7 +29,9 @@ Namespace Support
         Private Sub LoadVolumeName()
             Dim serial, maxLength, flags As Integer
             Try
-                If GetVolumeInformationA(Path.GetPathRoot(Environment.SystemDirectory), Nothing, 0, serial, maxLength, flags, Nothing, 0) <> 0 Then
+                ' Without a system folder (not Windows) the call takes the current drive.
+                Dim root = If(String.IsNullOrEmpty(Environment.SystemDirectory), Nothing, Path.GetPathRoot(Environment.SystemDirectory))
+                If GetVolumeInformationA(root, Nothing, 0, serial, maxLength, flags, Nothing, 0) <> 0 Then
                     volumeName = serial.ToString("X8")
                 Else
                     volumeName = ""

@@ -1,0 +1,2 @@
+// Stand-in of WPF (PresentationFramework) for test runs under Mono: same name and version as the real assembly.
+[assembly: System.Reflection.AssemblyVersion("4.0.0.0")]
