@@ -85,9 +85,10 @@ namespace ArcGIS.Desktop.Framework.Threading.Tasks
             });
         }
 
-        public static Task Run(Func<Task> function, Progressor progressor = null) => Run<Task>(function, progressor).Unwrap();
+        // A Visual Basic Sub lambda may bind to these two and return no task: that work is then done.
+        public static Task Run(Func<Task> function, Progressor progressor = null) => Run<Task>(() => function() ?? Task.CompletedTask, progressor).Unwrap();
 
-        public static Task<T> Run<T>(Func<Task<T>> function, Progressor progressor = null) => Run<Task<T>>(function, progressor).Unwrap();
+        public static Task<T> Run<T>(Func<Task<T>> function, Progressor progressor = null) => Run<Task<T>>(() => function() ?? Task.FromResult(default(T)), progressor).Unwrap();
     }
 }
 

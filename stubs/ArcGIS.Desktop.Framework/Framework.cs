@@ -58,7 +58,8 @@ namespace ArcGIS.Desktop.Framework
                 module = (Module)Activator.CreateInstance(type, true);
                 module.ID = m.Attribute("id").Value;
                 lock (Modules) Modules[module.ID] = module;
-                foreach (var c in m.Descendants().Where(e => e.Name == ns + "gallery" || e.Name == ns + "button"))
+                // Controls are declared with an id; the group entries only refer to them.
+                foreach (var c in m.Descendants().Where(e => (e.Name == ns + "gallery" || e.Name == ns + "button") && e.Attribute("id") != null))
                     PlugIns[c.Attribute("id").Value] = FullName(c.Attribute("className").Value);
                 if (!module.Initialize()) throw new InvalidOperationException("Module " + module.ID + " did not initialize.");
             }

@@ -107,6 +107,12 @@ namespace System.Windows.Controls
         public Orientation Orientation { get; set; } = Orientation.Vertical;
     }
 
+    public class ProgressBar : Primitives.RangeBase
+    {
+        public bool IsIndeterminate { get; set; }
+        public Orientation Orientation { get; set; } = Orientation.Horizontal;
+    }
+
     public sealed class TextChangedEventArgs : RoutedEventArgs
     {
         private TextChangedEventArgs() { }
@@ -124,6 +130,13 @@ namespace System.Windows.Controls.Primitives
     public class ToggleButton : ButtonBase
     {
         public bool? IsChecked { get; set; } = false;
+    }
+
+    public abstract class RangeBase : Control
+    {
+        public double Minimum { get; set; }
+        public double Maximum { get; set; } = 1;
+        public double Value { get; set; }
     }
 
     public abstract class TextBoxBase : Control

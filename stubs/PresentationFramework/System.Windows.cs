@@ -168,9 +168,17 @@ namespace System.Windows
     {
         internal readonly List<Window> WindowList = new List<Window>();
 
+        /// <summary>As with WPF, the "pack" address scheme of the application's resources is known once Application is.</summary>
+        static Application()
+        {
+            if (!UriParser.IsKnownScheme("pack")) UriParser.Register(new GenericUriParser(GenericUriParserOptions.GenericAuthority), "pack", -1);
+        }
+
         public Application()
         {
             if (Current != null) throw new InvalidOperationException("Cannot create more than one System.Windows.Application instance in the same AppDomain.");
+            // The application's thread gets its dispatcher, which Dispatcher then finds.
+            Dispatcher.CurrentDispatcher.VerifyAccess();
             Current = this;
         }
 

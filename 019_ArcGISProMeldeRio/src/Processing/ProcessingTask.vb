@@ -77,7 +77,7 @@ Namespace Processing
             ElseIf Not Application.Current.Dispatcher.CheckAccess() Then
                 ' Off the UI thread, the whole call is re-run on the dispatcher and its task
                 ' awaited, so the windowed path always runs on the UI thread.
-                Await Application.Current.Dispatcher.Invoke(Of Task)(Function() Execute())
+                Await CType(Application.Current.Dispatcher.Invoke(New Func(Of Task)(AddressOf Execute), New Object() {}), Task)
             Else
                 Try
                     ' The caller cannot be closed while the job runs; the main window is never

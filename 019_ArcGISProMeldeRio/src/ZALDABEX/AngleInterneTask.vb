@@ -95,7 +95,7 @@ Namespace ZALDABEX
             TaskProgress.Status = My.Resources.AnglesInternesDeBordures & _featureLayer.Name
 
             Dim errorDetectedQueue As New ConcurrentQueue(Of ErrorPoint)
-            Dim angleErrors As List(Of AngleInterne.AngleError) = Await GetFeatureAngleErrors(_featureLayer, _angleMin, TaskProgress.CancellationTokenSource?.Token)
+            Dim angleErrors As List(Of AngleInterne.AngleError) = Await GetFeatureAngleErrors(_featureLayer, _angleMin, If(TaskProgress.CancellationTokenSource?.Token, System.Threading.CancellationToken.None))
             If _showErrorsAsGraphics Then
                 _graphicsOverlay = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(_graphicLayerParam, MapView.Active.Map)
             End If

@@ -113,7 +113,7 @@ Public Class ProximiteInterGeometrieTask
 
         Dim errorPoints As ConcurrentQueue(Of ErrorPoint) = New ConcurrentQueue(Of ErrorPoint)
 
-        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, Me.TaskProgress.CancellationTokenSource?.Token)
+        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, If(Me.TaskProgress.CancellationTokenSource?.Token, System.Threading.CancellationToken.None))
 
         ' Points are merged only when X and Y are exactly equal, keeping the first one. Points
         ' that differ by any amount stay separate.
