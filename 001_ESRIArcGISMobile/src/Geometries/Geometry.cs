@@ -9,6 +9,7 @@ using System.Xml.Serialization;
 using aldeVio;
 using ESRI.ArcGIS.Mobile.Properties;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
+using SpatialReference = ESRI.ArcGIS.Mobile.SpatialReferences.SpatialReference;
 
 namespace ESRI.ArcGIS.Mobile.Geometries
 {
@@ -186,6 +187,14 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         {
             // A new Envelope is built from the parts on every call.
             get { return new Envelope(_parts); }
+        }
+
+        /// <summary>
+        /// The extent, in the form the older cache and map code asks for it.
+        /// </summary>
+        public Envelope GetExtent()
+        {
+            return Extent;
         }
 
         public abstract override string ToString();
@@ -978,7 +987,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
                 // The envelope is built from the extent of the shape's parts.
                 case GeometryType.Envelope:
                     aldeVio.Envelope _envelope = new aldeVio.Envelope();
-                    ESRI.ArcGIS.Mobile.Geometries.Envelope env = (this as Polygon).Extent;
+                    ESRI.ArcGIS.Mobile.Geometries.Envelope env = Extent;
                     _envelope.SetCoords(env.XMin, env.YMin, env.XMax, env.YMax);
                     return (aldeVio.Geometry)_envelope;
             }

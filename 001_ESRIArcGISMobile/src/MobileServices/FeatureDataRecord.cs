@@ -4,15 +4,16 @@ using System.Text;
 using System.Globalization;
 using System.Collections.Generic;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Extensibility;
 using System.ComponentModel;
+using ESRI.ArcGIS.Mobile.CoreApi;
+using ESRI.ArcGIS.Mobile.Native;
 
 namespace ESRI.ArcGIS.Mobile.MobileServices
 {
     /// <summary>
     /// Represents a single record in a table.
     /// </summary>
-    public sealed class FeatureDataRecord : IFeatureDataRecordEdit
+    public sealed class FeatureDataRecord : IFeatureDataRecordEdit, IFeatureDataRecord
     {
         #region private fields
 

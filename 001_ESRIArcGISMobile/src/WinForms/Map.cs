@@ -14,6 +14,9 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 using ESRI.ArcGIS.Mobile.Properties;
 using System.Threading;
+using ESRI.ArcGIS.Mobile.Sketch;
+using CoreColor = ESRI.ArcGIS.Mobile.NativeMethods.CoreColor;
+using Point = System.Drawing.Point;
 
 
 namespace ESRI.ArcGIS.Mobile.WinForms
@@ -44,7 +47,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         /// <summary>
         /// Built-in Navigation Map action maintained only when this map does not have not have a user defined map action.
         /// </summary>
-        private MapAction _builtInMapAction = new BuiltInMapAction();
+        private MapAction _builtInMapAction = new PanMapAction();
 
         /// <summary>
         /// Indicates whether we should use threads to draw layers or do it sequentially.
@@ -797,7 +800,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                 if (NativeMapHandle.IsInvalid)
                     return;
                 NativeMethods.Map_SetAntialiasingFactor(NativeMapHandle,
-                                                     _antialiased ? AntiAliasingOption.Antialiased : AntiAliasingOption.Aliased);
+                                                     _antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None);
                 Refresh();
             }
         }
@@ -853,6 +856,15 @@ namespace ESRI.ArcGIS.Mobile.WinForms
             // Initialize clear the reference, so the map counts as uninitialized even with a
             // handle.
             get { return _spatialReference != null && NativeMapHandle != null && !NativeMapHandle.IsInvalid; }
+        }
+
+        /// <summary>
+        /// Whether the map has a spatial reference and a native map, as the map actions and
+        /// sketch tools check before they act.
+        /// </summary>
+        internal bool IsInitialized
+        {
+            get { return ((IIMap)this).IsInitialized; }
         }
 
         /// <summary>
@@ -923,7 +935,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                 NativeMethods.Map_SetDrawingEnabled(NativeMapHandle, true);
                 NativeMethods.Map_SetRotationAngle(NativeMapHandle, ref _rotationAngle);
                 NativeMethods.Map_SetBackgroundColor(NativeMapHandle, new CoreColor(BackColor), false);
-                var antialiasing = _antialiased ? AntiAliasingOption.Antialiased : AntiAliasingOption.Aliased;
+                var antialiasing = _antialiased ? AntiAliasingOption.TwoByTwo : AntiAliasingOption.None;
                 NativeMethods.Map_SetAntialiasingFactor(NativeMapHandle, antialiasing);
                 Size size = ClientSize;
                 NativeMethods.Map_SetSize(NativeMapHandle, ref size);
@@ -1551,7 +1563,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                         MapLayers.Clear();
                         foreach (var disposableLayer in disposableLayers)
                         {
-                            disposableLayer.Dispose();
+                            ((IDisposable)disposableLayer).Dispose();
                         }
                     }
                 }

@@ -4,6 +4,8 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
+using ESRI.ArcGIS.Mobile.Sketch;
+using SnappingResult = ESRI.ArcGIS.Mobile.Sketch.SnappingResult;
 using Coordinate = ESRI.ArcGIS.Mobile.Geometries.Coordinate;
 using Envelope = ESRI.ArcGIS.Mobile.Geometries.Envelope;
 using Geometry = ESRI.ArcGIS.Mobile.Geometries.Geometry;
@@ -13,6 +15,7 @@ using Math = System.Math;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     /// <summary>
     /// Provides abstract implementation of base sketching tool. 
     /// </summary>
@@ -728,9 +731,9 @@ namespace ESRI.ArcGIS.Mobile.WinForms
             _snappingTip = string.Empty;
             if (_snappingResult == null) return null;
 
-            // Falls back to the feature source name when the agent has no name of its own.
+            // Falls back to the map layer name when the agent has no name of its own.
             _snappingTip = string.IsNullOrEmpty(_snappingResult.SnappingAgent.Name)
-                                     ? _snappingResult.SnappingAgent.FeatureSource.Name
+                                     ? _snappingResult.SnappingAgent.MapLayer.Name
                                      : _snappingResult.SnappingAgent.Name;
 
             double tolerance = SnappingEnvironment.ToleranceInMapUnits;
