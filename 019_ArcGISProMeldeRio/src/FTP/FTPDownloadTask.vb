@@ -5,8 +5,8 @@ Imports ArcGISPro_MeldeRio.Processing
 Namespace FTP
 ''' <summary>
 ''' Fetches the chosen server files into a local folder. A file that fails is noted in
-''' DownloadErrors (name, message) and the others go on; OutputPaths gives each fetched file's
-''' local path by name.
+''' DownloadErrors (server path, error) and the others go on; OutputPaths gives each fetched file's
+''' local path by its server path.
 ''' </summary>
 Public Class FTPDownloadTask
     Inherits ProcessingTask
@@ -43,9 +43,9 @@ Public Class FTPDownloadTask
             Dim localPath = IO.Path.Combine(_outputFolder, entry.FileName)
             Try
                 Await FTPManager.DownloadFileFromFTP(_pwd, entry, localPath, If(TaskProgress.CancellationTokenSource?.Token, Nothing))
-                OutputPaths(entry.FileName) = localPath
+                OutputPaths(entry.FullName) = localPath
             Catch ex As Exception When Not TypeOf ex Is OperationCanceledException
-                DownloadErrors(entry.FileName) = ex
+                DownloadErrors(entry.FullName) = ex
             End Try
             TaskProgress.PerformStep()
         Next
