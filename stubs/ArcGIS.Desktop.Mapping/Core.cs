@@ -206,7 +206,11 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
 
         public static IReadOnlyList<KeyValuePair<string, string>> MakeEnvironmentArray(object outputCoordinateSystem = null, object extent = null, object workspace = null,
             object overwriteoutput = null, object scratchWorkspace = null, object cellSize = null, object compression = null, object pyramid = null, object rasterStatistics = null,
-            object resamplingMethod = null, object tileSize = null, object nodata = null, object geographicTransformations = null, object outputZFlag = null, object outputMFlag = null)
+            object resamplingMethod = null, object tileSize = null, object nodata = null, object geographicTransformations = null, object outputZFlag = null, object outputMFlag = null,
+            object environment16 = null, object environment17 = null, object environment18 = null, object environment19 = null, object environment20 = null,
+            object environment21 = null, object environment22 = null, object environment23 = null, object environment24 = null, object environment25 = null,
+            object environment26 = null, object environment27 = null, object environment28 = null, object environment29 = null, object environment30 = null,
+            object environment31 = null, object environment32 = null, object environment33 = null, object environment34 = null)
         {
             var env = new List<KeyValuePair<string, string>>();
             void Add(string k, object v) { if (v != null) env.Add(new KeyValuePair<string, string>(k, ValueText(v))); }
@@ -214,6 +218,10 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             Add("scratchWorkspace", scratchWorkspace); Add("cellSize", cellSize); Add("compression", compression); Add("pyramid", pyramid);
             Add("rasterStatistics", rasterStatistics); Add("resamplingMethod", resamplingMethod); Add("tileSize", tileSize); Add("nodata", nodata);
             Add("geographicTransformations", geographicTransformations); Add("outputZFlag", outputZFlag); Add("outputMFlag", outputMFlag);
+            // Environments past these are kept under their position, which is all the stand-in knows of them.
+            var more = new[] { environment16, environment17, environment18, environment19, environment20, environment21, environment22, environment23, environment24, environment25,
+                               environment26, environment27, environment28, environment29, environment30, environment31, environment32, environment33, environment34 };
+            for (int i = 0; i < more.Length; i++) Add("environment" + (i + 16), more[i]);
             return env;
         }
 
@@ -274,5 +282,39 @@ namespace ArcGIS.Desktop.Editing
     }
 }
 
-namespace ArcGIS.Desktop.Catalog { internal static class CatalogNamespace { } }
+namespace ArcGIS.Desktop.Catalog
+{
+    using ArcGIS.Desktop.Core;
+
+    /// <summary>Filter ids of the host's browse dialogs.</summary>
+    public static class ItemFilters
+    {
+        public const string Folders = "esri_browseDialogFilters_folders";
+        public const string Workspaces = "esri_browseDialogFilters_workspaces_all";
+        public const string Geodatabases = "esri_browseDialogFilters_geodatabases";
+    }
+
+    /// <summary>The host's browse dialog. The stand-in has no user to browse: it shows nothing and returns no choice.</summary>
+    public class OpenItemDialog
+    {
+        public string Title { get; set; }
+        public string InitialLocation { get; set; }
+        public bool MultiSelect { get; set; }
+        public string Filter { get; set; }
+        public IEnumerable<Item> Items { get; private set; } = new List<Item>();
+        public bool? ShowDialog() => false;
+    }
+
+    /// <summary>The host's save dialog; like the browse dialog, it returns no choice.</summary>
+    public class SaveItemDialog
+    {
+        public string Title { get; set; }
+        public string InitialLocation { get; set; }
+        public string DefaultExt { get; set; }
+        public string Filter { get; set; }
+        public bool OverwritePrompt { get; set; }
+        public string FilePath { get; set; }
+        public bool? ShowDialog() => false;
+    }
+}
 namespace ArcGIS.Desktop.Internal.CatalogControls { internal static class InternalCatalogControls { } }

@@ -70,22 +70,4 @@ namespace System.Windows.Media
             get { return Color.FromArgb(0, 255, 255, 255); }
         }
     }
-
-    public abstract class Brush
-    {
-    }
-
-    public sealed class SolidColorBrush : Brush
-    {
-        public SolidColorBrush()
-        {
-        }
-
-        public SolidColorBrush(Color color)
-        {
-            Color = color;
-        }
-
-        public Color Color { get; set; }
-    }
 }
