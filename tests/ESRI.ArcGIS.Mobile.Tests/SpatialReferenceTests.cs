@@ -55,7 +55,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 Assert.True(utm.EquivalentTo(SpatialReference.Create(32632)));
                 Assert.False(utm.EquivalentTo(SpatialReference.Create(4326)));
             }
-            Assert.Throws<ArgumentException>(() => SpatialReference.Create("PROJCS[nonsense"));
+            Assert.Throws<ArgumentException>(() => SpatialReference.Create("PROJCS[\"Unknown\""));
         }
 
         [Fact]
@@ -64,10 +64,10 @@ namespace ESRI.ArcGIS.Mobile.Tests
             using (SpatialReference utm = SpatialReference.Create(32632))
             {
                 // 9°E is the zone's central meridian: easting 500000 exactly, northing about
-                // 5539109.82 m at 50°N.
+                // 5538630.70 m at 50°N.
                 Coordinate projected = utm.FromWgs84(9.0, 50.0);
                 Assert.Equal(500000.0, projected.X, 3);
-                Assert.Equal(5539109.82, projected.Y, 0);
+                Assert.Equal(5538630.70, projected.Y, 1);
 
                 Coordinate east = utm.FromWgs84(new Coordinate(10.0, 50.0));
                 Assert.InRange(east.X, 571000, 572000);
@@ -88,8 +88,8 @@ namespace ESRI.ArcGIS.Mobile.Tests
             using (SpatialReference mercator = SpatialReference.Create(3857))
             {
                 Coordinate projected = mercator.FromWgs84(-117.19568, 34.05648);
-                Assert.Equal(-13046103.2, projected.X, 0);
-                Assert.Equal(4036926.2, projected.Y, 0);
+                Assert.Equal(-13046163.42, projected.X, 1);
+                Assert.Equal(4036388.43, projected.Y, 1);
             }
         }
 

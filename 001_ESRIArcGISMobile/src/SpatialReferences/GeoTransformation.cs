@@ -10,7 +10,8 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
     /// <remarks>
     /// A transformation built from a single spatial reference changes no datum (the "null"
     /// method); one built from a spatial reference and parameters goes from that spatial
-    /// reference's datum to WGS84, as a mobile cache defines it.
+    /// reference's datum to WGS84, as a mobile cache defines it. The transformation holds its own
+    /// copies of the coordinate systems it joins, so disposing it frees nothing its callers hold.
     /// </remarks>
     public class GeoTransformation : IDisposable
     {
@@ -27,8 +28,8 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                 throw new ArgumentNullException("spatialReference");
             }
             PeGeogcs geogcs = spatialReference.PeGeographicCoordinateSystem;
-            m_geoTransformation = PeGeogtran.fromArgs(geogcs.getName() + "_To_WGS_1984", geogcs, Wgs84Geogcs(),
-                PeFactory.method(PeMethodDefs.PE_MTH_NULL), new PeParameter[0]);
+            m_geoTransformation = PeGeogtran.fromArgs(geogcs.getName() + "_To_WGS_1984", (PeGeogcs)geogcs.clone(), Wgs84Geogcs(),
+                PeFactory.method(PeMethodDefs.PE_MTH_NULL), new PeParameter[PeDefs.PE_PARM_MAX]);
             Name = m_geoTransformation.getName();
             GeoTransformationType = GeoTransformationType.Direct;
             IsReversible = true;
@@ -39,8 +40,8 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
         /// </summary>
         internal GeoTransformation(PeGeogcs geogcs)
         {
-            m_geoTransformation = PeGeogtran.fromArgs(geogcs.getName(), geogcs, geogcs,
-                PeFactory.method(PeMethodDefs.PE_MTH_NULL), new PeParameter[0]);
+            m_geoTransformation = PeGeogtran.fromArgs(geogcs.getName(), (PeGeogcs)geogcs.clone(), (PeGeogcs)geogcs.clone(),
+                PeFactory.method(PeMethodDefs.PE_MTH_NULL), new PeParameter[PeDefs.PE_PARM_MAX]);
             Name = m_geoTransformation.getName();
             GeoTransformationType = GeoTransformationType.Direct;
             IsReversible = true;
@@ -55,7 +56,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
             {
                 throw new ArgumentNullException("geogtran");
             }
-            m_geoTransformation = geogtran;
+            m_geoTransformation = (PeGeogtran)geogtran.clone();
             Name = geogtran.getName();
             GeoTransformationType = ToGeoTransformationType(geogtran.getMethod().getCode());
             IsReversible = true;
@@ -82,14 +83,17 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
             {
                 throw new ArgumentException(Properties.Resources.InvalidOperationException_NoDefinedGeoTransformation, "parameters");
             }
-            PeParameter[] peParameters = new PeParameter[codes.Length];
+            // The engine keeps a transformation's parameters in fixed slots (translations 0 to 2,
+            // rotations 3 to 5, scale 6, rotation origin 7 to 9, longitude offset 10).
+            PeParameter[] peParameters = new PeParameter[PeDefs.PE_PARM_MAX];
             for (int i = 0; i < codes.Length; i++)
             {
-                peParameters[i] = PeFactory.parameter(codes[i]);
-                peParameters[i].setValue(parameters[i]);
+                int slot = type == GeoTransformationType.LongitudeRotation ? PeDefs.PE_PARM_DLON : i;
+                peParameters[slot] = PeFactory.parameter(codes[i]);
+                peParameters[slot].setValue(parameters[i]);
             }
             m_geoTransformation = PeGeogtran.fromArgs(string.IsNullOrEmpty(name) ? type.ToString() : name,
-                spatialReference.PeGeographicCoordinateSystem, Wgs84Geogcs(), PeFactory.method(MethodCode(type)), peParameters);
+                (PeGeogcs)spatialReference.PeGeographicCoordinateSystem.clone(), Wgs84Geogcs(), PeFactory.method(MethodCode(type)), peParameters);
             Name = m_geoTransformation.getName();
             GeoTransformationType = type;
             IsReversible = isReversible;
@@ -152,7 +156,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
 
         private static PeGeogcs Wgs84Geogcs()
         {
-            return (PeGeogcs)PeFactory.coordsys(SpatialReference.Wgs84Code);
+            return (PeGeogcs)PeFactory.coordsys(SpatialReference.Wgs84Code).clone();
         }
 
         private static int MethodCode(GeoTransformationType type)
