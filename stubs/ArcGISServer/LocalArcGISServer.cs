@@ -8,7 +8,8 @@
 //   secure/arcgis/rest/  a token-secured 10.22 server; its token service is
 //                        secure/arcgis/tokens/generateToken (user "field", password "field.2010").
 // Each holds the services Basemap (MapServer, compact tile cache), Geocode (GeocodeServer) and the
-// folder Field with Parcels as MapServer, FeatureServer and MobileServer. The geocode service
+// folder Field with Parcels as MapServer, FeatureServer and MobileServer; Basemap serves its tiles
+// (tile/level/row/column, levels 0 to 3). The geocode service
 // knows three addresses (see Addresses) and answers findAddressCandidates and reverseGeocode.
 // Errors are answered as the server does, with status 200 and an "error" object; only the token
 // service refuses bad credentials with 403.
@@ -219,12 +220,13 @@ namespace ArcGISServer
                         }
                     }
                     int status = 200;
-                    string body = Route(request.Url.AbsolutePath.Trim('/'), parameters, ref status);
+                    string contentType = "text/plain; charset=utf-8";
+                    string body = Route(request.Url.AbsolutePath.Trim('/'), parameters, ref status, out contentType);
                     response.StatusCode = status;
                     if (body != null)
                     {
-                        byte[] bytes = Encoding.UTF8.GetBytes(body);
-                        response.ContentType = "text/plain; charset=utf-8";
+                        byte[] bytes = contentType.StartsWith("text/", StringComparison.Ordinal) ? Encoding.UTF8.GetBytes(body) : Encoding.ASCII.GetBytes(body);
+                        response.ContentType = contentType;
                         response.ContentLength64 = bytes.Length;
                         response.OutputStream.Write(bytes, 0, bytes.Length);
                     }
@@ -238,8 +240,9 @@ namespace ArcGISServer
             }
         }
 
-        private string Route(string path, NameValueCollection parameters, ref int status)
+        private string Route(string path, NameValueCollection parameters, ref int status, out string contentType)
         {
+            contentType = "text/plain; charset=utf-8";
             if (path.Equals("secure/arcgis/tokens/generateToken", StringComparison.OrdinalIgnoreCase))
             {
                 return GenerateToken(parameters, ref status);
@@ -305,6 +308,12 @@ namespace ArcGISServer
             if (services.Equals("Geocode/GeocodeServer/reverseGeocode", StringComparison.OrdinalIgnoreCase))
             {
                 return ReverseGeocode(parameters);
+            }
+
+            string[] tile = services.Split('/');
+            if (tile.Length == 6 && tile[0] == "Basemap" && tile[1] == "MapServer" && tile[2] == "tile")
+            {
+                return Tile(tile[3], tile[4], tile[5], ref status, out contentType);
             }
 
             string resource = null;
@@ -483,6 +492,32 @@ namespace ArcGISServer
             }
             json.Append("]}");
             return json.ToString();
+        }
+
+        /// <summary>
+        /// The image of one tile of the Basemap cache: levels 0 to 3, each 2^level tiles square;
+        /// its bytes name the tile (see <see cref="TileImage"/>). Tiles outside are not found.
+        /// </summary>
+        private static string Tile(string levelText, string rowText, string columnText, ref int status, out string contentType)
+        {
+            contentType = "image/png";
+            int level, row, column;
+            if (!int.TryParse(levelText, NumberStyles.None, CultureInfo.InvariantCulture, out level) ||
+                !int.TryParse(rowText, NumberStyles.None, CultureInfo.InvariantCulture, out row) ||
+                !int.TryParse(columnText, NumberStyles.None, CultureInfo.InvariantCulture, out column) ||
+                level > 3 || row >= 1 << level || column >= 1 << level)
+            {
+                status = 404;
+                contentType = "text/plain; charset=utf-8";
+                return "Tile not found.";
+            }
+            return TileImage(level, row, column);
+        }
+
+        /// <summary>The bytes served for a tile of the Basemap cache.</summary>
+        public static string TileImage(int level, int row, int column)
+        {
+            return string.Format(CultureInfo.InvariantCulture, "PNG tile {0}/{1}/{2}", level, row, column);
         }
 
         private static string Description(ServiceRecord record)

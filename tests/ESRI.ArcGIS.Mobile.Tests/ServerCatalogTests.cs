@@ -1,11 +1,16 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Text;
+using System.Threading;
 using ArcGISServer;
+using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 using ESRI.ArcGIS.Mobile.CatalogServices;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.Locators;
+using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices;
 using Xunit;
 
 namespace ESRI.ArcGIS.Mobile.Tests
@@ -129,6 +134,45 @@ namespace ESRI.ArcGIS.Mobile.Tests
             ServerCatalog refused = ServerCatalog.Create(_server.SecureRestUrl, new TokenCredential(LocalArcGISServer.UserName, "wrong"), null);
             TokenCredentialException error = Assert.Throws<TokenCredentialException>(() => refused.GetServicesInfo());
             Assert.Equal(403, error.StatusCode);
+        }
+
+        [Fact]
+        public void OnlineTileLayerFetchesMissingTilesIntoItsLocalCache()
+        {
+            string cache = Path.Combine(Path.GetTempPath(), "ESRI.ArcGIS.Mobile.Tests", "online-" + Guid.NewGuid().ToString("N"));
+            TileWebEngine engine = new TileWebEngine(_server.RestUrl + "/services/Basemap/MapServer", cache);
+            List<TileMapLayerErrorEventArgs> errors = new List<TileMapLayerErrorEventArgs>();
+            int arrived = 0;
+            engine.TileRequestErrorCallBack = errors.Add;
+            engine.DataChangedCallBack = extent => Interlocked.Increment(ref arrived);
+            engine.Open();
+            try
+            {
+                Assert.Empty(errors);
+                Assert.True(engine.IsOpen);
+                Assert.Equal(4, engine.TileCacheInfo.TileInfo.Lods.Count);
+                Assert.Equal(-20037508.342787, engine.TileCacheInfo.TileInfo.Origin.X, 6);
+                Assert.Equal(-13100000, engine.TileCacheInfo.FullExtent.XMin);
+
+                // The north-west quarter of the world at level 1 is the tile at row 0, column 0.
+                Envelope view = new Envelope(-20000000, 100, -100, 20000000);
+                MapTiles first = engine.GetMapTiles(view, view, 256, 256);
+                Assert.Equal(1, first.Level);
+                Assert.Null(Assert.Single(first.Tiles));
+
+                SpinWait.SpinUntil(() => Volatile.Read(ref arrived) > 0, 20000);
+                Assert.Equal(1, arrived);
+                MapTiles second = engine.GetMapTiles(view, view, 256, 256);
+                byte[] expected = Encoding.ASCII.GetBytes(LocalArcGISServer.TileImage(1, 0, 0));
+                // The cached file is read back in whole blocks, so the image may be padded.
+                Assert.Equal(expected, Assert.Single(second.Tiles).Take(expected.Length).ToArray());
+                Assert.Empty(errors);
+            }
+            finally
+            {
+                engine.Close();
+            }
+            Assert.False(Directory.Exists(cache));
         }
 
         [Fact]
