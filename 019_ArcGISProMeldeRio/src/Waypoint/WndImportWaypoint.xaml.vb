@@ -2,10 +2,10 @@ Imports ARCGIS.DESKTOP.FRAMEWORK.DIALOGS
 Imports ARCGIS.CORE.CIM
 Imports ARCGIS.DESKTOP.MAPPING
 Imports ARCGISPRO_MELDERIO.BROWSERDIALOGS
-Imports ARCGISPRO_MELDERIO.PORTAILGSF.PORTAILGSFMANAGER
+Imports ArcGISPro_MeldeRio.PortailVALVOBEX.PortailVALVOBEXManager
 Imports ARCGISPRO_MELDERIO.FILEHELPER.FILE
 Imports ARCGISPRO_MELDERIO.OUTILSPROTASK.BASETASK
-Imports ARCGISPRO_MELDERIO.PORTAILGSF
+Imports ArcGISPro_MeldeRio.PortailVALVOBEX
 Imports ARCGISPRO_MELDERIO.FTP
 Imports ARCGISPRO_MELDERIO.OUTILSPROTASK
 Imports ARCGISPRO_MELDERIO.GEOPROCESS
@@ -83,7 +83,7 @@ Public Class WndImportWaypoint
     ''' Walks the folder tree recursively and returns only checked files, never folders. With no
     ''' argument it starts from CloudEntries.
     ''' </summary>
-    Default Public ReadOnly Property SelectedCloudEntries(Optional entries As List(Of FtpEntry) = Nothing) As List(Of FtpEntry)
+    Public ReadOnly Property SelectedCloudEntries(Optional entries As List(Of FtpEntry) = Nothing) As List(Of FtpEntry)
         Get
             If entries Is Nothing Then entries = CloudEntries
 

@@ -53,7 +53,7 @@ Public Class ProximiteInterGeometrieTask
         If _featureLayer Is Nothing Then Throw New ArgumentNullException("featureLayer")
     End Sub
 
-    Private Function IsPolygonValid(geometry As Geometry) As Boolean
+    Private Function IsPolygonValid(geometry As ArcGIS.Core.Geometry.Geometry) As Boolean
         ' The area is divided by 10000 before the comparison, so polygons use a threshold on a
         ' scale 10000 times larger than polylines. For example, an area of 25000 gives 2.5, which
         ' passes a threshold of 2.
@@ -61,7 +61,7 @@ Public Class ProximiteInterGeometrieTask
         Return areaGeometry >= Me._smallGeometryThreshold
     End Function
 
-    Private Function IsPolylineValid(geometry As Geometry) As Boolean
+    Private Function IsPolylineValid(geometry As ArcGIS.Core.Geometry.Geometry) As Boolean
         ' Polylines compare their raw length against the same threshold value that polygons use.
         Dim lengthGeometry As Double = GeometryEngine.Instance.Length(geometry)
         Return lengthGeometry >= Me._smallGeometryThreshold
@@ -113,7 +113,7 @@ Public Class ProximiteInterGeometrieTask
 
         Dim errorPoints As ConcurrentQueue(Of ErrorPoint) = New ConcurrentQueue(Of ErrorPoint)
 
-        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, Me.TaskProgress.CancellationTokenSource?.Token)
+        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, If(Me.TaskProgress.CancellationTokenSource?.Token, System.Threading.CancellationToken.None))
 
         ' Points are merged only when X and Y are exactly equal, keeping the first one. Points
         ' that differ by any amount stay separate.
@@ -178,7 +178,7 @@ Public Class ProximiteInterGeometrieTask
                                                  ' Cancellation is checked once per row, so a long
                                                  ' scan can stop part way through.
                                                  cancelToken.ThrowIfCancellationRequested()
-                                                 Dim geom As Geometry = Row.GetShape()
+                                                 Dim geom As ArcGIS.Core.Geometry.Geometry = Row.GetShape()
 
                                                  ' Features below the size threshold are dropped here
                                                  ' and never take part in the proximity check.

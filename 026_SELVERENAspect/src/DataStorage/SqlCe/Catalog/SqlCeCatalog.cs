@@ -66,7 +66,14 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
             InnerStorage.Update();
         }
 
-        public SqlCeCatalog(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.Normal)
+        /// <summary>
+        /// A catalog opened without a lock file.
+        /// </summary>
+        public SqlCeCatalog(string projectPath) : this(projectPath, (LockFile)null)
+        {
+        }
+
+        public SqlCeCatalog(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite)
         {
         }
 
