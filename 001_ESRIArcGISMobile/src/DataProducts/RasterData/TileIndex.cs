@@ -8,6 +8,14 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
   public class TileIndex
   {
     /// <summary>
+    /// A tile without its extent, as a downloader lists the tiles to fetch.
+    /// </summary>
+    public TileIndex(int level, int column, int row)
+      : this(level, column, row, null)
+    {
+    }
+
+    /// <summary>
     /// Initializes a new instance of the <see cref="TileIndex"/> class.
     /// </summary>
     /// <param name="level">The level of detail.</param>
@@ -43,6 +51,21 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
     /// Gets the <see cref="Envelope"/> of the tile.
     /// </summary>
     public Envelope Extent { get; private set; }
+
+    /// <summary>
+    /// Two indexes are the same tile when level, column and row agree, so queued requests and
+    /// tile lists find a tile again.
+    /// </summary>
+    public override bool Equals(object obj)
+    {
+      TileIndex other = obj as TileIndex;
+      return other != null && other.LevelOfDetail == LevelOfDetail && other.Column == Column && other.Row == Row;
+    }
+
+    public override int GetHashCode()
+    {
+      return (LevelOfDetail * 397 ^ Column) * 397 ^ Row;
+    }
 
     /// <summary>
     /// Outputs the <see cref="TileIndex"/> as a readable string.
