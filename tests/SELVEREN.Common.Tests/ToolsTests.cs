@@ -160,7 +160,8 @@ namespace SELVEREN.Common.Tests
 
             var ran = false;
             var task = Task.Factory.StartNew(() => ran = true);
-            Assert.True(task.Wait(5000) || task.IsCompleted);
+            // A finished task disposes itself, so Wait may meet a disposed task: poll instead.
+            Assert.True(SpinWait.SpinUntil(() => task.IsCompleted, 5000));
             Assert.True(ran);
 
             var token = new SELVEREN.Common.Tasks.CancellationToken();
