@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Drawing;
 using System.IO;
 using System.Runtime.InteropServices;
 
@@ -30,15 +31,71 @@ namespace ESRI.ArcGIS.Mobile.Native
       public int y;
     }
 
-    [DllImport(User32)]
-    internal static extern IntPtr GetDC(IntPtr hWnd);
+    [DllImport(User32, EntryPoint = "GetDC")]
+    private static extern IntPtr GetWindowDC(IntPtr hWnd);
 
-    [DllImport(User32)]
-    internal static extern int ReleaseDC(IntPtr hWnd, IntPtr hdc);
+    [DllImport(User32, EntryPoint = "ReleaseDC")]
+    private static extern int ReleaseWindowDC(IntPtr hWnd, IntPtr hdc);
 
-    [DllImport(Gdi32)]
+    [DllImport(Gdi32, EntryPoint = "BitBlt")]
     [return: MarshalAs(UnmanagedType.Bool)]
-    internal static extern bool BitBlt(IntPtr hdc, int nXDest, int nYDest, int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, uint dwRop);
+    private static extern bool GdiBitBlt(IntPtr hdc, int nXDest, int nYDest, int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, uint dwRop);
+
+    private static bool IsWindows
+    {
+      get { return Environment.OSVersion.Platform == PlatformID.Win32NT; }
+    }
+
+    /// <summary>
+    /// A device context of the window; elsewhere than on Windows there is none to draw on outside
+    /// a paint, and zero is returned.
+    /// </summary>
+    internal static IntPtr GetDC(IntPtr hWnd)
+    {
+      return IsWindows ? GetWindowDC(hWnd) : IntPtr.Zero;
+    }
+
+    internal static int ReleaseDC(IntPtr hWnd, IntPtr hdc)
+    {
+      return IsWindows ? ReleaseWindowDC(hWnd, hdc) : 1;
+    }
+
+    /// <summary>
+    /// Copies from a canvas of the map core to a device context. Elsewhere than on Windows the
+    /// device contexts are those System.Drawing gives out, and the copy goes through it.
+    /// </summary>
+    internal static bool BitBlt(IntPtr hdc, int nXDest, int nYDest, int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, uint dwRop)
+    {
+      if (IsWindows)
+      {
+        return GdiBitBlt(hdc, nXDest, nYDest, nWidth, nHeight, hdcSrc, nXSrc, nYSrc, dwRop);
+      }
+      CoreCanvas source = CoreCanvas.FromDeviceContext(hdcSrc);
+      if (source == null || hdc == IntPtr.Zero)
+      {
+        return false;
+      }
+      DrawImage(hdc, source.Bitmap, new Rectangle(nXDest, nYDest, nWidth, nHeight), new Rectangle(nXSrc, nYSrc, nWidth, nHeight));
+      return true;
+    }
+
+    /// <summary>
+    /// Draws the part of the image on the device context.
+    /// </summary>
+    internal static void DrawImage(IntPtr hdc, Image image, Rectangle destination, Rectangle source)
+    {
+      try
+      {
+        using (Graphics graphics = Graphics.FromHdc(hdc))
+        {
+          graphics.DrawImage(image, destination, source, GraphicsUnit.Pixel);
+        }
+      }
+      catch (Exception)
+      {
+        // A device context System.Drawing cannot draw on: nothing is drawn.
+      }
+    }
 
     [DllImport(User32)]
     [return: MarshalAs(UnmanagedType.Bool)]

@@ -1,0 +1,74 @@
+// Stand-in for ESRIMobileCore.dll (the native map renderer and cache engine of ESRI.ArcGIS.Mobile):
+// the features of a server's answer as the sync agents hand them to the cache engine.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Text;
+
+namespace ESRI.ArcGIS.Mobile
+{
+    internal static class CoreServerData
+    {
+        /// <summary>
+        /// From the start index: a count (Int32), then for each feature its id (Int32), whether it
+        /// is removed (Boolean) and, when it is not, for each field in order whether it has a value
+        /// (Boolean) and the value (Int16, Int32, Single or Double as the field's type says, a date
+        /// as an OLE Automation Double, text, guids and global ids as strings, blobs as a length and
+        /// bytes), then the geometry as a length (0 for none) and the core's geometry bytes. The
+        /// ids of removed features go to the list given; the other features are returned.
+        /// </summary>
+        internal static List<CoreFeature> ReadFeatures(CoreLayer layer, byte[] data, int start, List<int> removed)
+        {
+            List<CoreFeature> features = new List<CoreFeature>();
+            using (BinaryReader reader = new BinaryReader(new MemoryStream(data, start, data.Length - start), Encoding.UTF8))
+            {
+                int count = reader.ReadInt32();
+                for (int i = 0; i < count; i++)
+                {
+                    int fid = reader.ReadInt32();
+                    if (reader.ReadBoolean())
+                    {
+                        removed.Add(fid);
+                        continue;
+                    }
+                    CoreFeature feature = new CoreFeature(layer, fid);
+                    for (int f = 0; f < layer.Schema.Fields.Count; f++)
+                    {
+                        if (reader.ReadBoolean())
+                        {
+                            feature.Values[f] = ReadValue(reader, layer.Schema.Fields[f].NativeType);
+                        }
+                    }
+                    int length = reader.ReadInt32();
+                    feature.Geometry = length == 0 ? null : CoreGeometry.FromBytes(reader.ReadBytes(length));
+                    features.Add(feature);
+                }
+            }
+            return features;
+        }
+
+        private static object ReadValue(BinaryReader reader, NativeFieldType type)
+        {
+            switch (type)
+            {
+                case NativeFieldType.Int16:
+                    return reader.ReadInt16();
+                case NativeFieldType.Int32:
+                case NativeFieldType.Oid:
+                    return reader.ReadInt32();
+                case NativeFieldType.Single:
+                    return reader.ReadSingle();
+                case NativeFieldType.Double:
+                    return reader.ReadDouble();
+                case NativeFieldType.Date:
+                case NativeFieldType.DateTime:
+                    return DateTime.FromOADate(reader.ReadDouble());
+                case NativeFieldType.Blob:
+                case NativeFieldType.Raster:
+                    return CoreValues.FromStored(type, reader.ReadBytes(reader.ReadInt32()));
+                default:
+                    return CoreValues.FromStored(type, reader.ReadString());
+            }
+        }
+    }
+}
