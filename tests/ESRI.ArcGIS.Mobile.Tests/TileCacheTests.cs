@@ -46,7 +46,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
             return Encoding.ASCII.GetBytes(string.Format(CultureInfo.InvariantCulture, "tile L{0} R{1} C{2}", level, row, column));
         }
 
-        private static string ConfXml(string storageFormat)
+        internal static string ConfXml(string storageFormat)
         {
             return "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n" +
                 "<CacheInfo xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:xs=\"http://www.w3.org/2001/XMLSchema\" " +
@@ -78,7 +78,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 "</CacheInfo>\n";
         }
 
-        private const string ConfCdi =
+        internal const string ConfCdi =
             "<?xml version=\"1.0\" encoding=\"utf-8\"?>\n" +
             "<EnvelopeN xmlns:xsi=\"http://www.w3.org/2001/XMLSchema-instance\" xmlns:typens=\"http://www.esri.com/schemas/ArcGIS/10.1\" xsi:type=\"typens:EnvelopeN\">\n" +
             " <XMin>0</XMin><YMin>488</YMin><XMax>512</XMax><YMax>1000</YMax>\n" +
