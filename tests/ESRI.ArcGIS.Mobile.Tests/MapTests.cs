@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 using ESRI.ArcGIS.Mobile.Geometries;
@@ -139,6 +140,29 @@ namespace ESRI.ArcGIS.Mobile.Tests
             // The view is shrunk into the dragged box (half the map's width, in its middle): the
             // map shows twice as much around the same center.
             AssertEnvelope(-64, 760, 192, 1016, _map.Extent);
+        }
+
+        [Fact]
+        public void SketchToolsAddInsertAndMoveVertices()
+        {
+            SketchGraphicLayer sketch = new SketchGraphicLayer();
+            _map.MapGraphicLayers.Add(sketch);
+            sketch.Geometry = new Polyline();
+
+            _map.MapAction = new AddVertexSketchTool();
+            _map.Tap(64, 64);
+            _map.Tap(192, 64);
+            _map.Tap(192, 192);
+            _map.MapAction = new InsertVertexSketchTool();
+            _map.Tap(128, 65);
+            _map.MapAction = new MoveVertexSketchTool();
+            _map.Tap(191, 190);
+            _map.Tap(128, 192);
+
+            // Three clicks add three vertices; the insert snaps onto the first segment; the move
+            // takes the last vertex and drops it where the second click is.
+            CoordinateCollection vertices = sketch.Geometry.Parts[0];
+            Assert.Equal(new[] { "128 872", "256 872", "384 872", "256 616" }, vertices.Select(c => c.X + " " + c.Y).ToArray());
         }
     }
 }
