@@ -34,7 +34,11 @@ namespace ESRI.ArcGIS.Mobile
 
         internal static CacheSchema Parse(byte[] data)
         {
-            CacheSchema schema = JsonConvert.DeserializeObject<CacheSchema>(Encoding.UTF8.GetString(data));
+            CacheSchema schema;
+            using (StreamReader reader = new StreamReader(new MemoryStream(data), Encoding.UTF8, true))
+            {
+                schema = JsonConvert.DeserializeObject<CacheSchema>(reader.ReadToEnd());
+            }
             if (schema == null || schema.Layers == null)
             {
                 throw new InvalidDataException("The cache schema holds no layers.");
@@ -128,7 +132,8 @@ namespace ESRI.ArcGIS.Mobile
         public int RasterHeight;
 
         /// <summary>
-        /// Fills what a schema may leave out: the feature id field.
+        /// Fills what a schema may leave out (the feature id field) and puts the feature id last
+        /// of the fields, where the 9.3 classes read it (the 10.x ones find it by name).
         /// </summary>
         internal void Normalize()
         {
@@ -136,10 +141,13 @@ namespace ESRI.ArcGIS.Mobile
             {
                 Fields = new List<FieldData>();
             }
-            if (IndexOf(FidField) < 0)
+            int fidIndex = IndexOf(FidField);
+            FieldData fid = fidIndex < 0 ? new FieldData { Name = FidField, Type = (int)NativeFieldType.Oid, Editable = false, Nullable = false } : Fields[fidIndex];
+            if (fidIndex >= 0)
             {
-                Fields.Insert(0, new FieldData { Name = FidField, Type = (int)NativeFieldType.Oid, Editable = false, Nullable = false });
+                Fields.RemoveAt(fidIndex);
             }
+            Fields.Add(fid);
             if (Subtypes == null)
             {
                 Subtypes = new List<CodedValueData>();

@@ -98,12 +98,15 @@ namespace ESRI.ArcGIS.Mobile
 
         internal void Close()
         {
-            if (Connection != null)
+            lock (Sync)
             {
-                Connection.Dispose();
-                Connection = null;
+                if (Connection != null)
+                {
+                    Connection.Dispose();
+                    Connection = null;
+                }
+                Layers.Clear();
             }
-            Layers.Clear();
         }
 
         /// <summary>
@@ -142,8 +145,15 @@ namespace ESRI.ArcGIS.Mobile
             return command;
         }
 
+        /// <summary>
+        /// The cache is used from the transaction thread of the classes and from the caller's;
+        /// one statement (or transaction) at a time holds the database.
+        /// </summary>
+        internal readonly object Sync = new object();
+
         internal int Execute(string sql, params object[] values)
         {
+            lock (Sync)
             using (SQLiteCommand command = Command(sql, values))
             {
                 return command.ExecuteNonQuery();
@@ -152,6 +162,7 @@ namespace ESRI.ArcGIS.Mobile
 
         internal object Scalar(string sql, params object[] values)
         {
+            lock (Sync)
             using (SQLiteCommand command = Command(sql, values))
             {
                 object value = command.ExecuteScalar();
@@ -181,6 +192,7 @@ namespace ESRI.ArcGIS.Mobile
         /// </summary>
         internal T InTransaction<T>(Func<T> work)
         {
+            lock (Sync)
             using (SQLiteTransaction transaction = Connection.BeginTransaction())
             {
                 T result = work();

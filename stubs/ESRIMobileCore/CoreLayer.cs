@@ -128,6 +128,7 @@ namespace ESRI.ArcGIS.Mobile
             }
             sql += " ORDER BY " + FidColumn;
             List<CoreFeature> features = new List<CoreFeature>();
+            lock (Cache.Sync)
             using (SQLiteCommand command = Cache.Command(sql, values.ToArray()))
             using (SQLiteDataReader reader = command.ExecuteReader())
             {
@@ -164,6 +165,7 @@ namespace ESRI.ArcGIS.Mobile
 
         private CoreFeature Stored(int fid)
         {
+            lock (Cache.Sync)
             using (SQLiteCommand command = Cache.Command("SELECT * FROM " + Features + " WHERE " + FidColumn + " = @p0", fid))
             using (SQLiteDataReader reader = command.ExecuteReader())
             {
@@ -173,6 +175,7 @@ namespace ESRI.ArcGIS.Mobile
 
         internal CoreFeature Original(int fid)
         {
+            lock (Cache.Sync)
             using (SQLiteCommand command = Cache.Command("SELECT * FROM " + Originals + " WHERE " + FidColumn + " = @p0", fid))
             using (SQLiteDataReader reader = command.ExecuteReader())
             {
@@ -203,23 +206,24 @@ namespace ESRI.ArcGIS.Mobile
         }
 
         /// <summary>
-        /// An id that no feature of the layer has had: above every id stored and every id given
-        /// out before.
+        /// An id for a feature added here: below zero (the server's ids are above), below every id
+        /// stored and every id given out before. The server gives the feature its own id once it
+        /// takes it.
         /// </summary>
         internal int NewFid()
         {
             string key = "nextfid" + Schema.Id.ToString(CultureInfo.InvariantCulture);
             byte[] stored = Cache.GetMeta(key);
-            long next = stored == null ? 1 : BitConverter.ToInt64(stored, 0);
+            long next = stored == null ? -1 : BitConverter.ToInt64(stored, 0);
             foreach (string table in new[] { Features, Originals })
             {
-                object max = Cache.Scalar("SELECT MAX(" + FidColumn + ") FROM " + table);
-                if (max != null)
+                object min = Cache.Scalar("SELECT MIN(" + FidColumn + ") FROM " + table);
+                if (min != null)
                 {
-                    next = Math.Max(next, Convert.ToInt64(max, CultureInfo.InvariantCulture) + 1);
+                    next = Math.Min(next, Convert.ToInt64(min, CultureInfo.InvariantCulture) - 1);
                 }
             }
-            Cache.SetMeta(key, BitConverter.GetBytes(next + 1));
+            Cache.SetMeta(key, BitConverter.GetBytes(next - 1));
             return (int)next;
         }
 
@@ -284,7 +288,7 @@ namespace ESRI.ArcGIS.Mobile
 
         internal TransactionErrors SaveNew(CoreFeature feature)
         {
-            if (feature.Fid <= 0 && Schema.FidIndex >= 0)
+            if (feature.Fid >= 0)
             {
                 return TransactionErrors.InvalidFIDForNewFeature;
             }
@@ -562,7 +566,7 @@ namespace ESRI.ArcGIS.Mobile
 
         #region Attachments
 
-        private static int AttachmentState(EditState state, out string condition)
+        private static void AttachmentState(EditState state, out string condition)
         {
             switch (state)
             {
@@ -582,7 +586,6 @@ namespace ESRI.ArcGIS.Mobile
                     condition = "__edit IN (0, 4)";
                     break;
             }
-            return 0;
         }
 
         internal List<CoreAttachment> SelectAttachments(EditState state, int[] fids)
@@ -597,6 +600,7 @@ namespace ESRI.ArcGIS.Mobile
                 values.AddRange(fids.Cast<object>());
             }
             List<CoreAttachment> attachments = new List<CoreAttachment>();
+            lock (Cache.Sync)
             using (SQLiteCommand command = Cache.Command(sql + " ORDER BY ATTACHMENTID", values.ToArray()))
             using (SQLiteDataReader reader = command.ExecuteReader())
             {

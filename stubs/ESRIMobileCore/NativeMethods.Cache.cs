@@ -1186,6 +1186,7 @@ namespace ESRI.ArcGIS.Mobile
         {
             CoreLayer layer = LayerOf(nativeHandle);
             List<string> indexes = new List<string>();
+            lock (layer.Cache.Sync)
             using (System.Data.SQLite.SQLiteCommand command = layer.Cache.Command("SELECT sql FROM sqlite_master WHERE type = 'index' AND tbl_name = @p0 AND sql IS NOT NULL", "F" + layer.Schema.Id.ToString(CultureInfo.InvariantCulture)))
             using (System.Data.SQLite.SQLiteDataReader reader = command.ExecuteReader())
             {
