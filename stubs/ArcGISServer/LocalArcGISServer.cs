@@ -11,6 +11,8 @@
 // folder Field with Parcels as MapServer, FeatureServer and MobileServer; Basemap serves its tiles
 // (tile/level/row/column, levels 0 to 3). The geocode service
 // knows three addresses (see Addresses) and answers findAddressCandidates and reverseGeocode.
+// The feature service Field/Parcels/FeatureServer holds the layer Poles and answers the replica
+// requests of a handheld (see FeatureService.cs).
 // Errors are answered as the server does, with status 200 and an "error" object; only the token
 // service refuses bad credentials with 403.
 using System;
@@ -26,7 +28,7 @@ using System.Threading;
 
 namespace ArcGISServer
 {
-    public sealed class LocalArcGISServer : IDisposable
+    public sealed partial class LocalArcGISServer : IDisposable
     {
         /// <summary>The address used when neither the ArcGISServer setting nor the ARCGIS_SERVER variable names one.</summary>
         public const string DefaultAddress = "http://localhost:8643/";
@@ -211,21 +213,27 @@ namespace ArcGISServer
                         _requests.Add(request.Url.PathAndQuery);
                     }
                     NameValueCollection parameters = new NameValueCollection(request.QueryString);
+                    byte[] content = null;
                     if (request.HasEntityBody)
                     {
-                        using (StreamReader reader = new StreamReader(request.InputStream, Encoding.UTF8))
+                        using (MemoryStream buffer = new MemoryStream())
                         {
-                            NameValueCollection form = System.Web.HttpUtility.ParseQueryString(reader.ReadToEnd());
-                            parameters.Add(form);
+                            request.InputStream.CopyTo(buffer);
+                            content = buffer.ToArray();
+                        }
+                        if (request.ContentType == null || !request.ContentType.StartsWith("multipart/", StringComparison.OrdinalIgnoreCase))
+                        {
+                            parameters.Add(System.Web.HttpUtility.ParseQueryString(Encoding.UTF8.GetString(content)));
                         }
                     }
                     int status = 200;
                     string contentType = "text/plain; charset=utf-8";
-                    string body = Route(request.Url.AbsolutePath.Trim('/'), parameters, ref status, out contentType);
+                    byte[] data = null;
+                    string body = Route(request.Url.AbsolutePath.Trim('/'), parameters, content, request.ContentType, ref status, out contentType, out data);
                     response.StatusCode = status;
-                    if (body != null)
+                    if (body != null || data != null)
                     {
-                        byte[] bytes = contentType.StartsWith("text/", StringComparison.Ordinal) ? Encoding.UTF8.GetBytes(body) : Encoding.ASCII.GetBytes(body);
+                        byte[] bytes = data ?? (contentType.StartsWith("text/", StringComparison.Ordinal) ? Encoding.UTF8.GetBytes(body) : Encoding.ASCII.GetBytes(body));
                         response.ContentType = contentType;
                         response.ContentLength64 = bytes.Length;
                         response.OutputStream.Write(bytes, 0, bytes.Length);
@@ -240,9 +248,10 @@ namespace ArcGISServer
             }
         }
 
-        private string Route(string path, NameValueCollection parameters, ref int status, out string contentType)
+        private string Route(string path, NameValueCollection parameters, byte[] content, string requestType, ref int status, out string contentType, out byte[] data)
         {
             contentType = "text/plain; charset=utf-8";
+            data = null;
             if (path.Equals("secure/arcgis/tokens/generateToken", StringComparison.OrdinalIgnoreCase))
             {
                 return GenerateToken(parameters, ref status);
@@ -308,6 +317,17 @@ namespace ArcGISServer
             if (services.Equals("Geocode/GeocodeServer/reverseGeocode", StringComparison.OrdinalIgnoreCase))
             {
                 return ReverseGeocode(parameters);
+            }
+
+            string feature;
+            string answer;
+            if (StartsWith(services, FeatureServicePath, out feature) && TryFeatureService(feature, parameters, content, requestType, out answer, out data))
+            {
+                if (data != null)
+                {
+                    contentType = "application/octet-stream";
+                }
+                return answer;
             }
 
             string[] tile = services.Split('/');
