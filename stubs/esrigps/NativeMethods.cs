@@ -57,6 +57,7 @@ namespace ESRI.ArcGIS.Mobile.Gps
             internal int TimeoutInterval = 3000;
             internal volatile GpsStatus State = GpsStatus.NotConnected;
             internal volatile bool Stopping;
+            internal readonly ManualResetEvent StopSignal = new ManualResetEvent(false);
             internal Thread Thread;
             internal TextReader Reader;
             internal SerialPort SerialPort;
@@ -222,6 +223,7 @@ namespace ESRI.ArcGIS.Mobile.Gps
                 driver.SerialPort = OpenSerialPort(driver.Port);
             }
             driver.Stopping = false;
+            driver.StopSignal.Reset();
             driver.State = GpsStatus.OK;
             driver.Thread = new Thread(() => Read(driver)) { IsBackground = true, Name = "GPS driver " + driver.Port.Name };
             driver.Thread.Start();
@@ -249,7 +251,7 @@ namespace ESRI.ArcGIS.Mobile.Gps
                         if (line == null)
                         {
                             SetStatus(driver, GpsStatus.Timeout);
-                            Thread.Sleep(Math.Max(50, driver.TimeoutInterval));
+                            driver.StopSignal.WaitOne(Math.Max(50, driver.TimeoutInterval));
                             continue;
                         }
                     }
@@ -302,6 +304,7 @@ namespace ESRI.ArcGIS.Mobile.Gps
         {
             Driver driver = DriverOf(driverHandle);
             driver.Stopping = true;
+            driver.StopSignal.Set();
             if (driver.SerialPort != null)
             {
                 driver.SerialPort.Close();

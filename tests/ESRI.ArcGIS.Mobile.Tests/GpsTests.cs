@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
+using System.Threading;
 using System.Linq;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
@@ -177,6 +179,51 @@ namespace ESRI.ArcGIS.Mobile.Tests
                     Assert.Equal(second.X, line.CurrentPart[1].X, 3);
                     Assert.Equal(second.Y, line.CurrentPart[1].Y, 3);
                 }
+            }
+        }
+
+        [Fact]
+        public void SerialPortConnectionReadsTheSentencesOfItsPort()
+        {
+            string log = Path.GetTempFileName();
+            File.WriteAllLines(log, new[] { Gsa(1.8), Gga("4807.038", "01131.000", 1) });
+            Environment.SetEnvironmentVariable("ESRIGPS_COM7", log);
+            try
+            {
+                using (SerialPortGpsConnection gps = new SerialPortGpsConnection { PortName = "COM7", BaudRate = GpsBaudRate.BaudRate9600 })
+                using (ManualResetEvent positioned = new ManualResetEvent(false))
+                {
+                    gps.GpsChanged += (sender, e) =>
+                    {
+                        if (!double.IsNaN(gps.Latitude))
+                        {
+                            positioned.Set();
+                        }
+                    };
+                    gps.Open();
+                    Assert.True(positioned.WaitOne(5000));
+                    Assert.Equal("COM7", gps.UsedPortName);
+                    Assert.Equal(GpsBaudRate.BaudRate9600, gps.BaudRate);
+                    Assert.Equal(48.1173, gps.Latitude, 4);
+                    Assert.Equal(11.5167, gps.Longitude, 4);
+                    Assert.Equal(1.8, gps.PositionDilutionOfPrecision, 6);
+                    gps.Close();
+                    Assert.False(gps.IsOpen);
+                }
+
+                // A port whose device does not exist cannot be opened.
+                Environment.SetEnvironmentVariable("ESRIGPS_COM8", log + ".missing");
+                using (SerialPortGpsConnection gps = new SerialPortGpsConnection { PortName = "COM8" })
+                {
+                    Assert.Throws<InvalidOperationException>(() => gps.Open());
+                    Assert.False(gps.IsOpen);
+                }
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("ESRIGPS_COM7", null);
+                Environment.SetEnvironmentVariable("ESRIGPS_COM8", null);
+                File.Delete(log);
             }
         }
     }
