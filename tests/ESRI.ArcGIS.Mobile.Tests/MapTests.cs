@@ -14,9 +14,18 @@ using Point = System.Drawing.Point;
 namespace ESRI.ArcGIS.Mobile.Tests
 {
     /// <summary>
+    /// The tests that show forms run one after the other: the WinForms of Mono runs one UI thread.
+    /// </summary>
+    [CollectionDefinition("WinForms")]
+    public class WinFormsCollection
+    {
+    }
+
+    /// <summary>
     /// The WinForms map of the handheld program on a tile cache layer, driven by mouse events as
     /// the control receives them: what it shows, and how the map actions move and zoom it.
     /// </summary>
+    [Collection("WinForms")]
     public class MapTests : IDisposable
     {
         /// <summary>A map whose mouse input the test sends.</summary>
@@ -49,7 +58,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
         {
             _form.Controls.Add(_map);
             _form.Show();
-            TileCacheMapLayer layer = new TileCacheMapLayer(WriteTileCache());
+            TileCacheMapLayer layer = new TileCacheMapLayer(WriteTileCache(_folder));
             layer.Open();
             _map.MapLayers.Add(layer);
             Application.DoEvents();
@@ -71,16 +80,16 @@ namespace ESRI.ArcGIS.Mobile.Tests
         /// An exploded cache in UTM 32N: 512 m square from (0, 488), one level of 1 m pixels, four
         /// tiles of one color each.
         /// </summary>
-        private string WriteTileCache()
+        internal static string WriteTileCache(string folder)
         {
-            Directory.CreateDirectory(_folder);
-            File.WriteAllText(Path.Combine(_folder, "conf.xml"), TileCacheTests.ConfXml("esriMapCacheStorageModeExploded"));
-            File.WriteAllText(Path.Combine(_folder, "conf.cdi"), TileCacheTests.ConfCdi);
+            Directory.CreateDirectory(folder);
+            File.WriteAllText(Path.Combine(folder, "conf.xml"), TileCacheTests.ConfXml("esriMapCacheStorageModeExploded"));
+            File.WriteAllText(Path.Combine(folder, "conf.cdi"), TileCacheTests.ConfCdi);
             for (int row = 0; row < 2; row++)
             {
                 for (int column = 0; column < 2; column++)
                 {
-                    string rowFolder = Path.Combine(_folder, "_alllayers", "L00", string.Format(CultureInfo.InvariantCulture, "R{0:x8}", row));
+                    string rowFolder = Path.Combine(folder, "_alllayers", "L00", string.Format(CultureInfo.InvariantCulture, "R{0:x8}", row));
                     Directory.CreateDirectory(rowFolder);
                     using (Bitmap tile = new Bitmap(256, 256))
                     using (Graphics graphics = Graphics.FromImage(tile))
@@ -90,7 +99,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
                     }
                 }
             }
-            return _folder;
+            return folder;
         }
 
         private static void AssertEnvelope(double xMin, double yMin, double xMax, double yMax, Envelope actual)
