@@ -49,7 +49,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 "{\"Name\":\"HEIGHT\",\"Type\":3}]}]}", Encoding.UTF8);
         }
 
-        private static void Add(FeatureDataTable table, double x, double y, string name, double height)
+        internal static void Add(FeatureDataTable table, double x, double y, string name, double height)
         {
             FeatureDataRow row = table.NewRow();
             row.Geometry = new Point(x, y);

@@ -6,6 +6,7 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
+using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.WinForms;
 using Xunit;
@@ -172,6 +173,41 @@ namespace ESRI.ArcGIS.Mobile.Tests
             // takes the last vertex and drops it where the second click is.
             CoordinateCollection vertices = sketch.Geometry.Parts[0];
             Assert.Equal(new[] { "128 872", "256 872", "384 872", "256 616" }, vertices.Select(c => c.X + " " + c.Y).ToArray());
+        }
+
+        [Fact]
+        public void SelectionSelectsTheCacheFeaturesInTheBoxAndShowsThem()
+        {
+            string cacheFolder = Path.Combine(_folder, "cache");
+            CacheTests.WriteCache(cacheFolder, 14);
+            using (MobileCache cache = new MobileCache(cacheFolder))
+            {
+                cache.Open();
+                FeatureSource poles = cache.FeatureSources["Poles"];
+                FeatureDataTable table = poles.GetDataTable();
+                CacheTests.Add(table, 100, 900, "Inside", 9);
+                CacheTests.Add(table, 400, 600, "Outside", 9);
+                poles.SaveEdits(table);
+                _map.MapLayers.Add(new MobileCacheMapLayer(cache));
+                WinForms.MapGraphicLayer selection = new WinForms.MapGraphicLayer("Selection");
+                _map.MapGraphicLayers.Add(selection);
+
+                SelectionMapAction action = new SelectionMapAction { SelectionGraphicLayer = selection };
+                action.SelectionFeatureSources.Add(poles);
+                _map.MapAction = action;
+                // The box from (40, 960) to (200, 800) in map units.
+                _map.Drag(MouseButtons.Left, new Point(20, 20), new Point(60, 60), new Point(100, 100));
+
+                Assert.Equal(new[] { "Inside" }, action.SelectedFeatures.SelectMany(t => t.Rows.Cast<FeatureDataRow>()).Select(r => (string)r["NAME"]).ToArray());
+                Assert.Single(selection.Graphics);
+                using (Bitmap image = _map.ToBitmap())
+                {
+                    // The selected pole is drawn over the red tile where it stands.
+                    Assert.NotEqual(Color.Red.ToArgb(), image.GetPixel(50, 50).ToArgb());
+                    Assert.Equal(Color.Red.ToArgb(), image.GetPixel(20, 20).ToArgb());
+                }
+                _map.MapLayers.RemoveAt(1);
+            }
         }
     }
 }
