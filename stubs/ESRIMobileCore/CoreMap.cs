@@ -618,9 +618,10 @@ namespace ESRI.ArcGIS.Mobile
         }
 
         /// <summary>
-        /// Copies the image into 32-bit ARGB rows at the address.
+        /// Copies the image into rows at the address: 32-bit ARGB, or 24-bit blue-green-red (the
+        /// WPF map's back buffer).
         /// </summary>
-        internal bool CopyTo(IntPtr scan0, int stride, int width, int height)
+        internal bool CopyTo(IntPtr scan0, int stride, int width, int height, PixelFormat format = PixelFormat.Format32bppArgb)
         {
             Bitmap image = Image;
             if (image == null)
@@ -628,10 +629,10 @@ namespace ESRI.ArcGIS.Mobile
                 return false;
             }
             Rectangle area = new Rectangle(0, 0, Math.Min(width, image.Width), Math.Min(height, image.Height));
-            BitmapData data = image.LockBits(area, ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb);
+            BitmapData data = image.LockBits(area, ImageLockMode.ReadOnly, format);
             try
             {
-                byte[] row = new byte[area.Width * 4];
+                byte[] row = new byte[Math.Min(area.Width * System.Drawing.Image.GetPixelFormatSize(format) / 8, Math.Min(stride, data.Stride))];
                 for (int y = 0; y < area.Height; y++)
                 {
                     Marshal.Copy(data.Scan0 + y * data.Stride, row, 0, row.Length);

@@ -571,12 +571,13 @@ namespace ESRI.ArcGIS.Mobile
         }
 
         /// <summary>
-        /// The WPF map's form: the image goes into a back buffer of the map's size.
+        /// The WPF map's form: the image goes into its back buffer, of the map's size in 24-bit
+        /// blue-green-red pixels.
         /// </summary>
         internal static void Map_CopyOffscreenImage(IntPtr mapHandle, IntPtr buffer, int stride, int backgroundArgb, CoreEnvelope rect, bool useRotation)
         {
             CoreMap map = MapOf(mapHandle);
-            map.CopyTo(buffer, stride, map.Size.Width, map.Size.Height);
+            map.CopyTo(buffer, stride, map.Size.Width, map.Size.Height, PixelFormat.Format24bppRgb);
         }
 
         /// <summary>
