@@ -63,9 +63,13 @@ switch (dir)
 
   if ((verttran == null) || (h == null) || (n <= 0)) return 0;
 
-  //get geogcs
+  //get geogcs; a verttran between two vertcs alone has none, and only methods that need no
+  //coordinates can run then
   geogcs = (PeGeogcs)verttran.getCoordsys();
-
+  c0 = 0.0;
+  u = PeDefs.PE_PI180;
+  if (geogcs != null)
+  {
   //get primem
   primem = geogcs.getPrimem();
   c0     = primem.getLongitude();
@@ -82,6 +86,7 @@ switch (dir)
   // Flattening becomes eccentricity squared, e2 = f(2 - f): f = 1/298.257223563 gives about
   // 0.00669438.
   abcd[1] = abcd[1] * (2 - abcd[1]);
+  }
 
   //get source vertcs conversion factor
   vertcs1 = verttran.getVertcs1();
@@ -144,7 +149,7 @@ switch (dir)
     case 129761:
     case 129861:
     case 129961:
-      if (coord == null) return 0;
+      if (coord == null || geogcs == null) return 0;
 
       // The name of parameter 15, not its value, selects the constants these methods need.
       vm_name = (parms[15] != null) ? parms[15].getName() : null;
@@ -166,7 +171,7 @@ switch (dir)
 
     //methods that need coordinates --
     case 129657:
-      if (coord == null) return 0;
+      if (coord == null || geogcs == null) return 0;
       break;
 
     case 129616:
