@@ -1,0 +1,60 @@
+using ESRI.ArcGIS.PE;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace ESRI.ArcGIS.PE.Tests
+{
+    /// <summary>Jobs P1 and P2: coordinate systems by code and by well-known text.</summary>
+    public class CoordinateSystemTests
+    {
+        const string Wgs84 = "GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]]";
+
+        [Fact]
+        public void ProjectedSystemByCodePrintsItsDefinition()
+        {
+            PeProjcs utm = PeFactory.projcs(32633);
+            Assert.Equal("PROJCS[\"WGS_1984_UTM_Zone_33N\"," + Wgs84 + ",PROJECTION[\"Transverse_Mercator\"],"
+                + "PARAMETER[\"False_Easting\",500000.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Central_Meridian\",15.0],"
+                + "PARAMETER[\"Scale_Factor\",0.9996],PARAMETER[\"Latitude_Of_Origin\",0.0],UNIT[\"Meter\",1.0]]", utm.toString());
+            Assert.Equal(PeType.PE_TYPE_GEOGCS, PeFactory.coordsys(4326).getType());
+        }
+
+        [Fact]
+        public void ReplacedCodeGivesTheCurrentSystem()
+        {
+            PeProjcs webMercator = PeFactory.projcs(102100);
+            Assert.Equal(3857, webMercator.getCode());
+            Assert.Equal("WGS_1984_Web_Mercator_Auxiliary_Sphere", webMercator.getName());
+        }
+
+        [Fact]
+        public void UnknownCodeGivesNull()
+        {
+            Assert.Null(PeFactory.coordsys(999999));
+            Assert.Null(PeFactory.geogtran(999999));
+        }
+
+        [Fact]
+        public void WellKnownTextReadsAndPrintsBack()
+        {
+            string text = "PROJCS[\"Lambert\"," + Wgs84 + ",PROJECTION[\"Lambert_Conformal_Conic\"],PARAMETER[\"False_Easting\",0.0],"
+                + "PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Central_Meridian\",-96.0],PARAMETER[\"Standard_Parallel_1\",20.0],"
+                + "PARAMETER[\"Standard_Parallel_2\",60.0],PARAMETER[\"Latitude_Of_Origin\",40.0],UNIT[\"Meter\",1.0]]";
+            PeCoordsys cs = PeCoordsys.fromString(text);
+            Assert.Equal(PeType.PE_TYPE_PROJCS, cs.getType());
+            Assert.Equal(text, cs.toString());
+            Assert.True(cs.isEqual(PeCoordsys.fromString(cs.toString())));
+        }
+
+        [Theory]
+        [InlineData("GEOGCS[\"x\",DATUM[\"D\",SPHEROID[\"S\",6378137.0,298.257223563]]")]
+        [InlineData("GEOGCS")]
+        [InlineData("GEOGCS[\"x\",UNIT[\"Degree\",0.0174532925199433]]")]
+        [InlineData("SPHEROID[\"S\",6378137.0,298.257223563]")]
+        public void MalformedTextGivesNull(string text)
+        {
+            Assert.Null(PeCoordsys.fromString(text));
+        }
+    }
+}

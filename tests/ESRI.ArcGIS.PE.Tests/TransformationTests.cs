@@ -1,0 +1,122 @@
+using System;
+using System.IO;
+using System.Text;
+using ESRI.ArcGIS.PE;
+using Xunit;
+
+namespace ESRI.ArcGIS.PE.Tests
+{
+    /// <summary>Jobs P3 to P6: projecting points, datum and vertical shifts, transformation lists.</summary>
+    public class TransformationTests
+    {
+        [Theory]
+        [InlineData(3857, -122.4194, 37.7749, -13627665.2712, 4547675.3543)]
+        [InlineData(32633, 15.0, 52.0, 500000.0, 5761038.2126)]
+        [InlineData(32633, 13.4, 52.5, 391390.7313, 5817855.2408)]
+        public void ProjectsBothWays(int code, double lon, double lat, double x, double y)
+        {
+            PeProjcs pcs = PeFactory.projcs(code);
+            double[,] p = { { lon, lat } };
+            Assert.Equal(1, PeCSTransformations.geogToProj(pcs, 1, p));
+            Assert.Equal(x, p[0, 0], 3);
+            Assert.Equal(y, p[0, 1], 3);
+            Assert.Equal(1, PeCSTransformations.projToGeog(pcs, 1, p));
+            Assert.Equal(lon, p[0, 0], 7);
+            Assert.Equal(lat, p[0, 1], 7);
+        }
+
+        [Fact]
+        public void GeocentricTranslationShiftsDatum()
+        {
+            // ED_1950_To_WGS_1984_1: translations -87, -98, -121 metres.
+            PeGeogtran gt = PeFactory.geogtran(1133);
+            double[,] p = { { 10.0, 50.0 } };
+            Assert.Equal(1, PeGTTransformations.geog1ToGeog2(gt, 1, p, null));
+            Assert.Equal(9.998864620, p[0, 0], 8);
+            Assert.Equal(49.999198592, p[0, 1], 8);
+            PeGTTransformations.geog2ToGeog1(gt, 1, p, null);
+            Assert.Equal(10.0, p[0, 0], 7);
+            Assert.Equal(50.0, p[0, 1], 7);
+        }
+
+        static void Record(BinaryWriter w, string label, byte[] value)
+        {
+            w.Write(Encoding.ASCII.GetBytes(label.PadRight(8)));
+            w.Write(value);
+        }
+
+        static byte[] Int(int v) { byte[] b = new byte[8]; BitConverter.GetBytes(v).CopyTo(b, 0); return b; }
+        static byte[] Text(string s) { return Encoding.ASCII.GetBytes(s.PadRight(8)); }
+
+        /// <summary>A one-cell NTv2 grid, 10-11E by 50-51N, shifting 1" north and 2" west everywhere.</summary>
+        static void WriteGrid(string path)
+        {
+            using (BinaryWriter w = new BinaryWriter(File.Create(path)))
+            {
+                Record(w, "NUM_OREC", Int(11)); Record(w, "NUM_SREC", Int(11)); Record(w, "NUM_FILE", Int(1));
+                Record(w, "GS_TYPE", Text("SECONDS")); Record(w, "VERSION", Text("NTv2.0"));
+                Record(w, "SYSTEM_F", Text("A")); Record(w, "SYSTEM_T", Text("B"));
+                foreach (string l in new[] { "MAJOR_F", "MINOR_F", "MAJOR_T", "MINOR_T" })
+                    Record(w, l, BitConverter.GetBytes(6378137.0));
+                Record(w, "SUB_NAME", Text("TINY")); Record(w, "PARENT", Text("NONE"));
+                Record(w, "CREATED", Text("")); Record(w, "UPDATED", Text(""));
+                double[] bounds = { 50 * 3600.0, 51 * 3600.0, -11 * 3600.0, -10 * 3600.0, 3600.0, 3600.0 };
+                string[] names = { "S_LAT", "N_LAT", "E_LONG", "W_LONG", "LAT_INC", "LONG_INC" };
+                for (int i = 0; i < names.Length; i++)
+                    Record(w, names[i], BitConverter.GetBytes(bounds[i]));
+                Record(w, "GS_COUNT", Int(4));
+                for (int i = 0; i < 4; i++)
+                {
+                    w.Write(1.0f); w.Write(2.0f); w.Write(0f); w.Write(0f);
+                }
+                Record(w, "END", new byte[8]);
+            }
+        }
+
+        [Fact]
+        public void GridShiftReadsFileUnderDataHome()
+        {
+            string home = Path.Combine(Path.GetTempPath(), "pe-home-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Path.Combine(home, "ntv2"));
+            WriteGrid(Path.Combine(home, "ntv2", "tiny.gsb"));
+            Environment.SetEnvironmentVariable("PEDATAHOME", home);
+            try
+            {
+                PeGeogtran gt = PeGeogtran.fromString("GEOGTRAN[\"tiny\"," + PeFactory.geogcs(4326).toString() + ","
+                    + PeFactory.geogcs(4258).toString() + ",METHOD[\"NTv2\"],PARAMETER[\"Dataset_tiny\",0.0]]");
+                double[,] p = { { 10.5, 50.5 } };
+                Assert.Equal(1, PeGTTransformations.geogToGeog(gt, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
+                Assert.Equal(10.5 - 2 / 3600.0, p[0, 0], 9);
+                Assert.Equal(50.5 + 1 / 3600.0, p[0, 1], 9);
+            }
+            finally
+            {
+                Directory.Delete(home, true);
+            }
+        }
+
+        [Fact]
+        public void VerticalOffsetMovesHeights()
+        {
+            // NZVD2009_To_One_Tree_Point_1: a 0.06 m offset.
+            PeVerttran vt = PeFactory.verttran(4441);
+            double[] h = { 10.0 };
+            Assert.Equal(1, PeVTTransformations.vert1ToVert2(vt, 1, null, h));
+            Assert.Equal(10.06, h[0], 9);
+            PeVTTransformations.vert2ToVert1(vt, 1, null, h);
+            Assert.Equal(10.0, h[0], 9);
+        }
+
+        [Fact]
+        public void TransformationListCoversDataExtent()
+        {
+            PeInteger n = new PeInteger();
+            PeGCSExtent kansas = new PeGCSExtent(38.0, -99.0, 39.0, -98.0, 0.0, Math.PI / 180.0);
+            PeGTlistExtendedEntry[] list = PeGTlistExtended.getGTlist(PeFactory.geogcs(4267), PeFactory.geogcs(4326), 1, 15, kansas, n);
+            Assert.True(n.val > 0);
+            PeInteger m = new PeInteger();
+            PeGTlistEntry[] all = PeGTlist.getGTlist(PeFactory.geogcs(4267), PeFactory.geogcs(4326), 1, m);
+            Assert.Contains(all, e => e.getGeogtran1().getCode() == 1173);
+        }
+    }
+}
