@@ -60,8 +60,8 @@ namespace ESRI.ArcGIS.PE
             {
               PeFactoryObjMetadata meta = (PeFactoryObjMetadata)obj;
               PeGCSExtent gext = new PeGCSExtent(
-                                meta.mSlat, meta.mLlon, 
-                                meta.mNlat, meta.mRlon,
+                                meta.mLlon, meta.mSlat,
+                                meta.mRlon, meta.mNlat,
                                 meta.mPrimem, meta.mFactor);
 
               // The extent of each object is built from its metadata before it is compared with

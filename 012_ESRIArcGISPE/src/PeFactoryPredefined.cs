@@ -103,8 +103,8 @@ namespace ESRI.ArcGIS.PE
 						if (obj != null&& (obj.mHdr.getStatus() & 15) != 0) 
 						{
 							m = (PeFactoryObjMetadata) obj;
-							ext_tmp = new PeGCSExtent(m.mSlat, m.mLlon,
-								m.mNlat, m.mRlon, m.mPrimem, m.mFactor);
+							ext_tmp = new PeGCSExtent(m.mLlon, m.mSlat,
+								m.mRlon, m.mNlat, m.mPrimem, m.mFactor);
 							// The return code selects keep rules below: 4 always keeps, 2 and 3
 							// keep only with the partial option, anything else drops the code.
 							ret = PeGCSExtent.gcs_extent_intersect(ext, ext_tmp, null);

@@ -108,14 +108,20 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Fact]
-        public void TransformationListCoversDataExtent()
+        public void TransformationListFollowsDataExtent()
         {
-            PeInteger n = new PeInteger();
-            PeGCSExtent kansas = new PeGCSExtent(38.0, -99.0, 39.0, -98.0, 0.0, Math.PI / 180.0);
-            PeGTlistExtendedEntry[] list = PeGTlistExtended.getGTlist(PeFactory.geogcs(4267), PeFactory.geogcs(4326), 1, 15, kansas, n);
+            PeGeogcs nad27 = PeFactory.geogcs(4267), wgs = PeFactory.geogcs(4326);
+            PeInteger n = new PeInteger(5);
+            PeGTlistExtendedEntry[] alaska = PeGTlistExtended.getGTlist(nad27, wgs, 1, 15, new PeGCSExtent(-150.0, 60.0, -149.0, 61.0), n);
+            Assert.Equal(1, n.val);
+            Assert.Equal("NAD_1927_To_WGS_1984_7", alaska[0].getEntries()[0].getGeogtran().getName());
+            n = new PeInteger(5);
+            PeGTlistExtendedEntry[] kansas = PeGTlistExtended.getGTlist(nad27, wgs, 1, 15, new PeGCSExtent(-99.0, 38.0, -98.0, 39.0), n);
             Assert.True(n.val > 0);
+            Assert.DoesNotContain(kansas, e => e != null && e.getEntries()[0].getGeogtran().getName() == "NAD_1927_To_WGS_1984_7");
+
             PeInteger m = new PeInteger();
-            PeGTlistEntry[] all = PeGTlist.getGTlist(PeFactory.geogcs(4267), PeFactory.geogcs(4326), 1, m);
+            PeGTlistEntry[] all = PeGTlist.getGTlist(nad27, wgs, 1, m);
             Assert.Contains(all, e => e.getGeogtran1().getCode() == 1173);
         }
     }
