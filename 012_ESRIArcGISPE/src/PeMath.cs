@@ -65,10 +65,9 @@ namespace ESRI.ArcGIS.PE
 		{
 			double nn = third_flattening(e2);
 			double n2 = nn * nn, n3 = n2 * nn, n4 = n3 * nn;
-			double A = a / (1.0 + nn) * (1.0 + n2 / 4.0 + n4 / 64.0);
-			return A * (phi
+			return a / (1.0 + nn) * ((1.0 + n2 / 4.0 + n4 / 64.0) * phi
 				- (1.5 * nn - 3.0 / 16.0 * n3) * Math.Sin(2.0 * phi)
-				+ (15.0 / 16.0 * n2 - 15.0 / 32.0 * n4) * Math.Sin(4.0 * phi)
+				+ (15.0 / 16.0 * n2 - 15.0 / 64.0 * n4) * Math.Sin(4.0 * phi)
 				- 35.0 / 48.0 * n3 * Math.Sin(6.0 * phi)
 				+ 315.0 / 512.0 * n4 * Math.Sin(8.0 * phi));
 		}

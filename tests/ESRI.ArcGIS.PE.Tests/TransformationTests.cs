@@ -25,6 +25,30 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(lat, p[0, 1], 7);
         }
 
+        const string Wgs84 = "GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]]";
+
+        /// <summary>Projections the projection table lists beyond the originals; values from PROJ's cs2cs.</summary>
+        [Theory]
+        [InlineData("Albers", "Central_Meridian,-96;Standard_Parallel_1,29.5;Standard_Parallel_2,45.5;Latitude_Of_Origin,23", -77.0, 39.0, 1619396.692, 1937334.606)]
+        [InlineData("Bonne", "Central_Meridian,0;Standard_Parallel_1,45", 10.0, 50.0, 715153.577, 599909.772)]
+        [InlineData("Polyconic", "Central_Meridian,-54;Latitude_Of_Origin,0", -50.0, -10.0, 438546.714, -1108513.101)]
+        [InlineData("Rectified_Skew_Orthomorphic_Center", "Scale_Factor,0.99984;Azimuth,53.31582047222222;Longitude_Of_Center,115;Latitude_Of_Center,4;XY_Plane_Rotation,53.13010236111111", 116.0, 5.0, 110529.147, 110994.052)]
+        [InlineData("Stereographic_Auxiliary_Sphere", "Central_Meridian,5;Scale_Factor,1;Latitude_Of_Origin,52;Auxiliary_Sphere_Type,0", 10.0, 50.0, 357698.300, -210522.708)]
+        public void AddedProjectionsMatchReference(string projection, string parameters, double lon, double lat, double x, double y)
+        {
+            string text = "PROJCS[\"p\"," + Wgs84 + ",PROJECTION[\"" + projection + "\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0]";
+            foreach (string p in parameters.Split(';'))
+                text += ",PARAMETER[\"" + p.Split(',')[0] + "\"," + p.Split(',')[1] + "]";
+            PeProjcs pcs = (PeProjcs)PeCoordsys.fromString(text + ",UNIT[\"Meter\",1.0]]");
+            double[,] c = { { lon, lat } };
+            Assert.Equal(1, PeCSTransformations.geogToProj(pcs, 1, c));
+            Assert.Equal(x, c[0, 0], 2);
+            Assert.Equal(y, c[0, 1], 2);
+            Assert.Equal(1, PeCSTransformations.projToGeog(pcs, 1, c));
+            Assert.Equal(lon, c[0, 0], 8);
+            Assert.Equal(lat, c[0, 1], 8);
+        }
+
         [Fact]
         public void GeocentricTranslationShiftsDatum()
         {
