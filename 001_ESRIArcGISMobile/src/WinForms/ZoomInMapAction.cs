@@ -2,9 +2,11 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.WinForms
 {
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
     public class ZoomInMapAction : MapAction
     {
         /// <summary>

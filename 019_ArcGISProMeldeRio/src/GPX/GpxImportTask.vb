@@ -185,7 +185,7 @@ Public Class GpxImportTask
         Return resultQueue
     End Function
 
-    Protected Async Function AddGPXDataToLayerAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
+    Protected Async Function AddGPXDataToLayerAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
         TaskProgress.Status = My.Resources.ImportationDesDonnéesGPX
 
 
@@ -210,8 +210,8 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function ImportActiveTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function ImportActiveTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
             Dim iFilePath = Await iFile.GetPath
@@ -224,7 +224,7 @@ Public Class GpxImportTask
 
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
 
         Next
@@ -232,8 +232,8 @@ Public Class GpxImportTask
         Return resultCollection
     End Function
 
-    Private Async Function ImportTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function ImportTrackAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
 
@@ -245,14 +245,14 @@ Public Class GpxImportTask
             Dim result = Await ImportTracksAsync(listOfTracks)
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
         Next
         Return resultCollection
     End Function
 
-    Private Async Function ImportWaypoints() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function ImportWaypoints() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         For Each iFile In ListOfGpxFiles
             Dim iFilePath = Await iFile.GetPath
@@ -263,22 +263,22 @@ Public Class GpxImportTask
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(listOfWaypoints)
                 For Each keyValuePair In result
-                    resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                    resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
                 Next
 
             ElseIf GeometryType = ArcGIS.Core.Geometry.GeometryType.Polyline Then
                 Dim result = Await GetPolylineFeatureFromListOfGpxPointsAsync(listOfWaypoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             Else
                 Dim result = Await GetPolygonFeatureFromListOfGpxPointsAsync(listOfWaypoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             End If
         Next
         Return resultCollection
     End Function
 
-    Private Async Function ImportAndroidGpxAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of Geometry, Dictionary(Of String, Object))))
-        Dim resultCollection As New List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function ImportAndroidGpxAsync() As Threading.Tasks.Task(Of List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))))
+        Dim resultCollection As New List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
         'Get lists of gpx elements
         Dim listOfTracks = Await GetListOfTracks()
@@ -292,7 +292,7 @@ Public Class GpxImportTask
             Dim result = Await ImportTracksAsync(listOfTracks)
 
             For Each keyValuePair In result
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
             Next
 
         ElseIf listOfPoints.Any Then
@@ -300,15 +300,15 @@ Public Class GpxImportTask
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(listOfPoints)
                 For Each keyValuePair In result
-                    resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
+                    resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(keyValuePair.Key, keyValuePair.Value))
                 Next
 
             ElseIf GeometryType = ArcGIS.Core.Geometry.GeometryType.Polyline Then
                 Dim result = Await GetPolylineFeatureFromListOfGpxPointsAsync(listOfPoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             Else
                 Dim result = Await GetPolygonFeatureFromListOfGpxPointsAsync(listOfPoints)
-                resultCollection.Add(New Tuple(Of Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
+                resultCollection.Add(New Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(result.Key, result.Value))
             End If
 
         End If
@@ -320,8 +320,8 @@ Public Class GpxImportTask
     ''' Every feature comes from one track: a point per track point, or one line or polygon per
     ''' track.
     ''' </summary>
-    Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of Geometry, Dictionary(Of String, Object)))
-        Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
+    Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
+        Dim resultCollection As New Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))
 
         For Each gpxTrack In listOfTracks
             ' The progress bar restarts for each track and takes its step count from that track's
@@ -377,9 +377,9 @@ Public Class GpxImportTask
     End Function
 
 
-    Private Async Function GetListOfPointFeaturesFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of Dictionary(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetListOfPointFeaturesFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
 
-        Dim resultCollection As New Dictionary(Of Geometry, Dictionary(Of String, Object))
+        Dim resultCollection As New Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))
 
         For Each gpxPoint In listOfGpxPoints
 
@@ -424,24 +424,24 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function GetPolylineFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetPolylineFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         ' Only the first point supplies the attributes of the whole line. First throws on an empty
         ' list, so every track or file turned into a line needs at least one point.
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolyline = PolylineBuilderEx.CreatePolyline(listOfMapPoints)
-        Dim result = New KeyValuePair(Of Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
+        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
         Return result
 
     End Function
 
-    Private Async Function GetPolygonFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of Geometry, Dictionary(Of String, Object)))
+    Private Async Function GetPolygonFeatureFromListOfGpxPointsAsync(ByVal listOfGpxPoints As IEnumerable(Of GpxPoint)) As Threading.Tasks.Task(Of KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         ' Same rule as for lines: attributes come from the first point, and an empty list makes
         ' First throw.
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolygon = PolygonBuilderEx.CreatePolygon(listOfMapPoints)
-        Dim result = New KeyValuePair(Of Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
+        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
         Return result
 
     End Function
@@ -461,7 +461,7 @@ Public Class GpxImportTask
 
     End Function
 
-    Private Async Function AddFeaturesToOutputFeatureLayer(listOfNewFeatures As List(Of Tuple(Of Geometry, Dictionary(Of String, Object)))) As Task
+    Private Async Function AddFeaturesToOutputFeatureLayer(listOfNewFeatures As List(Of Tuple(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))) As Task
         TaskProgress.Status = My.Resources.AjoutDesEntités & _outputName
         TaskProgress.SetIndeterminate()
 
