@@ -52,9 +52,6 @@ namespace ESRI.ArcGIS.PE
 
         coord[n, 0] = x;
         coord[n, 1] = y;
-        // tick already counts the points done by the base projection, so the returned value is
-        // that count plus n_in.
-        tick++;
       }
       return (tick);
     }
