@@ -48,6 +48,20 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Theory]
+        [InlineData(PeDefs.PE_TYPE_SPHEROID, 7030)]
+        [InlineData(PeDefs.PE_TYPE_DATUM, 6267)]
+        [InlineData(PeDefs.PE_TYPE_GEOGTRAN, 1173)]
+        [InlineData(PeDefs.PE_TYPE_VERTCS, 5703)]
+        [InlineData(PeDefs.PE_TYPE_VERTTRAN, 5196)]
+        [InlineData(PeDefs.PE_TYPE_HVCOORDSYS, 7406)]
+        public void EveryObjectKindPrintsTextItReadsBack(int type, int code)
+        {
+            PeObject o = PeFactory.factoryByType(type, code);
+            string text = o.toString();
+            Assert.Equal(text, PeObject.fromString(text).toString());
+        }
+
+        [Theory]
         [InlineData("GEOGCS[\"x\",DATUM[\"D\",SPHEROID[\"S\",6378137.0,298.257223563]]")]
         [InlineData("GEOGCS")]
         [InlineData("GEOGCS[\"x\",UNIT[\"Degree\",0.0174532925199433]]")]
