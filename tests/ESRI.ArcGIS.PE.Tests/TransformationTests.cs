@@ -102,12 +102,12 @@ namespace ESRI.ArcGIS.PE.Tests
         {
             string home = Path.Combine(Path.GetTempPath(), "pe-home-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(home, "ntv2"));
-            WriteGrid(Path.Combine(home, "ntv2", "tiny.gsb"));
+            // NAD_1927_To_NAD_1983_NTv2_Canada names the grid file NTv2_0.
+            WriteGrid(Path.Combine(home, "ntv2", "NTv2_0.gsb"));
             Environment.SetEnvironmentVariable("PEDATAHOME", home);
             try
             {
-                PeGeogtran gt = PeGeogtran.fromString("GEOGTRAN[\"tiny\"," + PeFactory.geogcs(4326).toString() + ","
-                    + PeFactory.geogcs(4258).toString() + ",METHOD[\"NTv2\"],PARAMETER[\"Dataset_tiny\",0.0]]");
+                PeGeogtran gt = PeFactory.geogtran(1313);
                 double[,] p = { { 10.5, 50.5 } };
                 Assert.Equal(1, PeGTTransformations.geogToGeog(gt, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
                 Assert.Equal(10.5 - 2 / 3600.0, p[0, 0], 9);
@@ -137,11 +137,11 @@ namespace ESRI.ArcGIS.PE.Tests
             PeGeogcs nad27 = PeFactory.geogcs(4267), wgs = PeFactory.geogcs(4326);
             PeInteger n = new PeInteger(5);
             PeGTlistExtendedEntry[] alaska = PeGTlistExtended.getGTlist(nad27, wgs, 1, 15, new PeGCSExtent(-150.0, 60.0, -149.0, 61.0), n);
-            Assert.Equal(1, n.val);
-            Assert.Equal("NAD_1927_To_WGS_1984_7", alaska[0].getEntries()[0].getGeogtran().getName());
+            Assert.Contains(alaska, e => e != null && e.getEntries()[0].getGeogtran().getName() == "NAD_1927_To_WGS_1984_7");
+            Assert.DoesNotContain(alaska, e => e != null && e.getEntries()[0].getGeogtran().getName() == "NAD_1927_To_WGS_1984_4");
             n = new PeInteger(5);
             PeGTlistExtendedEntry[] kansas = PeGTlistExtended.getGTlist(nad27, wgs, 1, 15, new PeGCSExtent(-99.0, 38.0, -98.0, 39.0), n);
-            Assert.True(n.val > 0);
+            Assert.Contains(kansas, e => e != null && e.getEntries()[0].getGeogtran().getName() == "NAD_1927_To_WGS_1984_4");
             Assert.DoesNotContain(kansas, e => e != null && e.getEntries()[0].getGeogtran().getName() == "NAD_1927_To_WGS_1984_7");
 
             PeInteger m = new PeInteger();
