@@ -46,11 +46,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>90.0) {
-					lat=90.0;
+				if (lat>PeDefs.PE_PI2) {
+					lat=PeDefs.PE_PI2;
 				}
-				else if (lat<-90.0) {
-					lat=-90.0;
+				else if (lat<-PeDefs.PE_PI2) {
+					lat=-PeDefs.PE_PI2;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);
@@ -160,11 +160,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>90.0) {
-					lat=90.0;
+				if (lat>PeDefs.PE_PI2) {
+					lat=PeDefs.PE_PI2;
 				}
-				else if (lat<-90.0) {
-					lat=-90.0;
+				else if (lat<-PeDefs.PE_PI2) {
+					lat=-PeDefs.PE_PI2;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);
@@ -235,11 +235,11 @@ namespace ESRI.ArcGIS.PE{
 				double lat=coord[i,1]*angfac;
 				double lon=coord[i,0]*angfac;
 				lon=PeMath.delta(lon);
-				if (lat>90.0) {
-					lat=90.0;
+				if (lat>PeDefs.PE_PI2) {
+					lat=PeDefs.PE_PI2;
 				}
-				else if (lat<-90.0) {
-					lat=-90.0;
+				else if (lat<-PeDefs.PE_PI2) {
+					lat=-PeDefs.PE_PI2;
 				}
 				lat=PeMacros.PE_RAD_TO_DEG(lat);
 				lon=PeMacros.PE_RAD_TO_DEG(lon);
