@@ -203,6 +203,8 @@ namespace ESRI.ArcGIS.PE
 
 		public override void Delete()
 		{
+			// A system handed to several owners is deleted by each of them; only the first call has work to do.
+			if (mHdr == null) return;
 			mHdr.Delete();
 			mHdr = null;
 

@@ -82,7 +82,13 @@ namespace ESRI.ArcGIS.PE
                 mGeogcs1 = geogcs1;
                 mGeogcs2 = geogcs2;
                 mMethod = method;
-                // The caller's array is stored as is, not copied. Delete frees its entries.
+                // A full 16-slot array is stored as is, not copied; a shorter one is copied into 16
+                // slots, which every reader of the parameters expects. Delete frees the entries.
+                if (parameters.Length != PeDefs.PE_PARM_MAX) {
+                    PeParameter[] slots = new PeParameter[PeDefs.PE_PARM_MAX];
+                    Array.Copy(parameters, slots, Math.Min(parameters.Length, slots.Length));
+                    parameters = slots;
+                }
                 mParameters = parameters;
                 mGTconstants = null;
             }
@@ -183,6 +189,8 @@ namespace ESRI.ArcGIS.PE
         {
             // Every owned component is freed and its reference cleared, so after this the getters
             // return null.
+            // A system handed to several owners is deleted by each of them; only the first call has work to do.
+            if (mHdr == null) return;
             mHdr.Delete();
             mHdr = null;
             if (mAuthority != null) {

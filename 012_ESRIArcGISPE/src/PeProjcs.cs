@@ -141,6 +141,8 @@ namespace ESRI.ArcGIS.PE
         public override void Delete()
         {
             // After Delete every member is null, so the object must not be used again.
+            // A system handed to several owners is deleted by each of them; only the first call has work to do.
+            if (mHdr == null) return;
             mHdr.Delete(); mHdr = null;
             if (mAuthority != null) { mAuthority.Delete(); } mAuthority = null;
             if (mMetadata != null) { mMetadata.Delete(); } mMetadata = null;
