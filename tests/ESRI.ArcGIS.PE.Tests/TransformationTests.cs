@@ -63,6 +63,20 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(50.0, p[0, 1], 7);
         }
 
+        [Fact]
+        public void NullTransformationSharingOneSystemRunsAndDeletes()
+        {
+            // The mapping SDK builds identity transformations this way: one system on both sides
+            // and no parameter slots.
+            PeGeogcs wgs = PeFactory.geogcs(4326);
+            PeGeogtran gt = PeGeogtran.fromArgs("identity", wgs, wgs, PeFactory.method(PeMethodDefs.PE_MTH_NULL), new PeParameter[0]);
+            double[,] p = { { 9.0, 50.0 } };
+            Assert.Equal(1, PeGTTransformations.geogToGeog(gt, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
+            Assert.Equal(9.0, p[0, 0]);
+            Assert.Contains("METHOD[\"Null\"]", gt.toString());
+            gt.Delete();
+        }
+
         static void Record(BinaryWriter w, string label, byte[] value)
         {
             w.Write(Encoding.ASCII.GetBytes(label.PadRight(8)));
