@@ -61,7 +61,7 @@ namespace SELVEREN.Aspect.Mobile
         public static Bitmap GetBitmapIcon(Color statusColor)
         {
             // Low resolution gives 15 pixels, otherwise 35.
-            var pixels = Resolution == UI.Views.Resolution.Low ? 15 : 35;
+            var pixels = Resolution == UI.Views.Resolution.QVGA ? 15 : 35;
             var bitmap = new Bitmap(pixels, pixels);
             using (var g = Graphics.FromImage(bitmap))
             {

@@ -98,26 +98,12 @@ namespace SELVEREN.Aspect.Mobile
     /// The MEMORYSTATUS structure is used by the GlobalMemoryStatus function.
     /// </summary>
     /// <remarks>
-    /// The MEMORYSTATUS structure provides information about current memory availability.
+    /// The MEMORYSTATUS structure provides information about current memory availability. The
+    /// fields are in the order of the native structure, which GlobalMemoryStatus fills.
     /// </remarks>
     internal struct MEMORYSTATUS
     {
-        /// <summary>
-        /// The available bytes in the paging file.
-        /// </summary>
-        public Int32 dwAvailPageFile;
-
         #region MemoryStatus Members
-
-        /// <summary>
-        /// The available bytes of physical memory.
-        /// </summary>
-        public Int32 dwAvailPhys;
-
-        /// <summary>
-        /// The available bytes of virtual memory.
-        /// </summary>
-        public Int32 dwAvailVirtual;
 
         /// <summary>
         /// The size of the MEMORYSTATUS structure, in bytes.
@@ -130,19 +116,34 @@ namespace SELVEREN.Aspect.Mobile
         public Int32 dwMemoryLoad;
 
         /// <summary>
-        /// The total bytes of the paging file.
-        /// </summary>
-        public Int32 dwTotalPageFile;
-
-        /// <summary>
         /// The total bytes of physical memory.
         /// </summary>
         public Int32 dwTotalPhys;
 
         /// <summary>
+        /// The available bytes of physical memory.
+        /// </summary>
+        public Int32 dwAvailPhys;
+
+        /// <summary>
+        /// The total bytes of the paging file.
+        /// </summary>
+        public Int32 dwTotalPageFile;
+
+        /// <summary>
+        /// The available bytes in the paging file.
+        /// </summary>
+        public Int32 dwAvailPageFile;
+
+        /// <summary>
         /// The total bytes of virtual memory.
         /// </summary>
         public Int32 dwTotalVirtual;
+
+        /// <summary>
+        /// The available bytes of virtual memory.
+        /// </summary>
+        public Int32 dwAvailVirtual;
 
         #endregion
     }

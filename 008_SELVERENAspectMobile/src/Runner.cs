@@ -5,7 +5,6 @@ using System.Linq;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Gps;
-using SELVEREN.Aspect.Tools;
 using SELVEREN.Common.Serialization;
 using Microsoft.Win32;
 using Ninject;
@@ -18,7 +17,7 @@ using SELVEREN.Common.Data.SqlCe;
 using SELVEREN.Common.Licensing;
 using SELVEREN.Common.Logging;
 using SELVEREN.Common.Power;
-using SELVEREN.Aspect.Projects.WorkOrders;
+using PowerState = SELVEREN.Common.Power.PowerState;
 using SELVEREN.Aspect.Symbology;
 using log4net;
 
@@ -212,9 +211,9 @@ namespace SELVEREN.Aspect.Mobile
                 {
                     var catalog = new CatalogInfo(ReservedGuids.HandheldPartsCatalog) { Name = "Custom Catalog", CreatedBy = "Aspect" };
 
-                    CatalogFactory.CreateCatalog(catalog);
+                    CatalogFactory.CreateCatalog(catalog, StorageEngine.SqlCe);
  
-                    catalogManager.LoadPartCatalog(CatalogFactory.GetCatalog(catalog));
+                    catalogManager.LoadPartCatalog(CatalogFactory.GetCatalog(catalog, StorageEngine.SqlCe));
                     
                     var loader = new CustomCatalogDefaultLoader(catalogManager.CurrentCatalog.Storage);
                     loader.LoadData();

@@ -20,6 +20,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 
     using Point = ESRI.ArcGIS.Mobile.Geometries.Point;
     using TextAlignment = ESRI.ArcGIS.Mobile.TextAlignment;
+    using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
 
     #endregion NameSpaces
 

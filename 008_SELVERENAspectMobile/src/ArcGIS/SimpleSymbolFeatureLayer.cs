@@ -5,6 +5,7 @@ using ESRI.ArcGIS.Mobile.FeatureCaching;
 using SELVEREN.Aspect.Symbology;
 using SELVEREN.Aspect.Projects;
 using Point = System.Drawing.Point;
+using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
 
 namespace SELVEREN.Aspect.Mobile.ArcGIS
 {

@@ -92,6 +92,14 @@ namespace SELVEREN.Aspect.Mobile.Properties
             }
         }
 
+        internal static string MapObjectIdentifier
+        {
+            get
+            {
+                return ResourceManager.GetString("MapObjectIdentifier", resourceCulture);
+            }
+        }
+
         internal static string Not_a_valid_geometry
         {
             get
@@ -116,6 +124,14 @@ namespace SELVEREN.Aspect.Mobile.Properties
             }
         }
         
+        internal static string ProductName
+        {
+            get
+            {
+                return ResourceManager.GetString("ProductName", resourceCulture);
+            }
+        }
+
         internal static string ReleaseLogConfig {
             get {
                 return ResourceManager.GetString("ReleaseLogConfig", resourceCulture);

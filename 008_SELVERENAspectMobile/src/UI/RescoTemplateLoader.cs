@@ -27,9 +27,8 @@ namespace SELVEREN.Aspect.Mobile.UI
 
         static RescoTemplateLoader()
         {
-            // CodeBase is a file URI, so its directory begins with "file:\"; removing it leaves a
-            // plain directory path.
-            var executingPath = Path.GetDirectoryName( Assembly.GetExecutingAssembly().GetName().CodeBase ).Replace( @"file:\", string.Empty );
+            // CodeBase is a file URI; its local path is the assembly's file.
+            var executingPath = Path.GetDirectoryName( new Uri( Assembly.GetExecutingAssembly().GetName().CodeBase ).LocalPath );
             TemplateDirectoryPath = Path.Combine( executingPath, RelativeTemplatesPath );
         }
 

@@ -4,7 +4,6 @@ using System.IO.Ports;
 using System.Linq;
 using ESRI.ArcGIS.Mobile.Gps;
 using GalaSoft.MvvmLight.Command;
-using SELVEREN.Aspect.Mobile.Forms.ViewModels;
 using SELVEREN.Common.Logging;
 using SELVEREN.Common.Serialization;
 using SELVEREN.MvvmLight.CF;

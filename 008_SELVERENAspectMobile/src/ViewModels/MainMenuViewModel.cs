@@ -18,7 +18,6 @@ using SELVEREN.Common.Storage;
 using SELVEREN.MvvmLight.CF.Extra;
 using SELVEREN.MvvmLight.CF.Extra.Binding;
 using Ninject;
-using OpenNETCF.Windows.Forms;
 
 namespace SELVEREN.Aspect.Mobile.ViewModels
 {

@@ -4,15 +4,10 @@ using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using Ninject;
 using Ninject.Parameters;
-using SELVEREN.Aspect.DataAccess.Models;
-using SELVEREN.Aspect.LocationServices.Simulator;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
-using SELVEREN.Aspect.Mobile.UI.Helpers;
 using SELVEREN.Aspect.Mobile.UI.Views;
 using SELVEREN.Aspect.Mobile.Views;
-using SELVEREN.Common.Gps;
 using SELVEREN.Common.Licensing;
-using SELVEREN.Common.ViewModels;
 using SELVEREN.MvvmLight.CF.Extra;
 using SELVEREN.MvvmLight.CF.Extra.Binding;
 

@@ -6,8 +6,6 @@ using Resco.Controls.CommonControls;
 using System;
 using System.ComponentModel;
 using System.Drawing;
-using SELVEREN.MvvmLight.CF.Extra.Binding.Mediators;
-using SELVEREN.MvvmLight.CF.Extra.Messaging;
 
 namespace SELVEREN.Aspect.Mobile.Views
 {

@@ -103,11 +103,11 @@ namespace SELVEREN.Aspect.Mobile.Views
                 Image background = null;
                 // Only portrait (Angle0) has a background image; in any other orientation nothing
                 // loads and the flag stays false, so a later resize back to portrait tries again.
-                if (Resolution == Resolution.QVGA && Orientation == ScreenOrientation.Angle0)
+                if (Resolution == UI.Views.Resolution.QVGA && Orientation == UI.Views.Orientation.Portrait)
                 {
                     background = Resources.MainBackgroundQVGA;
                 }
-                else if (Orientation == ScreenOrientation.Angle0)
+                else if (Orientation == UI.Views.Orientation.Portrait)
                 {
                     background = Resources.MainBackgroundVGA;
                 }

@@ -105,16 +105,16 @@ namespace SELVEREN.Aspect.Mobile.Views
 		private void OnResize(object sender, EventArgs e)
 		{
 			Image splashImage = null;
-			// An image is chosen only in portrait (Angle0), so other orientations leave the box
-			// empty. QVGA 320p gets the QVGA image and every other resolution gets VGA.
-			if(Resolution == DisplayResolution.QVGA_320p)
+			// An image is chosen only in portrait, so other orientations leave the box
+			// empty. QVGA gets the QVGA image and every other resolution gets VGA.
+			if(Resolution == Resolution.QVGA)
 			{
-				if(Orientation == ScreenOrientation.Angle0)
+				if(Orientation == UI.Views.Orientation.Portrait)
 				{
 					splashImage = Resources.SplashPortraitQVGA;
 				}
 			}
-			else if(Orientation == ScreenOrientation.Angle0)
+			else if(Orientation == UI.Views.Orientation.Portrait)
 			{
 				splashImage = Resources.SplashPortraitVGA;
 			}

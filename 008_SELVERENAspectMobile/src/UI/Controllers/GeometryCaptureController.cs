@@ -11,14 +11,9 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
     using SELVEREN.Aspect.ArcGIS;
     using SELVEREN.Aspect.Mobile.ArcGIS;
     using SELVEREN.Aspect.Mobile.UI.Views;
-    using SELVEREN.Aspect.Mobile.Utility;
     using SELVEREN.Aspect.Mobile.Views;
     using SELVEREN.Common.Logging;
     using SELVEREN.Common.Power;
-    using SELVEREN.Common.Utility;
-    using SELVEREN.Common.Windows.Forms;
-    using SELVEREN.Mobility.Data.Location;
-    using SELVEREN.Mobility.Diagnostics.Logging;
     using MVCSharpCF.Core;
     using Ninject;
     using Timer = System.Threading.Timer;

@@ -10,7 +10,6 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
     using ESRI.ArcGIS.Mobile.Gps;
     using ESRI.ArcGIS.Mobile.WinForms;
 
-    using SELVEREN.Aspect.Core.Common;
     using SELVEREN.Aspect.DataStorage;
     using SELVEREN.Aspect.Features;
     using SELVEREN.Aspect.Features.Attributes;

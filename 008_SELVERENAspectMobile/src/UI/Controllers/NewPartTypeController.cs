@@ -8,7 +8,6 @@ using SELVEREN.Aspect.Properties;
 using MVCSharpCF.Core;
 using Ninject;
 using ESRI.ArcGIS.Mobile.Geometries;
-using SELVEREN.Aspect.Data;
 
 #endregion
 

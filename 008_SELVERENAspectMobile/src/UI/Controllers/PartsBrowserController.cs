@@ -2,11 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
-using eSurvey3.Data;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Catalog;
-using SELVEREN.Aspect.Mobile.Extensions;
 using SELVEREN.Aspect.Mobile.UI.Views;
 using MVCSharpCF.Core;
 

@@ -12,11 +12,10 @@ using ESRI.ArcGIS.Mobile.WinForms;
 using Resco.Controls.CommonControls;
 using Resco.Controls.ProgressBar;
 using SELVEREN.Aspect.Mobile.ArcGIS;
-using SELVEREN.Aspect.Mobile.Extensions;
-using SELVEREN.Aspect.Mobile.HardwarePlatform;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
 using SELVEREN.Common.Logging;
 using Point = ESRI.ArcGIS.Mobile.Geometries.Point;
+using Map = ESRI.ArcGIS.Mobile.WinForms.Map;
 
 namespace SELVEREN.Aspect.Mobile.UI.Views
 {

@@ -1,5 +1,5 @@
 using MVCSharpCF.Core.Views;
-using Preferences=SELVEREN.Aspect.Project.Preferences;
+using Preferences=SELVEREN.Aspect.Preferences;
 
 namespace SELVEREN.Aspect.Mobile.UI.Views
 {

@@ -6,7 +6,6 @@ using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
-using ESRI.ArcGIS.Mobile.Semantics.SemanticOverrides;
 using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices;
 using ESRI.ArcGIS.Mobile.WinForms;
 
@@ -15,11 +14,13 @@ using SELVEREN.Aspect.Symbology;
 
 using Resco.Controls.CommonControls;
 using Resco.Controls.OutlookControls;
-using ESRI.ArcGIS.Mobile.SystemFramework;
 using Ninject;
 
 using SELVEREN.Aspect.Mobile.ArcGIS;
-using SELVEREN.Common.Mobile.UI;
+using Map = ESRI.ArcGIS.Mobile.WinForms.Map;
+using Point = System.Drawing.Point;
+using Alignment = Resco.Controls.CommonControls.Alignment;
+using ScaleBarDisplayPosition = ESRI.ArcGIS.Mobile.WinForms.ScaleBarDisplayPosition;
 
 namespace SELVEREN.Aspect.Mobile.UI.Views
 {

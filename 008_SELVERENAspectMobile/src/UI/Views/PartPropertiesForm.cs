@@ -6,14 +6,7 @@ using System.Windows.Forms;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
-using SELVEREN.Aspect.Features.Helpers;
-using SELVEREN.Aspect.Mobile.Common;
-using SELVEREN.Aspect.Mobile.Extensions.Features;
 using SELVEREN.Aspect.Mobile.Properties;
-using SELVEREN.Controls;
-using SELVEREN.Controls.DetailView;
-using SELVEREN.Controls.Formatters;
-using SELVEREN.Mobile.UI.Views.Forms;
 using SELVEREN.Common.Logging;
 using MVCSharpCF.Core.Views;
 using Ninject;
@@ -27,10 +20,7 @@ using ComboBoxStyle = Resco.Controls.DetailView.RescoComboBoxStyle;
 using DateTimePickerStyle = Resco.Controls.DetailView.RescoDateTimePickerStyle;
 using DateTimePicker = Resco.Controls.DetailView.ItemDateTime;
 using DetailViewStyle = Resco.Controls.DetailView.RescoItemStyle;
-using SELVEREN.Aspect.Mobile.UI.Views.Common;
 
-using SELVEREN.Mobile;
-using SELVEREN.Mobile.UI.Views.Common;
 
 namespace SELVEREN.Aspect.Mobile.UI.Views
 {
