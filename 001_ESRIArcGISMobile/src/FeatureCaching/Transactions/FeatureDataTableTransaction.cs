@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
           int[] modifiedOids = null;
           int[] deletedOids = null;
           // write the features back to the cache
-          NativeMethods.FeatureWriter_ApplyChanges(featureWriter, out newOids, out modifiedOids, out deletedOids,
+          NativeMethods.FeatureWriter_ApplyChanges(featureWriter, ref newOids, ref modifiedOids, ref deletedOids,
               modifiedExtent);
 
           newFids = newOids;
@@ -143,7 +143,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
         }
 
         TransactionErrors tres = SaveNewFeature(featureRow, writer, modifiedExtent);
-        if (tres == TransactionErrors.TRANSACTION_SUCCESS)
+        if (tres == TransactionErrors.NoError)
         {
           // all successful, accept the changes
           row.AcceptChanges();
@@ -170,7 +170,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
         FeatureDataRow featureRow = row as FeatureDataRow;
 
         TransactionErrors tres = SaveModifedFeature(featureRow, writer, modifiedExtent);
-        if (tres == TransactionErrors.TRANSACTION_SUCCESS)
+        if (tres == TransactionErrors.NoError)
         {
           // all successful, accept the changes
           row.AcceptChanges();
