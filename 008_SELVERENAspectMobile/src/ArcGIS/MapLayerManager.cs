@@ -333,7 +333,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                 case GeometryType.Point:
                     insertIndex = 0;
                     break;
-                case GeometryType.Line:
+                case GeometryType.Polyline:
                     insertIndex = GetInsertIndexForPolylineMultilayer();
                     break;
                 case GeometryType.Polygon:
@@ -365,7 +365,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
             MapLayerEx firstPolygonLayer = _layers.FirstOrDefault(l => l.GeometryType == GeometryType.Polygon);
             if (firstPolygonLayer == null)
             {
-                MapLayerEx lastPolylineLayer = _layers.LastOrDefault(l => l.GeometryType == GeometryType.Line);
+                MapLayerEx lastPolylineLayer = _layers.LastOrDefault(l => l.GeometryType == GeometryType.Polyline);
                 if (lastPolylineLayer == null)
                 {
                     MapLayerEx lastPointLayer = _layers.LastOrDefault(l => l.GeometryType == GeometryType.Point);
@@ -386,7 +386,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
         /// </summary>
         private int GetInsertIndexForPolylineMultilayer()
         {
-            MapLayerEx firstPolylineLayer = _layers.FirstOrDefault(l => l.GeometryType == GeometryType.Line);
+            MapLayerEx firstPolylineLayer = _layers.FirstOrDefault(l => l.GeometryType == GeometryType.Polyline);
             if (firstPolylineLayer == null)
             {
                 if (_layers.Count == 0)
