@@ -371,7 +371,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                 {
                     var labelPosition = GetLabelPosition(geometry);
                     mapSurface.DrawText(
-                        label, _labelFont, Color.Black, Color.Empty, labelPosition, TextAlignment.CentreCentre);
+                        label, _labelFont, Color.Black, Color.Empty, labelPosition, TextAlignment.MiddleCenter);
                 }
             }
         }
@@ -515,7 +515,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 
             switch (e.DataChangeType)
             {
-                case DataChangeType.Added:
+                case DataChangeType.Add:
                     // The part key of the attribute is used to look up the owning feature. If the
                     // feature is no longer found, the addition is ignored.
                     SpatialFeature feature = _projectStorage.GetFeature(e.FeatureAttribute.PartKey);
@@ -531,11 +531,11 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 
                     break;
 
-                case DataChangeType.Modified:
+                case DataChangeType.Modify:
                     changeExtent = UpdateAttachedGeometry(e.FeatureAttribute.PartKey, attribute.Value);
                     break;
 
-                case DataChangeType.Deleted:
+                case DataChangeType.Delete:
                     changeExtent = RemoveAttachedGeometry(e.FeatureAttribute.PartKey);
                     break;
             }

@@ -267,10 +267,10 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 			Envelope changedExtent = null;
 			switch(e.DataChangeType)
 			{
-				case DataChangeType.Insert:
+				case DataChangeType.Add:
 					changedExtent = AddPart(e.Part.Key, e.Part.Geometry);
 					break;
-				case DataChangeType.Update:
+				case DataChangeType.Modify:
 					changedExtent = UpdatePart(e.Part.Key, e.Part.Geometry);
 					break;
 				case DataChangeType.Delete:
@@ -301,7 +301,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 				return;
 			}
 
-			if(e.ChangeType == DataChangeType.Insert)
+			if(e.ChangeType == DataChangeType.Add)
 			{
 				if(!this._partsLabelMap.ContainsKey(featureLabel.FeatureKey))
 				{
@@ -320,7 +320,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 					this._partsLabelPositions.Add(featureLabel.FeatureKey, labelPosition);
 				}
 			}
-			else if(e.ChangeType == DataChangeType.Update)
+			else if(e.ChangeType == DataChangeType.Modify)
 			{
 				if(!this._partsLabelMap.ContainsKey(featureLabel.FeatureKey))
 				{

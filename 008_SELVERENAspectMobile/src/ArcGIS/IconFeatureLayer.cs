@@ -151,7 +151,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 					mapLabel = mapSurface.Map.ToMap(tapLabel);
 				}
 
-				mapSurface.DrawText(label, this._labelFont, Color.Black, Color.Empty, mapLabel, TextAlignment.LeftBottom);
+				mapSurface.DrawText(label, this._labelFont, Color.Black, Color.Empty, mapLabel, TextAlignment.BottomLeft);
 			}
 		}
 

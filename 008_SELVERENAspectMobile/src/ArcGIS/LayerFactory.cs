@@ -176,16 +176,16 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 					// layer fallback both need it.
 					int iconSize = ParseIconSize(symbolSettings.SymbolSize);
 
-					if (symbolSettings.SymbolType == SymbolType.UserDefinedImage)
+					if (symbolSettings.SymbolType == SymbolType.Custom)
 					{
 						icon = GetResizedCustomImage(symbolSettings.UserDefinedImage.Image, symbolSettings.SymbolSize);
 					}
-					else if (symbolSettings.SymbolType == SymbolType.IconPack && symbolSettings.IconIndex > 0)
+					else if (symbolSettings.SymbolType == SymbolType.Icon && symbolSettings.IconIndex > 0)
 					{
 						IconPackReader reader = Runner.NinjectKernel.Get<IconPackReader>();
-						icon = reader.GetIcon(IconType.Point, symbolSettings.SymbolSize, symbolSettings.IconIndex);
+						icon = reader.GetIcon(IconType.MapIcon, symbolSettings.SymbolSize, symbolSettings.IconIndex);
 					}
-					else if (symbolSettings.SymbolType == SymbolType.SimpleMarker && symbolSettings.BorderThickness > 0)
+					else if (symbolSettings.SymbolType == SymbolType.Simple && symbolSettings.BorderThickness > 0)
 					{
 						Color color = ColorHelper.GetColorFromHexString(symbolSettings.Fill);
 						layer = new SimpleSymbolFeatureLayer(layerKey, GetLabelFont(resolution), projectStorage, color, iconSize, symbolSettings.SimpleSymbolType, symbolSettings.BorderThickness) { Name = layerKey.LayerName };
@@ -300,12 +300,12 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 		{
 			switch (value)
 			{
-				case IconSize.Small: return 16;
+				case IconSize.Size16X16: return 16;
 				// Medium gives 10, which is smaller than Small at 16. Unknown values fall back to
 				// 16.
-				case IconSize.Medium: return 10;
-				case IconSize.Large: return 24;
-				case IconSize.ExtraLarge: return 48;
+				case IconSize.Size10X10: return 10;
+				case IconSize.Size24X24: return 24;
+				case IconSize.Size48X48: return 48;
 				default: return 16;
 			}
 		}

@@ -64,7 +64,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS {
 				// Without an explicit label position, the label goes at the centre of the line's
 				// extent, which need not lie on the line.
 				var labelCoord = labelPosition ?? polyline.Extent.Center;
-				mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoord, TextAlignment.UpperCenter);
+				mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoord, TextAlignment.TopCenter);
 			}
 
 		}

@@ -590,7 +590,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
         /// </summary>
         private void OnPartTypeChanged(object sender, FeatureTypeChangedEventArgs e)
         {
-            if (e.DataChangeType == DataChangeType.Rename)
+            if (e.DataChangeType == DataChangeType.Modify)
             {
                 return;
             }

@@ -106,7 +106,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                     labelCoordinate = mapSurface.Map.ToMap(pt1);
                 }
 
-                mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoordinate, TextAlignment.CenterBaseline);
+                mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoordinate, TextAlignment.BottomCenter);
             }
         }
 

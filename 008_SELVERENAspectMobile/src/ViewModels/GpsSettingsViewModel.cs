@@ -154,23 +154,23 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
             switch (baudRateNumber)
             {
                 case "4800":
-                    return GpsBaudRate.Baud_4800;
+                    return GpsBaudRate.BaudRate4800;
                 case "9600":
-                    return GpsBaudRate.Baud_9600;
+                    return GpsBaudRate.BaudRate9600;
                 case "14400":
-                    return GpsBaudRate.Baud_14400;
+                    return GpsBaudRate.BaudRate14400;
                 case "19200":
-                    return GpsBaudRate.Baud_19200;
+                    return GpsBaudRate.BaudRate19200;
                 case "38400":
-                    return GpsBaudRate.Baud_38400;
+                    return GpsBaudRate.BaudRate38400;
                 case "56000":
-                    return GpsBaudRate.Baud_56000;
+                    return GpsBaudRate.BaudRate56000;
                 case "57600":
-                    return GpsBaudRate.Baud_57600;
+                    return GpsBaudRate.BaudRate57600;
                 case "115200":
-                    return GpsBaudRate.Baud_115200;
+                    return GpsBaudRate.BaudRate115200;
             }
-            return GpsBaudRate.Baud_4800;
+            return GpsBaudRate.BaudRate4800;
         }
 
         /// <summary>
@@ -181,25 +181,25 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
         {
             switch (baudRate)
             {
-                case GpsBaudRate.Baud_1200:
+                case GpsBaudRate.BaudRate1200:
                     return "1200";
-                case GpsBaudRate.Baud_2400:
+                case GpsBaudRate.BaudRate2400:
                     return "2400";
-                case GpsBaudRate.Baud_4800:
+                case GpsBaudRate.BaudRate4800:
                     return "4800";
-                case GpsBaudRate.Baud_9600:
+                case GpsBaudRate.BaudRate9600:
                     return "9600";
-                case GpsBaudRate.Baud_14400:
+                case GpsBaudRate.BaudRate14400:
                     return "14400";
-                case GpsBaudRate.Baud_19200:
+                case GpsBaudRate.BaudRate19200:
                     return "19200";
-                case GpsBaudRate.Baud_38400:
+                case GpsBaudRate.BaudRate38400:
                     return "38400";
-                case GpsBaudRate.Baud_56000:
+                case GpsBaudRate.BaudRate56000:
                     return "56000";
-                case GpsBaudRate.Baud_57600:
+                case GpsBaudRate.BaudRate57600:
                     return "57600";
-                case GpsBaudRate.Baud_115200:
+                case GpsBaudRate.BaudRate115200:
                     return "115200";
             }
             return "4800";

@@ -67,14 +67,14 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
         /// </summary>
         public void SortProjects()
         {
-            if (_currentSortOrder == ProjectSortOrder.ByNameAscending)
-                SortProjects(ProjectSortOrder.ByNameDescending);
-            else if (_currentSortOrder == ProjectSortOrder.ByNameDescending)
-                SortProjects(ProjectSortOrder.ByDateTimeAscending);
-            else if (_currentSortOrder == ProjectSortOrder.ByDateTimeAscending)
-                SortProjects(ProjectSortOrder.ByDateTimeDescending);
+            if (_currentSortOrder == ProjectSortOrder.AlphabeticalAscending)
+                SortProjects(ProjectSortOrder.AlphabeticalDescending);
+            else if (_currentSortOrder == ProjectSortOrder.AlphabeticalDescending)
+                SortProjects(ProjectSortOrder.DateAscending);
+            else if (_currentSortOrder == ProjectSortOrder.DateAscending)
+                SortProjects(ProjectSortOrder.DateDescending);
             else
-                SortProjects(ProjectSortOrder.ByNameAscending);
+                SortProjects(ProjectSortOrder.AlphabeticalAscending);
         }
 
         #endregion
@@ -95,7 +95,7 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
             // This is the initial order, and it must match the sort order recorded next or the
             // first toggle would skip a step.
             _projects.Sort((a, b) => string.CompareOrdinal(a.Name, b.Name));
-            _currentSortOrder = ProjectSortOrder.ByNameAscending;
+            _currentSortOrder = ProjectSortOrder.AlphabeticalAscending;
             RaisePropertyChanged("Projects");
         }
 
@@ -107,18 +107,18 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
 
             switch (sortOrder)
             {
-                case ProjectSortOrder.ByNameAscending:
+                case ProjectSortOrder.AlphabeticalAscending:
                     _projects.Sort((a, b) => string.CompareOrdinal(a.Name, b.Name));
                     break;
-                case ProjectSortOrder.ByNameDescending:
+                case ProjectSortOrder.AlphabeticalDescending:
                     // Naming the parameters (b, a) reverses the comparison, giving descending
                     // order with the same body as the ascending case.
                     _projects.Sort((b, a) => string.CompareOrdinal(a.Name, b.Name)); // swap here for descending
                     break;
-                case ProjectSortOrder.ByDateTimeAscending:
+                case ProjectSortOrder.DateAscending:
                     _projects.Sort((a, b) => a.CreationDate.CompareTo(b.CreationDate));
                     break;
-                case ProjectSortOrder.ByDateTimeDescending:
+                case ProjectSortOrder.DateDescending:
                     _projects.Sort((b, a) => a.CreationDate.CompareTo(b.CreationDate)); // swap here for descending
                     break;
             }

@@ -186,7 +186,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
         }
 
         /// <summary>
-        /// Runs on each good averaged reading. Points and continuous capture wait for
+        /// Runs on each good averaged reading. Points and manual capture wait for
         /// NumberOfPointsToAverage readings; time and distance styles accept after a single one.
         /// </summary>
         public void OnGpsAveragingGoodPositionAcquired(object sender, EventArgs e)
@@ -195,7 +195,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
 
             var numberOfPoints = 1;
 
-            if (preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Continuous ||
+            if (preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Manual ||
                 _geoType == GeometryType.Point)
             {
                 numberOfPoints = preferences.GeometryCollectionSettings.NumberOfPointsToAverage;
@@ -252,7 +252,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                                 ThreadPool.QueueUserWorkItem(StartAveragingToolAsync);
                             }
                             break;
-                        case GeometryCollectionStyle.Continuous:
+                        case GeometryCollectionStyle.Manual:
                             View.UpdateProgressValue(100);
                             ProcessCoordinate(_averagedPoint);
                             break;
@@ -270,7 +270,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
         }
 
         /// <summary>
-        /// Adds a vertex, then either stops capture for a point or continuous capture, or restarts
+        /// Adds a vertex, then either stops capture for a point or manual capture, or restarts
         /// averaging for time or distance capture. Nothing is restarted in no-GPS mode.
         /// </summary>
         public void ProcessCoordinate(Point point)
@@ -282,7 +282,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             if (!_inAddNewPointWithoutGps)
             {
                 Preferences preferences = Runner.NinjectKernel.Get<Preferences>();
-                if (_geoType == GeometryType.Point || preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Continuous)
+                if (_geoType == GeometryType.Point || preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Manual)
                 {
                     ToggleCapture();
                 }
@@ -636,7 +636,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             try
             {
                 View.UpdateConnectionStatistics(_gpsConnection.PositionDilutionOfPrecision,
-                                                _gpsConnection.SatellitesInView.Count,
+                                                _gpsConnection.Satellites.Count,
                                                 _gpsConnection.FixSatelliteCount);
 
                 View.SetGpsStatus();
@@ -690,7 +690,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
 
             Preferences preferences = Runner.NinjectKernel.Get<Preferences>();
 
-            if (preferences.MeasureUnit == MeasureUnit.Imperial)
+            if (preferences.MeasureUnit == MeasureUnit.Feet)
             {
                 return UnitsConverter.MetersToFeet(_previousPoint.Distance(point)) >=
                        preferences.GeometryCollectionSettings.Interval;
@@ -704,7 +704,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             Preferences preferences = Runner.NinjectKernel.Get<Preferences>();
 
             return preferences.GeometryCollectionSettings.NumberOfPointsToAverage >= 1 &&
-                    (preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Continuous ||
+                    (preferences.GeometryCollectionSettings.Style == GeometryCollectionStyle.Manual ||
                      _geoType == GeometryType.Point);
         }
 

@@ -55,11 +55,11 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                     // "12.35", and 12.0 gives "12". GetUnitString(false) is used for lengths and
                     // GetUnitString(true) for areas.
                     var perimeter = new StringAttribute(string.Format("{0} Perimeter", Properties.Resources.MapObjectIdentifier),
-                                                        (((Polygon)geometry).GetPerimeter(preferences.MeasureUnit)).ToString("0.##") + preferences.MeasureUnit.GetUnitString(false))
+                                                        (((Polygon)geometry).GetPerimeter(preferences.MeasureUnit)).ToString("0.##") + UnitsConverter.GetUnitString(preferences.MeasureUnit, false))
                     { AttributeType = AttributeType.ReadOnlyString };
 
                     var area = new StringAttribute(string.Format("{0} Area", Properties.Resources.MapObjectIdentifier),
-                                                   (((Polygon)geometry).GetArea(preferences.MeasureUnit)).ToString("0.##") + preferences.MeasureUnit.GetUnitString(true))
+                                                   (((Polygon)geometry).GetArea(preferences.MeasureUnit)).ToString("0.##") + UnitsConverter.GetUnitString(preferences.MeasureUnit, true))
                     { AttributeType = AttributeType.ReadOnlyString };
 
                     geometryInfo.Add(perimeter);
@@ -68,7 +68,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                 else if (geometry.GeometryType == GeometryType.Polyline)
                 {
                     var length = new StringAttribute(string.Format("{0} Length", Properties.Resources.MapObjectIdentifier),
-                                                     (((Polyline)geometry).GetLength(preferences.MeasureUnit)).ToString("0.##") + preferences.MeasureUnit.GetUnitString(false))
+                                                     (((Polyline)geometry).GetLength(preferences.MeasureUnit)).ToString("0.##") + UnitsConverter.GetUnitString(preferences.MeasureUnit, false))
                     { AttributeType = AttributeType.ReadOnlyString };
 
                     geometryInfo.Add(length);
@@ -79,11 +79,11 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                 if (coverageDataTag != null && coverageDataTag.Value != null)
                 {
                     var perimeter = new StringAttribute("Coverage Perimeter",
-                                                        ((((Polygon)coverageDataTag.Value).GetPerimeter(preferences.MeasureUnit)).ToString("0.##") + preferences.MeasureUnit.GetUnitString(false)))
+                                                        ((((Polygon)coverageDataTag.Value).GetPerimeter(preferences.MeasureUnit)).ToString("0.##") + UnitsConverter.GetUnitString(preferences.MeasureUnit, false)))
                     { AttributeType = AttributeType.ReadOnlyString };
 
                     var area = new StringAttribute("Coverage Area",
-                                                    (((Polygon)coverageDataTag.Value).GetArea(preferences.MeasureUnit)).ToString("0.##") + preferences.MeasureUnit.GetUnitString(true))
+                                                    (((Polygon)coverageDataTag.Value).GetArea(preferences.MeasureUnit)).ToString("0.##") + UnitsConverter.GetUnitString(preferences.MeasureUnit, true))
                     { AttributeType = AttributeType.ReadOnlyString };
 
                     geometryInfo.Add(perimeter);

@@ -251,7 +251,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
         {
             // Back is allowed only while the browser is inside a category; at every other
             // navigation state the button is hidden.
-            View.SetBackEnabled(Browser.NavigationState == ObjectBrowserNavigationState.Category);
+            View.SetBackEnabled(Browser.NavigationState == ObjectBrowserNavigationState.Back);
         }
 
         /// <summary>
@@ -360,9 +360,9 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
         /// <param name="e">Information about the event.</param>
         private void OnBrowserReset(object sender, EventArgs e)
         {
-            // The part-type list is shown only when the browser is in its Nothing state and has at
+            // The part-type list is shown only when the browser is in its part type mode and has at
             // least one part type; an empty or null list falls through to the later checks.
-            if (Browser.State == ObjectBrowserState.Nothing && Browser.PartTypes != null &&
+            if (Browser.State == ObjectBrowserState.ObjectTypeMode && Browser.PartTypes != null &&
                 Browser.PartTypes.Count > 0)
             {
                 // Adding user parts is offered only for the reserved handheld parts catalog.
@@ -370,7 +370,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                     Browser.CurrentCatalog.Id == ReservedGuids.HandheldPartsCatalog);
                 View.LoadPartTypeList(Browser.PartTypes, Browser.CurrentCatalog.Id);
             }
-            else if (Browser.State == ObjectBrowserState.CatalogList && Browser.AvailableCatalogs != null &&
+            else if (Browser.State == ObjectBrowserState.DatabaseSelectionMode && Browser.AvailableCatalogs != null &&
                      Browser.AvailableCatalogs.Count != 0)
             {
                 View.SetAddNewEnabled(false);

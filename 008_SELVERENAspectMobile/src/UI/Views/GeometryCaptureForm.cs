@@ -303,8 +303,8 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                         _gpsConnectionStatus = GpsConnectionStatus.GpsConnectionNoFix;
                         break;
                     case GpsFixStatus.GpsFix:
-                    case GpsFixStatus.DifferentialGpsFix:
-                    case GpsFixStatus.PrecisePositioningServiceFix:
+                    case GpsFixStatus.DGpsFix:
+                    case GpsFixStatus.PpsFix:
                         _gpsConnectionStatus = GpsConnectionStatus.Gps2DFix;
                         break;
                     default:
@@ -313,7 +313,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                 }
                 // This check runs after the switch, so four satellites show as 3D even when the
                 // fix status is Invalid.
-                if (_gpsConnection.SatellitesUsedInFix.Count >= 4)
+                if (_gpsConnection.FixSatelliteCount >= 4)
                     _gpsConnectionStatus = GpsConnectionStatus.Gps3DFix;
                
             }

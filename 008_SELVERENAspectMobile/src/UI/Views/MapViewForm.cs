@@ -663,16 +663,16 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
 
                         // Only the image pair for the current resolution is set. The other pair
                         // stays null after CleanToolbarItem.
-                        var iconsize = Resolution == Resolution.VGA ? IconSize.SizeVga : IconSize.SizeQvga;
-                        if (iconsize == IconSize.SizeQvga)
+                        var iconsize = Resolution == Resolution.VGA ? IconSize.VGA : IconSize.QVGA;
+                        if (iconsize == IconSize.QVGA)
                         {
-                            item.ImageDefault = iconPack.GetIcon(IconType.PartTypes, iconsize, icon + "-up");
-                           item.ImagePressed = iconPack.GetIcon(IconType.PartTypes, iconsize, icon + "-down");
+                            item.ImageDefault = iconPack.GetIcon(IconType.PartUsageIcon, iconsize, icon + "-up");
+                           item.ImagePressed = iconPack.GetIcon(IconType.PartUsageIcon, iconsize, icon + "-down");
                         }
                         else
                         {
-                            item.ImageDefaultVGA = iconPack.GetIcon(IconType.PartTypes, iconsize, icon + "-up");
-                            item.ImagePressedVGA =iconPack.GetIcon(IconType.PartTypes, iconsize, icon + "-down");
+                            item.ImageDefaultVGA = iconPack.GetIcon(IconType.PartUsageIcon, iconsize, icon + "-up");
+                            item.ImagePressedVGA =iconPack.GetIcon(IconType.PartUsageIcon, iconsize, icon + "-down");
                         }
 
                         var partCount = partTypeSelectorItems[idx].PartCount;
@@ -700,7 +700,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
 
             string distanceBetweenSelectedPartAndCurrentPosition;
 
-            if (preferences.MeasureUnit == MeasureUnit.English)
+            if (preferences.MeasureUnit == MeasureUnit.Feet)
             {
                 var distanceInFeet = UnitsConverter.MetersToFeet(distanceBetweenObjects);
                 // "0.00" rounds to two decimals. For example, 3.14159 becomes "3.14 feet".
@@ -894,7 +894,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
 
             var preferences = Runner.NinjectKernel.Get<Preferences>();
             // The scale bar units are read from preferences only once, when the form is built.
-            esriMap.ScaleBar.UnitSystem = (preferences.MeasureUnit == MeasureUnit.English ? ScaleBarUnitSystem.Imperial : ScaleBarUnitSystem.Metric);
+            esriMap.ScaleBar.UnitSystem = (preferences.MeasureUnit == MeasureUnit.Feet ? ScaleBarUnitSystem.USCustomary : ScaleBarUnitSystem.Metric);
 
             ResetSelectedMapControlItem();
         }

@@ -167,7 +167,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
             switch (tag.DataType)
             {
                 case AttributeDataType.String: 
-                    if (tag.AttributeType == AttributeType.Catalog)
+                    if (tag.AttributeType == AttributeType.Category)
                     {
                         // get the catalog from the CatalogManager
                         var catalogMgr = Runner.NinjectKernel.Get<CatalogManager>(); //gets configured singleton catalog manager
@@ -272,7 +272,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                                        };
                     }
                     break;
-                case AttributeDataType.Integer:
+                case AttributeDataType.Int:
 
                     item = new ItemNumeric
                                {

@@ -87,19 +87,19 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
 
 			  // VGA screens get 64 pixel icons and other resolutions get 32 pixel icons. The size
 			  // is part of the cache key.
-			  var iconSize = (Resolution == Resolution.VGA) ? IconSize.Size64px : IconSize.Size32px;
+			  var iconSize = (Resolution == Resolution.VGA) ? IconSize.VGA : IconSize.QVGA;
 				var iconIndex = symbolSettings.IconIndex;
-        IconIdentifier iconId = new IconIdentifier(IconType.Unknown, iconSize, iconIndex);
+        IconIdentifier iconId = new IconIdentifier(IconType.PartBrowserIcon, iconSize, iconIndex);
         int iconListIndex = -1;
         // Part types that share an icon index reuse one image slot instead of adding the bitmap
         // again.
         if (!_cachedUpIcons.ContainsKey(iconId) && !_cachedDownIcons.ContainsKey(iconId))
         {
-          var iconImage = _iconPack.GetIcon(IconType.Unknown, iconSize, iconIndex + "-up");
+          var iconImage = _iconPack.GetIcon(IconType.PartBrowserIcon, iconSize, iconIndex + "-up");
           _cachedUpIcons.Add(iconId, iconImage);
           _upIcons.Images.Add(iconImage);
 
-          var downIconImage = _iconPack.GetIcon(IconType.Unknown, iconSize, iconIndex + "-down");
+          var downIconImage = _iconPack.GetIcon(IconType.PartBrowserIcon, iconSize, iconIndex + "-down");
           _cachedDownIcons.Add(iconId, downIconImage);
           _downIcons.Images.Add(downIconImage);
 
