@@ -1,0 +1,82 @@
+using System.IO;
+using System.Reflection;
+using SELVEREN.Aspect.Mobile.Loader;
+using SELVEREN.Aspect.Symbology;
+using Xunit;
+
+namespace SELVEREN.Aspect.Mobile.Tests
+{
+    /// <summary>
+    /// The handheld program's maintenance switches, run through the loader's Main as the command
+    /// line gives them.
+    /// </summary>
+    public class LoaderTests
+    {
+        // The 1.x data folder is a fixed path of the device; on this machine it is at the root.
+        private const string OldDataPath = "/My Documents/IntuiTrace Irrigation Mapping Software";
+        private static readonly string OldSettingsPath = Path.Combine(Locations.ApplicationData, "Velviza Systems", "IntuiTrace Irrigation Mapping Software");
+
+        private static void RunLoader(params string[] args)
+        {
+            typeof(Program).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { args });
+        }
+
+        [Fact]
+        public void IconPackRemoveSwitchDeletesTheExtractedIconsAndKeepsThePack()
+        {
+            foreach (var folder in new[] { "MapIcons", "PartBrowserIcons", "PartUsageIcons" })
+                Directory.CreateDirectory(Path.Combine(Locations.IconPack, folder, "QVGA"));
+
+            RunLoader("ipremove");
+
+            Assert.False(IconPackExtractor.IconPackExists(Locations.IconPack));
+            Assert.False(Directory.Exists(Path.Combine(Locations.IconPack, "MapIcons")));
+            Assert.True(File.Exists(Locations.IconPackZipFile));
+        }
+
+        [Fact]
+        public void MigrateSwitchMovesOldDataAndSettingsAndDropsStaleInfoFiles()
+        {
+            try
+            {
+                CleanUp();
+                // Old projects: one whose name is free and one that already exists in the new folder.
+                Directory.CreateDirectory(Path.Combine(OldDataPath, "Field A"));
+                File.WriteAllText(Path.Combine(OldDataPath, "Field A", "Field A.info"), "info");
+                File.WriteAllText(Path.Combine(OldDataPath, "Field A", "Field A.version"), "1");
+                File.WriteAllText(Path.Combine(OldDataPath, "Field A", "Field A.jsp"), "data");
+                Directory.CreateDirectory(Path.Combine(OldDataPath, "Field B"));
+                Directory.CreateDirectory(Path.Combine(Locations.ActiveProjectDirectory, "Field B"));
+                // Old settings with no settings folder yet: the whole folder moves and the licence file is renamed.
+                Directory.CreateDirectory(Path.Combine(OldSettingsPath, "Catalog", "Pipes"));
+                File.WriteAllText(Path.Combine(OldSettingsPath, "immobile.act"), "licence");
+                File.WriteAllText(Path.Combine(OldSettingsPath, "Catalog", "Pipes", "Pipes.version"), "1");
+
+                RunLoader("migrate");
+
+                var movedProject = Path.Combine(Locations.ActiveProjectDirectory, "Field A");
+                Assert.True(File.Exists(Path.Combine(movedProject, "Field A.jsp")));
+                Assert.False(File.Exists(Path.Combine(movedProject, "Field A.info")));
+                Assert.False(File.Exists(Path.Combine(movedProject, "Field A.version")));
+                Assert.True(Directory.Exists(Path.Combine(OldDataPath, "Field B")));
+                Assert.False(Directory.Exists(OldSettingsPath));
+                Assert.True(File.Exists(Path.Combine(Locations.Settings, "aspect.act")));
+                Assert.True(Directory.Exists(Path.Combine(Locations.ActiveCatalogsDirectory, "Pipes")));
+                Assert.False(File.Exists(Path.Combine(Locations.ActiveCatalogsDirectory, "Pipes", "Pipes.version")));
+            }
+            finally
+            {
+                CleanUp();
+            }
+        }
+
+        private static void CleanUp()
+        {
+            foreach (var folder in new[] { "/My Documents", OldSettingsPath, Locations.ActiveProjectDirectory, Locations.Settings })
+            {
+                if (Directory.Exists(folder))
+                    Directory.Delete(folder, true);
+            }
+        }
+    }
+}
