@@ -6,7 +6,6 @@ using System.Text.RegularExpressions;
 using ESRI.ArcGIS.Mobile.Geometries;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features.Attributes;
-using SELVEREN.Aspect.Features.Catalog.Attributes;
 using SELVEREN.Aspect.Symbology;
 
 namespace SELVEREN.Aspect.Features.Catalog.Csv
@@ -290,7 +289,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
         #region Private Methods
 
         /// <summary>
-        /// An unknown geometry word becomes GeometryType.None, which the caller treats as a row
+        /// An unknown geometry word becomes GeometryType.Null, which the caller treats as a row
         /// error.
         /// </summary>
         private CatalogFeatureType StringToPartType(string partType, string geometry)
@@ -313,7 +312,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     break;
 
                 default:
-                    type = new CatalogFeatureType(partType, GeometryType.None, currentCatalog);
+                    type = new CatalogFeatureType(partType, GeometryType.Null, currentCatalog);
                     break;
             }
 
@@ -327,7 +326,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
         private bool AddPartToCatalog(List<string> row, List<string> headerColumns)
         {
             var currentPartType = StringToPartType(row[0], row[1]);
-            if (currentPartType.GeometryType == GeometryType.None)
+            if (currentPartType.GeometryType == GeometryType.Null)
             {
                 return false;
             }
