@@ -33,6 +33,13 @@ namespace MVCSharpCF.Mobile
 {
     public class MobileFormView : Form, IView
     {
+        public MobileFormView()
+        {
+            // As on the handheld, the view's window exists from construction, so controllers may
+            // invoke on it before it is shown.
+            CreateHandle();
+        }
+
         public IController Controller { get; set; }
 
         protected override void OnLoad(EventArgs e)

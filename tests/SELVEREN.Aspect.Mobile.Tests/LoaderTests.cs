@@ -10,6 +10,7 @@ namespace SELVEREN.Aspect.Mobile.Tests
     /// The handheld program's maintenance switches, run through the loader's Main as the command
     /// line gives them.
     /// </summary>
+    [Collection("Settings folder")]
     public class LoaderTests
     {
         // The 1.x data folder is a fixed path of the device; on this machine it is at the root.

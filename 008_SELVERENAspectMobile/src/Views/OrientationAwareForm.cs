@@ -13,6 +13,15 @@ namespace SELVEREN.Aspect.Mobile.Views
     /// <seealso cref="BindingForm"/>
     public class OrientationAwareForm : BindingForm
     {
+        /// <summary>
+        /// The Compact Framework creates a form's window when the form is made, and the views
+        /// invoke on their controls from then on; the window is created here as well.
+        /// </summary>
+        public OrientationAwareForm()
+        {
+            CreateHandle();
+        }
+
         #region Properties
 
         /// <summary>
