@@ -24,7 +24,7 @@ namespace Resco.Controls.AdvancedList
         public AdvancedList()
         {
             _dataRows = new RowCollection(this);
-            SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.ResizeRedraw | ControlStyles.UserPaint | ControlStyles.Selectable, true);
+            SetStyle(ControlStyles.AllPaintingInWmPaint | ControlStyles.OptimizedDoubleBuffer | ControlStyles.ResizeRedraw | ControlStyles.UserPaint | ControlStyles.Selectable | ControlStyles.SupportsTransparentBackColor, true);
             ScrollbarWidth = 16;
             ScrollbarSmallChange = 16;
         }
