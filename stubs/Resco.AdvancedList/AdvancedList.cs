@@ -93,7 +93,7 @@ namespace Resco.Controls.AdvancedList
             }
         }
 
-        /// <summary>A list of items: one row each, drawn with the current templates; cells read the items' properties by column name.</summary>
+        /// <summary>A list of items: one row each, drawn with the current templates; cells read the items' properties by column name or position.</summary>
         public object DataSource
         {
             get { return _dataSource; }
@@ -102,11 +102,11 @@ namespace Resco.Controls.AdvancedList
                 _dataSource = value;
                 _selectedRow = null;
                 _dataRows.Clear();
-                var items = value as IEnumerable;
+                var items = value as IList;
                 if (items != null)
                 {
-                    foreach (var item in items)
-                        _dataRows.Add(new Row(item));
+                    for (var i = 0; i < items.Count; i++)
+                        _dataRows.Add(new Row(items, i));
                 }
             }
         }
@@ -397,6 +397,7 @@ namespace Resco.Controls.AdvancedList
             var handler = ButtonClick;
             if (handler != null)
                 handler(this, args);
+            Invalidate();
         }
     }
 }

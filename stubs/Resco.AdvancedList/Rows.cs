@@ -1,6 +1,7 @@
 // Stand-in for Resco's AdvancedList rows: a row holds its values (an array named through a
 // Mapping, or a data source item read by property name) and the templates it is drawn with.
 using System;
+using System.Collections;
 using System.Collections.ObjectModel;
 using System.Reflection;
 
@@ -26,7 +27,8 @@ namespace Resco.Controls.AdvancedList
     {
         private readonly object[] _data;
         private readonly Mapping _mapping;
-        private readonly object _item;
+        private readonly IList _source;
+        private readonly int _sourceIndex;
 
         public Row(int templateIndex, int selectedTemplateIndex, object[] data, Mapping mapping)
         {
@@ -36,12 +38,21 @@ namespace Resco.Controls.AdvancedList
             _mapping = mapping;
         }
 
-        /// <summary>A row for a data source item, drawn with the list's current templates.</summary>
-        internal Row(object item)
+        /// <summary>
+        /// A row for a data source item, drawn with the list's current templates; it shows
+        /// whatever item the source holds at its index when drawn.
+        /// </summary>
+        internal Row(IList source, int sourceIndex)
         {
             TemplateIndex = -1;
             SelectedTemplateIndex = -1;
-            _item = item;
+            _source = source;
+            _sourceIndex = sourceIndex;
+        }
+
+        private object SourceItem
+        {
+            get { return _source != null && _sourceIndex < _source.Count ? _source[_sourceIndex] : null; }
         }
 
         public int TemplateIndex { get; set; }
@@ -55,8 +66,9 @@ namespace Resco.Controls.AdvancedList
                 if (_data != null)
                     return index >= 0 && index < _data.Length ? _data[index] : null;
                 // A data source item's columns are its public properties, in order.
-                var properties = _item == null ? new PropertyInfo[0] : _item.GetType().GetProperties(BindingFlags.Public | BindingFlags.Instance);
-                return index >= 0 && index < properties.Length ? properties[index].GetValue(_item, null) : null;
+                var item = SourceItem;
+                var properties = item == null ? new PropertyInfo[0] : item.GetType().GetProperties(BindingFlags.Public | BindingFlags.Instance);
+                return index >= 0 && index < properties.Length ? properties[index].GetValue(item, null) : null;
             }
             set
             {
@@ -69,10 +81,11 @@ namespace Resco.Controls.AdvancedList
         {
             get
             {
-                if (_item != null)
+                if (_source != null)
                 {
-                    var property = _item.GetType().GetProperty(name, BindingFlags.Public | BindingFlags.Instance);
-                    return property == null ? null : property.GetValue(_item, null);
+                    var item = SourceItem;
+                    var property = item == null ? null : item.GetType().GetProperty(name, BindingFlags.Public | BindingFlags.Instance);
+                    return property == null ? null : property.GetValue(item, null);
                 }
                 return _mapping == null ? null : this[_mapping.IndexOf(name)];
             }

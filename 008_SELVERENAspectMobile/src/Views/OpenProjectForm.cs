@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 using SELVEREN.Aspect.Mobile.UI;
+using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.UI.Views;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Logging;
@@ -104,6 +105,7 @@ namespace SELVEREN.Aspect.Mobile.Views
             switch (e.Cell.Name)
             {
                     case "SortButton":
+                    ((OpenProjectViewModel)ViewModel).SortProjects();
                     break;
             }
         }
