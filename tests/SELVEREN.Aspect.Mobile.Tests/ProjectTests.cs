@@ -78,10 +78,10 @@ namespace SELVEREN.Aspect.Mobile.Tests
 
                 viewModel.Name = "north field";
                 Assert.Equal("A project with that name already exists.", viewModel["Name"]);
+                Assert.False(viewModel.CreateProjectCommand.CanExecute(null));
                 viewModel.CreateProjectCommand.Execute(null);
             }
 
-            Assert.Equal(new[] { "A project with that name already exists." }, prompter.Messages);
             Assert.Null(_projectManager.CurrentProject);
             Assert.Single(ProjectFactory.FindLocalProjects());
         }
