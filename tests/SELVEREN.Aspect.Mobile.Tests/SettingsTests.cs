@@ -1,5 +1,11 @@
 using System.IO;
+using System.Reflection;
 using ESRI.ArcGIS.Mobile.Gps;
+using Ninject;
+using Resco.Controls.DetailView;
+using SELVEREN.Aspect.Mobile.UI.Controllers;
+using SELVEREN.Aspect.Mobile.UI.Views;
+using SELVEREN.Common.Licensing;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
 using SELVEREN.Common.Serialization;
@@ -84,6 +90,27 @@ namespace SELVEREN.Aspect.Mobile.Tests
             Assert.Equal(6, saved.GeometryCollectionSettings.MaxPdop);
             Assert.Equal(5, saved.GeometryCollectionSettings.NumberOfPointsToAverage);
             Assert.Equal(MeasureUnit.Meters, saved.MeasureUnit);
+        }
+    
+        [Fact]
+        public void AboutShowsThatThereIsNoLicenceAndTheProgramVersion()
+        {
+            if (File.Exists(Locations.ActivationFile))
+                File.Delete(Locations.ActivationFile);
+            var licenseProvider = Runner.NinjectKernel.Get<LicenseProvider<AspectLicense>>();
+            using (var form = new AboutForm())
+            {
+                new AboutController(licenseProvider) { View = form };
+
+                Assert.Equal("Unknown", AboutText(form, "itemTextBoxExpirationDate"));
+                Assert.Equal("Unknown", AboutText(form, "textBoxSerialNumber"));
+                Assert.Equal(typeof(Runner).Assembly.GetName().Version.ToString(), AboutText(form, "textBoxVersion"));
+            }
+        }
+
+        private static string AboutText(AboutForm form, string item)
+        {
+            return ((Item)typeof(AboutForm).GetField(item, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Text;
         }
     }
 }
