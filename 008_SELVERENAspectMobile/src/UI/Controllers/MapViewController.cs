@@ -174,7 +174,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
                                    {
                                        AttributeType =
                                            AttributeType
-                                               .SurveyAttribute,
+                                               .UserEntered,
                                        IsMultiLine
                                            =
                                            true
