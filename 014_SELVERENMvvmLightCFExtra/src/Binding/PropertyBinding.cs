@@ -115,17 +115,18 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
             _bindingPropertyName = bindingPropertyName;
             _propertyBindingTarget = propertyBindingTarget;
 
-            // Only TwoWay targets are subscribed. DetachBinding tests the same mode, so it removes
-            // exactly what was added.
-            if (_propertyBindingTarget.BindingMode == BindingMode.TwoWay)
+            // Only TwoWay and OneWayToSource targets are subscribed. DetachBinding tests the same
+            // mode, so it removes exactly what was added.
+            if (_propertyBindingTarget.BindingMode != BindingMode.OneWay)
             {
                 _propertyBindingTarget.ValueChanged += OnPropertyBindingTargetValueChanged;
             }
 
             // The first push is forced so the control shows the source even when the equality
-            // check would skip it. Validation runs afterwards, so errors appear against the synced
-            // value.
-            SyncCurrentPropertyValue(true);
+            // check would skip it; a OneWayToSource control is never set from the source.
+            // Validation runs afterwards, so errors appear against the synced value.
+            if (_propertyBindingTarget.BindingMode != BindingMode.OneWayToSource)
+                SyncCurrentPropertyValue(true);
             Validate();
         }
 
@@ -147,7 +148,7 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
                 _propertyChangedContext.PropertyChanged -= OnPropertyChanged;
             }
 
-            if (_propertyBindingTarget != null && _propertyBindingTarget.BindingMode == BindingMode.TwoWay)
+            if (_propertyBindingTarget != null && _propertyBindingTarget.BindingMode != BindingMode.OneWay)
             {
                 _propertyBindingTarget.ValueChanged -= OnPropertyBindingTargetValueChanged;
             }
@@ -259,7 +260,8 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
 
                 // The sync is not forced, so a control already showing the value is left
                 // untouched.
-                SyncPropertyValue(propertyValue, false);
+                if (_propertyBindingTarget.BindingMode != BindingMode.OneWayToSource)
+                    SyncPropertyValue(propertyValue, false);
 
                 // Validation runs after the control is synced and before triggers and
                 // BindingChanged, so listeners see the current error state.

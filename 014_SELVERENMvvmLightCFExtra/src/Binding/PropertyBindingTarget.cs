@@ -108,14 +108,14 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
         }
 
         /// <summary>
-        /// Value is always recorded here, but only TwoWay targets raise ValueChanged to write back
-        /// into the source. OneWay targets keep the value locally.
+        /// Value is always recorded here, but only TwoWay and OneWayToSource targets raise ValueChanged to
+        /// write back into the source. OneWay targets keep the value locally.
         /// </summary>
         private void InternalSetValueFromTarget(T value)
         {
             Value = value;
 
-            if (BindingMode == BindingMode.TwoWay)
+            if (BindingMode != BindingMode.OneWay)
             {
                 RaiseBindingTargetValueChanged(new BindingTargetValueChangedEventArgs<T>(value));
             }
