@@ -16,7 +16,7 @@ namespace ArcGIS.Desktop.Framework.Dialogs
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button) => System.Windows.MessageBox.Show(text, caption, button);
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult = MessageBoxResult.None)
             => System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult);
-        public static MessageBoxResult Show(Window owner, string text, string caption, MessageBoxButton button = MessageBoxButton.OK, MessageBoxImage icon = MessageBoxImage.None, MessageBoxResult defaultResult = MessageBoxResult.None)
+        public static MessageBoxResult Show(Window owner, string text, string caption = "", MessageBoxButton button = MessageBoxButton.OK, MessageBoxImage icon = MessageBoxImage.None, MessageBoxResult defaultResult = MessageBoxResult.None)
             => owner == null ? System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult) : System.Windows.MessageBox.Show(owner, text, caption, button, icon, defaultResult);
     }
 }
@@ -85,9 +85,10 @@ namespace ArcGIS.Desktop.Framework.Threading.Tasks
             });
         }
 
-        public static Task Run(Func<Task> function, Progressor progressor = null) => Run<Task>(function, progressor).Unwrap();
+        // A Visual Basic Sub lambda may bind to these two and return no task: that work is then done.
+        public static Task Run(Func<Task> function, Progressor progressor = null) => Run<Task>(() => function() ?? Task.CompletedTask, progressor).Unwrap();
 
-        public static Task<T> Run<T>(Func<Task<T>> function, Progressor progressor = null) => Run<Task<T>>(function, progressor).Unwrap();
+        public static Task<T> Run<T>(Func<Task<T>> function, Progressor progressor = null) => Run<Task<T>>(() => function() ?? Task.FromResult(default(T)), progressor).Unwrap();
     }
 }
 
