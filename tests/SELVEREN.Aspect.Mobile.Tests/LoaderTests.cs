@@ -73,7 +73,8 @@ namespace SELVEREN.Aspect.Mobile.Tests
 
         private static void CleanUp()
         {
-            foreach (var folder in new[] { "/My Documents", OldSettingsPath, Locations.ActiveProjectDirectory, Locations.Settings })
+            // The settings' company folder goes too: a fresh device has none.
+            foreach (var folder in new[] { "/My Documents", OldSettingsPath, Locations.ActiveProjectDirectory, Path.GetDirectoryName(Locations.Settings) })
             {
                 if (Directory.Exists(folder))
                     Directory.Delete(folder, true);

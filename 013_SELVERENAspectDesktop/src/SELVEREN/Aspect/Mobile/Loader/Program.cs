@@ -147,6 +147,8 @@ namespace SELVEREN.Aspect.Mobile.Loader
 				}
 				else
 				{
+					// The folder moves into the company folder, which a fresh install may lack.
+					di.CreateDirectory( Path.GetDirectoryName( Locations.Settings ) );
 					di.Move( OldSettingsPath, Locations.Settings );
 					migrated = true ;
 
