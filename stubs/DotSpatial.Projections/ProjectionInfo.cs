@@ -4,7 +4,7 @@ using OSGeo.OSR;
 
 namespace DotSpatial.Projections
 {
-    public class ProjectionInfo
+    public partial class ProjectionInfo
     {
         internal SpatialReference Reference { get; }
 
