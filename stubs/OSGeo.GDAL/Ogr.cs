@@ -5,7 +5,7 @@ using OSGeo.GDAL;
 
 namespace OSGeo.OGR
 {
-    public static class Ogr
+    public static partial class Ogr
     {
         public static void RegisterAll() => Native.OGRRegisterAll();
 
@@ -44,7 +44,7 @@ namespace OSGeo.OGR
         }
     }
 
-    public class DataSource : IDisposable
+    public partial class DataSource : IDisposable
     {
         internal IntPtr Handle { get; private set; }
 
@@ -82,7 +82,7 @@ namespace OSGeo.OGR
         }
     }
 
-    public class Layer
+    public partial class Layer
     {
         internal IntPtr Handle { get; }
         private readonly DataSource _owner;
