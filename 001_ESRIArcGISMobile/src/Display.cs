@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Native;
+using ESRI.ArcGIS.Mobile.CoreApi;
 
 using Envelope = ESRI.ArcGIS.Mobile.Geometries.Envelope;
 using Point = System.Drawing.Point;
@@ -181,7 +182,7 @@ namespace ESRI.ArcGIS.Mobile
     #endregion
 
     #region NativeMap related
-    private NativeMap NativeMap
+    private NativeMapHandle NativeMap
     {
       get
       {
@@ -206,7 +207,7 @@ namespace ESRI.ArcGIS.Mobile
       {
         // This goes through the owner map, while GetExtent goes straight to the native map; both
         // read the map's current view.
-        return OwnerMap.GetExtent();
+        return OwnerMap.Extent;
       }
     }
        
@@ -1124,8 +1125,8 @@ namespace ESRI.ArcGIS.Mobile
       TextSize mapSize = TextSize.Empty;
       // Width and height are converted separately with the same distance conversion, so the map's
       // x and y units are taken to be the same scale.
-      NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, ref mapSize.Width, size.Width);
-      NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, ref mapSize.Height, size.Height);
+      mapSize.Width = NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, size.Width);
+      mapSize.Height = NativeMethods.Map_ConvertDistanceToMap(NativeMap.Handle, size.Height);
 
       return mapSize;        
     }
