@@ -61,6 +61,8 @@ namespace SELVEREN.Aspect.Installer.Helper {
                     string[] projectDirectories = directoryEx.GetDirectories(OldDataPath);
                     foreach (string projectDirectory in projectDirectories) {
                         string directoryName = Path.GetFileName(projectDirectory);
+                        // The Catalog subfolder holds catalogs, moved in the catalog step below.
+                        if (directoryName == "Catalog") continue;
                         string projectNewLocationPath = Path.Combine(Locations.ActiveProjectDirectory, directoryName);
                         // A project that already exists in the new location is never overwritten;
                         // its former copy stays where it was.
