@@ -84,7 +84,7 @@ namespace SELVEREN.Aspect.CAD
                                 MaximumValue = 100,
                                 Text = "Extracting geometry from CAD file..."
                             });
-                    var entList = cadLayer.GetListOfPointsFromAllEntitysOnLayer(layerName);
+                    IList<EntityData> entList = cadLayer.GetListOfPointsFromAllEntitysOnLayer(layerName);
 
                     // Get CAD file meta data.  There was not an exact match, so we use the cloest match we could find.
                     if (ProgressChanged != null)
