@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Windows;
-using SELVEREN.Aspect.DataStorage.Sqlite.Project;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
 using SELVEREN.Aspect.Projects;
 using MessageBox = System.Windows.MessageBox;

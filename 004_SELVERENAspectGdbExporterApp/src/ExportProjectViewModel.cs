@@ -10,8 +10,6 @@ using System.Windows;
 using System.Windows.Input;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
-using SELVEREN.Aspect.Catalogs;
-using SELVEREN.Aspect.Catalogs.Data;
 using SELVEREN.Aspect.GdbExporterApp.Properties;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Projects.Csv;

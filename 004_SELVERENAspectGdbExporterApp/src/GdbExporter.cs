@@ -13,10 +13,13 @@ using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.GdbExporterApp.GdbStrategy;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Projects.Csv;
-using SELVEREN.Common.IO;
 using SELVEREN.Common.Logging;
 using SELVEREN.Common.Serialization;
 using GeometryType = ESRI.ArcGIS.Mobile.Geometries.GeometryType;
+using Multipoint = ESRI.ArcGIS.Mobile.Geometries.Multipoint;
+using Polygon = ESRI.ArcGIS.Mobile.Geometries.Polygon;
+using Polyline = ESRI.ArcGIS.Mobile.Geometries.Polyline;
+using Path = System.IO.Path;
 
 
 namespace SELVEREN.Aspect.GdbExporterApp
@@ -249,7 +252,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             // It is possible to have an attached geometry on the part that is a different
             // type than the this part type (i.e. cable on a route).  In this case, there
             // will be 2 tables
-            var attachedGeometryType = GeometryType.None;
+            var attachedGeometryType = GeometryType.Null;
 
             foreach (var part in parts)
             {
@@ -366,7 +369,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             // Get the list of parts for a given part type
             var partsWithAdditionalGeometry = new List<SpatialFeature>();
 
-            if (attachedGeometryType != GeometryType.None)
+            if (attachedGeometryType != GeometryType.Null)
             {
                 attachedGeometries = new List<GeometryAttribute>();
             }
@@ -400,7 +403,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     // Coverages are retrieved from attached geometries, so iterate over the parts to retrieve those
                     // particular attachments.  Only handle this case if we know that this part type has an attached
                     // geometry of a different type.
-                    if (attachedGeometryType != GeometryType.None)
+                    if (attachedGeometryType != GeometryType.Null)
                     {
                         foreach (var part in parts)
                         {
@@ -479,7 +482,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                             case GeometryType.Point:
                                 shapeBuffer = ConvertPointToPointShapeBuffer((ESRI.ArcGIS.Mobile.Geometries.Point)part.Geometry);
                                 break;
-                            case GeometryType.MultiPoint:
+                            case GeometryType.Multipoint:
                                 shapeBuffer = ConvertMultiPointToMultiPointShapeBuffer((Multipoint)part.Geometry);
                                 break;
                             case GeometryType.Polyline:
@@ -615,7 +618,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         private void ExportAttachedGeometry(SpatialFeatureType partType, GeometryType attachedGeometryType, Geodatabase geoDatabase,
                                             IEnumerable<GeometryAttribute> attachedGeometries)
         {
-            if (attachedGeometryType != GeometryType.None)
+            if (attachedGeometryType != GeometryType.Null)
             {
                 var attachedGeometryTable = new DETable
                 {
@@ -677,7 +680,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                     case GeometryType.Point:
                                         shapeBuffer = ConvertPointToPointShapeBuffer((ESRI.ArcGIS.Mobile.Geometries.Point) attachedGeometry.Value);
                                         break;
-                                    case GeometryType.MultiPoint:
+                                    case GeometryType.Multipoint:
                                         shapeBuffer = ConvertMultiPointToMultiPointShapeBuffer((Multipoint) attachedGeometry.Value);
                                         break;
                                     case GeometryType.Polyline:
@@ -869,7 +872,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             {
                 case GeometryType.Point:
                     return esriGeometryType.esriGeometryPoint;
-                case GeometryType.MultiPoint:
+                case GeometryType.Multipoint:
                     return esriGeometryType.esriGeometryMultipoint;
                 case GeometryType.Polyline:
                     return esriGeometryType.esriGeometryPolyline;
@@ -1025,7 +1028,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 case GeometryType.Point:
                     geometryDef.GeometryType = esriGeometryType.esriGeometryPoint;
                     break;
-                case GeometryType.MultiPoint:
+                case GeometryType.Multipoint:
                     geometryDef.GeometryType = esriGeometryType.esriGeometryMultipoint;
                     break;
                 case GeometryType.Polyline:

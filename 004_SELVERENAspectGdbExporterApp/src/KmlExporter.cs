@@ -9,7 +9,6 @@ using System.Text;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows.Media;
-using DevExpress.Xpf.Editors.Helpers;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
 using SELVEREN.Aspect.ArcGIS;
@@ -27,6 +26,7 @@ using SharpKml.Dom;
 using SharpKml.Dom.Atom;
 using SharpKml.Dom.Styles;
 using SharpKml.Engine;
+using ColorMode = SharpKml.Dom.Styles.ColorMode;
 using CoordinateCollection = SharpKml.Dom.CoordinateCollection;
 using Geometry = SharpKml.Dom.Geometry;
 using Point = ESRI.ArcGIS.Mobile.Geometries.Point;
@@ -373,7 +373,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
                     // create a label with the color associated with this feature label
                     placemarkStyle.Label = new LabelStyle();
-                    var label = featureLabel.Color.GetColorFromHexString();
+                    var label = ColorHelper.GetColorFromHexString(featureLabel.Color);
                     ((ColorStyle) placemarkStyle.Label).Color = new Color32(label.A, label.B, label.G, label.R);
                     // The label text combined with the feature key Id gives each feature-specific
                     // style its own id within the folder.
@@ -545,7 +545,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             System.Windows.Media.Color fillColor;
             if (symbolSettings.Fill != null)
             {
-                fillColor = symbolSettings.Fill.GetColorFromHexString();
+                fillColor = ColorHelper.GetColorFromHexString(symbolSettings.Fill);
             }
             else
             {
@@ -581,7 +581,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
             if (geometryType == GeometryType.Polygon || geometryType == GeometryType.Polyline)
             {
-                var borderColor = symbolSettings.BorderColor != null ? symbolSettings.BorderColor.GetColorFromHexString() : Colors.White;
+                var borderColor = symbolSettings.BorderColor != null ? ColorHelper.GetColorFromHexString(symbolSettings.BorderColor) : Colors.White;
                 style.Line = new LineStyle();
                 ((ColorStyle)style.Line).Color = new Color32(borderColor.A, borderColor.B, borderColor.G, borderColor.R);
                 style.Line.Width = symbolSettings.BorderThickness;

@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 using ESRI.ArcGIS.Client.Geometry;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
-using GdbExporter;
 using SELVEREN.Aspect.BackgroundIo;
 using SELVEREN.Aspect.Exceptions;
 using SELVEREN.Aspect.Features;
@@ -24,6 +23,7 @@ using DataStorage = SELVEREN.Aspect.DataStorage;
 using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 using Feature = SharpKml.Dom.Feature;
 using Geometry = SharpKml.Dom.Geometry;
+using CoordinateCollection = ESRI.ArcGIS.Mobile.Geometries.CoordinateCollection;
 using GeometryType = ESRI.ArcGIS.Mobile.Geometries.GeometryType;
 using Point = SharpKml.Dom.Point;
 using Polygon = SharpKml.Dom.Polygon;
@@ -188,7 +188,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
         private void ImportRoot(Kml kml)
         {
-            _aspectExport = kml.Hint != null && kml.Hint.Contains("JuniperAspectKmlExporter");
+            _aspectExport = kml.Hint != null && kml.Hint.Contains("EvvaBexKmlExporter");
             if (_aspectExport)
             {
                 _aspectExporterVersion = kml.Hint.Substring(kml.Hint.IndexOf("V") + 1);
@@ -315,7 +315,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         private void DecomposeStyleId(string styleId, out String name, out Guid catalogId)
         {
             byte[] decoded = XmlNcNameSafeBase64Decode(styleId);
-            int nameLength = EndianAwareBitConverter.ToInt32(decoded, 0, Endianness.BigEndian);
+            int nameLength = EndianAwareBitConverter.ToInt32(decoded, 0, Endianness.Little);
             int remainder = decoded.Length - (4 + nameLength);
 
             name = Encoding.UTF8.GetString(decoded, 4, nameLength);
@@ -333,7 +333,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             }
             GeometryType geometryType = DetermineGeometryType(feature.Geometry);
 
-            if (geometryType == GeometryType.None)
+            if (geometryType == GeometryType.Null)
             {
                 ReportError(new BackgroundIoErrorArgs("Failed to determine geometry type for " + name));
                 return null;
@@ -847,7 +847,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             }
             else
             {
-                partTypeDefiningGeometryType = GeometryType.None;
+                partTypeDefiningGeometryType = GeometryType.Null;
             }
 
             return partTypeDefiningGeometryType;
@@ -858,7 +858,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             byte[] bytes = XmlNcNameSafeBase64Decode(packed);
             int remainder = bytes.Length - 4;
 
-            id = EndianAwareBitConverter.ToInt32(bytes, 0, Endianness.BigEndian);
+            id = EndianAwareBitConverter.ToInt32(bytes, 0, Endianness.Little);
             clientId = new Guid(bytes.Skip(4).ToArray());
         }
 

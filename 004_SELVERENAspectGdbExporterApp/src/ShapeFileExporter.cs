@@ -137,11 +137,11 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     ExportPointShapeFile(partType, _projectStorage, _folderPath);
                     break;
 
-                case GeometryType.MultiPoint:
+                case GeometryType.Multipoint:
                     ExportMultiPointShapeFile(partType, _projectStorage, _folderPath);
                     break;
 
-                case GeometryType.PolyLine:
+                case GeometryType.Polyline:
                     ExportPolyLineShapeFile(partType, _projectStorage, _folderPath);
                     break;
 
@@ -204,7 +204,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                         }
                         break;
 
-                    case GeometryType.MultiPoint:
+                    case GeometryType.Multipoint:
                         var esriMultiPoint = geometry as Multipoint;
                         if (esriMultiPoint != null)
                         {
@@ -217,7 +217,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                 ErrorType.Unknown));
                         }
                         break;
-                    case GeometryType.PolyLine:
+                    case GeometryType.Polyline:
                         var esriPolyLine = geometry as Polyline;
                         if (esriPolyLine != null)
                         {
@@ -557,7 +557,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                         case GeometryType.Point:
                                             ReportError(new BackgroundIoErrorArgs("Attached geometry of type Point is not currently supported", ErrorType.Unknown));
                                             break;
-                                        case GeometryType.PolyLine:
+                                        case GeometryType.Polyline:
                                             ReportError(new BackgroundIoErrorArgs("Attached geometry of type PolyLine is not currently supported", ErrorType.Unknown));
                                             break;
                                         case GeometryType.Polygon:
@@ -580,7 +580,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                                 ReportError(new BackgroundIoErrorArgs("The attached geometry was not an esri polygon as expected.  Part id: " + part.Key.Id, ErrorType.Unknown));
                                             }
                                             break;
-                                        case GeometryType.MultiPoint:
+                                        case GeometryType.Multipoint:
                                             ReportError(new BackgroundIoErrorArgs("Attached geometry of type MultiPoint is not currently supported", ErrorType.Unknown));
                                             break;
                                     }
@@ -626,7 +626,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             if (CheckForInvalidArgs(partType, projectStorage, folderPath))
                 return;
 
-            if (partType.GeometryType != GeometryType.PolyLine)
+            if (partType.GeometryType != GeometryType.Polyline)
             {
                 ReportError(
                     new BackgroundIoErrorArgs(
@@ -707,7 +707,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             if (CheckForInvalidArgs(partType, projectStorage, folderPath))
                 return;
 
-            if (partType.GeometryType != GeometryType.MultiPoint)
+            if (partType.GeometryType != GeometryType.Multipoint)
             {
                 ReportError(
                     new BackgroundIoErrorArgs(
