@@ -504,6 +504,10 @@ namespace SELVEREN.Aspect.GdbExporterApp
                         case AttributeDataType.List:
                         case AttributeDataType.Geometry:
                         case AttributeDataType.Image:
+                        case AttributeDataType.Jpeg:
+                        case AttributeDataType.Bmp:
+                        case AttributeDataType.Gif:
+                        case AttributeDataType.Png:
                         case AttributeDataType.Note:
                             break;
                         default:

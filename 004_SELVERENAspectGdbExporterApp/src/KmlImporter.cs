@@ -658,7 +658,8 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             {
                 if (Dispatcher != null)
                 {
-                   Dispatcher.Invoke(new Action(() => 
+                   // The priority form (Send, as Invoke(Action) uses) is the one Mono's WindowsBase also has.
+                   Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Send, new Action(() => 
                         PartImported(this, new ImportedProjectPartArgs(partType, spatialFeature))));
                 }
                 else

@@ -1,0 +1,117 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.IO.Compression;
+using System.Linq;
+using System.Threading;
+using OSGeo.OGR;
+using SELVEREN.Aspect.BackgroundIo;
+using SELVEREN.Aspect.Features;
+using SELVEREN.Aspect.Features.Attributes;
+using SELVEREN.Aspect.Projects.Csv;
+using Xunit;
+using NtsShapefile = NetTopologySuite.IO.Esri.Shapefile;
+
+namespace SELVEREN.Aspect.GdbExporterApp.Tests
+{
+    /// <summary>
+    /// The exporters and the KML importer run as the programs run them: on their background worker, with the
+    /// folder and file name set, until WorkCompleted.
+    /// </summary>
+    public class ExportTests
+    {
+        /// <summary>Runs the worker to its end; returns the errors it reported.</summary>
+        private static List<BackgroundIoErrorArgs> Run(BackgroundIoBase worker, string folder, string fileName)
+        {
+            var errors = new List<BackgroundIoErrorArgs>();
+            var done = new ManualResetEventSlim();
+            worker.DirectoryName = folder;
+            worker.Filename = fileName;
+            worker.ErrorOccured += (s, e) => errors.Add(e);
+            worker.WorkCompleted += (s, e) => done.Set();
+            worker.RunWorkerAsync();
+            Assert.True(done.Wait(TimeSpan.FromMinutes(2)), "the worker did not finish");
+            return errors;
+        }
+
+        private static string Messages(IEnumerable<BackgroundIoErrorArgs> errors) => string.Join("; ", errors.Select(e => e.Message));
+
+        [Fact]
+        public void GeodatabaseExport_WritesEachPartTypeAsAFeatureClass()
+        {
+            using (var test = new TestProject(withContent: true))
+            {
+                var errors = Run(new GdbExporter(test.Storage), test.Folder, "Site.gdb");
+                // Photos have no column in a geodatabase: each is reported, the rest is written.
+                Assert.True(errors.All(e => e.Message.StartsWith("Unexpected data type Photo")), Messages(errors));
+
+                using (DataSource gdb = Ogr.Open(Path.Combine(test.Folder, "Site.gdb"), 0))
+                {
+                    Assert.Equal(2, gdb.GetLayerByName("Poles").GetFeatureCount(1));
+                    Assert.Equal(1, gdb.GetLayerByName("Fences").GetFeatureCount(1));
+                    Assert.Equal(1, gdb.GetLayerByName("Fields").GetFeatureCount(1));
+                }
+            }
+        }
+
+        [Fact]
+        public void ShapefileExport_ZipsOneShapefilePerPartTypeWithItsAttributes()
+        {
+            using (var test = new TestProject(withContent: true))
+            {
+                var errors = Run(new ShapeFileExporter(test.Storage), test.Folder, "Site");
+                Assert.True(errors.Count == 0, Messages(errors));
+
+                string folder = Path.Combine(test.Folder, "Site");
+                foreach (string name in new[] { "Poles", "Fences", "Fields" })
+                {
+                    using (ZipArchive zip = ZipFile.OpenRead(Path.Combine(folder, name + ".zip")))
+                        Assert.Equal(new[] { ".cpg", ".dbf", ".prj", ".shp", ".shx" }, zip.Entries.Select(e => Path.GetExtension(e.Name)).OrderBy(x => x));
+                }
+                var poles = NtsShapefile.ReadAllFeatures(Path.Combine(folder, "Poles.shp"));
+                Assert.Equal(new[] { "Owner 0", "Owner 1" }, poles.Select(p => (string)p.Attributes["Owner"]).OrderBy(x => x));
+                Assert.Equal(new[] { "P0", "P1" }, poles.Select(p => (string)p.Attributes["Label"]).OrderBy(x => x));
+                var field = NtsShapefile.ReadAllFeatures(Path.Combine(folder, "Fields.shp")).Single();
+                Assert.Equal(2.5, Convert.ToDouble(field.Attributes["Yield"]));
+                Assert.Equal(100 * 100 - 10 * 10, field.Geometry.Area, 3);
+                Assert.Equal(2, NtsShapefile.ReadAllFeatures(Path.Combine(folder, "Fences.shp")).Single().Geometry.NumGeometries);
+            }
+        }
+
+        [Fact]
+        public void KmzExport_ImportedIntoAnotherProject_GivesThePartTypesAndFeaturesBack()
+        {
+            using (var source = new TestProject(withContent: true))
+            using (var target = new TestProject(withContent: false))
+            {
+                var errors = Run(new KmlExporter(source.Storage) { ExportAsKmz = true }, source.Folder, "Site.kmz");
+                Assert.True(errors.Count == 0, Messages(errors));
+
+                errors = Run(new KmlImporter(target.Storage), source.Folder, "Site.kmz");
+                Assert.True(errors.Count == 0, Messages(errors));
+
+                var types = target.Storage.GetFeatureLayerList().ToDictionary(t => t.Name);
+                Assert.Equal(new[] { "Fences", "Fields", "Poles" }, types.Keys.OrderBy(x => x));
+                var poles = target.Storage.GetFeatureListByType(types["Poles"].LayerKey);
+                Assert.Equal(2, poles.Count);
+                Assert.Equal(new[] { "P0", "P1" }, poles.Select(p => target.Storage.GetFeatureLabel(p.Key).Text).OrderBy(x => x));
+                Assert.Equal("Owner 0", target.Storage.GetAttributeByName<StringAttribute>(poles.OrderBy(p => ((ESRI.ArcGIS.Mobile.Geometries.Point)p.Geometry).X).First().Key, "Owner").Value);
+                var field = (ESRI.ArcGIS.Mobile.Geometries.Polygon)target.Storage.GetFeatureListByType(types["Fields"].LayerKey).Single().Geometry;
+                Assert.Equal(2, field.PartCount);
+            }
+        }
+
+        [Fact]
+        public void ImageExport_WritesEachPhotoUnderItsPartTypeNamedByLabel()
+        {
+            using (var test = new TestProject(withContent: true))
+            {
+                var errors = Run(new ImageExporter(test.Storage), test.Folder, "Site.images");
+                Assert.True(errors.Count == 0, Messages(errors));
+
+                string poles = Path.Combine(test.Folder, "Siteimages", "Poles");
+                Assert.Equal(new[] { "P0.jpg", "P1.jpg" }, Directory.GetFiles(poles).Select(Path.GetFileName).OrderBy(x => x));
+            }
+        }
+    }
+}
