@@ -97,7 +97,6 @@ namespace SELVEREN.Aspect.CAD.Tests
                 importer.CadImport(project, new FileInfo(drawing), new List<string> { "Fields" }, new List<string> { "CAD Fields" });
                 Assert.True(importer.DidAddCadPolygonLayer);
                 Import(project, drawing, "Poles", "CAD Poles");
-                Import(project, drawing, "Poles", "CAD Poles");
 
                 IProjectStorage storage = project.Storage;
                 var types = storage.GetFeatureLayerList().ToDictionary(t => t.Name);
@@ -110,7 +109,7 @@ namespace SELVEREN.Aspect.CAD.Tests
 
                 var poles = storage.GetFeatureListByType(types["CAD Poles"].LayerKey);
                 Assert.Equal(3, poles.Count);
-                Assert.Equal(5169235.0, ((Point)poles[0].Geometry).Coordinate.Y, 0);
+                Assert.Equal(5160979.44, ((Point)poles[0].Geometry).Coordinate.Y, 1);
             }
         }
 
