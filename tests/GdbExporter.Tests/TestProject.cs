@@ -22,15 +22,21 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         public TestProject(bool withContent)
         {
             Folder = Path.Combine(Path.GetTempPath(), "gdbexporter-tests-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(Folder);
-            string path = Path.Combine(Folder, "Site." + FileExtensions.Project);
-            new SqlCeProjectCreator().CreateEmptyProject(path, new ProjectInfo { Name = "Site", Notes = "test site" });
+            var info = new ProjectInfo(Guid.NewGuid()) { Name = "Site", Notes = "test site" };
+            // As in the programs' project folder: one folder a project, named by its id.
+            ProjectFolder = Path.Combine(Folder, info.Id.ToString());
+            Directory.CreateDirectory(ProjectFolder);
+            string path = Path.Combine(ProjectFolder, info.Name + "." + FileExtensions.Project);
+            new SqlCeProjectCreator().CreateEmptyProject(path, info);
             Project = new SqlCeProject(path);
             Project.Open();
             if (withContent) AddContent(Project.Storage);
         }
 
+        /// <summary>The test's folder, where exports go.</summary>
         public string Folder { get; }
+
+        public string ProjectFolder { get; }
 
         public SqlCeProject Project { get; }
 
