@@ -265,7 +265,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                         exportAsField = true;
 
                         // this is to avoid extra fields that should not be exported
-                        if (dataTag.Name != FeatureLabel.LABEL_POSITION_TAG_NAME && dataTag.Name != FeatureLabel.LABEL_TAG_NAME)
+                        if (dataTag.Name != ReservedAttributes.LabelPosition && dataTag.Name != ReservedAttributes.Label)
                         {
                             alreadyExportedFields.Add(dataTag.Name);
                         }
@@ -309,7 +309,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                             // attachedGeometryType for the coverage table, and if several tags
                             // carry geometry, the last one seen decides that type.
                             case AttributeDataType.Geometry:
-                                if (dataTag.Name != FeatureLabel.LABEL_POSITION_TAG_NAME)
+                                if (dataTag.Name != ReservedAttributes.LabelPosition)
                                 {
                                     field.Type = esriFieldType.esriFieldTypeGeometry;
                                     field.IsNullable = true;
@@ -504,7 +504,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                         var label = projectStorage.GetFeatureLabel(part.Key);
                         if (label != null)
                         {
-                            var normalizedOuputFieldName = NormalizeStringForOutput(FeatureLabel.LABEL_TAG_NAME);
+                            var normalizedOuputFieldName = NormalizeStringForOutput(ReservedAttributes.Label);
                             row.SetString(normalizedOuputFieldName, label.Text);
                         }
 
@@ -555,7 +555,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                             break;
                                         case AttributeDataType.Geometry:
                                             // don't export a label position -- this will exported by the FeatureLabel name "Label"
-                                            if (dataTag.Name != FeatureLabel.LABEL_POSITION_TAG_NAME)
+                                            if (dataTag.Name != ReservedAttributes.LabelPosition)
                                             {
                                                 var attributeAsAttachedGeom = dataTag as GeometryAttribute;
                                                 if (attributeAsAttachedGeom != null)
@@ -707,7 +707,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                     var label = _projectStorage.GetFeatureLabel(attachedGeometry.PartKey);
                                     if (label != null)
                                     {
-                                        var normalizedOuputFieldName = NormalizeStringForOutput(FeatureLabel.LABEL_TAG_NAME);
+                                        var normalizedOuputFieldName = NormalizeStringForOutput(ReservedAttributes.Label);
                                         attachedRow.SetString(normalizedOuputFieldName, label.Text);
                                     }
 
@@ -761,13 +761,13 @@ namespace SELVEREN.Aspect.GdbExporterApp
             // Add the label field because this is automatically set from the FeatureLabel
             var labelField = new Field
                 {
-                    Name = NormalizeStringForOutput(FeatureLabel.LABEL_TAG_NAME),
+                    Name = NormalizeStringForOutput(ReservedAttributes.Label),
                     Length = 0,
                     Editable = false,
                     EditableSpecified = true,
                     Required = false,
-                    AliasName = FeatureLabel.LABEL_TAG_NAME,
-                    ModelName = FeatureLabel.LABEL_TAG_NAME,
+                    AliasName = ReservedAttributes.Label,
+                    ModelName = ReservedAttributes.Label,
                     IsNullable = true
                 };
             labelField.Length = 250;

@@ -154,7 +154,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 if (string.IsNullOrWhiteSpace(e.Directory))
                 {
                     var directoryEx = new DirectoryNotFoundException("Could not determine the export directory");
-                    ReportError(new BackgroundIoErrorArgs(directoryEx.Message, directoryEx));
+                    ReportError(new BackgroundIoErrorArgs(directoryEx.Message, directoryEx, BackgroundIoErrorArgs.GENERIC_ERROR));
                     return;
                 }
                 if (e.Directory != DirectoryName)
@@ -168,7 +168,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             if (string.IsNullOrWhiteSpace(DirectoryName))
             {
                 var directoryEx = new DirectoryNotFoundException("Could not determine the export directory");
-                ReportError(new BackgroundIoErrorArgs(directoryEx.Message, directoryEx));
+                ReportError(new BackgroundIoErrorArgs(directoryEx.Message, directoryEx, BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -202,7 +202,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     else
                     {
                         var fileExistsEx = new IOException("File already exists: " + exportDir);
-                        ReportError(new BackgroundIoErrorArgs(fileExistsEx.Message, fileExistsEx));
+                        ReportError(new BackgroundIoErrorArgs(fileExistsEx.Message, fileExistsEx, BackgroundIoErrorArgs.GENERIC_ERROR));
                         return;
                     }
                 }
@@ -227,7 +227,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 else
                 {
                     var fileExistsEx = new IOException("File already exists: " + exportFilePath);
-                    ReportError(new BackgroundIoErrorArgs(fileExistsEx.Message, fileExistsEx));
+                    ReportError(new BackgroundIoErrorArgs(fileExistsEx.Message, fileExistsEx, BackgroundIoErrorArgs.GENERIC_ERROR));
                     return;
                 }
             }

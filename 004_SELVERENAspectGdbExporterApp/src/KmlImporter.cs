@@ -65,7 +65,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (string.IsNullOrWhiteSpace(DirectoryName) || string.IsNullOrWhiteSpace(Filename))
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid filename " + DirectoryName + Filename));
+                ReportError(new BackgroundIoErrorArgs("Invalid filename " + DirectoryName + Filename, BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -105,7 +105,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (string.IsNullOrWhiteSpace(filepath))
             {
-                ReportError(new BackgroundIoErrorArgs("Empty filepath"));
+                ReportError(new BackgroundIoErrorArgs("Empty filepath", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
             _filepath = Path.GetFullPath(filepath);
@@ -131,7 +131,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             
             if (stream == null)
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid input"));
+                ReportError(new BackgroundIoErrorArgs("Invalid input", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -164,7 +164,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Unsupported KML root"));
+                    ReportError(new BackgroundIoErrorArgs("Unsupported KML root", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
             else
@@ -247,7 +247,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (document == null || document.Features == null)
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid or empty document feature found"));
+                ReportError(new BackgroundIoErrorArgs("Invalid or empty document feature found", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -282,7 +282,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feature.Name + " [" + feature.GetType().Name + "]"));
+                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feature.Name + " [" + feature.GetType().Name + "]", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
 // ReSharper restore PossibleNullReferenceException
@@ -307,7 +307,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feat.Name + " [" + feat.GetType().Name + "]"));
+                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feat.Name + " [" + feat.GetType().Name + "]", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
         }
@@ -335,7 +335,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
             if (geometryType == GeometryType.Null)
             {
-                ReportError(new BackgroundIoErrorArgs("Failed to determine geometry type for " + name));
+                ReportError(new BackgroundIoErrorArgs("Failed to determine geometry type for " + name, BackgroundIoErrorArgs.GENERIC_ERROR));
                 return null;
             }
 
@@ -437,7 +437,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 catch (Exception ex)
                 {
-                    ReportError(new BackgroundIoErrorArgs("Failed to add " + partType.Name + " to database", ex));
+                    ReportError(new BackgroundIoErrorArgs("Failed to add " + partType.Name + " to database", ex, BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
 
@@ -645,7 +645,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     break;
 
                 default:
-                    ReportError(new BackgroundIoErrorArgs("Unsupported geometry " + feature.Name + " [" + feature.GetType().Name + "] " + partType.Name));
+                    ReportError(new BackgroundIoErrorArgs("Unsupported geometry " + feature.Name + " [" + feature.GetType().Name + "] " + partType.Name, BackgroundIoErrorArgs.GENERIC_ERROR));
                     return null;
             }
 
@@ -724,7 +724,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
                 return ConvertToEsriGeometry(subGeom as Point);
             }
 
-            ReportError(new BackgroundIoErrorArgs("Unknown geometry type."));
+            ReportError(new BackgroundIoErrorArgs("Unknown geometry type.", BackgroundIoErrorArgs.GENERIC_ERROR));
             return null;
         }
 
