@@ -55,6 +55,23 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         }
 
         [Fact]
+        public void GeodatabaseExport_OverAnEarlierOne_IsRefusedUnlessOverwriteIsSet()
+        {
+            using (var test = new TestProject(withContent: true))
+            {
+                Run(new GdbExporter(test.Storage), test.Folder, "Site.gdb");
+
+                var errors = Run(new GdbExporter(test.Storage), test.Folder, "Site.gdb");
+                Assert.Equal(new[] { "Export failed: file already exists" }, errors.Select(e => e.Message));
+
+                errors = Run(new GdbExporter(test.Storage) { Overwrite = true }, test.Folder, "Site.gdb");
+                Assert.True(errors.All(e => e.Message.StartsWith("Unexpected data type Photo")), Messages(errors));
+                using (DataSource gdb = Ogr.Open(Path.Combine(test.Folder, "Site.gdb"), 0))
+                    Assert.Equal(3, gdb.GetLayerCount());
+            }
+        }
+
+        [Fact]
         public void ShapefileExport_ZipsOneShapefilePerPartTypeWithItsAttributes()
         {
             using (var test = new TestProject(withContent: true))
