@@ -26,7 +26,7 @@ namespace GeocodeServer
         private readonly HttpListener _listener = new HttpListener();
         private readonly Thread _thread;
 
-        /// <param name="prefix">The address to answer on, such as http://localhost:8643/.</param>
+        /// <param name="prefix">The address to answer on, such as http://localhost:8644/.</param>
         public LocalGeocodeServer(string prefix)
         {
             _listener.Prefixes.Add(prefix);

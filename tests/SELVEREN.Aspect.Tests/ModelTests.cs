@@ -97,7 +97,7 @@ namespace SELVEREN.Aspect.Tests
         [Fact]
         public void AddressSearchFindsAnAddressOfTheLocalServiceAndNotAnUnknownOne()
         {
-            using (new LocalGeocodeServer("http://localhost:8643/"))
+            using (new LocalGeocodeServer("http://localhost:8644/"))
             {
                 var results = new ArcGISRestGeocoder().FindAddress("380 New York St Redlands", CancellationToken.None);
                 var found = Assert.Single(results);

@@ -107,7 +107,7 @@ namespace SELVEREN.Common.Tests
         [Fact]
         public void HttpClientChecksAvailabilityAndPosts()
         {
-            var port = 8643;
+            var port = 8645;
             var received = string.Empty;
             using (var listener = new HttpListener())
             {

@@ -24,7 +24,7 @@ namespace SELVEREN.Aspect.Location
         /// <summary>
         /// The geocode service, from the GeocodeServer setting; by default a service on this machine.
         /// </summary>
-        public static readonly string GeocodeServer = ConfigurationManager.AppSettings["GeocodeServer"] ?? @"http://localhost:8643/arcgis/rest/services/World/GeocodeServer";
+        public static readonly string GeocodeServer = ConfigurationManager.AppSettings["GeocodeServer"] ?? @"http://localhost:8644/arcgis/rest/services/World/GeocodeServer";
 
         private static readonly string TASK_URL = GeocodeServer;
 
