@@ -12,11 +12,10 @@ using ESRI.ArcGIS.Mobile.WinForms;
 using Resco.Controls.CommonControls;
 using Resco.Controls.ProgressBar;
 using SELVEREN.Aspect.Mobile.ArcGIS;
-using SELVEREN.Aspect.Mobile.Extensions;
-using SELVEREN.Aspect.Mobile.HardwarePlatform;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
 using SELVEREN.Common.Logging;
 using Point = ESRI.ArcGIS.Mobile.Geometries.Point;
+using Map = ESRI.ArcGIS.Mobile.WinForms.Map;
 
 namespace SELVEREN.Aspect.Mobile.UI.Views
 {
@@ -304,8 +303,8 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                         _gpsConnectionStatus = GpsConnectionStatus.GpsConnectionNoFix;
                         break;
                     case GpsFixStatus.GpsFix:
-                    case GpsFixStatus.DifferentialGpsFix:
-                    case GpsFixStatus.PrecisePositioningServiceFix:
+                    case GpsFixStatus.DGpsFix:
+                    case GpsFixStatus.PpsFix:
                         _gpsConnectionStatus = GpsConnectionStatus.Gps2DFix;
                         break;
                     default:
@@ -314,7 +313,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                 }
                 // This check runs after the switch, so four satellites show as 3D even when the
                 // fix status is Invalid.
-                if (_gpsConnection.SatellitesUsedInFix.Count >= 4)
+                if (_gpsConnection.FixSatelliteCount >= 4)
                     _gpsConnectionStatus = GpsConnectionStatus.Gps3DFix;
                
             }
