@@ -32,6 +32,10 @@ namespace ESRI.ArcGIS.Mobile
 			LayerName = layerName;
 		}
 
+		protected MapGraphicLayer()
+		{
+		}
+
 		#endregion
 	
 		#region Protected Methods
