@@ -10,11 +10,11 @@ namespace ESRI.ArcGIS.Mobile.DesktopConnection
     /// <summary>
     /// Manages a Mobile Desktop Connection using Server Object methods.
     /// </summary>
-    public class MobileDesktopConnection : Synchronization.MapDocumentConnection
+    public class MobileDesktopConnection : FeatureCaching.Synchronization.MapDocumentConnection
     {
         private IMobileSync3 m_mobileSync3;
         private IMapDocument m_mapDocument;
-        private IMap m_map;
+        private ESRI.ArcGIS.Carto.IMap m_map;
 
         /// <summary>
         /// Default Constructor
@@ -101,6 +101,37 @@ namespace ESRI.ArcGIS.Mobile.DesktopConnection
             // parameter.
             m_mobileSync3.GenerateReplicaMXD(m_map, clientVersion, m_map.SpatialReference, out outPackPath,
                 out outErrorString, out runtimeVersion);
+        }
+
+        /// <summary>
+        /// Creates the mobile cache in its storage folder from the map: the replica schema the sync
+        /// object generates for the map becomes the cache's MapSchema.bin. A folder that already
+        /// holds a cache is left as it is and false is returned.
+        /// </summary>
+        /// <param name="mobileCache">The cache to create.</param>
+        public bool CreateCache(ESRI.ArcGIS.Mobile.MobileServices.MobileCache mobileCache)
+        {
+            if (mobileCache == null)
+            {
+                throw new ArgumentNullException("mobileCache");
+            }
+            string schemaPath = System.IO.Path.Combine(mobileCache.StoragePath, "MapSchema.bin");
+            if (System.IO.File.Exists(schemaPath))
+            {
+                return false;
+            }
+            System.IO.Directory.CreateDirectory(mobileCache.StoragePath);
+
+            // The client version the synchronize tool asks for as well.
+            string replicaPath, errorString;
+            int runtimeVersion;
+            m_mobileSync3.GenerateReplicaMXD(m_map, 15, m_map.SpatialReference, out replicaPath, out errorString, out runtimeVersion);
+            if (!string.IsNullOrEmpty(errorString))
+            {
+                throw new System.IO.IOException(errorString);
+            }
+            System.IO.File.Move(replicaPath, schemaPath);
+            return true;
         }
 
         /// <summary>
