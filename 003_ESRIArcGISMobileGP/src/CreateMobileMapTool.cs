@@ -54,7 +54,7 @@ namespace ESRI.ArcGIS.Mobile.GP
 
         public string DisplayName
         {
-            get { return Properties.Resources.CreateMobileMapDisplayName; }
+            get { return Properties.Resources.CreateMobileCacheDisplayName; }
         }
 
         /// <summary>

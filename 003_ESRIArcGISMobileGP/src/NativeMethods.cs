@@ -11,6 +11,10 @@ namespace ESRI.ArcGIS.Mobile.GP
 {
     #region  object handle/safe handle for program fid list 
     
+    // A second copy of FidListHandle; FIDListHandle.cs is the one built, as it also wraps the
+    // list pointers the synchronize call hands back.
+#if SAFE_FID_LIST_HANDLE
+
     // a safe pointer object
     internal class FidListHandle : SafeHandleZeroOrMinusOneIsInvalid
     {
@@ -42,6 +46,7 @@ namespace ESRI.ArcGIS.Mobile.GP
       }
     }
 
+#endif
     #endregion
 
 

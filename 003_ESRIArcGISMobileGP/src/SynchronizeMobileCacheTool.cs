@@ -452,7 +452,7 @@ namespace ESRI.ArcGIS.Mobile.GP
 
               string version = gpVersion != null ? gpVersion.Value : "";
 
-              Utility.Synchronize(mapDocumentName, mobileCacheFolder, layersList, extent, downloadChanges, uploadChanges, message, trackcancel);
+              Utility.Synchronize(mapDocumentName, mobileCacheFolder, layersList, extent, uploadChanges, downloadChanges, message, trackcancel);
 
               // The output is set only after Synchronize returns without throwing.
               IGPParameterEdit3 outputParam = (IGPParameterEdit3)paramvalues.get_Element(6);

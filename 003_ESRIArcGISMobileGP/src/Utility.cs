@@ -5,7 +5,6 @@ using System.Collections.Generic;
 
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geometry;
-using ESRI.ArcGIS.Display;
 using ESRI.ArcGIS.esriSystem;
 
 using ESRI.ArcGIS.Mobile;
@@ -24,6 +23,19 @@ namespace ESRI.ArcGIS.Mobile.GP
   internal static class Utility
   {
     private static bool _writeLog;
+
+    /// <summary>
+    /// The error and warning codes under the names the create mobile map tool reports them by.
+    /// </summary>
+    internal enum ErrorWarning
+    {
+      CouldNotDeleteAndReCreateOutputFolder = ErrorWarningCodes.UnableToDeleteOutputFolderContents,
+      OutputCacheFolderAlreadyExists = ErrorWarningCodes.OutputAlreadyExists,
+      InvalidMapDocument = ErrorWarningCodes.NotValidMxdFile,
+      MapDocumentDoesNotExist = ErrorWarningCodes.MapDocDoesNotExist,
+      ProblemCopyingAmpTemplateFile = ErrorWarningCodes.UnableToCopyAmpFileToOutput,
+      CannotFindAmpTemplateFile = ErrorWarningCodes.UnableToLocateTemplateAmp
+    }
 
     #region <<Sync>>
     /// <summary>
@@ -233,18 +245,19 @@ namespace ESRI.ArcGIS.Mobile.GP
 
         // Counts per edit state are taken before upload so that the drop after commit gives the
         // number sent. For example 5 inserts before and 1 after reports 4 uploaded.
-        int bcount = featureSource.GetFeatureCount(EditState.efsNoEdits);
-        int nfCount = featureSource.GetFeatureCount(EditState.efsInsert);
-        int ufCount = featureSource.GetFeatureCount(EditState.efsUpdate);
-        int tfCount = featureSource.GetFeatureCount(EditState.efsDelete);
-        int scount = featureSource.GetFeatureCount(EditState.efsInsertHidden);
+        int bcount = featureSource.GetFeatureCount(EditState.Original);
+        int nfCount = featureSource.GetFeatureCount(EditState.Added);
+        int ufCount = featureSource.GetFeatureCount(EditState.Modified);
+        int tfCount = featureSource.GetFeatureCount(EditState.Deleted);
+        // The cache keeps no inserted-then-hidden features (it has no such edit state).
+        int scount = 0;
 
         int nat = 0;
         int dat = 0;
         if (featureSource.AttachmentManager != null && featureSource.AttachmentManager.HasAttachments)
         {
-          nat = featureSource.AttachmentManager.GetAttachments(null, EditState.efsInsert).Count;
-          dat = featureSource.AttachmentManager.GetAttachments(null, EditState.efsDelete).Count;
+          nat = featureSource.AttachmentManager.GetAttachments(null, EditState.Added).Count;
+          dat = featureSource.AttachmentManager.GetAttachments(null, EditState.Deleted).Count;
         }
 
         string tempInDataPackageFile;
@@ -283,11 +296,10 @@ namespace ESRI.ArcGIS.Mobile.GP
             return false;
           }
 
-          bcount = featureSource.GetFeatureCount(EditState.efsNoEdits);
-          insertedCount = featureSource.GetFeatureCount(EditState.efsInsert);
-          updatedCount = featureSource.GetFeatureCount(EditState.efsUpdate);
-          deletedCount = featureSource.GetFeatureCount(EditState.efsDelete);
-          scount = featureSource.GetFeatureCount(EditState.efsInsertHidden);
+          bcount = featureSource.GetFeatureCount(EditState.Original);
+          insertedCount = featureSource.GetFeatureCount(EditState.Added);
+          updatedCount = featureSource.GetFeatureCount(EditState.Modified);
+          deletedCount = featureSource.GetFeatureCount(EditState.Deleted);
 
           if (nfCount - insertedCount > 0)
           {
@@ -340,8 +352,8 @@ namespace ESRI.ArcGIS.Mobile.GP
             return false;
           }
 
-          int navat = featureSource.AttachmentManager.GetAttachments(null, EditState.efsInsert).Count;
-          int davat = featureSource.AttachmentManager.GetAttachments(null, EditState.efsDelete).Count;
+          int navat = featureSource.AttachmentManager.GetAttachments(null, EditState.Added).Count;
+          int davat = featureSource.AttachmentManager.GetAttachments(null, EditState.Deleted).Count;
 
           // Reported even when the difference is zero, unlike the feature messages above.
           message.AddMessage(string.Format(Properties.Resources.AttachmentsUploadFormatString, nat - navat));
@@ -456,7 +468,7 @@ namespace ESRI.ArcGIS.Mobile.GP
           IList<int> idList = new List<int>();
           // Only unedited attachments whose local file is missing are requested; if none are
           // missing the method returns true without contacting the desktop side.
-          foreach (Attachment att in fs.AttachmentManager.GetAttachments(null, EditState.efsNoEdits))
+          foreach (Attachment att in fs.AttachmentManager.GetAttachments(null, EditState.Original))
           {
             if (!att.FileExist)
             {
@@ -513,11 +525,11 @@ namespace ESRI.ArcGIS.Mobile.GP
 
               for (int i = 0; i < attachmentFileList.Count; i++)
               {
-                IList<Attachment> attachmentList = fs.AttachmentManager.GetAttachmentsUsingAttachmentIds(
-                    new int[] { attachmentIds.get_Element(i) } );
-                if (attachmentList.Count > 0)
+                Attachment attachment = fs.AttachmentManager.GetAttachmentUsingAttachmentId(
+                    attachmentIds.get_Element(i), EditState.Original);
+                if (attachment != null)
                 {
-                  string filePath = attachmentList[0].FilePath;
+                  string filePath = attachment.FilePath;
 
                   // File.Move fails if the target exists, so any older copy is removed first.
                   if (File.Exists(filePath))
@@ -550,6 +562,63 @@ namespace ESRI.ArcGIS.Mobile.GP
       return true;
     }
     #endregion
+
+    /// <summary>
+    /// Creates the mobile cache in the output folder from the map document's map and, unless only
+    /// the map's schema is asked for, extracts the layers' data into it within the extent.
+    /// </summary>
+    static public bool Extract(string mapDoc,
+        string outputFolder,
+        bool mapSchemaOnly,
+        Envelope extent,
+        List<string> layers,
+        string version,
+        IGPMessages message,
+        ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager envMgr,
+        ITrackCancel trackCancel)
+    {
+      message.AddMessage(Properties.Resources.CreatingMobileCacheSchema);
+      using (MobileDesktopConnection mdc = new MobileDesktopConnection())
+      {
+        try
+        {
+          mdc.Initialize(mapDoc, outputFolder);
+        }
+        catch (Exception e)
+        {
+          Utility.Log("Error creating MDC, " + e.Message);
+          message.AddError(ErrorWarningCodes.ErrorOpeningMapDocument, GetErrorWarningString(ErrorWarningCodes.ErrorOpeningMapDocument));
+          return false;
+        }
+
+        try
+        {
+          mdc.CreateCache(new ESRI.ArcGIS.Mobile.MobileServices.MobileCache(outputFolder));
+        }
+        catch (Exception e)
+        {
+          Utility.Log("error creating mobile cache schema " + e.ToString());
+          message.AddError(ErrorWarningCodes.ErrorCreatingMobileCacheSchema, GetErrorWarningString(ErrorWarningCodes.ErrorCreatingMobileCacheSchema));
+          return false;
+        }
+      }
+
+      if (mapSchemaOnly)
+      {
+        return true;
+      }
+
+      IEnvelope envelope = null;
+      if (extent != null)
+      {
+        envelope = new EnvelopeClass();
+        envelope.XMin = extent.XMin;
+        envelope.YMin = extent.YMin;
+        envelope.XMax = extent.XMax;
+        envelope.YMax = extent.YMax;
+      }
+      return Extract(mapDoc, outputFolder, layers, true, version, envelope, message, trackCancel);
+    }
 
     static public bool Extract(string mapDoc,
         string outputFolder,
@@ -604,6 +673,16 @@ namespace ESRI.ArcGIS.Mobile.GP
         return false;
       }
 
+      // As for Synchronize, no layer named means every feature source.
+      if (layers == null || layers.Count == 0)
+      {
+        layers = new List<string>();
+        foreach (FeatureSource fs in mobileCache.FeatureSources)
+        {
+          layers.Add(fs.Name);
+        }
+      }
+
       Envelope syncExtent = mobileCache.FullExtent;
       if (envelope != null)
       {
@@ -626,8 +705,7 @@ namespace ESRI.ArcGIS.Mobile.GP
 
       try
       {
-        // Unlike Synchronize, layers is iterated directly, so a null list throws here and each
-        // name must match a feature source in the cache.
+        // Each name must match a feature source in the cache.
         foreach (string fsName in layers)
         {
           Log("Start processing " + fsName);

@@ -54,8 +54,6 @@ namespace ESRI.ArcGIS.Geoprocessing
     /// </summary>
     public interface IGPFunctionFactory
     {
-        string Name { get; }
-        string Alias { get; }
         IGPFunction2 GetFunction(string Name);
         IGPFunctionName GetFunctionName(string Name);
     }

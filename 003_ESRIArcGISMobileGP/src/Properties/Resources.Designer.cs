@@ -249,6 +249,15 @@ namespace ESRI.ArcGIS.Mobile.GP.Properties {
         }
         
         /// <summary>
+        ///   Looks up a localized string similar to Map Schema Only.
+        /// </summary>
+        internal static string MapSchemaOnly {
+            get {
+                return ResourceManager.GetString("MapSchemaOnly", resourceCulture);
+            }
+        }
+        
+        /// <summary>
         ///   Looks up a localized string similar to Mobile Cache Folder.
         /// </summary>
         internal static string MobileCacheFolder {
