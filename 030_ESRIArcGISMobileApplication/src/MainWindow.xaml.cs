@@ -1293,7 +1293,7 @@ namespace ESRI.ArcGIS.Mobile.Application
 
             RepairWindow window = new RepairWindow();
             window.ProjectDocument = m_documentEditor.SelectedProject;
-            window.SelectedMapLayerModel = state as MapLayerModel;
+            window.SelectedMapDataSource = state as MapLayerModel;
             // The busy indicator was not set here. The handler only clears it once the dialog has
             // drawn, matching the other dialog flows.
             window.ContentRendered += OnContentRendered;
