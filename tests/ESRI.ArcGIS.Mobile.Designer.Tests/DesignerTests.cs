@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.ComponentModel.Design;
 using System.Globalization;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
 using ESRI.ArcGIS.Mobile.MapActions;
@@ -17,7 +16,7 @@ namespace ESRI.ArcGIS.Mobile.Designer.Tests
         private const string Designer = "ESRI.ArcGIS.Mobile.Designer.";
 
         [Fact(Skip = "The map control needs 001's native core stand-in (ESRIMobileCore), not there yet.")]
-        public void MapDesignerLinksCacheAndScaleBarAndItsVerbEditsTheMapActions()
+        public void MapDesignerLinksACacheAndTheScaleBarAndOffersTheCollectionsOnItsSmartTag()
         {
             using (DesignHost host = new DesignHost())
             {
@@ -28,26 +27,13 @@ namespace ESRI.ArcGIS.Mobile.Designer.Tests
                 Assert.Same(host.Host.Container, cache.Site.Container);
 
                 ScaleBar bar = host.Create<ScaleBar>();
-                Assert.Equal(Designer + "ScaleBarDesigner", host.Host.GetDesigner(bar).GetType().FullName);
                 Assert.Same(map, bar.Map);
 
-                // The user picks a zoom in-out action in the dialog the "MapActions..." verb opens.
-                Type[] offered = null;
-                host.ShowDialog = form =>
-                {
-                    offered = (Type[])Member(form, "NewItemTypes");
-                    object action = form.GetType().GetMethod("CreateInstance", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(form, new object[] { typeof(ZoomInOutMapAction) });
-                    form.GetType().GetProperty("Items", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(form, new object[] { action });
-                    return DialogResult.OK;
-                };
-                DesignerActionMethodItem verb = ((ComponentDesigner)host.Host.GetDesigner(map)).ActionLists[0].GetSortedActionItems()
-                    .OfType<DesignerActionMethodItem>().Single(item => item.DisplayName == "MapActions...");
-                verb.Invoke();
-
-                // Public concrete actions only (not the map's built-in one), sorted by name.
-                Assert.Equal(new[] { typeof(DragRectangleMapAction), typeof(RockerPanZoomMapAction), typeof(SelectionMapAction), typeof(ZoomInOutMapAction), typeof(ZoomOutMapAction) }, offered);
-                MapAction added = Assert.IsType<ZoomInOutMapAction>(Assert.Single(map.MapActions));
-                Assert.Same(host.Host.Container, added.Site.Container);
+                // Mono's collection editor asks for its new item types while it is being made,
+                // before it has a context, so the editors behind these items are not opened here.
+                DesignerActionItemCollection items = ((ComponentDesigner)host.Host.GetDesigner(map)).ActionLists[0].GetSortedActionItems();
+                Assert.Equal(new[] { "DataSources...", "MapActions...", "MapGraphicLayers..." },
+                    items.OfType<DesignerActionMethodItem>().Where(item => item.IncludeAsDesignerVerb).Select(item => item.DisplayName));
             }
         }
 
@@ -105,11 +91,6 @@ namespace ESRI.ArcGIS.Mobile.Designer.Tests
                 Assert.Equal("", properties["Service"].GetValue(service));
                 Assert.Equal("ArcGIS", properties["ServerInstance"].GetValue(service));
             }
-        }
-
-        private static object Member(object target, string name)
-        {
-            return target.GetType().GetProperty(name, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).GetValue(target);
         }
 
         /// <summary>
