@@ -8,7 +8,6 @@ using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Symbology;
-using SELVEREN.Aspect.UI.Ribbon;
 using SELVEREN.Common.Logging;
 using Ninject;
 using Ninject.Modules;

@@ -1,9 +1,7 @@
 using System;
 using System.IO;
 using SELVEREN.Aspect.Desktop.Properties;
-using SELVEREN.Aspect.Desktop.Services;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
-using SELVEREN.Aspect.Features.Errors;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Symbology;
 using SELVEREN.Common;

@@ -19,7 +19,6 @@ using ESRI.ArcGIS.Client;
 using ESRI.ArcGIS.Client.Toolkit;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Projects;
-using SELVEREN.Common.Extensions;
 using Ninject;
 using BitmapImage = System.Windows.Media.Imaging.BitmapImage;
 using Brushes = System.Drawing.Brushes;

@@ -1,7 +1,7 @@
 // Stand-in for the ArcGIS API for WPF (ESRI.ArcGIS.Client): the editor's commands over the map's
 // graphics layers. Selection clearing and deletion work on the layers named in LayerIDs and report
 // their changes through EditCompleted; the commands that need mouse input on a map (add, select,
-// edit vertices) only become the active command until CancelActive.
+// edit vertices) become the active command, reported through EditorActivated, until CancelActive.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -30,6 +30,7 @@ namespace ESRI.ArcGIS.Client
         }
 
         public event EventHandler<EditEventArgs> EditCompleted;
+        public event EventHandler<CommandEventArgs> EditorActivated;
 
         public enum EditAction
         {
@@ -92,6 +93,11 @@ namespace ESRI.ArcGIS.Client
         {
             ActiveAction = action;
             ActiveParameter = parameter;
+            var handler = EditorActivated;
+            if (handler != null)
+            {
+                handler(this, new CommandEventArgs(action, parameter));
+            }
         }
 
         private void ClearSelectedGraphics()
@@ -134,6 +140,19 @@ namespace ESRI.ArcGIS.Client
             public Layer Layer { get; private set; }
 
             public Graphic Graphic { get; private set; }
+        }
+
+        public class CommandEventArgs : EventArgs
+        {
+            public CommandEventArgs(EditAction action, object commandParameter)
+            {
+                Action = action;
+                CommandParameter = commandParameter;
+            }
+
+            public EditAction Action { get; private set; }
+
+            public object CommandParameter { get; private set; }
         }
 
         public class EditEventArgs : EventArgs

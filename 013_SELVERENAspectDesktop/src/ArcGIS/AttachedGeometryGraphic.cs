@@ -2,7 +2,6 @@ using System;
 using ESRI.ArcGIS.Client.Geometry;
 using ESRI.ArcGIS.Client.Symbols;
 using ESRI.ArcGIS.Mobile.Geometries;
-using ESRI.ArcGIS.Mobile.Utilities;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Symbology;

@@ -7,7 +7,6 @@ using ESRI.ArcGIS.Client;
 using ESRI.ArcGIS.Client.Tasks;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
-using SELVEREN.Aspect.Pipes;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common;
 using SELVEREN.Common.Logging;

@@ -3,7 +3,6 @@ using ESRI.ArcGIS.Client.Geometry;
 using ESRI.ArcGIS.Client.Tasks;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
-using SELVEREN.Aspect.Pipes;
 using SELVEREN.Aspect.Projects;
 using Key = SELVEREN.Aspect.DataStorage.Key;
 

@@ -6,7 +6,6 @@ using ESRI.ArcGIS.Client.Symbols;
 using ESRI.ArcGIS.Client.Tasks;
 using System.Windows;
 using System.Windows.Controls;
-using ESRI.ArcGIS.Client.Projection;
 using System.Windows.Media;
 using System.Xaml;
 

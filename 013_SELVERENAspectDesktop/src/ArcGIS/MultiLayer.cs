@@ -16,7 +16,6 @@ using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common;
 using SELVEREN.Common.Logging;
-using ScaleConstraint = SELVEREN.Aspect.Desktop.ViewModels.ScaleConstraint;
 using SELVEREN.Aspect.Features.Catalog;
 using System.Linq.Expressions;
 using SELVEREN.Aspect.Desktop.Resources;

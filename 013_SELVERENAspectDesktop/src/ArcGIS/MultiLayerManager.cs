@@ -14,7 +14,6 @@ using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
-using SELVEREN.Aspect.Projects.Import;
 using SELVEREN.Common;
 using SELVEREN.Common.Logging;
 using Ninject;

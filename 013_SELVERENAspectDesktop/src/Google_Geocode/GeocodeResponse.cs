@@ -8,7 +8,6 @@ using System.IO;
 using System.Xml;
 using System.Xml.Serialization;
 
-using SELVEREN.Aspect.Features.Geocode;
 
 namespace SELVEREN.Aspect.Desktop.Google_Geocode
 {

@@ -72,5 +72,14 @@ namespace SELVEREN.Aspect.Desktop.Properties {
                 this["CatalogWindowPosition"] = value;
             }
         }
+        
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("http://services.arcgisonline.com/ArcGIS/rest/services")]
+        public string ArcGISOnlineServicesUrl {
+            get {
+                return ((string)(this["ArcGISOnlineServicesUrl"]));
+            }
+        }
     }
 }

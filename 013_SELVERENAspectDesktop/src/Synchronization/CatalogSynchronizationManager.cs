@@ -4,9 +4,7 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
 
   using SELVEREN.Aspect.Desktop.ViewModels;
   using SELVEREN.Aspect.Desktop.Views;
-  using SELVEREN.Aspect.Desktop.Views.Popup;
   using SELVEREN.Aspect.Features.Catalog;
-  using SELVEREN.Aspect.Licensing;
   using SELVEREN.Aspect.Synchronization;
   using SELVEREN.Common.Logging;
   using SELVEREN.MobileBridge.MobileDevice;

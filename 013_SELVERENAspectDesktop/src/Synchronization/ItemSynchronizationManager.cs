@@ -9,7 +9,6 @@ using SELVEREN.Common.Data.Schema;
 using SELVEREN.Common.Data.SqlCe;
 using SELVEREN.Common.Logging;
 using SELVEREN.Common.Storage;
-using SELVEREN.Common.Threading;
 using SELVEREN.Aspect.Properties;
 using SELVEREN.Aspect.Synchronization;
 using SELVEREN.MobileBridge.MobileDevice;

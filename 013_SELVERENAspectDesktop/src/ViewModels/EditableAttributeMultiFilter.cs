@@ -5,7 +5,6 @@ using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using System.Windows.Controls;
 using SELVEREN.Aspect.Desktop.Resources;
-using SELVEREN.Aspect.DataStorage.SqlCe.Features.Attributes;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;

@@ -10,15 +10,12 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 
-using ESRI.ArcGIS.Client.Local;
 
 using SELVEREN.Aspect.CAD;
 using SELVEREN.Aspect.Desktop.ArcGIS;
 using SELVEREN.Aspect.Desktop.Converters;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
-using SELVEREN.Aspect.Features.Schedules;
-using SELVEREN.Aspect.Features.State;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common;
 using SELVEREN.Common.Logging;

@@ -9,7 +9,6 @@ using System.Collections.ObjectModel;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {
-    using SELVEREN.Aspect.Desktop.Data.Models;
 
     public abstract class PageViewModel : ViewModelBase
     {

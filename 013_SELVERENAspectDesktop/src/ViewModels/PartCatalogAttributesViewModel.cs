@@ -9,7 +9,6 @@ using Ninject;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {
-    using SELVEREN.Aspect.Desktop.Data.Models;
 
     /// <summary>
     /// Holds one attribute view model per catalog category of a part type, and passes their value

@@ -8,16 +8,9 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     using System.Windows.Input;
     using System.Windows.Threading;
 
-    using SELVEREN.Aspect.Desktop.Commands;
-    using SELVEREN.Aspect.Desktop.Data.Models;
-    using SELVEREN.Aspect.Desktop.DesktopServices;
-    using SELVEREN.Aspect.Desktop.Infrastructure;
     using SELVEREN.Aspect.Desktop.Messages;
     using SELVEREN.Aspect.Desktop.Synchronization;
-    using SELVEREN.Aspect.Desktop.ValueConverters;
     using SELVEREN.Aspect.Features.Catalog;
-    using SELVEREN.Aspect.Features.Project;
-    using SELVEREN.Aspect.Utilities;
     using SELVEREN.MobileBridge;
     using SELVEREN.MobileBridge.MobileDevice;
 

@@ -3,15 +3,8 @@ using System.Collections.Generic;
 using Ninject;
 using GalaSoft.MvvmLight.Messaging;
 using SELVEREN.Aspect.Desktop.Messages;
-using SELVEREN.Aspect.Features.Objects;
-using SELVEREN.Aspect.Maps.Layers;
-using SELVEREN.Aspect.Maps.Layers.Symbols;
-using SELVEREN.Aspect.Utility.Settings;
-using SELVEREN.Common.Cad;
-using SELVEREN.Common.Cad.Files.Dxf;
 using SELVEREN.Common.Data;
 using SELVEREN.Common.Logging;
-using SELVEREN.Common.Mobile;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
 using SELVEREN.Aspect.Desktop.Views;
 

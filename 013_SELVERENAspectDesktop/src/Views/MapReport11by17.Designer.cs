@@ -2,7 +2,6 @@
 
 namespace SELVEREN.Aspect.Desktop.Views {
     using System;
-    using DevExpress.XtraReports.Parameters;
     using System.Drawing;
     using DevExpress.XtraReports.UI;
     using DevExpress.XtraPrinting;

@@ -1,8 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using SELVEREN.Aspect.Features.Projects;
-using SELVEREN.Aspect.Spatial;
 
 namespace SELVEREN.Aspect.Desktop.Views
 {

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Controls;
-using SELVEREN.Aspect.Desktop.Resources.Help;
 
 namespace SELVEREN.Aspect.Desktop.Views
 {

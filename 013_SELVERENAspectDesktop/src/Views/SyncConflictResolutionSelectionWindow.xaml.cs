@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using SELVEREN.Aspect.Synchronization.ConflictResolution;
-using SELVEREN.Aspect.ViewModel.Synchronization.ConflictResolution;
 
 namespace SELVEREN.Aspect.Desktop.Views
 {

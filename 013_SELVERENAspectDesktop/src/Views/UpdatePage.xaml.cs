@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Animation;
-using SELVEREN.Aspect.Desktop.Resources.Help;
 
 namespace SELVEREN.Aspect.Desktop.Views
 {

@@ -4,7 +4,7 @@ using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Linq;
 using System.Windows;
-using ESRI.ArcGIS.Client.Editor;
+using static ESRI.ArcGIS.Client.Editor;
 using ESRI.ArcGIS.Client.Geometry;
 using GalaSoft.MvvmLight.Messaging;
 using SELVEREN.Aspect.ArcGIS;

@@ -1,6 +1,5 @@
 using System;
 using ESRI.ArcGIS.Client;
-using ESRI.ArcGIS.Client.FeatureService;
 using ESRI.ArcGIS.Client.Geometry;
 using SELVEREN.Aspect.ArcGIS;
 using SELVEREN.Aspect.DataStorage;

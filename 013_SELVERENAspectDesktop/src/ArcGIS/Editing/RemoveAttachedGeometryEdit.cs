@@ -1,6 +1,5 @@
 using System;
 using ESRI.ArcGIS.Client.Geometry;
-using ESRI.ArcGIS.Client.Projection;
 using SELVEREN.Aspect.ArcGIS;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features;

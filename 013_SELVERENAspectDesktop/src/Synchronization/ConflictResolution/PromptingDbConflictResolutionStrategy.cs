@@ -50,9 +50,9 @@ namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
                     return null;
                 }
 
-                // None gives null, meaning no decision. RemoteWon forces the remote row in, and
-                // any other choice keeps the local side.
-                return _prompt.AcceptedChange == AcceptedChange.RemoteWon ? ApplyAction.RetryWithForceWrite : ApplyAction.Continue;
+                // None gives null, meaning no decision. Keeping the handheld's change forces the
+                // remote row in, and keeping the desktop's leaves the local side.
+                return _prompt.AcceptedChange == AcceptedChange.Mobile ? ApplyAction.RetryWithForceWrite : ApplyAction.Continue;
             }
         }
 

@@ -1,7 +1,6 @@
 namespace SELVEREN.Aspect.Desktop.Views.Controls
 {
     using System.Windows.Controls;
-    using Lightbox;
 
     /// <summary>
     /// Interaction logic for AttributesEditor.xaml

@@ -2,7 +2,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using DevExpress.Xpf.Editors;
-using SELVEREN.Aspect.Desktop.Models;
 using SELVEREN.Aspect.Desktop.ViewModels;
 
 namespace SELVEREN.Aspect.Desktop.Views.Controls

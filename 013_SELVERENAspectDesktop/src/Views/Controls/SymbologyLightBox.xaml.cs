@@ -2,10 +2,8 @@ using System.Windows;
 using System.Windows.Controls;
 
 using ESRI.ArcGIS.Client.Symbols;
-using DevExpress.XtraEditors.DXErrorProvider;
 
 using SELVEREN.Aspect.Symbology;
-using SELVEREN.Aspect.Desktop.Symbology;
 using SELVEREN.Aspect.Desktop.Converters;
 
 namespace SELVEREN.Aspect.Desktop.Views.Controls
