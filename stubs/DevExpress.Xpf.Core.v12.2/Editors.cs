@@ -153,4 +153,20 @@ namespace DevExpress.Xpf.Editors
     public class PopupColorEdit : ColorEdit
     {
     }
+
+    /// <summary>A text editor with a list of items to pick from.</summary>
+    public class ComboBoxEdit : TextEdit
+    {
+        public event RoutedEventHandler SelectedIndexChanged;
+
+        protected override void OnEditValueChanged(object oldValue, object newValue)
+        {
+            base.OnEditValueChanged(oldValue, newValue);
+            var handler = SelectedIndexChanged;
+            if (handler != null)
+            {
+                handler(this, new RoutedEventArgs());
+            }
+        }
+    }
 }

@@ -4,29 +4,6 @@ using GalaSoft.MvvmLight.Messaging;
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {
     /// <summary>
-    /// Names the window a lightbox belongs to; Generic is accepted by every registered host.
-    /// </summary>
-    public enum LightboxHost
-    {
-        Generic,
-        MainWindow,
-        CanvasOverlayWindow,
-        MainStructureWindow,
-        AddEditAttributes,
-        ExportToFileWindow,
-        ExportToArcGisWindow,
-        ManageCatalogsWindow,
-        Login,
-        LicenseSelection,
-        LicenseActivation,
-        DeviceManager,
-        NetworkStrength,
-        SyncWindow,
-        ChangeServerLightbox,
-        ProjectAdmin
-    }
-
-    /// <summary>
     /// The constructor is private, so lightboxes are requested only through the static ShowLightbox
     /// methods, which send through the default MVVM Light messenger.
     /// </summary>

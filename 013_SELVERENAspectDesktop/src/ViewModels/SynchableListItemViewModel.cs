@@ -5,36 +5,6 @@ using SELVEREN.Common.Data.SqlCe;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {
-    public enum SynchableItemLoadState
-    {
-        NotLoaded,
-        LoadingFromMobile,
-        LoadingFromDesktop,
-        Loaded,
-        Busy
-    }
-
-    public enum SynchableItemStorageLocation
-    {
-        Error,
-        None,
-        DesktopDatabase,
-        DesktopFile,
-        MobileDatabase,
-        MobileFile,
-        Both
-    }
-
-    public enum SynchableItemSyncState
-    {
-        Unknown,
-        Error,
-        Synchronized,
-        UpdateAvailableForDesktop,
-        UpdateAvailableForMobile,
-        UpdateAvailableForBoth
-    }
-
     /// <summary>
     /// Base for list rows that exist on the desktop, the handheld, or both. Setting SyncState
     /// always recomputes SyncStatus through SetSyncStatus.
