@@ -1,6 +1,5 @@
 using System;
 
-using LayerTemplate = SELVEREN.Aspect.Desktop.ArcGIS.LayerTemplate;
 
 using SELVEREN.MobileBridge;
 

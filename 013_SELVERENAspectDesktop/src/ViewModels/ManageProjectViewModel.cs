@@ -19,13 +19,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     using Aspect.Desktop.Messages;
     using Aspect.Desktop.Views;
     using Aspect.Desktop.Views.Controls;
-    using Aspect.Desktop.Views.Lightboxes;
     using Aspect.Features;
     using Aspect.Features.Attributes;
     using Aspect.Features.Catalog;
     using Aspect.Features.IO.Shapefiles;
     using Aspect.GdbExporterApp;
-    using Aspect.Mobile;
     using Aspect.Projects;
     using Aspect.Symbology;
     using Common;

@@ -15,7 +15,7 @@ using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Common.Licensing;
 using Ninject;
 using ReactiveUI;
-using IDispatcherContext = SELVEREN.Aspect.Desktop.ViewModels.IDispatcherContext;
+using IDispatcherContext = SELVEREN.Aspect.Desktop.IDispatcherContext;
 using Properties = SELVEREN.Aspect.Desktop.Properties;
 
 // ReSharper disable CheckNamespace
