@@ -6,6 +6,7 @@ namespace ESRI.ArcGIS.Mobile
     using ESRI.ArcGIS.Mobile.Geometries;
     using ESRI.ArcGIS.Mobile.SpatialReferences;
     using ESRI.ArcGIS.Mobile.FeatureCaching;
+    using ESRI.ArcGIS.Mobile.Sketch;
 
 	public interface IMapEvents
 	{
@@ -369,7 +370,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         /// </summary>
         Version930 = CoreApi.SchemaVersion.Version930,
         Version100 = CoreApi.SchemaVersion.Version100,
-        Version101 = CoreApi.SchemaVersion.Version101
+        Version101 = CoreApi.SchemaVersion.Version101,
+
+        // Other names the sync and request code compares schema versions under.
+        Version920 = 5,
+        v105 = Version920,
+        Version1000 = CoreApi.SchemaVersion.Version100,
+        V1_2_0 = CoreApi.SchemaVersion.Version930,
+        V1_3_0 = CoreApi.SchemaVersion.Version100,
+        V1_4_0 = CoreApi.SchemaVersion.Version101
     }
     /// <summary>
     /// UnknownError is -1 and NoError is 0. Each positive code names a single kind of column
@@ -419,6 +428,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         Editable = 1,
         GeometryEditable = 2,
         VersionEditing = 16,
+        // The flags as the schema code reads them: attribute and geometry editing.
+        Attributes = Editable,
+        Geometry = GeometryEditable,
     }
     public enum FeaturesChangedType {
         None,
@@ -794,7 +806,16 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         // Summary:
         //     The interior and boundary of the first geometry must not intersect anywhere
         //     with the interior and boundary of the other geometry.
-        Disjoint = 10
+        Disjoint = 10,
+        //
+        // Summary:
+        //     The envelopes of the geometries intersect.
+        Envelop = 2,
+        //
+        // Summary:
+        //     A relationship given as a 9-intersection model pattern.
+        Custom = 9,
+        Relation = Custom
     }
 	//
 	// Summary:
@@ -1164,6 +1185,10 @@ namespace ESRI.ArcGIS.Mobile.Gps {
         // Summary:
         //     The current status of the GPS receiver is invalid.
         Invalid = 0,
+        //
+        // Summary:
+        //     The GPS receiver has no position fix; the same value as Invalid.
+        NoFix = Invalid,
         //
         // Summary:
         //     The GPS receiver has a valid GPS position fix.

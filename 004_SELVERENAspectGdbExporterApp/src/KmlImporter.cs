@@ -8,7 +8,6 @@ using System.Threading.Tasks;
 using ESRI.ArcGIS.Client.Geometry;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
-using GdbExporter;
 using SELVEREN.Aspect.BackgroundIo;
 using SELVEREN.Aspect.Exceptions;
 using SELVEREN.Aspect.Features;
@@ -24,6 +23,7 @@ using DataStorage = SELVEREN.Aspect.DataStorage;
 using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 using Feature = SharpKml.Dom.Feature;
 using Geometry = SharpKml.Dom.Geometry;
+using CoordinateCollection = ESRI.ArcGIS.Mobile.Geometries.CoordinateCollection;
 using GeometryType = ESRI.ArcGIS.Mobile.Geometries.GeometryType;
 using Point = SharpKml.Dom.Point;
 using Polygon = SharpKml.Dom.Polygon;
@@ -65,7 +65,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (string.IsNullOrWhiteSpace(DirectoryName) || string.IsNullOrWhiteSpace(Filename))
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid filename " + DirectoryName + Filename));
+                ReportError(new BackgroundIoErrorArgs("Invalid filename " + DirectoryName + Filename, BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -105,7 +105,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (string.IsNullOrWhiteSpace(filepath))
             {
-                ReportError(new BackgroundIoErrorArgs("Empty filepath"));
+                ReportError(new BackgroundIoErrorArgs("Empty filepath", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
             _filepath = Path.GetFullPath(filepath);
@@ -131,7 +131,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             
             if (stream == null)
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid input"));
+                ReportError(new BackgroundIoErrorArgs("Invalid input", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -164,7 +164,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Unsupported KML root"));
+                    ReportError(new BackgroundIoErrorArgs("Unsupported KML root", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
             else
@@ -188,7 +188,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
         private void ImportRoot(Kml kml)
         {
-            _aspectExport = kml.Hint != null && kml.Hint.Contains("JuniperAspectKmlExporter");
+            _aspectExport = kml.Hint != null && kml.Hint.Contains("EvvaBexKmlExporter");
             if (_aspectExport)
             {
                 _aspectExporterVersion = kml.Hint.Substring(kml.Hint.IndexOf("V") + 1);
@@ -247,7 +247,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         {
             if (document == null || document.Features == null)
             {
-                ReportError(new BackgroundIoErrorArgs("Invalid or empty document feature found"));
+                ReportError(new BackgroundIoErrorArgs("Invalid or empty document feature found", BackgroundIoErrorArgs.GENERIC_ERROR));
                 return;
             }
 
@@ -282,7 +282,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feature.Name + " [" + feature.GetType().Name + "]"));
+                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feature.Name + " [" + feature.GetType().Name + "]", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
 // ReSharper restore PossibleNullReferenceException
@@ -307,7 +307,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 else
                 {
-                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feat.Name + " [" + feat.GetType().Name + "]"));
+                    ReportError(new BackgroundIoErrorArgs("Warning: Unsupported KML Feature found: " + feat.Name + " [" + feat.GetType().Name + "]", BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
         }
@@ -315,7 +315,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
         private void DecomposeStyleId(string styleId, out String name, out Guid catalogId)
         {
             byte[] decoded = XmlNcNameSafeBase64Decode(styleId);
-            int nameLength = EndianAwareBitConverter.ToInt32(decoded, 0, Endianness.BigEndian);
+            int nameLength = EndianAwareBitConverter.ToInt32(decoded, 0, Endianness.Little);
             int remainder = decoded.Length - (4 + nameLength);
 
             name = Encoding.UTF8.GetString(decoded, 4, nameLength);
@@ -333,9 +333,9 @@ namespace SELVEREN.Aspect.GdbExporterApp
             }
             GeometryType geometryType = DetermineGeometryType(feature.Geometry);
 
-            if (geometryType == GeometryType.None)
+            if (geometryType == GeometryType.Null)
             {
-                ReportError(new BackgroundIoErrorArgs("Failed to determine geometry type for " + name));
+                ReportError(new BackgroundIoErrorArgs("Failed to determine geometry type for " + name, BackgroundIoErrorArgs.GENERIC_ERROR));
                 return null;
             }
 
@@ -437,7 +437,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
                 catch (Exception ex)
                 {
-                    ReportError(new BackgroundIoErrorArgs("Failed to add " + partType.Name + " to database", ex));
+                    ReportError(new BackgroundIoErrorArgs("Failed to add " + partType.Name + " to database", ex, BackgroundIoErrorArgs.GENERIC_ERROR));
                 }
             }
 
@@ -645,7 +645,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     break;
 
                 default:
-                    ReportError(new BackgroundIoErrorArgs("Unsupported geometry " + feature.Name + " [" + feature.GetType().Name + "] " + partType.Name));
+                    ReportError(new BackgroundIoErrorArgs("Unsupported geometry " + feature.Name + " [" + feature.GetType().Name + "] " + partType.Name, BackgroundIoErrorArgs.GENERIC_ERROR));
                     return null;
             }
 
@@ -658,7 +658,8 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             {
                 if (Dispatcher != null)
                 {
-                   Dispatcher.Invoke(new Action(() => 
+                   // The priority form (Send, as Invoke(Action) uses) is the one Mono's WindowsBase also has.
+                   Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Send, new Action(() => 
                         PartImported(this, new ImportedProjectPartArgs(partType, spatialFeature))));
                 }
                 else
@@ -723,7 +724,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
                 return ConvertToEsriGeometry(subGeom as Point);
             }
 
-            ReportError(new BackgroundIoErrorArgs("Unknown geometry type."));
+            ReportError(new BackgroundIoErrorArgs("Unknown geometry type.", BackgroundIoErrorArgs.GENERIC_ERROR));
             return null;
         }
 
@@ -847,7 +848,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             }
             else
             {
-                partTypeDefiningGeometryType = GeometryType.None;
+                partTypeDefiningGeometryType = GeometryType.Null;
             }
 
             return partTypeDefiningGeometryType;
@@ -858,7 +859,7 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
             byte[] bytes = XmlNcNameSafeBase64Decode(packed);
             int remainder = bytes.Length - 4;
 
-            id = EndianAwareBitConverter.ToInt32(bytes, 0, Endianness.BigEndian);
+            id = EndianAwareBitConverter.ToInt32(bytes, 0, Endianness.Little);
             clientId = new Guid(bytes.Skip(4).ToArray());
         }
 

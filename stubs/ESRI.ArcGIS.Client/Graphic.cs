@@ -1,15 +1,16 @@
 // Stand-in for the ArcGIS API for WPF (ESRI.ArcGIS.Client): the graphic, a geometry with a symbol
 // and attributes that a graphics layer draws. Plain: it holds its values and raises its events.
+// Not a WPF object, so the geometry tasks can make graphics where WPF does not run.
+using System;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
-using System.Windows;
 using System.Windows.Input;
 using ESRI.ArcGIS.Client.Symbols;
 
 namespace ESRI.ArcGIS.Client
 {
-    public class Graphic : DependencyObject, INotifyPropertyChanged
+    public class Graphic : INotifyPropertyChanged
     {
         private Geometry.Geometry _geometry;
         private Symbol _symbol;
@@ -20,13 +21,17 @@ namespace ESRI.ArcGIS.Client
             Attributes = new Dictionary<string, object>();
         }
 
+        // WPF types are kept out of the fields, so the class loads where WPF is missing.
+        private Delegate _mouseRightButtonUp;
+        private object _mapTip;
+
         public event PropertyChangedEventHandler PropertyChanged;
-        public event MouseButtonEventHandler MouseLeftButtonDown;
-        public event MouseButtonEventHandler MouseLeftButtonUp;
-        public event MouseButtonEventHandler MouseRightButtonDown;
-        public event MouseButtonEventHandler MouseRightButtonUp;
-        public event MouseEventHandler MouseEnter;
-        public event MouseEventHandler MouseLeave;
+
+        public event MouseButtonEventHandler MouseRightButtonUp
+        {
+            add { _mouseRightButtonUp = Delegate.Combine(_mouseRightButtonUp, value); }
+            remove { _mouseRightButtonUp = Delegate.Remove(_mouseRightButtonUp, value); }
+        }
 
         public IDictionary<string, object> Attributes { get; private set; }
 
@@ -48,7 +53,11 @@ namespace ESRI.ArcGIS.Client
             set { _selected = value; OnPropertyChanged("Selected"); }
         }
 
-        public FrameworkElement MapTip { get; set; }
+        public System.Windows.FrameworkElement MapTip
+        {
+            get { return (System.Windows.FrameworkElement)_mapTip; }
+            set { _mapTip = value; }
+        }
 
         public void Select()
         {

@@ -7,12 +7,11 @@ using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Linq;
-using System.Windows;
 using ESRI.ArcGIS.Client.Geometry;
 
 namespace ESRI.ArcGIS.Client
 {
-    public abstract class Layer : DependencyObject, INotifyPropertyChanged
+    public abstract class Layer : INotifyPropertyChanged
     {
         private string _id;
         private bool _visible = true;

@@ -6,7 +6,7 @@ using System.Windows.Media;
 
 namespace ESRI.ArcGIS.Client.Symbols
 {
-    public abstract class Symbol : DependencyObject
+    public abstract class Symbol
     {
         public ControlTemplate ControlTemplate { get; set; }
     }

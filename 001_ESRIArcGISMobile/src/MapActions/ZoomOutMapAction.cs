@@ -3,8 +3,9 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using ESRI.ArcGIS.Mobile.HelperControls;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Native;
+using Point = System.Drawing.Point;
 
 namespace ESRI.ArcGIS.Mobile.MapActions
 {
@@ -213,9 +214,9 @@ namespace ESRI.ArcGIS.Mobile.MapActions
                 // full map.
                 using (MapImage scaledImage = m_imageNormal.Scale(width, height))
                 {
-                    display.DrawMapImage(m_imageDark, 0, 0);
+                    display.DrawMapImage(m_imageDark, 0, 0, 0);
                     if (scaledImage != null)
-                        display.DrawMapImage(scaledImage, dest.Left, dest.Top);
+                        display.DrawMapImage(scaledImage, dest.Left, dest.Top, 0);
                 }
             }
 

@@ -94,10 +94,11 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
                 return;
             }
 
-            if (BindingForm != null)
+            // Off the form's thread, Invoke blocks until the form's thread has applied the value,
+            // so the control is updated when this returns. On the form's thread (or before its
+            // handle exists, when Invoke would throw) the value is applied directly.
+            if (BindingForm != null && BindingForm.InvokeRequired)
             {
-                // Invoke blocks until the form's thread has applied the value, so the control is
-                // updated when this returns.
                 BindingForm.Invoke(new Action(() => SyncTargetValue(value)));
             }
             else
@@ -107,14 +108,14 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
         }
 
         /// <summary>
-        /// Value is always recorded here, but only TwoWay targets raise ValueChanged to write back
-        /// into the source. OneWay targets keep the value locally.
+        /// Value is always recorded here, but only TwoWay and OneWayToSource targets raise ValueChanged to
+        /// write back into the source. OneWay targets keep the value locally.
         /// </summary>
         private void InternalSetValueFromTarget(T value)
         {
             Value = value;
 
-            if (BindingMode == BindingMode.TwoWay)
+            if (BindingMode != BindingMode.OneWay)
             {
                 RaiseBindingTargetValueChanged(new BindingTargetValueChangedEventArgs<T>(value));
             }

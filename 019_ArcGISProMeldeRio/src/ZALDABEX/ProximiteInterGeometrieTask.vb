@@ -113,7 +113,7 @@ Public Class ProximiteInterGeometrieTask
 
         Dim errorPoints As ConcurrentQueue(Of ErrorPoint) = New ConcurrentQueue(Of ErrorPoint)
 
-        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, Me.TaskProgress.CancellationTokenSource?.Token)
+        Dim listOfGeometriesZALDABEX = Await GetProximInterGeometriesErrorPoints(Me._featureLayer, Me._distance, If(Me.TaskProgress.CancellationTokenSource?.Token, System.Threading.CancellationToken.None))
 
         ' Points are merged only when X and Y are exactly equal, keeping the first one. Points
         ' that differ by any amount stay separate.
@@ -178,7 +178,7 @@ Public Class ProximiteInterGeometrieTask
                                                  ' Cancellation is checked once per row, so a long
                                                  ' scan can stop part way through.
                                                  cancelToken.ThrowIfCancellationRequested()
-                                                 Dim geom As Geometry = Row.GetShape()
+                                                 Dim geom As ArcGIS.Core.Geometry.Geometry = Row.GetShape()
 
                                                  ' Features below the size threshold are dropped here
                                                  ' and never take part in the proximity check.

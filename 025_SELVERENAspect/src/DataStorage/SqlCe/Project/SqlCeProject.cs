@@ -25,7 +25,12 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
         /// </summary>
         /// <param name="projectPath"> The path </param>
         /// <param name="lockFile"> The lock file. </param>
-        public SqlCeProject(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.AllMemory) { }
+        /// <summary>
+        /// A project opened without a lock file.
+        /// </summary>
+        public SqlCeProject(string projectPath) : this(projectPath, null) { }
+
+        public SqlCeProject(string projectPath, LockFile lockFile) : this(projectPath, lockFile, SqlCeFileMode.ReadWrite) { }
 
 
         /// <summary>
