@@ -5,6 +5,7 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Symbology;
+using Geometry = ESRI.ArcGIS.Client.Geometry.Geometry;
 
 namespace SELVEREN.Aspect.Desktop.ArcGIS
 {

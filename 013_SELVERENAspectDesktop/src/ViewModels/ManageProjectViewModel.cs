@@ -22,7 +22,6 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     using Aspect.Features;
     using Aspect.Features.Attributes;
     using Aspect.Features.Catalog;
-    using Aspect.Features.IO.Shapefiles;
     using Aspect.GdbExporterApp;
     using Aspect.Projects;
     using Aspect.Symbology;

@@ -13,6 +13,7 @@ using SELVEREN.Aspect.Properties;
 using SELVEREN.Aspect.Symbology;
 using Ninject;
 using System.Drawing;
+using Key = SELVEREN.Aspect.DataStorage.Key;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {

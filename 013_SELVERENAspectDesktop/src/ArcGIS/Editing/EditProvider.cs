@@ -17,8 +17,6 @@ using Polyline = ESRI.ArcGIS.Mobile.Geometries.Polyline;
 using Feature = SELVEREN.Aspect.Features.Feature<SELVEREN.Aspect.Features.Catalog.CatalogFeatureType>;
 using System.Reactive.Linq;
 using ReactiveUI;
-using Catalog=SELVEREN.Aspect.Features.Catalog.Catalog;
-using DataAttribute = SELVEREN.MobileBridge.Data.Attributes.DataAttribute;
 
 namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
 {
