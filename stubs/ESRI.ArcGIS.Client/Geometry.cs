@@ -57,6 +57,54 @@ namespace ESRI.ArcGIS.Client.Geometry
 
         public abstract Geometry Clone();
 
+        // Static helpers the WPF map API offers with the geometries (added for 013's map).
+        private const double WebMercatorHalfWorld = 20037508.342789244;
+        private const double MetersPerDegree = 111319.49079327358;
+        private const double InchesPerMeter = 39.37007874015748;
+
+        /// <summary>A copy of the geometry, or null for null.</summary>
+        public static Geometry Clone(Geometry geometry)
+        {
+            return geometry == null ? null : geometry.Clone();
+        }
+
+        /// <summary>
+        /// The map scale at a resolution (map units per pixel) on a display of the given dots per
+        /// inch: degrees count as their length on the equator, other units as metres.
+        /// </summary>
+        public static double GetScale(double resolution, SpatialReference spatialReference, double dpi)
+        {
+            return resolution * (IsGeographic(spatialReference) ? MetersPerDegree : 1.0) * InchesPerMeter * dpi;
+        }
+
+        /// <summary>
+        /// A point moved back into the world's one turn around the central meridian (longitude
+        /// -180..180, or the Web Mercator span); other geometries are copied unchanged.
+        /// </summary>
+        public static Geometry NormalizeCentralMeridian(Geometry geometry)
+        {
+            var point = geometry as MapPoint;
+            if (point == null)
+            {
+                return Clone(geometry);
+            }
+
+            var half = IsGeographic(point.SpatialReference) ? 180.0 : WebMercatorHalfWorld;
+            var x = point.X;
+            if (x < -half || x > half)
+            {
+                x = ((x + half) % (2 * half) + 2 * half) % (2 * half) - half;
+            }
+            return new MapPoint(x, point.Y, point.SpatialReference);
+        }
+
+        private static bool IsGeographic(SpatialReference spatialReference)
+        {
+            return spatialReference != null
+                   && (spatialReference.WKID == 4326
+                       || (spatialReference.WKT != null && spatialReference.WKT.TrimStart().StartsWith("GEOGCS", StringComparison.OrdinalIgnoreCase)));
+        }
+
         internal static Envelope ExtentOf(IEnumerable<MapPoint> points, SpatialReference spatialReference)
         {
             Envelope extent = null;

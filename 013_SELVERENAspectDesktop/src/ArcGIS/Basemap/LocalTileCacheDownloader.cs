@@ -278,7 +278,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
                 {
                     using (var streamWriter = new StreamWriter(fileStream))
                     {
-                        streamWriter.Write(Resources.conf_cdi);
+                        streamWriter.Write(Properties.Resources.conf_cdi);
                     }
                 }
 
