@@ -10,7 +10,7 @@ namespace SELVEREN.Aspect.Desktop
 		{
 			// Spaces are stripped from the product name, so a product name of "A B" yields
 			// "AB_log.txt" in the error log folder.
-			writer.Write(Path.Combine(Locations.DesktopErrorLog, string.Format("{0}_log.txt", Properties.Resources.ProductName.Replace(" ", string.Empty))));
+			writer.Write(Path.Combine(Locations.DesktopErrorLog, string.Format("{0}_log.txt", Desktop.Properties.Resources.ProductName.Replace(" ", string.Empty))));
 		}
 	}
 }

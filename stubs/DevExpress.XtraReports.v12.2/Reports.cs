@@ -115,6 +115,8 @@ namespace DevExpress.XtraReports.UI
 
         public PaddingInfo Padding { get; set; }
 
+        public PaddingInfo SnapLineMargin { get; set; }
+
         public BorderSide Borders { get; set; }
 
         public Color BorderColor { get; set; }

@@ -182,6 +182,10 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         public bool EnableAppearanceOddRow { get; set; }
 
+        public bool PrintFooter { get; set; } = true;
+
+        public bool PrintGroupFooter { get; set; } = true;
+
         public bool PrintHeader { get; set; } = true;
 
         public bool UsePrintStyles { get; set; }

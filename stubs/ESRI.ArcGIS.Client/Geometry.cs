@@ -25,6 +25,18 @@ namespace ESRI.ArcGIS.Client.Geometry
 
         public int WKID { get; set; }
 
+        /// <summary>
+        /// The width of the world in the units of a spatial reference: 360 degrees, else the Web
+        /// Mercator span in metres (added for 013's map).
+        /// </summary>
+        public static double WorldWidth(SpatialReference spatialReference)
+        {
+            var geographic = spatialReference != null
+                             && (spatialReference.WKID == 4326
+                                 || (spatialReference.WKT != null && spatialReference.WKT.TrimStart().StartsWith("GEOGCS", StringComparison.OrdinalIgnoreCase)));
+            return geographic ? 360.0 : 2 * 20037508.342789244;
+        }
+
         public string WKT { get; set; }
 
         /// <summary>

@@ -104,7 +104,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 case GeometryType.Point:
                     layerType = ESRI.ArcGIS.Client.Tasks.GeometryType.Point;
                     break;
-                case GeometryType.LineString:
+                case GeometryType.Polyline:
                     layerType = ESRI.ArcGIS.Client.Tasks.GeometryType.Polyline;
                     break;
                 case GeometryType.Polygon:
@@ -208,7 +208,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                              ControlTemplate = Application.Current.Resources["PolygonMarkerTemplate"] as ControlTemplate
                                          };
                     return fillSymbol;
-                case GeometryType.LineString:
+                case GeometryType.Polyline:
                     var lineSymbol = new SimpleLineSymbol
                                          {
                                              Color = new SolidColorBrush(ColorHelper.GetRandomColor()),
@@ -239,7 +239,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
             SymbolSettings symbolSettings = SymbolSettings.New();
             switch (geometryType)
             {
-                case GeometryType.LineString:
+                case GeometryType.Polyline:
                     symbolSettings.BorderThickness = 2;
                     symbolSettings.BorderColor = ColorHelper.GetRandomColorAsHexString();
             		break;
@@ -270,7 +270,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                     if (symbolSettings.SymbolType == SymbolType.PointCustom)
                     {
                         // Override whatever index might be there, the image should be used instead
-                        resizedImage = Desktop.ArcGIS.LegendIconMaker.GetResizedCustomImage(symbolSettings.UserDefinedImage.Image, symbolSettings.SymbolSize);
+                        resizedImage = LegendIconMaker.GetResizedCustomImage(symbolSettings.UserDefinedImage.Image, symbolSettings.SymbolSize);
                     }
                     else if (symbolSettings.SymbolType == SymbolType.PointStandard && symbolSettings.IconIndex > 0)
 				    {
@@ -297,7 +297,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                 var circleSymbol = new SimpleMarkerSymbol
                                 {
                                     Color = new SolidColorBrush(ColorHelper.GetColorFromHexString(symbolSettings.Fill)),
-                                    Size = Desktop.ArcGIS.LegendIconMaker.ConvertIconSizeToInt(symbolSettings.SymbolSize),
+                                    Size = LegendIconMaker.ConvertIconSizeToInt(symbolSettings.SymbolSize),
                                     Style = SimpleMarkerSymbol.SimpleMarkerStyle.Circle,
                                     ControlTemplate = controlTemplate
                                 };						
@@ -310,7 +310,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                 var pointSymbol = new SimpleMarkerSymbol
                                 {
                                     Color = new SolidColorBrush(ColorHelper.GetColorFromHexString(symbolSettings.Fill)),
-                                    Size = Desktop.ArcGIS.LegendIconMaker.ConvertIconSizeToInt(symbolSettings.SymbolSize),
+                                    Size = LegendIconMaker.ConvertIconSizeToInt(symbolSettings.SymbolSize),
                                     Style = SimpleMarkerSymbol.SimpleMarkerStyle.Square,
                                     ControlTemplate = controlTemplate
                                 };
@@ -351,7 +351,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                     };
                     return polygonSymbol;
 
-                case GeometryType.LineString:
+                case GeometryType.Polyline:
 				    if (Application.Current != null)
 				    {
 				        controlTemplate = Application.Current.Resources["PolylineMarkerTemplate"] as ControlTemplate;

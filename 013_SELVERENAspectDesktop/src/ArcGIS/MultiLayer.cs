@@ -18,7 +18,7 @@ using SELVEREN.Common;
 using SELVEREN.Common.Logging;
 using SELVEREN.Aspect.Features.Catalog;
 using System.Linq.Expressions;
-using SELVEREN.Aspect.Desktop.Resources;
+using SELVEREN.Aspect.Desktop.ViewResources;
 using Ninject;
 using Image = System.Windows.Controls.Image;
 
@@ -344,7 +344,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                             Icon =
                                                 new Image
                                                 {
-                                                    Source = new ViewIconHelper().GetIconForTheme("tools", 16)
+                                                    Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "tools")
                                                 }
                                         });
 
@@ -355,7 +355,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 Icon =
                     new Image
                     {
-                        Source = new ViewIconHelper().GetIconForTheme("delete", 16)
+                        Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "delete")
                     }
             });
 
@@ -366,7 +366,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                             Icon =
                                                 new Image
                                                 {
-                                                    Source = new ViewIconHelper().GetIconForTheme("zoom-to-layer", 16)
+                                                    Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "zoom-to-layer")
                                                 }
                                         });
 
@@ -379,7 +379,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 Icon =
                     new Image
                     {
-                        Source = new ViewIconHelper().GetIconForTheme("copy", 16)
+                        Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "copy")
                     }
             });
 

@@ -23,7 +23,7 @@ namespace SELVEREN.Aspect.Desktop.Google_Geocode
             GeocodeResponse results = GeocodeResponse.DownloadGeocodeResponse(address);
             // Any status other than OK gives null, the same as cancellation, so callers can't tell
             // "no match" from "cancelled".
-            if (results.Status == GoogleResponseStatus.OK)
+            if (results.Status == GeocodeResponseStatusCode.OK)
             {
                 // For each result, its location becomes the point and the southwest and northeast
                 // viewport corners become a polyline that gives the extent. Lat and Lng are

@@ -99,5 +99,23 @@ namespace SELVEREN.Aspect.Desktop.Properties {
                 return ResourceManager.GetString("conf_xml", resourceCulture);
             }
         }
+
+        /// <summary>
+        ///   Looks up a localized string similar to Part.
+        /// </summary>
+        internal static string MapObjectIdentifier {
+            get {
+                return ResourceManager.GetString("MapObjectIdentifier", resourceCulture);
+            }
+        }
+
+        /// <summary>
+        ///   Looks up a localized string similar to parts.
+        /// </summary>
+        internal static string MapObjectIdentifierPluralLower {
+            get {
+                return ResourceManager.GetString("MapObjectIdentifierPluralLower", resourceCulture);
+            }
+        }
     }
 }

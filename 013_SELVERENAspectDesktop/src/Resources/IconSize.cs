@@ -1,4 +1,4 @@
-namespace SELVEREN.Aspect.Desktop.Resources
+namespace SELVEREN.Aspect.Desktop.ViewResources
 {
 	/// <summary>
 	/// Icon sizes in pixels, named by their width.

@@ -2,7 +2,7 @@ using System.Globalization;
 using System.Reflection;
 using System.Resources;
 
-namespace SELVEREN.Aspect.Desktop.Resources
+namespace SELVEREN.Aspect.Desktop.ViewResources
 {
     public static class ResourceFetcher
     {

@@ -1,4 +1,4 @@
-namespace SELVEREN.Aspect.Desktop.Resources
+namespace SELVEREN.Aspect.Desktop.ViewResources
 {
     using System;
     using System.Globalization;

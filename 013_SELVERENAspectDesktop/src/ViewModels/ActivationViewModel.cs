@@ -61,7 +61,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             if (licenseProvider == null)
                 throw new ArgumentNullException("licenseProvider");
 
-            _demoSettings = new DemoSettings(SELVEREN.Aspect.Desktop.Locations.DemoSettingsFile);
+            _demoSettings = new DemoSettings(SELVEREN.Aspect.Locations.DemoSettingsFile);
      
             // Registered before any page is shown, so a sender can set up the wizard (load the
             // stored license, allow a serial change) right after construction.

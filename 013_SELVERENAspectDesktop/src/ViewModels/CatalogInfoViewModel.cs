@@ -195,9 +195,8 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 // Set first so the select and clear commands are disabled for the whole import, as
                 // the existing comment requires before progress events arrive.
                 IsImporting = true; //isImporting must be true before calling OnImportProgressChanged
-                // The CSV files are read without a header row, so every line is treated as a part
-                // record.
-                var partImporter = new CatalogCsvImporter(_catalogManager.CurrentCatalog.Storage, doesHaveHeaderRecord:false);
+                // The catalog was just created, so the import overwrites nothing.
+                var partImporter = new CatalogCsvImporter(_catalogManager.CurrentCatalog.Storage, overwrite:false);
                 partImporter.ProgressChanged += OnImportProgressChanged;
                 partImporter.ErrorOccured += OnImportErrorOccured;
                 partImporter.ImportDirectory(ImportFolder);

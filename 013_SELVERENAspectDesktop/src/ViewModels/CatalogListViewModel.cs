@@ -15,7 +15,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     using SELVEREN.Common.Logging;
     using SELVEREN.MobileBridge.MobileDevice;
     using Ninject;
-    using SELVEREN.Aspect.Desktop.Resources;
+    using SELVEREN.Aspect.Desktop.ViewResources;
     using SELVEREN.Common.Licensing;
 
     /// <summary>
@@ -162,14 +162,14 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     var catalogManager = App.Kernel.Get<CatalogManager>();
                     catalogManager.RefreshCatalogs();
 
-                    CancelItemInfoEdit();
+                    CancelItemInfoEdit(null);
                 }
             }
             else
             {
                 CatalogInfo updatedCatalogInfo = new CatalogInfo(catalogViewModel.ItemId) { Name = catalogInfoViewModel.ItemName, CreatedBy = catalogInfoViewModel.CreatedBy };
                 SyncManager.UpdateItemInfo(updatedCatalogInfo, catalogViewModel);
-                CancelItemInfoEdit();
+                CancelItemInfoEdit(null);
             }
         }
 
@@ -305,7 +305,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         /// </summary>
         private void PartImportCompleteAction()
         {
-            CancelItemInfoEdit();
+            CancelItemInfoEdit(null);
 
             var catalogManager = App.Kernel.Get<CatalogManager>();
             catalogManager.RefreshCatalogs();

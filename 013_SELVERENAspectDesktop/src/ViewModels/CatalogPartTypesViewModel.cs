@@ -14,6 +14,7 @@ using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
 using Ninject;
 using SELVEREN.Aspect.Desktop;
+using Key = SELVEREN.Aspect.DataStorage.Key;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {

@@ -4,7 +4,7 @@ using System.ComponentModel;
 using System.Collections.ObjectModel;
 using System.Collections.Specialized;
 using System.Windows.Controls;
-using SELVEREN.Aspect.Desktop.Resources;
+using SELVEREN.Aspect.Desktop.ViewResources;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;

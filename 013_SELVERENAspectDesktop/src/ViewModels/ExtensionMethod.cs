@@ -1,3 +1,5 @@
+using System;
+using System.Collections.ObjectModel;
 using System.Collections.Generic;
 using System.Linq;
 using SELVEREN.Aspect.Symbology;
@@ -6,6 +8,29 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 {
     public static class ExtensionMethod
     {
+        #region Collection Methods
+
+        /// <summary>
+        /// Removes the items that match one at a time, so a collection that reports its changes
+        /// reports each removal.
+        /// </summary>
+        public static int RemoveAll<T>(this Collection<T> collection, Predicate<T> match)
+        {
+            var removed = 0;
+            for (var i = collection.Count - 1; i >= 0; i--)
+            {
+                if (match(collection[i]))
+                {
+                    collection.RemoveAt(i);
+                    removed++;
+                }
+            }
+
+            return removed;
+        }
+
+        #endregion
+
         #region String Methods
 
         /// <summary>

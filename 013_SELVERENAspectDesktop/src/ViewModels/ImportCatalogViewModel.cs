@@ -10,6 +10,7 @@ using SELVEREN.Aspect.Desktop.Properties;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Features.Catalog.Csv;
 using SELVEREN.Aspect.Properties;
+using Resources = SELVEREN.Aspect.Properties.Resources;
 using Ninject;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels

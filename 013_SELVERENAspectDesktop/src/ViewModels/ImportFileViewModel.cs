@@ -17,6 +17,7 @@ using SELVEREN.Aspect.Symbology;
 using log4net;
 using Microsoft.Win32;
 using Ninject;
+using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {

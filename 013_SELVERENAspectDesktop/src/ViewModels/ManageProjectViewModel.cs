@@ -37,6 +37,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     using GalaSoft.MvvmLight.Messaging;
     using Microsoft.Win32;
     using Ninject;
+    using App = SELVEREN.Aspect.Desktop.App;
 
     public class ManageProjectViewModel : LightboxHostViewModelBase, IMapViewModel
     {

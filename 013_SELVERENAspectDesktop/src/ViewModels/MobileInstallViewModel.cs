@@ -825,7 +825,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             var securityConfiguration = _windowsMobileDevice.SecurityConfiguration;
             // Order matters. A device that denies RAPI is rejected before any attempt to install
             // the helper on it.
-            if (securityConfiguration.RapiSecurityPolicy == RapiSecurityPolicy.DenyRapi)
+            if (securityConfiguration.RapiSecurityPolicy == RapiSecurityPolicy.Disabled)
             {
                 FinishText = "The mobile device's security configuration will not allow Velviza Aspect to be installed.";
                 SetPage((int)InstallPage.Finish);

@@ -7,7 +7,7 @@ using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using GalaSoft.MvvmLight.Messaging;
 using SELVEREN.Aspect.Desktop.Messages;
-using SELVEREN.Aspect.Desktop.Resources;
+using SELVEREN.Aspect.Desktop.ViewResources;
 using SELVEREN.Aspect.Desktop.Synchronization;
 using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Aspect.Features.Catalog;

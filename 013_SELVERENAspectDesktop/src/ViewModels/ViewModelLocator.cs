@@ -285,7 +285,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     // A throwaway ArcGIS map, shared by the map wrapper and the draw wrapper so
                     // both refer to the same map.
                     var esriProject = new ESRI.ArcGIS.Client.Map();
-                    return new ManageProjectViewModel(new EsriMap(esriProject), new EsriDrawWrapper(new ESRI.ArcGIS.Client.Draw(esriProject)), new SELVEREN.Common.Licensing.LocalLicenseProvider<AspectLicense>(), new SELVEREN.Aspect.Features.Catalog.CatalogManager(), new SqlCeProject(string.Empty));
+                    return new ManageProjectViewModel(new EsriMap(esriProject), new EsriDrawWrapper(new ESRI.ArcGIS.Client.Draw(esriProject)), new SELVEREN.Common.Licensing.LocalLicenseProvider<AspectLicense>(Locations.ActivationFile, new SELVEREN.Common.Licensing.LicenseServer(new SELVEREN.Common.Web.HttpServer()), null), new SELVEREN.Aspect.Features.Catalog.CatalogManager(), new SqlCeProject(string.Empty));
                 }
 
                 return null;

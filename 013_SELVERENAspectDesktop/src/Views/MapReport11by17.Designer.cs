@@ -485,7 +485,7 @@ namespace SELVEREN.Aspect.Desktop.Views {
         private System.Drawing.Point FillInLegend(ReportInfo reportInfo) {
             var legendRowCounter = 0;
             var currentPoint = new System.Drawing.Point(xrPictureBox1.Location.X, xrPictureBox1.Location.Y);
-            foreach (var legendInfo in reportInfo.LegendData) {
+            foreach (PartRecord legendInfo in reportInfo.LegendData) {
                 if (legendRowCounter == 0) {
                     xrPictureBox1.Image = legendInfo.PartImage;
                     xrLabel1.Text = legendInfo.PartName;

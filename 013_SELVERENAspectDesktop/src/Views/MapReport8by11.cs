@@ -211,7 +211,7 @@ namespace SELVEREN.Aspect.Desktop.Views
             // Detail cannot grow, so the legend rows must fit within the band's fixed height.
             Detail.CanGrow = false;
             Point leftMostPoint = new Point(xrPictureBox1.Location.X, xrPictureBox1.Location.Y);
-            foreach (var partRecord in reportInfo.LegendData)
+            foreach (PartRecord partRecord in reportInfo.LegendData)
             {
                 if (i == 0)
                 {

@@ -91,7 +91,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
             }
             foreach (LabelGraphic labelGraphic in labels)
             {
-                labelGraphic.Symbol.Foreground = color.GetBrushFromHex();
+                labelGraphic.Symbol.Foreground = ColorHelper.GetBrushFromHex(color);
                 labelGraphic.FeatureLabel.Color = color;
             }
         }
