@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using SELVEREN.Aspect.Desktop.Licensing;
 using SELVEREN.Aspect.Desktop.Properties;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
 using SELVEREN.Aspect.Projects;
@@ -113,7 +114,7 @@ namespace SELVEREN.Aspect.Desktop
 
 		    // Both licence providers share one service type and differ only by name, so callers
 		    // must request "Volume" or "WindowsMobile"; an unnamed request cannot pick one.
-		    Bind<LicenseProvider<AspectLicense>>().ToMethod(c => new LocalLicenseProvider<AspectLicense>(Locations.ActivationFile, c.Kernel.Get<ILicenseCloud>(), new UniqueIdRegistrationProvider(DesktopToken, string.Empty))).Named("Volume");
+		    Bind<LicenseProvider<AspectLicense>>().ToMethod(c => new LocalLicenseProvider<AspectLicense>(Locations.ActivationFile, c.Kernel.Get<ILicenseCloud>(), new DesktopRegistrationProvider(DesktopToken, string.Empty))).Named("Volume");
             
             Bind<LicenseProvider<AspectLicense>>().ToMethod(c =>
                {
