@@ -1,0 +1,46 @@
+using System.Globalization;
+using SELVEREN.Aspect.Desktop.Converters;
+using SELVEREN.Aspect.Symbology;
+using Xunit;
+
+namespace SELVEREN.Aspect.Desktop.Tests
+{
+    /// <summary>
+    /// The catalog editor's symbology pickers: a size or symbol type shown in a picker comes back
+    /// as the same value when the user picks it.
+    /// </summary>
+    public class ConverterTests
+    {
+        [Theory]
+        [InlineData(IconSize.Small, 10, "Small")]
+        [InlineData(IconSize.Medium, 16, "Medium")]
+        [InlineData(IconSize.Large, 24, "Large")]
+        [InlineData(IconSize.ExtraLarge, 48, "Extra Large")]
+        public void Symbol_size_shown_as_pixels_or_text_comes_back_as_the_same_size(IconSize size, int pixels, string text)
+        {
+            var sizeConverter = new SymbolSizeConverter();
+            var textConverter = new IconSizeConverter();
+
+            Assert.Equal(pixels, sizeConverter.Convert(size, typeof(int), null, CultureInfo.InvariantCulture));
+            Assert.Equal(size, sizeConverter.ConvertBack(pixels, typeof(IconSize), null, CultureInfo.InvariantCulture));
+            Assert.Equal(text, textConverter.Convert(size, typeof(string), null, CultureInfo.InvariantCulture));
+            Assert.Equal(size, textConverter.ConvertBack(text, typeof(IconSize), null, CultureInfo.InvariantCulture));
+            // The size picker's pixel values are read back by the text converter too.
+            Assert.Equal(size, textConverter.ConvertBack(pixels, typeof(IconSize), null, CultureInfo.InvariantCulture));
+        }
+
+        [Fact]
+        public void Symbol_type_names_come_back_as_the_same_type_and_other_text_is_kept()
+        {
+            var converter = new SymbolTypeConverter();
+
+            foreach (var type in new[] { SymbolType.Simple, SymbolType.Icon, SymbolType.Custom })
+            {
+                var name = converter.Convert(type, typeof(string), null, CultureInfo.InvariantCulture);
+                Assert.Equal(type, converter.ConvertBack(name, typeof(SymbolType), null, CultureInfo.InvariantCulture));
+            }
+
+            Assert.Equal("simple", converter.ConvertBack("simple", typeof(SymbolType), null, CultureInfo.InvariantCulture));
+        }
+    }
+}
