@@ -5,6 +5,7 @@ using ESRI.ArcGIS.Mobile.FeatureCaching;
 using SELVEREN.Aspect.Symbology;
 using SELVEREN.Aspect.Projects;
 using Point = System.Drawing.Point;
+using Symbol = ESRI.ArcGIS.Mobile.FeatureCaching.Symbol;
 
 namespace SELVEREN.Aspect.Mobile.ArcGIS
 {
@@ -105,7 +106,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                     labelCoordinate = mapSurface.Map.ToMap(pt1);
                 }
 
-                mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoordinate, TextAlignment.CenterBaseline);
+                mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoordinate, TextAlignment.BottomCenter);
             }
         }
 
