@@ -12,7 +12,8 @@
 // (tile/level/row/column, levels 0 to 3). The geocode service
 // knows three addresses (see Addresses) and answers findAddressCandidates and reverseGeocode.
 // The feature service Field/Parcels/FeatureServer holds the layer Poles and answers the replica
-// requests of a handheld (see FeatureService.cs).
+// requests of a handheld (see FeatureService.cs); Field/Parcels/MapServer/MobileServer answers the
+// binary requests of the 9.3 cache classes on the same poles (see MobileServer.cs).
 // Errors are answered as the server does, with status 200 and an "error" object; only the token
 // service refuses bad credentials with 403.
 using System;
@@ -231,6 +232,9 @@ namespace ArcGISServer
                     byte[] data = null;
                     string body = Route(request.Url.AbsolutePath.Trim('/'), parameters, content, request.ContentType, ref status, out contentType, out data);
                     response.StatusCode = status;
+                    // Each answer closes its connection: Mono's client may otherwise send the next
+                    // request on a kept connection the listener has just let go.
+                    response.KeepAlive = false;
                     if (body != null || data != null)
                     {
                         byte[] bytes = data ?? (contentType.StartsWith("text/", StringComparison.Ordinal) ? Encoding.UTF8.GetBytes(body) : Encoding.ASCII.GetBytes(body));
@@ -245,6 +249,19 @@ namespace ArcGISServer
             }
             catch (ObjectDisposedException)
             {
+            }
+            catch (Exception error)
+            {
+                // A fault in a service answers 500, as a server does, instead of ending the process.
+                try
+                {
+                    context.Response.StatusCode = 500;
+                    context.Response.Close();
+                }
+                catch (Exception)
+                {
+                }
+                Console.Error.WriteLine("Local ArcGIS Server: " + error);
             }
         }
 
@@ -317,6 +334,13 @@ namespace ArcGISServer
             if (services.Equals("Geocode/GeocodeServer/reverseGeocode", StringComparison.OrdinalIgnoreCase))
             {
                 return ReverseGeocode(parameters);
+            }
+
+            if (services.Equals(MobileServicePath, StringComparison.OrdinalIgnoreCase) && content != null)
+            {
+                contentType = "application/octet-stream";
+                data = MobileServer(content);
+                return null;
             }
 
             string feature;

@@ -14,13 +14,15 @@ namespace ESRI.ArcGIS.Mobile
         /// is removed (Boolean) and, when it is not, for each field in order whether it has a value
         /// (Boolean) and the value (Int16, Int32, Single or Double as the field's type says, a date
         /// as an OLE Automation Double, text, guids and global ids as strings, blobs as a length and
-        /// bytes), then the geometry as a length (0 for none) and the core's geometry bytes. The
+        /// bytes), then the geometry as a length (0 for none) and the core's geometry bytes. Strings
+        /// are written as the cache classes write them to the server: their UTF-16 byte count plus
+        /// one as a 7-bit encoded number (0 for null), then the bytes. The
         /// ids of removed features go to the list given; the other features are returned.
         /// </summary>
         internal static List<CoreFeature> ReadFeatures(CoreLayer layer, byte[] data, int start, List<int> removed)
         {
             List<CoreFeature> features = new List<CoreFeature>();
-            using (BinaryReader reader = new BinaryReader(new MemoryStream(data, start, data.Length - start), Encoding.UTF8))
+            using (ServerReader reader = new ServerReader(new MemoryStream(data, start, data.Length - start)))
             {
                 int count = reader.ReadInt32();
                 for (int i = 0; i < count; i++)
@@ -45,6 +47,20 @@ namespace ESRI.ArcGIS.Mobile
                 }
             }
             return features;
+        }
+
+        private sealed class ServerReader : BinaryReader
+        {
+            public ServerReader(Stream stream)
+                : base(stream, Encoding.Unicode)
+            {
+            }
+
+            public override string ReadString()
+            {
+                int length = Read7BitEncodedInt();
+                return length == 0 ? null : Encoding.Unicode.GetString(ReadBytes(length - 1));
+            }
         }
 
         private static object ReadValue(BinaryReader reader, NativeFieldType type)

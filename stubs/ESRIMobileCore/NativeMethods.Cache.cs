@@ -1173,7 +1173,10 @@ namespace ESRI.ArcGIS.Mobile
                     (state == EditState.NotDefined ? added : updated).Add(feature.Fid);
                     layer.SaveOriginal(feature);
                 }
-                layer.RemoveUnedited(null, null, removed.ToArray());
+                if (removed.Count > 0)
+                {
+                    layer.RemoveUnedited(null, null, removed.ToArray());
+                }
                 return true;
             });
             addedFids = added.ToArray();

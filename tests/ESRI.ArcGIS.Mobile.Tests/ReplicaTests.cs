@@ -48,27 +48,28 @@ namespace ESRI.ArcGIS.Mobile.Tests
             using (FeatureServiceReplicaManager manager = new FeatureServiceReplicaManager { Url = _server.FeatureServiceUrl, MobileCache = cache })
             {
                 IDictionary<int, FeatureServiceReplicaResults> created = manager.CreateReplica();
-                Assert.Equal(3, created[0].NewFeaturesDownloaded.Count);
+                IList<LocalArcGISServer.Pole> served = _server.Poles;
+                Assert.Equal(served.Count, created[0].NewFeaturesDownloaded.Count);
 
                 cache.Open();
                 Assert.True(manager.IsRegistered);
                 FeatureSource poles = cache.FeatureSources["Poles"];
-                Assert.Equal(new[] { "P-1", "P-2", "P-3" }, Names(poles).Values.OrderBy(n => n).ToArray());
+                Assert.Equal(served.ToDictionary(p => p.ObjectId, p => p.Name), Names(poles));
                 Attachment photo = poles.AttachmentManager.GetAttachments(null).Single();
                 Assert.Equal("photo.jpg", photo.Name);
                 Assert.Equal("photo of pole P-1", File.ReadAllText(photo.FilePath));
 
                 // Edits here: one pole renamed, one added, one deleted; and one renamed on the server.
                 FeatureDataTable table = poles.GetDataTable(new FeatureCaching.QueryFilter());
-                table.Rows.Cast<FeatureDataRow>().Single(r => (string)r["NAME"] == "P-2")["NAME"] = "P-2 checked";
-                table.Rows.Cast<FeatureDataRow>().Single(r => (string)r["NAME"] == "P-3").Delete();
+                table.Rows.Cast<FeatureDataRow>().Single(r => r.Fid == served[1].ObjectId)["NAME"] = "R-checked";
+                table.Rows.Cast<FeatureDataRow>().Single(r => r.Fid == served[2].ObjectId).Delete();
                 FeatureDataRow added = table.NewRow();
                 added.Geometry = new Point(-117.19, 34.055);
-                added["NAME"] = "P-4";
+                added["NAME"] = "R-new";
                 added["HEIGHT"] = 8.0;
                 table.Rows.Add(added);
                 Assert.Equal(3, poles.SaveEdits(table));
-                _server.RenamePole(_server.Poles.Single(p => p.Name == "P-1").ObjectId, "P-1 moved");
+                _server.RenamePole(served[0].ObjectId, "R-moved");
 
                 IDictionary<int, FeatureServiceReplicaResults> synchronized = manager.Synchronize();
                 Assert.Single(synchronized[0].NewFeaturesUploaded);
@@ -79,12 +80,58 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 // Both sides now hold the same poles, under the server's ids, and no edit is left.
                 Dictionary<int, string> local = Names(poles);
                 Assert.Equal(_server.Poles.ToDictionary(p => p.ObjectId, p => p.Name), local);
-                Assert.Equal(new[] { "P-1 moved", "P-2 checked", "P-4" }, local.Values.OrderBy(n => n).ToArray());
+                Assert.Subset(new HashSet<string>(local.Values), new HashSet<string> { "R-moved", "R-checked", "R-new" });
+                Assert.DoesNotContain(served[2].ObjectId, local.Keys);
                 Assert.False(poles.HasEdits);
 
                 manager.UnregisterReplica();
                 Assert.False(manager.IsRegistered);
                 Assert.Throws<InvalidOperationException>(() => manager.Synchronize());
+            }
+        }
+
+        /// <summary>The cache's agent and each layer's ran without an error.</summary>
+        private static void AssertSynchronized(MobileServices.MobileCacheSyncAgent agent)
+        {
+            MobileServices.MobileCacheSyncResults results = (MobileServices.MobileCacheSyncResults)agent.Synchronize();
+            Assert.Null(results.Exception);
+            Assert.All(results.SyncResults.Values, r => Assert.Null(r.Exception));
+        }
+
+        [Fact]
+        public void MobileServiceCacheIsCreatedAndSynchronizedBothWays()
+        {
+            using (MobileServices.MobileServiceConnection connection = new MobileServices.MobileServiceConnection { Url = _server.MobileServiceUrl, WebClientProtocolType = MobileServices.WebClientProtocolType.BinaryWebService })
+            {
+                Assert.True(connection.CreateCache(_folder));
+                using (MobileServices.MobileCache cache = new MobileServices.MobileCache(_folder))
+                {
+                    cache.Open();
+                    MobileServices.MobileCacheSyncAgent agent = new MobileServices.MobileCacheSyncAgent(cache, connection);
+                    AssertSynchronized(agent);
+                    MobileServices.FeatureLayer poles = cache.FeatureLayers["Poles"];
+                    Assert.Equal(_server.Poles.Count, poles.GetFeatureCount());
+
+                    // A pole renamed here, one renamed on the server.
+                    LocalArcGISServer.Pole first = _server.Poles.First(), last = _server.Poles.Last();
+                    MobileServices.FeatureDataTable table = poles.GetDataTable(new Mobile.QueryFilter(new[] { first.ObjectId }));
+                    table.Rows[0]["NAME"] = "P-handheld";
+                    MobileServices.FeatureDataRow added = table.NewRow();
+                    added[table.GeometryColumnIndex] = new Point(-117.19, 34.055);
+                    added["NAME"] = "P-new";
+                    table.Rows.Add(added);
+                    Assert.Equal(2, poles.SaveEdits(table));
+                    _server.RenamePole(last.ObjectId, "P-server");
+
+                    AssertSynchronized(agent);
+                    Assert.Equal("P-handheld", _server.Poles.Single(p => p.ObjectId == first.ObjectId).Name);
+                    MobileServices.FeatureDataTable local = poles.GetDataTable(new Mobile.QueryFilter(new[] { last.ObjectId }));
+                    Assert.Equal("P-server", local.Rows[0]["NAME"]);
+                    Assert.False(poles.HasEdits);
+                    // The pole added here is on the server, under the id the server gave it.
+                    int newId = _server.Poles.Single(p => p.Name == "P-new").ObjectId;
+                    Assert.Equal("P-new", poles.GetDataTable(new Mobile.QueryFilter(new[] { newId })).Rows[0]["NAME"]);
+                }
             }
         }
     }
