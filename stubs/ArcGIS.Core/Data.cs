@@ -126,6 +126,13 @@ namespace ArcGIS.Core.Data
         }
 
         internal void Remove(Row row) => Rows.Remove(row);
+
+        /// <summary>Adds a field at the end; the rows get an empty value for it.</summary>
+        internal void AddField(Field field)
+        {
+            Fields.Add(field);
+            foreach (var row in Rows) Array.Resize(ref row.Values, Fields.Count);
+        }
     }
 
     public class FeatureClass : Table
@@ -166,7 +173,7 @@ namespace ArcGIS.Core.Data
     public class RowBuffer : IDisposable
     {
         internal readonly Table Table;
-        internal readonly object[] Values;
+        internal object[] Values;
         internal RowBuffer(Table table) { Table = table; Values = new object[table.Fields.Count]; }
         public object this[int index] { get => Values[index]; set => Values[index] = value; }
         public object this[string name]

@@ -181,11 +181,73 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         public IEnumerable<GPMessage> ErrorMessages => Messages.Where(m => m.Type == GPMessageType.Error || m.Type == GPMessageType.Abort);
     }
 
+    /// <summary>
+    /// The host's data-management tools on the stand-in's data: a table is named by a layer of the active map
+    /// or by "geodatabase path/dataset name".
+    /// </summary>
+    internal static class HostTools
+    {
+        private static IGPResult Done(params string[] values) => new GPResult(values);
+        private static IGPResult Failed(string message) => new GPResult(null, new[] { new GPMessage(GPMessageType.Error, message, 1) });
+
+        internal static Table FindTable(string name)
+        {
+            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
+            if (layer != null) return layer.GetTable();
+            var table = MapView.Active?.Map.StandaloneTables.FirstOrDefault(t => t.Name == name);
+            if (table != null) return table.GetTable();
+            var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(name), UriKind.RelativeOrAbsolute)));
+            return gdb.OpenDataset<Table>(System.IO.Path.GetFileName(name));
+        }
+
+        private static FieldType FieldTypeOf(string name)
+        {
+            switch (name.ToUpperInvariant())
+            {
+                case "SHORT": return FieldType.SmallInteger;
+                case "LONG": return FieldType.Integer;
+                case "FLOAT": return FieldType.Single;
+                case "DOUBLE": return FieldType.Double;
+                case "DATE": return FieldType.Date;
+                case "BLOB": return FieldType.Blob;
+                case "GUID": return FieldType.GUID;
+                default: return FieldType.String;
+            }
+        }
+
+        private static int Int(IReadOnlyList<string> v, int i) => i < v.Count && int.TryParse(v[i], out var n) ? n : 0;
+
+        /// <summary>in_table, field_name, field_type, field_precision, field_scale, field_length.</summary>
+        public static IGPResult AddField(IReadOnlyList<string> v)
+        {
+            Table table;
+            try { table = FindTable(v[0]); }
+            catch (GeodatabaseException ex) { return Failed(ex.Message); }
+            if (table.FindField(v[1]) >= 0) return Failed("Field " + v[1] + " already exists.");
+            table.AddField(new Field(v[1], FieldTypeOf(v[2]), Int(v, 5), Int(v, 3), Int(v, 4)));
+            return Done(v[0]);
+        }
+
+        /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
+        public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
+        {
+            if (!Enum.TryParse<GeometryType>(v[2], true, out var type)) return Failed("Unknown geometry type " + v[2]);
+            var sr = Int(v, 6) == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(Int(v, 6));
+            var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(v[0], UriKind.RelativeOrAbsolute)));
+            gdb.Register(new FeatureClass(v[1], type, sr, new List<Field>(), v.Count > 5 && v[5] == "ENABLED", v.Count > 4 && v[4] == "ENABLED"));
+            return Done(System.IO.Path.Combine(v[0], v[1]));
+        }
+    }
+
     public static class Geoprocessing
     {
         /// <summary>Host's part: the tools this host can run, by name ("toolbox.Tool" or "Tool_toolbox"), given their value array and environments.</summary>
         public static IDictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>> Tools { get; }
-            = new Dictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>>(StringComparer.OrdinalIgnoreCase);
+            = new Dictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>>(StringComparer.OrdinalIgnoreCase)
+            {
+                ["management.AddField"] = (v, e) => HostTools.AddField(v),
+                ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
+            };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();
 

@@ -129,7 +129,25 @@ namespace System.Windows.Controls.Primitives
 
     public class ToggleButton : ButtonBase
     {
-        public bool? IsChecked { get; set; } = false;
+        public static readonly RoutedEvent CheckedEvent = EventManager.RegisterRoutedEvent("Checked", RoutingStrategy.Bubble, typeof(RoutedEventHandler), typeof(ToggleButton));
+        public static readonly RoutedEvent UncheckedEvent = EventManager.RegisterRoutedEvent("Unchecked", RoutingStrategy.Bubble, typeof(RoutedEventHandler), typeof(ToggleButton));
+        private bool? _isChecked = false;
+
+        public event RoutedEventHandler Checked { add => AddHandler(CheckedEvent, value); remove => RemoveHandler(CheckedEvent, value); }
+        public event RoutedEventHandler Unchecked { add => AddHandler(UncheckedEvent, value); remove => RemoveHandler(UncheckedEvent, value); }
+
+        /// <summary>Setting it raises Checked or Unchecked when it changes.</summary>
+        public bool? IsChecked
+        {
+            get => _isChecked;
+            set
+            {
+                if (_isChecked == value) return;
+                _isChecked = value;
+                if (value == true) RaiseEvent(new RoutedEventArgs(CheckedEvent, this));
+                else if (value == false) RaiseEvent(new RoutedEventArgs(UncheckedEvent, this));
+            }
+        }
     }
 
     public abstract class RangeBase : Control
@@ -156,4 +174,129 @@ namespace System.Windows.Shapes
     }
 
     public sealed class Ellipse : Shape { }
+}
+
+namespace System.Windows.Controls
+{
+    public class HeaderedContentControl : ContentControl
+    {
+        public object Header { get; set; }
+    }
+
+    public class GroupBox : HeaderedContentControl { }
+
+    public class DockPanel : Panel
+    {
+        public static void SetDock(UIElement element, Dock dock) { }
+    }
+
+    public enum Dock { Left, Top, Right, Bottom }
+
+    public enum SelectionMode { Single, Multiple, Extended }
+
+    /// <summary>The items of a list: those added, or those of its ItemsSource once one is set.</summary>
+    public sealed class ItemCollection : IList
+    {
+        private readonly List<object> _items = new List<object>();
+        internal IEnumerable Source;
+        private IList View => Source == null ? (IList)_items : new List<object>(System.Linq.Enumerable.Cast<object>(Source));
+        public object this[int index] { get => View[index]; set => _items[index] = value; }
+        public int Count => View.Count;
+        public int Add(object newItem) { _items.Add(newItem); return _items.Count - 1; }
+        public void Clear() => _items.Clear();
+        public bool Contains(object containItem) => View.Contains(containItem);
+        public int IndexOf(object item) => View.IndexOf(item);
+        public void Insert(int insertIndex, object insertItem) => _items.Insert(insertIndex, insertItem);
+        public void Remove(object removeItem) => _items.Remove(removeItem);
+        public void RemoveAt(int removeIndex) => _items.RemoveAt(removeIndex);
+        public bool IsFixedSize => false;
+        public bool IsReadOnly => Source != null;
+        public bool IsSynchronized => false;
+        public object SyncRoot => _items;
+        public void CopyTo(Array array, int index) => View.CopyTo(array, index);
+        public IEnumerator GetEnumerator() => View.GetEnumerator();
+    }
+
+    public class ItemsControl : Control
+    {
+        public ItemsControl() { Items = new ItemCollection(); }
+        public ItemCollection Items { get; }
+        public IEnumerable ItemsSource { get => Items.Source; set => Items.Source = value; }
+        public string DisplayMemberPath { get; set; }
+        public bool HasItems => Items.Count > 0;
+    }
+
+    public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
+
+    public class SelectionChangedEventArgs : RoutedEventArgs
+    {
+        public SelectionChangedEventArgs(RoutedEvent id, IList removedItems, IList addedItems)
+        { RoutedEvent = id; RemovedItems = removedItems; AddedItems = addedItems; }
+        public IList RemovedItems { get; }
+        public IList AddedItems { get; }
+    }
+
+    public class ComboBox : Primitives.Selector
+    {
+        public bool IsEditable { get; set; }
+        public string Text { get; set; } = "";
+    }
+
+    public class ListBox : Primitives.Selector
+    {
+        private readonly List<object> _selected = new List<object>();
+        public SelectionMode SelectionMode { get; set; }
+        public IList SelectedItems => _selected;
+        public void SelectAll() { _selected.Clear(); foreach (var i in Items) _selected.Add(i); }
+        public void UnselectAll() => _selected.Clear();
+    }
+}
+
+namespace System.Windows.Controls.Primitives
+{
+    /// <summary>A list with one selected item (Nothing or one of its items).</summary>
+    public abstract class Selector : ItemsControl
+    {
+        public static readonly RoutedEvent SelectionChangedEvent = EventManager.RegisterRoutedEvent("SelectionChanged", RoutingStrategy.Bubble, typeof(SelectionChangedEventHandler), typeof(Selector));
+        private object _selected;
+
+        public event SelectionChangedEventHandler SelectionChanged { add => AddHandler(SelectionChangedEvent, value); remove => RemoveHandler(SelectionChangedEvent, value); }
+
+        public object SelectedItem
+        {
+            get => _selected != null && Items.Contains(_selected) ? _selected : null;
+            set
+            {
+                var old = SelectedItem;
+                _selected = value != null && Items.Contains(value) ? value : null;
+                if (!Equals(old, _selected))
+                    RaiseEvent(new SelectionChangedEventArgs(SelectionChangedEvent, old == null ? new object[0] : new[] { old }, _selected == null ? new object[0] : new[] { _selected }));
+            }
+        }
+
+        public int SelectedIndex
+        {
+            get => SelectedItem == null ? -1 : Items.IndexOf(SelectedItem);
+            set => SelectedItem = value >= 0 && value < Items.Count ? Items[value] : null;
+        }
+
+        public string SelectedValuePath { get; set; }
+
+        public object SelectedValue
+        {
+            get
+            {
+                var item = SelectedItem;
+                if (item == null || string.IsNullOrEmpty(SelectedValuePath)) return item;
+                return item.GetType().GetProperty(SelectedValuePath)?.GetValue(item);
+            }
+            set
+            {
+                if (string.IsNullOrEmpty(SelectedValuePath)) { SelectedItem = value; return; }
+                foreach (var item in Items)
+                    if (Equals(item.GetType().GetProperty(SelectedValuePath)?.GetValue(item), value)) { SelectedItem = item; return; }
+                SelectedItem = null;
+            }
+        }
+    }
 }

@@ -1,7 +1,8 @@
 // Stand-in of WPF (PresentationFramework, namespace System.Windows) for test runs under Mono, which has
 // no WPF. A window records that it is shown and closed and never renders: Show and ShowDialog raise
 // Loaded (so a class handler registered with EventManager sees each window shown), ShowDialog returns
-// as soon as the Loaded handlers are done, with the DialogResult they left. Application.LoadComponent
+// as soon as the Loaded handlers are done, with the DialogResult they left. There is no native window, so
+// SourceInitialized (the native window is made) never comes. Application.LoadComponent
 // reads no markup: it gives each named element field of the component a new element of its type,
 // named after the field (FindName finds it), so the code behind the markup can run.
 using System.Collections;
@@ -107,7 +108,7 @@ namespace System.Windows
             set { _dialogResult = value; if (_modal) Close(); }
         }
 
-        public event EventHandler SourceInitialized;
+        public event EventHandler SourceInitialized { add { } remove { } }
         public event EventHandler Activated;
         public event EventHandler ContentRendered;
         public event CancelEventHandler Closing;
@@ -118,7 +119,6 @@ namespace System.Windows
             if (_closed) throw new InvalidOperationException("Cannot show a window that was closed.");
             if (!IsLoaded)
             {
-                SourceInitialized?.Invoke(this, EventArgs.Empty);
                 RaiseLoaded();
                 ContentRendered?.Invoke(this, EventArgs.Empty);
             }
@@ -227,5 +227,16 @@ namespace System.Windows
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon) => MessageBoxResult.None;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult) => defaultResult;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult, MessageBoxOptions options) => defaultResult;
+    }
+}
+
+namespace System.Windows.Interop
+{
+    /// <summary>The stand-in's windows have no native handle.</summary>
+    public sealed class WindowInteropHelper
+    {
+        public WindowInteropHelper(Window window) { }
+        public IntPtr Handle => IntPtr.Zero;
+        public IntPtr Owner { get; set; }
     }
 }

@@ -14,7 +14,7 @@ Public Class AddInTests
 
     Friend Shared Function LoadedModule() As ArcGIS.Desktop.Framework.Contracts.Module
         If _module Is Nothing Then
-            If Application.Current.MainWindow Is Nothing Then Application.Current.MainWindow = New Window()
+            Host.Start()
             _module = FrameworkApplication.LoadAddIn(AddIn, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config.daml"))
         End If
         Return _module
@@ -22,6 +22,7 @@ Public Class AddInTests
 
     <Fact>
     Public Sub Load_InitializesModuleLicenceAndState_RefusedLicenceAsksForRegistration()
+        Host.Start()
         Windows.Reset()
         Dim addInModule = LoadedModule()
 

@@ -82,7 +82,7 @@ Namespace Processing
                 Try
                     ' The caller cannot be closed while the job runs; the main window is never
                     ' blocked.
-                    If Not Application.Current.MainWindow.Equals(CallerWindow) Then AddHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
+                    If Application.Current.MainWindow IsNot CallerWindow Then AddHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
 
                     Await BeforeValidation()
                     Await ValidateAsync()
@@ -103,7 +103,7 @@ Namespace Processing
                 Finally
                     Finish()
                     ' Removed in Finally so the caller can close again after success or failure.
-                    If Not Application.Current.MainWindow.Equals(CallerWindow) Then RemoveHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
+                    If Application.Current.MainWindow IsNot CallerWindow Then RemoveHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
                 End Try
             End If
         End Function

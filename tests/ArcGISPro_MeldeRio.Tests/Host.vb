@@ -1,0 +1,91 @@
+Imports System.Threading
+Imports System.Windows
+Imports System.Windows.Threading
+Imports ArcGIS.Core.Data
+Imports ArcGIS.Core.Geometry
+Imports ArcGIS.Desktop.Core
+Imports ArcGIS.Desktop.Framework
+Imports ArcGIS.Desktop.Framework.Contracts
+Imports ArcGIS.Desktop.Mapping
+
+''' <summary>
+''' The host's part in the tests: the application runs on its own thread, which pumps its
+''' dispatcher as the host's does; a project with one map in an active view; the add-in loaded
+''' from its manifest; gallery items clicked as the user does.
+''' </summary>
+Friend Module Host
+
+    Public ReadOnly Projected As SpatialReference = SpatialReferenceBuilder.CreateSpatialReference(32188)
+    Private _ui As Dispatcher
+
+    ''' <summary>Starts the application's thread once (before any window or task needs it).</summary>
+    Public Sub Start()
+        If _ui IsNot Nothing Then Return
+        Dim ready As New ManualResetEventSlim()
+        Dim thread As New Thread(Sub()
+                                     If Application.Current Is Nothing Then
+                                         Dim app As New Application()
+                                     End If
+                                     Application.Current.MainWindow = New Window()
+                                     _ui = Dispatcher.CurrentDispatcher
+                                     ready.Set()
+                                     Dispatcher.Run()
+                                 End Sub) With {.IsBackground = True}
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        ready.Wait()
+        Windows.Reset()
+    End Sub
+
+    ''' <summary>Runs the work on the application's thread, as a click does.</summary>
+    Public Async Function OnUi(work As Func(Of Task)) As Task
+        Start()
+        Dim done As New TaskCompletionSource(Of Task)()
+        _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub()
+                                                                  Try
+                                                                      done.SetResult(work())
+                                                                  Catch ex As Exception
+                                                                      done.SetException(ex)
+                                                                  End Try
+                                                              End Sub))
+        Await Await done.Task
+    End Function
+
+    ''' <summary>A new project whose one map, in the given layers' spatial reference, is in the active view.</summary>
+    Public Function NewMap() As Map
+        Dim map As New Map("Carte", Projected)
+        Project.Create(IO.Path.Combine(IO.Path.GetTempPath(), "projet.aprx"), map)
+        MapView.Open(map)
+        Return map
+    End Function
+
+    Public Function AddLayer(map As Map, name As String, type As GeometryType, fields As IEnumerable(Of Field), ParamArray shapes As ArcGIS.Core.Geometry.Geometry()) As FeatureLayer
+        Dim featureClass As New FeatureClass(name, type, Projected, fields)
+        For Each shape In shapes
+            featureClass.CreateFeature(shape)
+        Next
+        Return LayerFactory.Instance.CreateFeatureLayer(featureClass, map, map.Layers.Count)
+    End Function
+
+    Public Function Pts(ParamArray xy As Double()) As List(Of MapPoint)
+        Return Enumerable.Range(0, xy.Length \ 2).Select(Function(i) MapPointBuilderEx.CreateMapPoint(xy(2 * i), xy(2 * i + 1), Projected)).ToList()
+    End Function
+
+    Public Function Square(x As Double, y As Double, side As Double) As Polygon
+        Return PolygonBuilderEx.CreatePolygon(Pts(x, y, x, y + side, x + side, y + side, x + side, y), Projected)
+    End Function
+
+    ''' <summary>Clicks the gallery's item (by its place) and returns the window it opened.</summary>
+    Public Function ClickGalleryItem(Of TWindow As Window)(galleryId As String, index As Integer) As TWindow
+        AddInTests.LoadedModule()
+        Dim gallery = CType(FrameworkApplication.CreatePlugIn(galleryId), Gallery)
+        FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index))
+        Return Application.Current.Windows.OfType(Of TWindow)().Single()
+    End Function
+
+    ''' <summary>A named element of a window (the markup's x:Name).</summary>
+    Public Function Element(Of T)(window As FrameworkElement, name As String) As T
+        Return CType(window.FindName(name), T)
+    End Function
+
+End Module
