@@ -58,4 +58,31 @@ Public Class GeoprocessTests
         Assert.Equal((205.0, 5.0), (written(1).X, written(1).Y))
     End Function
 
+    <Fact>
+    Public Async Function ChangeGeometryType_PointsIntoLines_GroupedByField_SplitWhereTooFarApart() As Task
+        Dim map = NewMap()
+        Dim points = AddLayer(map, "sommets", GeometryType.Point, {New Field("PARCELLE", FieldType.String, 10)},
+                              Pts(0, 0).Single(), Pts(10, 0).Single(), Pts(20, 0).Single(), Pts(500, 0).Single(), Pts(510, 0).Single(),
+                              Pts(0, 50).Single(), Pts(10, 50).Single())
+        SetValues(points, "PARCELLE", "A", "A", "A", "A", "A", "B", "B")
+        Dim lines = AddLayer(map, "lignes", GeometryType.Polyline, New List(Of Field))
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
+                       Element(Of ComboBox)(wnd, "cboInput").SelectedItem = points
+                       Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = lines
+                       Element(Of ComboBox)(wnd, "cboGroupBy").SelectedItem = "PARCELLE"
+                       Element(Of TextBox)(wnd, "txtMaxDistance").Text = "100"
+                       Await wnd.RunAsync()
+                       wnd.Close()
+                   End Function)
+
+        Assert.Equal({"A", "A", "B"}, Values(lines, "PARCELLE"))
+        Assert.Equal({20.0, 10.0, 10.0}, Shapes(lines).Select(Function(l) GeometryEngine.Instance.Length(l)))
+
+        ' A conversion into the input's own geometry type is refused before anything is read.
+        Dim same As New ChangeGeometryType(points, New ArcGISPro_MeldeRio.Geometry.Geometry(ArcGIS.Core.CIM.esriGeometryType.esriGeometryPoint), points, False, Nothing)
+        Await Assert.ThrowsAsync(Of ApplicationException)(Function() same.Execute())
+    End Function
+
 End Class
