@@ -11,29 +11,6 @@ Imports Xunit
 ''' </summary>
 Public Class GeoprocessTests
 
-    Private Shared Function Values(layer As FeatureLayer, field As String) As List(Of Object)
-        Dim result As New List(Of Object)
-        Using cursor = layer.GetTable().Search()
-            While cursor.MoveNext()
-                result.Add(cursor.Current(field))
-            End While
-        End Using
-        Return result
-    End Function
-
-    Private Shared Sub SetValues(layer As FeatureLayer, field As String, ParamArray values As Object())
-        Using cursor = layer.GetTable().Search()
-            For Each value In values
-                cursor.MoveNext()
-                cursor.Current(field) = value
-            Next
-        End Using
-    End Sub
-
-    Private Shared Function Shapes(layer As FeatureLayer) As List(Of ArcGIS.Core.Geometry.Geometry)
-        Return Values(layer, layer.GetFeatureClass().GetDefinition().GetShapeField()).Cast(Of ArcGIS.Core.Geometry.Geometry).ToList()
-    End Function
-
     <Fact>
     Public Async Function Centroids_GalleryItemWindow_WritesAPointInsideEachPolygonWithItsAttributes() As Task
         Dim map = NewMap()

@@ -21,6 +21,16 @@ Friend Module Host
     ''' <summary>Starts the application's thread once (before any window or task needs it).</summary>
     Public Sub Start()
         If _ui IsNot Nothing Then Return
+        ' Mono saves the user settings that were never read as empty values, which the next run
+        ' would read: each run starts from the add-in's default settings.
+        Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+        If IO.Directory.Exists(userData) Then
+            For Each company In IO.Directory.GetDirectories(userData)
+                For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
+                    IO.Directory.Delete(settings, True)
+                Next
+            Next
+        End If
         Dim ready As New ManualResetEventSlim()
         Dim thread As New Thread(Sub()
                                      If Application.Current Is Nothing Then
@@ -81,6 +91,32 @@ Friend Module Host
         Dim gallery = CType(FrameworkApplication.CreatePlugIn(galleryId), Gallery)
         FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index))
         Return Application.Current.Windows.OfType(Of TWindow)().Single()
+    End Function
+
+    ''' <summary>The values of a field, feature by feature.</summary>
+    Public Function Values(layer As FeatureLayer, field As String) As List(Of Object)
+        Dim result As New List(Of Object)
+        Using cursor = layer.GetTable().Search()
+            While cursor.MoveNext()
+                result.Add(cursor.Current(field))
+            End While
+        End Using
+        Return result
+    End Function
+
+    ''' <summary>Gives the features, in order, these values of a field.</summary>
+    Public Sub SetValues(layer As FeatureLayer, field As String, ParamArray values As Object())
+        Using cursor = layer.GetTable().Search()
+            For Each value In values
+                cursor.MoveNext()
+                cursor.Current(field) = value
+            Next
+        End Using
+    End Sub
+
+    ''' <summary>The shapes of the features, in order.</summary>
+    Public Function Shapes(layer As FeatureLayer) As List(Of ArcGIS.Core.Geometry.Geometry)
+        Return Values(layer, layer.GetFeatureClass().GetDefinition().GetShapeField()).Cast(Of ArcGIS.Core.Geometry.Geometry).ToList()
     End Function
 
     ''' <summary>A named element of a window (the markup's x:Name).</summary>
