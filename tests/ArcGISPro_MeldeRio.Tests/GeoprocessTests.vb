@@ -62,4 +62,27 @@ Public Class GeoprocessTests
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() same.Execute())
     End Function
 
+    <Fact>
+    Public Async Function TransferFeatures_CopiesTheSelectedFeaturesWithTheirAttributes_IntoTheTargetLayer() As Task
+        Dim map = NewMap()
+        Dim source = AddLayer(map, "source", GeometryType.Polygon, {New Field("NOM", FieldType.String, 20)}, Square(0, 0, 10), Square(50, 0, 10))
+        SetValues(source, "NOM", "premier", "second")
+        source.Select(New QueryFilter With {.ObjectIDs = {2L}})
+        Dim target = AddLayer(map, "cible", GeometryType.Polygon, {New Field("NOM", FieldType.String, 20)}, Square(100, 0, 10))
+        AddLayer(map, "points", GeometryType.Point, New List(Of Field))
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of WndTransferFeatures)("ArcGISPro_MeldeRio_GeoprocessingGallery", 1)
+                       Element(Of ComboBox)(wnd, "cboInput").SelectedItem = source
+                       ' Only the other layers of the same geometry type are offered.
+                       Assert.Equal({target}, Element(Of ComboBox)(wnd, "cboOutput").Items.Cast(Of FeatureLayer))
+                       Element(Of CheckBox)(wnd, "chkSelection").IsChecked = True
+                       Await wnd.RunAsync()
+                       wnd.Close()
+                   End Function)
+
+        Assert.Equal(New Object() {Nothing, "second"}, Values(target, "NOM"))
+        Assert.Equal(50.0, Shapes(target)(1).Extent.XMin)
+    End Function
+
 End Class
