@@ -26,7 +26,6 @@ Public Class CalculTests
                        entries("chemins").Perimetre = True
                        Element(Of CheckBox)(wnd, "chkSelection").IsChecked = True
                        Await wnd.RunAsync()
-                       wnd.Close()
                    End Function)
 
         Assert.Equal(New Object() {4.0, Nothing}, Values(polygons, "SUPERFICIE"))

@@ -2,6 +2,7 @@ Imports ArcGIS.Core.Data
 Imports ArcGIS.Core.Geometry
 Imports ArcGIS.Desktop.Mapping
 Imports ArcGISPro_MeldeRio.ZALDABEX
+Imports System.Windows.Controls
 Imports Xunit
 
 ''' <summary>
@@ -78,6 +79,26 @@ Public Class GeometryChecksTests
         Assert.Equal(AngleInterneTask.ERROR_TYPE, spike.Type)
         Dim arrow = layer.Map.GetLayersAsFlattenedList().OfType(Of GraphicsLayer).Single().GetElements().Single()
         Assert.Equal(3, CType(arrow.Graphic, ArcGIS.Core.CIM.CIMLineGraphic).Line.PointCount)
+    End Function
+
+    <Fact>
+    Public Async Function Window_RunsTheChosenChecks_ListsAndDrawsTheErrors() As Task
+        Dim map = NewMap()
+        Dim layer = AddLayer(map, "peuplements", GeometryType.Polygon, New List(Of Field),
+                             PolygonBuilderEx.CreatePolygon(Pts(0, 0, 0, 100, 49, 100, 50, 150, 51, 100, 100, 100, 100, 0), Projected))
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of WndGeometriesZALDABEX)("ArcGISPro_MeldeRio_GeoprocessingGallery", 2)
+                       Assert.Same(layer, Element(Of ComboBox)(wnd, "cboLayer").SelectedItem)
+                       Element(Of CheckBox)(wnd, "chkAngle").IsChecked = True
+                       Element(Of TextBox)(wnd, "txtAngle").Text = "10"
+                       Element(Of TextBox)(wnd, "txtSmall").Text = "0"
+                       Element(Of CheckBox)(wnd, "chkGraphics").IsChecked = True
+                       Await wnd.RunAsync()
+                       Assert.StartsWith("1 ", Element(Of TextBox)(wnd, "txtResults").Text)
+                   End Function)
+
+        Assert.Single(map.GetLayersAsFlattenedList().OfType(Of GraphicsLayer).Single().GetElements())
     End Function
 
 End Class

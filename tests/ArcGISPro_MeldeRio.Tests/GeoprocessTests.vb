@@ -26,7 +26,6 @@ Public Class GeoprocessTests
                        Assert.Same(points, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
                        Element(Of CheckBox)(wnd, "chkInside").IsChecked = True
                        Await wnd.RunAsync()
-                       wnd.Close()
                    End Function)
 
         Assert.Equal({"L", "carré"}, Values(points, "NOM"))
@@ -51,7 +50,6 @@ Public Class GeoprocessTests
                        Element(Of ComboBox)(wnd, "cboGroupBy").SelectedItem = "PARCELLE"
                        Element(Of TextBox)(wnd, "txtMaxDistance").Text = "100"
                        Await wnd.RunAsync()
-                       wnd.Close()
                    End Function)
 
         Assert.Equal({"A", "A", "B"}, Values(lines, "PARCELLE"))
@@ -78,7 +76,6 @@ Public Class GeoprocessTests
                        Assert.Equal({target}, Element(Of ComboBox)(wnd, "cboOutput").Items.Cast(Of FeatureLayer))
                        Element(Of CheckBox)(wnd, "chkSelection").IsChecked = True
                        Await wnd.RunAsync()
-                       wnd.Close()
                    End Function)
 
         Assert.Equal(New Object() {Nothing, "second"}, Values(target, "NOM"))

@@ -47,18 +47,23 @@ Friend Module Host
         Windows.Reset()
     End Sub
 
-    ''' <summary>Runs the work on the application's thread, as a click does.</summary>
+    ''' <summary>Runs the work on the application's thread, as a click does; the windows it left open are closed then.</summary>
     Public Async Function OnUi(work As Func(Of Task)) As Task
         Start()
-        Dim done As New TaskCompletionSource(Of Task)()
-        _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub()
+        Dim done As New TaskCompletionSource(Of Boolean)()
+        _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Async Sub()
                                                                   Try
-                                                                      done.SetResult(work())
+                                                                      Await work()
+                                                                      done.SetResult(True)
                                                                   Catch ex As Exception
                                                                       done.SetException(ex)
+                                                                  Finally
+                                                                      For Each window In Application.Current.Windows.OfType(Of Window)().Where(Function(w) w IsNot Application.Current.MainWindow).ToList()
+                                                                          window.Close()
+                                                                      Next
                                                                   End Try
                                                               End Sub))
-        Await Await done.Task
+        Await done.Task
     End Function
 
     ''' <summary>A new project whose one map, in the given layers' spatial reference, is in the active view.</summary>

@@ -62,7 +62,7 @@ Public MustInherit Class LayerWindow
                                                                      IsEnabled = True
                                                                  End Try
                                                              End If
-                                                         End Function)
+                                                         End Function).Task
 
 
     End Sub
