@@ -441,6 +441,12 @@ namespace ArcGIS.Core.Geometry
 
         public bool Within(Geometry inner, Geometry outer) => Contains(outer, inner);
 
+        /// <summary>The common part of two polygons (NetTopologySuite's overlay); empty when they only touch.</summary>
+        public Geometry Intersection(Geometry a, Geometry b) => Nts.ToPolygon(Nts.Of(a).Intersection(Nts.Of(b)), a.SpatialReference);
+
+        /// <summary>Polygons overlap when their common part has an area.</summary>
+        public bool Overlaps(Geometry a, Geometry b) => a.Extent.Intersects(b.Extent) && Nts.Of(a).Intersection(Nts.Of(b)).Area > 0;
+
         public bool Intersects(Geometry a, Geometry b)
         {
             if (!a.Extent.Intersects(b.Extent)) return false;
@@ -491,6 +497,43 @@ namespace ArcGIS.Core.Geometry
             if (g is Multipart m)
                 foreach (var r in m.PartPoints)
                     for (int i = 0; i + 1 < r.Count; i++) yield return Tuple.Create(r[i], r[i + 1]);
+        }
+    }
+
+    /// <summary>Polygons to and from NetTopologySuite: clockwise rings are outer rings, the others holes.</summary>
+    internal static class Nts
+    {
+        private static readonly NetTopologySuite.Geometries.GeometryFactory Factory = new NetTopologySuite.Geometries.GeometryFactory();
+
+        private static NetTopologySuite.Geometries.Coordinate[] Ring(IEnumerable<MapPoint> ring)
+            => ring.Select(p => new NetTopologySuite.Geometries.Coordinate(p.X, p.Y)).ToArray();
+
+        public static NetTopologySuite.Geometries.Geometry Of(Geometry g)
+        {
+            if (!(g is Polygon polygon)) throw new NotSupportedException("The host stand-in overlays polygons only.");
+            NetTopologySuite.Geometries.Geometry outer = Factory.CreatePolygon();
+            foreach (var ring in polygon.PartPoints.Where(r => Planar.RingArea(r) > 0)) outer = outer.Union(Factory.CreatePolygon(Ring(ring)));
+            foreach (var hole in polygon.PartPoints.Where(r => Planar.RingArea(r) < 0)) outer = outer.Difference(Factory.CreatePolygon(Ring(hole)));
+            return outer;
+        }
+
+        public static Polygon ToPolygon(NetTopologySuite.Geometries.Geometry g, SpatialReference sr)
+        {
+            var rings = new List<IEnumerable<MapPoint>>();
+            for (int i = 0; i < g.NumGeometries; i++)
+            {
+                if (!(g.GetGeometryN(i) is NetTopologySuite.Geometries.Polygon p) || p.IsEmpty) continue;
+                rings.Add(Oriented(p.Shell, true, sr));
+                rings.AddRange(p.Holes.Select(h => Oriented(h, false, sr)));
+            }
+            return new Polygon(rings, sr);
+        }
+
+        private static IEnumerable<MapPoint> Oriented(NetTopologySuite.Geometries.LineString ring, bool clockwise, SpatialReference sr)
+        {
+            var points = ring.Coordinates.Select(c => new MapPoint(c.X, c.Y, sr)).ToList();
+            if (Planar.RingArea(points) > 0 != clockwise) points.Reverse();
+            return points;
         }
     }
 

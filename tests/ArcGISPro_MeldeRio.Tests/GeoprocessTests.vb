@@ -82,4 +82,30 @@ Public Class GeoprocessTests
         Assert.Equal(50.0, Shapes(target)(1).Extent.XMin)
     End Function
 
+    <Fact>
+    Public Async Function DetectOverlaps_ListsEachOverlappingPair_WritesTheCommonAreas_SelectsTheFeatures() As Task
+        Dim map = NewMap()
+        ' 1 and 2 overlap, 2 and 4 overlap, 1 and 4 only touch, 3 stands alone.
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, New List(Of Field), Square(0, 0, 10), Square(5, 5, 10), Square(100, 0, 10), Square(10, 0, 10))
+        Dim zones = AddLayer(map, "superpositions", GeometryType.Polygon, New List(Of Field))
+        Dim listed As List(Of String) = Nothing
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of TroueeSuperposition.WndDetectionSuperposition)("ArcGISPro_MeldeRio_SuperpositionGallery", 0)
+                       Element(Of ComboBox)(wnd, "cboInput").SelectedItem = stands
+                       Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = zones
+                       Element(Of CheckBox)(wnd, "chkSelectOverlaps").IsChecked = True
+                       Await wnd.RunAsync()
+                       Dim output = System.Windows.Application.Current.Windows.OfType(Of TroueeSuperposition.WndDetectionSuperpOutput).Single()
+                       ' What the output window lists (its list is filled from it when the window loads).
+                       listed = CType(output.GetType().GetField("output", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(output), List(Of String))
+                   End Function)
+
+        Assert.Equal(2, listed.Count)
+        Assert.Contains("1", listed(0))
+        Assert.Contains("2", listed(0))
+        Assert.Equal({25.0, 25.0}, Shapes(zones).Select(Function(z) GeometryEngine.Instance.Area(z)))
+        Assert.Equal({1L, 2L, 4L}, stands.GetSelection().GetObjectIDs().OrderBy(Function(id) id))
+    End Function
+
 End Class
