@@ -108,4 +108,36 @@ Public Class GeoprocessTests
         Assert.Equal({1L, 2L, 4L}, stands.GetSelection().GetObjectIDs().OrderBy(Function(id) id))
     End Function
 
+    <Fact>
+    Public Async Function SamplePlots_OnAFixedGrid_NumberedRowByRowFromTheNorthWest_GridDrawn() As Task
+        Dim map = NewMap()
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, New List(Of Field), Square(0, 0, 100))
+        Dim plots = AddLayer(map, "placettes", GeometryType.Point, New List(Of Field))
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of Sondage.WndCreationPlacettes)("ArcGISPro_MeldeRio_GeoprocessingGallery", 3)
+                       Assert.Same(stands, Element(Of ComboBox)(wnd, "cboPeuplements").SelectedItem)
+                       Assert.Same(plots, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
+                       Element(Of RadioButton)(wnd, "radGridSize").IsChecked = True
+                       For Each box In {"txtGridX", "txtGridY"}
+                           Element(Of TextBox)(wnd, box).Text = "30"
+                       Next
+                       For Each box In {"txtAngle", "txtBuffer", "txtMinArea", "txtMinGrid"}
+                           Element(Of TextBox)(wnd, box).Text = "0"
+                       Next
+                       Element(Of CheckBox)(wnd, "chkGrid").IsChecked = True
+                       Await wnd.RunAsync()
+                   End Function)
+
+        ' Nodes 30 m apart around the stand's centre: 3 rows of 3.
+        Assert.Equal(Enumerable.Range(1, 9).Select(Function(i) CObj(i.ToString())), Values(plots, "NO_PE"))
+        Dim first = CType(Shapes(plots)(0), MapPoint)
+        Assert.Equal((20.0, 80.0), (first.X, first.Y))
+        Assert.NotEmpty(map.GetLayersAsFlattenedList().OfType(Of GraphicsLayer).Single(Function(l) l.Name = "Graphics").GetElements())
+
+        ' Plots are placed in polygons only.
+        Dim onPoints As New Sondage.PlanSondageTask(New Sondage.GridSizePlanSondageTaskParameters(plots, False, 30, 30), plots, Nothing, map)
+        Await Assert.ThrowsAsync(Of ArgumentException)(Function() onPoints.Execute())
+    End Function
+
 End Class

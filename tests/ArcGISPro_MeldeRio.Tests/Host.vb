@@ -38,6 +38,8 @@ Friend Module Host
                                      End If
                                      Application.Current.MainWindow = New Window()
                                      _ui = Dispatcher.CurrentDispatcher
+                                     ' As with WPF, awaits on the application's thread come back to it.
+                                     SynchronizationContext.SetSynchronizationContext(New UiContext())
                                      ready.Set()
                                      Dispatcher.Run()
                                  End Sub) With {.IsBackground = True}
@@ -128,5 +130,31 @@ Friend Module Host
     Public Function Element(Of T)(window As FrameworkElement, name As String) As T
         Return CType(window.FindName(name), T)
     End Function
+
+    ''' <summary>Posts to the application's dispatcher (Mono's own dispatcher context is not written).</summary>
+    Private Class UiContext
+        Inherits SynchronizationContext
+
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub() d(state)))
+        End Sub
+
+        Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
+            If _ui.CheckAccess() Then
+                d(state)
+            Else
+                Dim done As New ManualResetEventSlim()
+                _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub()
+                                                                          d(state)
+                                                                          done.Set()
+                                                                      End Sub))
+                done.Wait()
+            End If
+        End Sub
+
+        Public Overrides Function CreateCopy() As SynchronizationContext
+            Return Me
+        End Function
+    End Class
 
 End Module
