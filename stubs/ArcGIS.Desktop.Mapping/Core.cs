@@ -228,6 +228,27 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(v[0]);
         }
 
+        /// <summary>Input_Features (";" between them), Output_Folder: one shapefile a table, named after it, with its attribute fields.</summary>
+        public static IGPResult FeatureClassToShapefile(IReadOnlyList<string> v)
+        {
+            var written = new List<string>();
+            foreach (var name in v[0].Split(';'))
+            {
+                if (!(FindTable(name) is FeatureClass featureClass)) return Failed(name + " is no feature class.");
+                var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
+                var features = featureClass.Rows.Cast<Feature>().Where(f => f.GetShape() != null).Select(f =>
+                {
+                    var attributes = new NetTopologySuite.Features.AttributesTable();
+                    foreach (var field in fields) attributes.Add(field.Name, f[field.Name] ?? (field.FieldType == FieldType.String ? (object)"" : 0));
+                    return (NetTopologySuite.Features.IFeature)new NetTopologySuite.Features.Feature(Nts.Of(f.GetShape()), attributes);
+                }).ToList();
+                var path = System.IO.Path.Combine(v[1], System.IO.Path.GetFileName(name) + ".shp");
+                NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(features, path);
+                written.Add(path);
+            }
+            return Done(written.ToArray());
+        }
+
         /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
         public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
         {
@@ -239,6 +260,28 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         }
     }
 
+    /// <summary>The stand-in's shapes as NetTopologySuite geometries.</summary>
+    internal static class Nts
+    {
+        private static readonly NetTopologySuite.Geometries.GeometryFactory Factory = new NetTopologySuite.Geometries.GeometryFactory();
+        private static NetTopologySuite.Geometries.Coordinate[] Coordinates(IEnumerable<MapPoint> points) => points.Select(p => new NetTopologySuite.Geometries.Coordinate(p.X, p.Y)).ToArray();
+
+        public static NetTopologySuite.Geometries.Geometry Of(ArcGIS.Core.Geometry.Geometry g)
+        {
+            switch (g)
+            {
+                case MapPoint p: return Factory.CreatePoint(new NetTopologySuite.Geometries.Coordinate(p.X, p.Y));
+                case Polygon polygon:
+                    return Factory.CreateMultiPolygon(Enumerable.Range(0, polygon.PartCount).Where(polygon.IsExteriorRing)
+                        .Select(i => Factory.CreatePolygon(Coordinates(polygon.Parts[i].Select(s => s.StartPoint).Concat(new[] { polygon.Parts[i].Last().EndPoint })))).ToArray());
+                case Polyline line:
+                    return Factory.CreateMultiLineString(Enumerable.Range(0, line.PartCount)
+                        .Select(i => Factory.CreateLineString(Coordinates(line.Parts[i].Select(s => s.StartPoint).Concat(new[] { line.Parts[i].Last().EndPoint })))).ToArray());
+                default: throw new NotSupportedException("The host stand-in exports points, lines and polygons.");
+            }
+        }
+    }
+
     public static class Geoprocessing
     {
         /// <summary>Host's part: the tools this host can run, by name ("toolbox.Tool" or "Tool_toolbox"), given their value array and environments.</summary>
@@ -247,6 +290,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             {
                 ["management.AddField"] = (v, e) => HostTools.AddField(v),
                 ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
+                ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
             };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();

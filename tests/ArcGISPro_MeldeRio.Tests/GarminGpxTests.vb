@@ -41,4 +41,37 @@ Public Class GarminGpxTests
         Assert.Equal(-71.22, line.Points(1).X)
     End Function
 
+    <Fact>
+    Public Async Function GarminImg_LayersWrittenAsShapefiles_CompiledIntoTheImgWithLabelsAndTypes() As Task
+        Dim map = NewMap()
+        Dim garminFields = {New Field("Label", FieldType.String, 50), New Field("Type", FieldType.String, 10)}
+        Dim points = AddLayer(map, "camps", GeometryType.Point, garminFields, Pts(100, 200).Single(), Pts(300, 400).Single())
+        SetValues(points, "Label", "Camp nord", "Camp sud")
+        SetValues(points, "Type", "0x2b00", "0x2b01")
+        Dim lines = AddLayer(map, "chemins", GeometryType.Polyline, garminFields, PolylineBuilderEx.CreatePolyline(Pts(0, 0, 50, 50), Projected))
+        SetValues(lines, "Label", "Chemin")
+        Dim output = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "img_" & Guid.NewGuid().ToString("N"))).FullName
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of Garmin.WndImgGarmin)("ArcGISPro_MeldeRio_GarminGallery", 0)
+                       Element(Of ComboBox)(wnd, "cboPoints").SelectedItem = points
+                       Element(Of ComboBox)(wnd, "cboLines").SelectedItem = lines
+                       Element(Of TextBox)(wnd, "txtMapName").Text = "Forêt"
+                       Element(Of TextBox)(wnd, "txtOutput").Text = output
+                       Element(Of CheckBox)(wnd, "chkUseType").IsChecked = True
+                       Await wnd.RunAsync()
+                   End Function)
+
+        Dim img = File.ReadAllLines(Directory.GetFiles(output, "*.img").Single())
+        Assert.Contains("Name=Forêt", img)
+        ' The points take the types of their Type field, the line (no type given) its layer's.
+        Assert.Equal({"Type=0x2b00", "Label=Camp nord", "Data0=(200,100)"}, img.SkipWhile(Function(l) l <> "[POI]").Skip(1).Take(3))
+        Assert.Equal({"Type=0x40", "Label=Chemin", "Data0=(0,0),(50,50)"}, img.SkipWhile(Function(l) l <> "[POLYLINE]").Skip(1).Take(3))
+
+        ' What the compiler tells on its error output fails the task.
+        Dim missing As New Garmin.ImgFileCreateTask(IO.Path.Combine(output, "autre.img"), IO.Path.Combine(output, "absent.mp"), "1", "Autre", False, Nothing)
+        Dim failure = Await Assert.ThrowsAnyAsync(Of Exception)(Function() missing.Execute())
+        Assert.Contains("absent.mp", failure.Message)
+    End Function
+
 End Class

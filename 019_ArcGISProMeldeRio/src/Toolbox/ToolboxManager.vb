@@ -68,6 +68,20 @@ Public Class ToolboxManager
         End Function
     End Class
 
+    ''' <summary>Writes each layer's features, with their attributes, as a shapefile named after it in a folder.</summary>
+    Public Class FeatureClassToShapefile
+        Inherits ToolParameters
+        Private ReadOnly _inputs As IEnumerable(Of Object)
+        Private ReadOnly _folder As String
+        Public Sub New(inputs As IEnumerable(Of Object), folder As String)
+            _inputs = inputs : _folder = folder
+        End Sub
+        Public Overrides ReadOnly Property ToolName As String = "conversion.FeatureClassToShapefile"
+        Public Overrides Function GetValueArray() As IReadOnlyList(Of String)
+            Return Geoprocessing.MakeValueArray(_inputs, _folder)
+        End Function
+    End Class
+
     ''' <summary>Cuts a raster into tiles of width by height cells, written as TIFF files named from baseName.</summary>
     Public Class SplitRaster
         Inherits ToolParameters
