@@ -249,6 +249,34 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(written.ToArray());
         }
 
+        /// <summary>
+        /// in_raster (a raster layer of the active map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
+        /// format (TIFF), resampling, -, tile_size ("width height" in cells): the raster's file cut with GDAL into tiles
+        /// named base name and number from 0, row by row from the top left.
+        /// </summary>
+        public static IGPResult SplitRaster(IReadOnlyList<string> v)
+        {
+            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
+            var path = layer?.GetPath() is Uri uri ? (uri.IsAbsoluteUri ? uri.LocalPath : uri.OriginalString) : v[0];
+            if (!System.IO.File.Exists(path)) return Failed("Raster not found: " + v[0]);
+            var size = v[7].Split(' ').Select(int.Parse).ToArray();
+            OSGeo.GDAL.Gdal.AllRegister();
+            var tiles = new List<string>();
+            using (var source = OSGeo.GDAL.Gdal.Open(path, OSGeo.GDAL.Access.GA_ReadOnly))
+            {
+                for (int y = 0; y < source.RasterYSize; y += size[1])
+                    for (int x = 0; x < source.RasterXSize; x += size[0])
+                    {
+                        var tile = System.IO.Path.Combine(v[1], v[2] + tiles.Count + ".TIF");
+                        var window = new[] { x, y, Math.Min(size[0], source.RasterXSize - x), Math.Min(size[1], source.RasterYSize - y) };
+                        using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "GTiff", "-srcwin" }.Concat(window.Select(n => n.ToString())).ToArray()))
+                            OSGeo.GDAL.Gdal.wrapper_GDALTranslate(tile, source, options, null, null).Dispose();
+                        tiles.Add(tile);
+                    }
+            }
+            return Done(tiles.ToArray());
+        }
+
         /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
         public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
         {
@@ -291,6 +319,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["management.AddField"] = (v, e) => HostTools.AddField(v),
                 ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
                 ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
+                ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
             };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();

@@ -113,7 +113,9 @@ namespace System.Windows.Controls
         public Orientation Orientation { get; set; } = Orientation.Horizontal;
     }
 
-    public sealed class TextChangedEventArgs : RoutedEventArgs
+    public delegate void TextChangedEventHandler(object sender, TextChangedEventArgs e);
+
+    public class TextChangedEventArgs : RoutedEventArgs
     {
         private TextChangedEventArgs() { }
     }
@@ -160,6 +162,9 @@ namespace System.Windows.Controls.Primitives
     public abstract class TextBoxBase : Control
     {
         public bool IsReadOnly { get; set; }
+        public event TextChangedEventHandler TextChanged { add { } remove { } }
+        /// <summary>Not raised by the stand-in (text set in code is simply held).</summary>
+        protected virtual void OnTextChanged(TextChangedEventArgs e) { }
     }
 }
 

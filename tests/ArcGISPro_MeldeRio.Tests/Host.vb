@@ -1,5 +1,6 @@
 Imports System.Threading
 Imports System.Windows
+Imports System.Windows.Controls
 Imports System.Windows.Threading
 Imports ArcGIS.Core.Data
 Imports ArcGIS.Core.Geometry
@@ -131,9 +132,33 @@ Friend Module Host
         Return CType(window.FindName(name), T)
     End Function
 
-    ''' <summary>Posts to the application's dispatcher (Mono's own dispatcher context is not written).</summary>
+    ''' <summary>
+    ''' Clicks the button as the user does and waits until what the click started on the
+    ''' application's thread (its Async Sub handlers) is over.
+    ''' </summary>
+    Public Async Function Click(button As Primitives.ButtonBase) As Task
+        Dim before = _pending
+        button.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
+        Dim waited = Stopwatch.StartNew()
+        While _pending > before
+            If waited.Elapsed > TimeSpan.FromMinutes(2) Then Throw New TimeoutException(button.Name)
+            Await Task.Delay(20)
+        End While
+    End Function
+
+    Private _pending As Integer
+
+    ''' <summary>Posts to the application's dispatcher (Mono's own dispatcher context is not written); counts the Async Sub calls running.</summary>
     Private Class UiContext
         Inherits SynchronizationContext
+
+        Public Overrides Sub OperationStarted()
+            Interlocked.Increment(_pending)
+        End Sub
+
+        Public Overrides Sub OperationCompleted()
+            Interlocked.Decrement(_pending)
+        End Sub
 
         Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
             _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub() d(state)))

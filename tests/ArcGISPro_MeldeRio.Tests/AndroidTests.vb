@@ -1,0 +1,55 @@
+Imports System.IO
+Imports System.Windows.Controls
+Imports ArcGIS.Core.Data.Raster
+Imports ArcGIS.Core.Geometry
+Imports ArcGIS.Desktop.Mapping
+Imports ArcGISPro_MeldeRio.GSFNAV.Android
+Imports Xunit
+
+''' <summary>The handheld (Android) map gallery's jobs.</summary>
+Public Class AndroidTests
+
+    ''' <summary>A raster of 4 by 3 cells of 10 m, as a grid file, on the active map.</summary>
+    Private Shared Function AddRaster(map As Map, folder As String) As RasterLayer
+        Dim path = IO.Path.Combine(folder, "ortho.asc")
+        File.WriteAllText(path, "ncols 4" & vbLf & "nrows 3" & vbLf & "xllcorner 0" & vbLf & "yllcorner 0" & vbLf & "cellsize 10" & vbLf &
+                                "1 2 3 4" & vbLf & "5 6 7 8" & vbLf & "9 10 11 12" & vbLf)
+        Dim layer As New RasterLayer("ortho", New Raster(4, 3, 1, RasterPixelType.U8, EnvelopeBuilderEx.CreateEnvelope(0, 0, 40, 30, Projected)), New Uri(path))
+        map.AddLayer(layer)
+        Return layer
+    End Function
+
+    Private Shared Function NewFolder(name As String) As String
+        Return Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), name & "_" & Guid.NewGuid().ToString("N"))).FullName
+    End Function
+
+    <Fact>
+    Public Async Function SplitRaster_CutsTheRasterIntoTilesOfTheGivenSize() As Task
+        Dim map = NewMap()
+        Dim raster = AddRaster(map, NewFolder("raster"))
+        Dim output = NewFolder("tuiles")
+
+        Await OnUi(Async Function()
+                       Dim wnd = ClickGalleryItem(Of WndSplitRaster)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 2)
+                       Dim layers = Element(Of ComboBox)(wnd, "cboLayers")
+                       layers.ItemsSource = wnd.ListOfLayers
+                       layers.SelectedItem = raster
+                       Element(Of TextBox)(wnd, "txtHeight").Text = "2"
+                       Element(Of TextBox)(wnd, "txtWidth").Text = "2"
+                       Element(Of RadioButton)(wnd, "radGlobal").IsChecked = True
+                       Element(Of RadioButton)(wnd, "radProjData").IsChecked = True
+                       Element(Of TextBox)(wnd, "txtOutput").Text = output
+                       Await Click(Element(Of Button)(wnd, "BtnOK"))
+                   End Function)
+
+        ' 4 by 3 cells in tiles of 2 by 2: two columns, two rows (the last one cell high).
+        Dim tiles = Directory.GetFiles(output, "*.TIF").OrderBy(Function(t) t).ToList()
+        Assert.Equal(4, tiles.Count)
+
+        ' A raster whose file is gone fails the tool, and the task.
+        File.Delete(raster.GetPath().LocalPath)
+        Dim gone As New SplitRasterTask(raster, output, 2, 2, Nothing, Projected, Nothing)
+        Await Assert.ThrowsAsync(Of ApplicationException)(Function() gone.Execute())
+    End Function
+
+End Class
