@@ -30,7 +30,7 @@ Public Class AndroidTests
         Dim output = NewFolder("tuiles")
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndSplitRaster)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 2)
+                       Dim wnd = Await ClickGalleryItem(Of WndSplitRaster)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 2)
                        Dim layers = Element(Of ComboBox)(wnd, "cboLayers")
                        layers.ItemsSource = wnd.ListOfLayers
                        layers.SelectedItem = raster

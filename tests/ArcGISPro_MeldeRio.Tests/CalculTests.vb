@@ -18,7 +18,7 @@ Public Class CalculTests
         lines.Select()
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndCalculSupPerim)("ArcGISPro_MeldeRio_CalculationsGallery", 0)
+                       Dim wnd = Await ClickGalleryItem(Of WndCalculSupPerim)("ArcGISPro_MeldeRio_CalculationsGallery", 0)
                        Dim entries = wnd.Layers.ToDictionary(Function(l) l.Name)
                        Assert.False(entries("chemins").IsPolygon)
                        entries("peuplements").Superficie = True

@@ -7,15 +7,15 @@ Imports Xunit
 ''' <summary>The configuration window, from its gallery item: what it saves is what the tools use.</summary>
 Public Class ConfigTests
 
-    Private Shared Sub SaveAreaField(name As String)
-        Dim wnd = ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
+    Private Shared Async Function SaveAreaField(name As String) As Task
+        Dim wnd = Await ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
         Element(Of TextBox)(wnd, "txtAreaField").Text = name
-        Element(Of Button)(wnd, "BtnOK").RaiseEvent(New RoutedEventArgs(ButtonBase.ClickEvent))
-    End Sub
+        Await Click(Element(Of Button)(wnd, "BtnOK"))
+    End Function
 
-    Private Shared Function AreaFieldUsed() As String
+    Private Shared Async Function AreaFieldUsed() As Task(Of String)
         AddLayer(NewMap(), "peuplements", ArcGIS.Core.Geometry.GeometryType.Polygon, New List(Of ArcGIS.Core.Data.Field))
-        Dim wnd = ClickGalleryItem(Of WndCalculSupPerim)("ArcGISPro_MeldeRio_CalculationsGallery", 0)
+        Dim wnd = Await ClickGalleryItem(Of WndCalculSupPerim)("ArcGISPro_MeldeRio_CalculationsGallery", 0)
         Dim used = wnd.Layers.Single().AreaField
         wnd.Close()
         Return used
@@ -25,23 +25,22 @@ Public Class ConfigTests
     Public Async Function AreaFieldName_SavedByOK_UsedByTheAreaTool_AReservedNameIsRefused() As Task
         Await OnUi(Async Function()
                        NewMap()
-                       Dim wnd = ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
+                       Dim wnd = Await ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
                        ' The window shows the saved settings.
                        Assert.Equal("SUPERFICIE", Element(Of TextBox)(wnd, "txtAreaField").Text)
                        Assert.Equal("12", Element(Of TextBox)(wnd, "txtAreaLen").Text)
                        wnd.Close()
 
-                       SaveAreaField("SUP_HA")
+                       Await SaveAreaField("SUP_HA")
                        Assert.Empty(Application.Current.Windows.OfType(Of WndConfig))
-                       Assert.Equal("SUP_HA", AreaFieldUsed())
+                       Assert.Equal("SUP_HA", Await AreaFieldUsed())
 
                        ' A field name the geodatabase keeps for itself is not saved; the window stays open.
-                       SaveAreaField("shape")
+                       Await SaveAreaField("shape")
                        Assert.Single(Application.Current.Windows.OfType(Of WndConfig)).Close()
-                       Assert.Equal("SUP_HA", AreaFieldUsed())
+                       Assert.Equal("SUP_HA", Await AreaFieldUsed())
 
-                       SaveAreaField("SUPERFICIE")
-                       Await Task.CompletedTask
+                       Await SaveAreaField("SUPERFICIE")
                    End Function)
     End Function
 

@@ -26,7 +26,7 @@ Public Class GarminGpxTests
         File.WriteAllText(path, Gpx)
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of GPX.WndImportGpx)("ArcGISPro_MeldeRio_GarminGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of GPX.WndImportGpx)("ArcGISPro_MeldeRio_GarminGallery", 1)
                        Element(Of ListBox)(wnd, "lstFiles").Items.Add(path)
                        Element(Of RadioButton)(wnd, "radTrack").IsChecked = True
                        Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = lines
@@ -53,7 +53,7 @@ Public Class GarminGpxTests
         Dim output = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "img_" & Guid.NewGuid().ToString("N"))).FullName
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of Garmin.WndImgGarmin)("ArcGISPro_MeldeRio_GarminGallery", 0)
+                       Dim wnd = Await ClickGalleryItem(Of Garmin.WndImgGarmin)("ArcGISPro_MeldeRio_GarminGallery", 0)
                        Element(Of ComboBox)(wnd, "cboPoints").SelectedItem = points
                        Element(Of ComboBox)(wnd, "cboLines").SelectedItem = lines
                        Element(Of TextBox)(wnd, "txtMapName").Text = "Forêt"

@@ -88,7 +88,7 @@ Public Class GeometryChecksTests
                              PolygonBuilderEx.CreatePolygon(Pts(0, 0, 0, 100, 49, 100, 50, 150, 51, 100, 100, 100, 100, 0), Projected))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndGeometriesZALDABEX)("ArcGISPro_MeldeRio_GeoprocessingGallery", 2)
+                       Dim wnd = Await ClickGalleryItem(Of WndGeometriesZALDABEX)("ArcGISPro_MeldeRio_GeoprocessingGallery", 2)
                        Assert.Same(layer, Element(Of ComboBox)(wnd, "cboLayer").SelectedItem)
                        Element(Of CheckBox)(wnd, "chkAngle").IsChecked = True
                        Element(Of TextBox)(wnd, "txtAngle").Text = "10"

@@ -21,7 +21,7 @@ Public Class GeoprocessTests
         Dim points = AddLayer(map, "centres", GeometryType.Point, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndCentroid)("ArcGISPro_MeldeRio_GeneralGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndCentroid)("ArcGISPro_MeldeRio_GeneralGallery", 1)
                        Assert.Same(polygons, Element(Of ComboBox)(wnd, "cboInput").SelectedItem)
                        Assert.Same(points, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
                        Element(Of CheckBox)(wnd, "chkInside").IsChecked = True
@@ -44,7 +44,7 @@ Public Class GeoprocessTests
         Dim lines = AddLayer(map, "lignes", GeometryType.Polyline, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = points
                        Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = lines
                        Element(Of ComboBox)(wnd, "cboGroupBy").SelectedItem = "PARCELLE"
@@ -70,7 +70,7 @@ Public Class GeoprocessTests
         AddLayer(map, "points", GeometryType.Point, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndTransferFeatures)("ArcGISPro_MeldeRio_GeoprocessingGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndTransferFeatures)("ArcGISPro_MeldeRio_GeoprocessingGallery", 1)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = source
                        ' Only the other layers of the same geometry type are offered.
                        Assert.Equal({target}, Element(Of ComboBox)(wnd, "cboOutput").Items.Cast(Of FeatureLayer))
@@ -91,7 +91,7 @@ Public Class GeoprocessTests
         Dim listed As List(Of String) = Nothing
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of TroueeSuperposition.WndDetectionSuperposition)("ArcGISPro_MeldeRio_SuperpositionGallery", 0)
+                       Dim wnd = Await ClickGalleryItem(Of TroueeSuperposition.WndDetectionSuperposition)("ArcGISPro_MeldeRio_SuperpositionGallery", 0)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = stands
                        Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = zones
                        Element(Of CheckBox)(wnd, "chkSelectOverlaps").IsChecked = True
@@ -115,7 +115,7 @@ Public Class GeoprocessTests
         Dim plots = AddLayer(map, "placettes", GeometryType.Point, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of Sondage.WndCreationPlacettes)("ArcGISPro_MeldeRio_GeoprocessingGallery", 3)
+                       Dim wnd = Await ClickGalleryItem(Of Sondage.WndCreationPlacettes)("ArcGISPro_MeldeRio_GeoprocessingGallery", 3)
                        Assert.Same(stands, Element(Of ComboBox)(wnd, "cboPeuplements").SelectedItem)
                        Assert.Same(plots, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
                        Element(Of RadioButton)(wnd, "radGridSize").IsChecked = True

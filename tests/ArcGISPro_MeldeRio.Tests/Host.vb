@@ -39,6 +39,10 @@ Friend Module Host
                                      End If
                                      Application.Current.MainWindow = New Window()
                                      _ui = Dispatcher.CurrentDispatcher
+                                     AddHandler _ui.UnhandledException, Sub(sender, e)
+                                                                            _failure = e.Exception
+                                                                            e.Handled = True
+                                                                        End Sub
                                      ' As with WPF, awaits on the application's thread come back to it.
                                      SynchronizationContext.SetSynchronizationContext(New UiContext())
                                      ready.Set()
@@ -93,11 +97,11 @@ Friend Module Host
         Return PolygonBuilderEx.CreatePolygon(Pts(x, y, x, y + side, x + side, y + side, x + side, y), Projected)
     End Function
 
-    ''' <summary>Clicks the gallery's item (by its place) and returns the window it opened.</summary>
-    Public Function ClickGalleryItem(Of TWindow As Window)(galleryId As String, index As Integer) As TWindow
+    ''' <summary>Clicks the gallery's item (by its place) and returns the window it opened, once loaded.</summary>
+    Public Async Function ClickGalleryItem(Of TWindow As Window)(galleryId As String, index As Integer) As Task(Of TWindow)
         AddInTests.LoadedModule()
         Dim gallery = CType(FrameworkApplication.CreatePlugIn(galleryId), Gallery)
-        FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index))
+        Await Settle(Sub() FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index)))
         Return Application.Current.Windows.OfType(Of TWindow)().Single()
     End Function
 
@@ -132,19 +136,29 @@ Friend Module Host
         Return CType(window.FindName(name), T)
     End Function
 
-    ''' <summary>
-    ''' Clicks the button as the user does and waits until what the click started on the
-    ''' application's thread (its Async Sub handlers) is over.
-    ''' </summary>
-    Public Async Function Click(button As Primitives.ButtonBase) As Task
+    ''' <summary>Clicks the button as the user does, once what the click started is over.</summary>
+    Public Function Click(button As Primitives.ButtonBase) As Task
+        Return Settle(Sub() button.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent)))
+    End Function
+
+    ''' <summary>Does what the user does, then waits until what it started on the application's thread (its Async Sub handlers) is over.</summary>
+    Public Async Function Settle(action As Action) As Task
         Dim before = _pending
-        button.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent))
+        action()
         Dim waited = Stopwatch.StartNew()
-        While _pending > before
-            If waited.Elapsed > TimeSpan.FromMinutes(2) Then Throw New TimeoutException(button.Name)
+        While _pending > before AndAlso _failure Is Nothing
+            If waited.Elapsed > TimeSpan.FromMinutes(2) Then Throw New TimeoutException()
             Await Task.Delay(20)
         End While
+        If _failure IsNot Nothing Then
+            Dim failure = _failure
+            _failure = Nothing
+            Throw New InvalidOperationException("A handler failed on the application's thread.", failure)
+        End If
     End Function
+
+    ''' <summary>What an Async Sub let escape on the application's thread (the host would report it).</summary>
+    Private _failure As Exception
 
     Private _pending As Integer
 
