@@ -347,6 +347,8 @@ namespace ArcGIS.Core.Geometry
 
     public enum LabelPointMode { Default }
 
+    [Flags] public enum JsonImportFlags { JsonImportDefaults = 0, JsonImportNonTrusted = 1 }
+
     /// <summary>Planar geometry operations on the stand-in's geometries.</summary>
     public class GeometryEngine
     {
@@ -440,6 +442,20 @@ namespace ArcGIS.Core.Geometry
         }
 
         public bool Within(Geometry inner, Geometry outer) => Contains(outer, inner);
+
+        /// <summary>A geometry from its JSON ("x"/"y", "points", "paths" or "rings", and "spatialReference" with its "wkid").</summary>
+        public Geometry ImportFromJSON(JsonImportFlags flags, string json)
+        {
+            var o = Newtonsoft.Json.Linq.JObject.Parse(json);
+            var wkid = (int?)o["spatialReference"]?["latestWkid"] ?? (int?)o["spatialReference"]?["wkid"];
+            var sr = wkid.HasValue ? SpatialReferenceBuilder.CreateSpatialReference(wkid.Value) : null;
+            IEnumerable<MapPoint> Points(Newtonsoft.Json.Linq.JToken path) => path.Select(p => new MapPoint((double)p[0], (double)p[1], sr));
+            if (o["x"] != null) return new MapPoint((double)o["x"], (double)o["y"], sr);
+            if (o["points"] != null) return new Multipoint(Points(o["points"]), sr);
+            if (o["paths"] != null) return new Polyline(o["paths"].Select(Points), sr);
+            if (o["rings"] != null) return new Polygon(o["rings"].Select(Points), sr);
+            throw new ArgumentException("No geometry in this JSON.");
+        }
 
         /// <summary>The common part of two polygons (NetTopologySuite's overlay); empty when they only touch.</summary>
         public Geometry Intersection(Geometry a, Geometry b) => Nts.ToPolygon(Nts.Of(a).Intersection(Nts.Of(b)), a.SpatialReference);

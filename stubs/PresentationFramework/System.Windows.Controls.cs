@@ -305,3 +305,83 @@ namespace System.Windows.Controls.Primitives
         }
     }
 }
+
+namespace System.Windows.Controls
+{
+    public struct DataGridLength
+    {
+        public DataGridLength(double pixels) { Value = pixels; IsAuto = false; }
+        public double Value { get; }
+        public bool IsAuto { get; private set; }
+        public static DataGridLength Auto => new DataGridLength { IsAuto = true };
+    }
+
+    public abstract class DataGridColumn : DependencyObject
+    {
+        public object Header { get; set; }
+        public bool IsReadOnly { get; set; }
+        public Visibility Visibility { get; set; }
+        public DataGridLength Width { get; set; }
+    }
+
+    public class DataGridTemplateColumn : DataGridColumn
+    {
+        public DataTemplate CellTemplate { get; set; }
+    }
+
+    /// <summary>A grid of rows: its items and columns, one selected item or several.</summary>
+    public class DataGrid : Primitives.Selector
+    {
+        public System.Collections.ObjectModel.ObservableCollection<DataGridColumn> Columns { get; } = new System.Collections.ObjectModel.ObservableCollection<DataGridColumn>();
+        public IList SelectedItems { get; } = new List<object>();
+        public bool AutoGenerateColumns { get; set; } = true;
+        public bool IsReadOnly { get; set; }
+        public bool CanUserAddRows { get; set; } = true;
+    }
+}
+
+namespace System.Windows
+{
+    public abstract class FrameworkTemplate { }
+    public class DataTemplate : FrameworkTemplate { }
+}
+
+namespace System.Windows.Data
+{
+    public abstract class BindingBase { }
+
+    public class Binding : BindingBase
+    {
+        public Binding() { }
+        public Binding(string path) { Path = new PropertyPath(path); }
+        public PropertyPath Path { get; set; }
+    }
+}
+
+namespace System.Windows
+{
+    public sealed class PropertyPath
+    {
+        public PropertyPath(string path, params object[] pathParameters) { Path = path; }
+        public string Path { get; set; }
+    }
+}
+
+namespace System.Windows.Controls
+{
+    public class TreeView : ItemsControl
+    {
+        public object SelectedItem { get; internal set; }
+    }
+
+    public class TreeViewItem : HeaderedItemsControl
+    {
+        public bool IsExpanded { get; set; }
+        public bool IsSelected { get; set; }
+    }
+
+    public class HeaderedItemsControl : ItemsControl
+    {
+        public object Header { get; set; }
+    }
+}

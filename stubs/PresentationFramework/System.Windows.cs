@@ -252,3 +252,12 @@ namespace System.Windows.Interop
         public IntPtr Owner { get; set; }
     }
 }
+
+namespace System.Windows.Markup
+{
+    /// <summary>Implemented by code generated from markup whose styles set events.</summary>
+    public interface IStyleConnector
+    {
+        void Connect(int connectionId, object target);
+    }
+}
