@@ -11,8 +11,6 @@ Imports Xunit
 ''' </summary>
 Public Class GeometryChecksTests
 
-    Private Shared ReadOnly Projected As SpatialReference = SpatialReferenceBuilder.CreateSpatialReference(32188)
-
     Private Shared Function CheckedLayer(type As GeometryType, ParamArray shapes As ArcGIS.Core.Geometry.Geometry()) As FeatureLayer
         Dim featureClass As New FeatureClass("checked", type, Projected, New List(Of Field))
         For Each shape In shapes

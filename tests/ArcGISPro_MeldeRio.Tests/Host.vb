@@ -19,19 +19,23 @@ Friend Module Host
     Public ReadOnly Projected As SpatialReference = SpatialReferenceBuilder.CreateSpatialReference(32188)
     Private _ui As Dispatcher
 
+    ''' <summary>
+    ''' Mono saves the user settings that were never read as empty values, which the next run
+    ''' would read: each run starts from the add-in's default settings, before any test reads them.
+    ''' </summary>
+    Sub New()
+        Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+        If Not IO.Directory.Exists(userData) Then Return
+        For Each company In IO.Directory.GetDirectories(userData)
+            For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
+                IO.Directory.Delete(settings, True)
+            Next
+        Next
+    End Sub
+
     ''' <summary>Starts the application's thread once (before any window or task needs it).</summary>
     Public Sub Start()
         If _ui IsNot Nothing Then Return
-        ' Mono saves the user settings that were never read as empty values, which the next run
-        ' would read: each run starts from the add-in's default settings.
-        Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
-        If IO.Directory.Exists(userData) Then
-            For Each company In IO.Directory.GetDirectories(userData)
-                For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
-                    IO.Directory.Delete(settings, True)
-                Next
-            Next
-        End If
         Dim ready As New ManualResetEventSlim()
         Dim thread As New Thread(Sub()
                                      If Application.Current Is Nothing Then
