@@ -277,6 +277,15 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(tiles.ToArray());
         }
 
+        /// <summary>out_folder_path, out_name, out_version: the geodatabase's folder (".gdb" added when missing).</summary>
+        public static IGPResult CreateFileGDB(IReadOnlyList<string> v)
+        {
+            var path = System.IO.Path.Combine(v[0], v[1].EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) ? v[1] : v[1] + ".gdb");
+            if (System.IO.Directory.Exists(path)) return Failed("The geodatabase already exists: " + path);
+            System.IO.Directory.CreateDirectory(path);
+            return Done(path);
+        }
+
         /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
         public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
         {
@@ -320,6 +329,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
                 ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
                 ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
+                ["management.CreateFileGDB"] = (v, e) => HostTools.CreateFileGDB(v),
             };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();

@@ -385,3 +385,14 @@ namespace System.Windows.Controls
         public object Header { get; set; }
     }
 }
+
+namespace System.Windows.Controls.Primitives
+{
+    public class Popup : FrameworkElement
+    {
+        public bool IsOpen { get; set; }
+        public bool StaysOpen { get; set; } = true;
+        public UIElement Child { get; set; }
+        public UIElement PlacementTarget { get; set; }
+    }
+}

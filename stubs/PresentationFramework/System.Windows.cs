@@ -40,6 +40,19 @@ namespace System.Windows
         public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
     }
 
+    public enum GridUnitType { Auto, Pixel, Star }
+
+    public struct GridLength
+    {
+        public GridLength(double pixels) : this(pixels, GridUnitType.Pixel) { }
+        public GridLength(double value, GridUnitType type) { Value = value; GridUnitType = type; }
+        public double Value { get; }
+        public GridUnitType GridUnitType { get; }
+        public bool IsAuto => GridUnitType == GridUnitType.Auto;
+        public bool IsStar => GridUnitType == GridUnitType.Star;
+        public static GridLength Auto => new GridLength(1, GridUnitType.Auto);
+    }
+
     public struct Thickness
     {
         public Thickness(double uniformLength) { Left = Top = Right = Bottom = uniformLength; }

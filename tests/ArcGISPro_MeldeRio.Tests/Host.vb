@@ -135,6 +135,12 @@ Friend Module Host
         Return Values(layer, layer.GetFeatureClass().GetDefinition().GetShapeField()).Cast(Of ArcGIS.Core.Geometry.Geometry).ToList()
     End Function
 
+    ''' <summary>Raises what the markup connects to an element's event (the test-run WPF reads no markup): the window's handler of that name.</summary>
+    Public Function RaiseMarkupHandler(window As Window, handler As String, sender As Object) As Task
+        Dim method = window.GetType().GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
+        Return Settle(Sub() method.Invoke(window, {sender, New RoutedEventArgs()}))
+    End Function
+
     ''' <summary>A named element of a window (the markup's x:Name).</summary>
     Public Function Element(Of T)(window As FrameworkElement, name As String) As T
         Return CType(window.FindName(name), T)

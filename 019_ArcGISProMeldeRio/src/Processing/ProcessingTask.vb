@@ -77,7 +77,15 @@ Namespace Processing
             ElseIf Not Application.Current.Dispatcher.CheckAccess() Then
                 ' Off the UI thread, the whole call is re-run on the dispatcher and its task
                 ' awaited, so the windowed path always runs on the UI thread.
-                Await CType(Application.Current.Dispatcher.Invoke(New Func(Of Task)(AddressOf Execute), New Object() {}), Task)
+                Dim started As New TaskCompletionSource(Of Task)()
+                Application.Current.Dispatcher.BeginInvoke(Threading.DispatcherPriority.Normal, New Action(Sub()
+                                                                                                             Try
+                                                                                                                 started.SetResult(Execute())
+                                                                                                             Catch ex As Exception
+                                                                                                                 started.SetException(ex)
+                                                                                                             End Try
+                                                                                                         End Sub))
+                Await Await started.Task
             Else
                 Try
                     ' The caller cannot be closed while the job runs; the main window is never

@@ -1,0 +1,62 @@
+Imports System.Data.SQLite
+Imports System.IO
+Imports System.Windows.Controls
+Imports ArcGIS.Core.Data
+Imports ArcGIS.Core.Geometry
+Imports ArcGIS.Desktop.Mapping
+Imports ArcGISPro_MeldeRio.Processing
+Imports ArcGISPro_MeldeRio.Waypoint
+Imports Xunit
+
+''' <summary>Machines' waypoints imported from their files into a point layer.</summary>
+Public Class WaypointTests
+
+    Private Shared Sub Execute(database As String, sql As String)
+        Using connection As New SQLiteConnection("Data Source=" & database)
+            connection.Open()
+            Using command As New SQLiteCommand(sql, connection)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Async Function ImportWaypoints_OfTheAndroidAndWindowsFiles_IntoThePointLayer() As Task
+        Dim map = NewMap()
+        Dim waypoints = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("waypoints", GeometryType.Point, SpatialReferences.WGS84, New List(Of Field)), map)
+        Dim folder = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "waypoints_" & Guid.NewGuid().ToString("N"))).FullName
+        ' A machine's file of the Android program (its spatial reference is set to WGS 84 on import).
+        Dim android = IO.Path.Combine(folder, "abatteuse.geogsf")
+        Execute(android, "CREATE TABLE features (layer TEXT, valvobex_prj_wkid INTEGER, valvobex_geometry_type TEXT, valvobex_geometry_json TEXT, Ident TEXT, machine_name TEXT, machine_id TEXT);" &
+                         "INSERT INTO features VALUES ('waypoint', 0, 'POINT', '{""x"":-71.2,""y"":46.8,""spatialReference"":{""wkid"":4326}}', 'Pile 1', 'Abatteuse 7', 'A7')")
+        ' A file of the Windows program: its Waypoint table.
+        Dim windows = IO.Path.Combine(folder, "debardeur.geogsf")
+        Execute(windows, "CREATE TABLE Waypoint (Ident TEXT, CMT TEXT, X_coord REAL, Y_coord REAL, Time_ TEXT, valvobex_prj_wkid INTEGER);" &
+                         "INSERT INTO Waypoint VALUES ('Pile 2', 'sapin', -71.3, 46.9, '2024 05 02 10:00:00', 4326)")
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndImportWaypoint)("ArcGISPro_MeldeRio_DALNORELGallery", 1)
+                       Element(Of RadioButton)(wnd, "radLocalFiles").IsChecked = True
+                       wnd.FilesToImport.Add(New CheckedItem(Of String)(android, True))
+                       wnd.FilesToImport.Add(New CheckedItem(Of String)(windows, True))
+                       ' The layer chosen in the output list.
+                       Dim outputs = CType(GetType(Geoprocess.UscGeoprocessingOutput).GetField("_outputs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Element(Of Geoprocess.UscGeoprocessingOutput)(wnd, "uscGeoprocessingOutput")), ComboBox)
+                       outputs.SelectedItem = outputs.Items.OfType(Of ProcessingOutputExistingLayer).Single(Function(o) o.FeatureLayer Is waypoints)
+                       Await RaiseMarkupHandler(wnd, "BtnOK_OnClick", Element(Of Button)(wnd, "btnOK"))
+                   End Function)
+
+        Assert.Equal(New Object() {"abatteuse.geogsf", "debardeur.geogsf"}, Values(waypoints, "FICH_NOM"))
+        Assert.Equal(New Object() {"Pile 1", "Pile 2"}, Values(waypoints, "Ident"))
+        Assert.Equal(New Object() {"Abatteuse 7", Nothing}, Values(waypoints, "Machine"))
+        Assert.Equal(New Object() {-71.2, -71.3}, Values(waypoints, "X_coord"))
+        ' The temporary layers of the import are not left in the map.
+        Assert.Single(map.GetLayersAsFlattenedList())
+
+        ' A file with neither table is refused by the import of Windows files.
+        Dim empty = IO.Path.Combine(folder, "vide.geogsf")
+        Execute(empty, "CREATE TABLE autre (x REAL)")
+        Dim refused As New GSFNAV.Windows.ImportGSFNAVWindowsGeogsfTask(empty, "waypoint", folder, Nothing)
+        Await Assert.ThrowsAsync(Of ApplicationException)(Function() refused.Execute())
+    End Function
+
+End Class
