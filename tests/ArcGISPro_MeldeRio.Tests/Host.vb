@@ -20,16 +20,21 @@ Friend Module Host
     Private _ui As Dispatcher
 
     ''' <summary>
-    ''' Mono saves the user settings that were never read as empty values, which the next run
-    ''' would read: each run starts from the add-in's default settings, before any test reads them.
+    ''' Mono saves the user settings that were never read as empty values (and then reads them so):
+    ''' each run starts from the add-in's default settings, all read once before any test saves them.
     ''' </summary>
     Sub New()
         Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
-        If Not IO.Directory.Exists(userData) Then Return
-        For Each company In IO.Directory.GetDirectories(userData)
-            For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
-                IO.Directory.Delete(settings, True)
+        If IO.Directory.Exists(userData) Then
+            For Each company In IO.Directory.GetDirectories(userData)
+                For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
+                    IO.Directory.Delete(settings, True)
+                Next
             Next
+        End If
+        Dim addInSettings = CType(GetType(ArcGISPro_MeldeRio.MapLayerManager).Assembly.GetType("ArcGISPro_MeldeRio.My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
+        For Each setting As Configuration.SettingsProperty In addInSettings.Properties
+            Dim value = addInSettings(setting.Name)
         Next
     End Sub
 
