@@ -16,10 +16,9 @@ using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common;
 using SELVEREN.Common.Logging;
-using ScaleConstraint = SELVEREN.Aspect.Desktop.ViewModels.ScaleConstraint;
 using SELVEREN.Aspect.Features.Catalog;
 using System.Linq.Expressions;
-using SELVEREN.Aspect.Desktop.Resources;
+using SELVEREN.Aspect.Desktop.ViewResources;
 using Ninject;
 using Image = System.Windows.Controls.Image;
 
@@ -345,7 +344,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                             Icon =
                                                 new Image
                                                 {
-                                                    Source = new ViewIconHelper().GetIconForTheme("tools", 16)
+                                                    Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "tools")
                                                 }
                                         });
 
@@ -356,7 +355,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 Icon =
                     new Image
                     {
-                        Source = new ViewIconHelper().GetIconForTheme("delete", 16)
+                        Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "delete")
                     }
             });
 
@@ -367,7 +366,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                                             Icon =
                                                 new Image
                                                 {
-                                                    Source = new ViewIconHelper().GetIconForTheme("zoom-to-layer", 16)
+                                                    Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "zoom-to-layer")
                                                 }
                                         });
 
@@ -380,7 +379,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 Icon =
                     new Image
                     {
-                        Source = new ViewIconHelper().GetIconForTheme("copy", 16)
+                        Source = ViewIconHelper.GetIcon(ViewResources.IconSize.I16, "copy")
                     }
             });
 

@@ -11,15 +11,13 @@ using SELVEREN.Aspect.BackgroundIo;
 using SELVEREN.Aspect.Desktop.ArcGIS;
 using SELVEREN.Aspect.Desktop.Properties;
 using SELVEREN.Aspect.Features;
-using SELVEREN.Aspect.Features.Common;
-using SELVEREN.Aspect.Features.References;
 using SELVEREN.Aspect.GdbExporterApp;
-using SELVEREN.Aspect.ProductivityTable;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Symbology;
 using log4net;
 using Microsoft.Win32;
 using Ninject;
+using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 
 namespace SELVEREN.Aspect.Desktop.ViewModels
 {

@@ -5,12 +5,7 @@ using System.Windows;
 using System.Windows.Media;
 using ESRI.ArcGIS.Client;
 using ESRI.ArcGIS.Client.Geometry;
-using SELVEREN.Aspect.SearchModule;
-using SELVEREN.Aspect.ViewModel;
 using SELVEREN.Common.Logging;
-using SELVEREN.MobileBridge.Data;
-using SELVEREN.MobileBridge.Data.Attributes;
-using SELVEREN.MobileBridge.Schema;
 using GeometryExtensions = SELVEREN.Aspect.ArcGIS.GeometryExtensions;
 using SELVEREN.Aspect.ArcGIS;
 using GeometryType = ESRI.ArcGIS.Mobile.Geometries.GeometryType;
@@ -22,8 +17,6 @@ using Polyline = ESRI.ArcGIS.Mobile.Geometries.Polyline;
 using Feature = SELVEREN.Aspect.Features.Feature<SELVEREN.Aspect.Features.Catalog.CatalogFeatureType>;
 using System.Reactive.Linq;
 using ReactiveUI;
-using Catalog=SELVEREN.Aspect.Features.Catalog.Catalog;
-using DataAttribute = SELVEREN.MobileBridge.Data.Attributes.DataAttribute;
 
 namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
 {
