@@ -286,6 +286,87 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(path);
         }
 
+        /// <summary>The geodatabase of a path that may end with a feature dataset's name.</summary>
+        private static Geodatabase GeodatabaseOf(string path)
+        {
+            var gdb = path.EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) || !System.IO.Path.GetDirectoryName(path).EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) ? path : System.IO.Path.GetDirectoryName(path);
+            return new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(gdb, UriKind.RelativeOrAbsolute)));
+        }
+
+        /// <summary>out_dataset_path (the geodatabase), out_name, spatial_reference (WKID).</summary>
+        public static IGPResult CreateFeatureDataset(IReadOnlyList<string> v)
+        {
+            GeodatabaseOf(v[0]).Register(new FeatureDataset(v[1], Int(v, 2) == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(Int(v, 2))));
+            return Done(System.IO.Path.Combine(v[0], v[1]));
+        }
+
+        /// <summary>Input_Features (";" between them: layers of the active map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
+        public static IGPResult FeatureClassToGeodatabase(IReadOnlyList<string> v)
+        {
+            var target = GeodatabaseOf(v[1]);
+            var written = new List<string>();
+            foreach (var input in v[0].Split(';'))
+            {
+                var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                FeatureClass source;
+                try { source = layer?.GetFeatureClass() ?? (FeatureClass)FindTable(input); }
+                catch (GeodatabaseException ex) { return Failed(ex.Message); }
+                var name = layer?.Name ?? System.IO.Path.GetFileName(input);
+                var copy = new FeatureClass(name, source.ShapeType, source.SpatialReference, source.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry), source.HasZ, source.HasM);
+                var rows = layer != null && layer.SelectionCount > 0 ? layer.GetSelection().GetObjectIDs() : source.Rows.Select(r => r.GetObjectID()).ToList();
+                foreach (var row in source.Rows.Cast<Feature>().Where(r => rows.Contains(r.GetObjectID())))
+                    copy.CreateFeature(row.GetShape(), copy.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry).ToDictionary(f => f.Name, f => row[f.Name]));
+                target.Register(copy);
+                written.Add(System.IO.Path.Combine(v[1], name));
+            }
+            return Done(written.ToArray());
+        }
+
+        /// <summary>
+        /// in_map (the active map), output_file, ..., extent, ..., title: a zip holding the package's mobile
+        /// geodatabase (p20/tempandroid.geodatabase, SQLite: one table a layer with its features' JSON shape and
+        /// attributes, and GDB_ServiceItems describing each layer, read only) and its map (p20/map.mmap, JSON).
+        /// </summary>
+        public static IGPResult CreateMobileMapPackage(IReadOnlyList<string> v)
+        {
+            var map = MapView.Active?.Map;
+            if (map == null || map.Name != v[0]) return Failed("Map not found: " + v[0]);
+            var layers = map.GetLayersAsFlattenedList().OfType<FeatureLayer>().ToList();
+            var folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "mmpk_" + Guid.NewGuid().ToString("N"));
+            System.IO.Directory.CreateDirectory(System.IO.Path.Combine(folder, "p20"));
+            var geodatabase = System.IO.Path.Combine(folder, "p20", "tempandroid.geodatabase");
+            using (var connection = new System.Data.SQLite.SQLiteConnection("Data Source=" + geodatabase))
+            {
+                connection.Open();
+                void Execute(string sql, params (string, object)[] parameters)
+                {
+                    using (var command = new System.Data.SQLite.SQLiteCommand(sql, connection))
+                    {
+                        foreach (var (name, value) in parameters) command.Parameters.AddWithValue(name, value ?? DBNull.Value);
+                        command.ExecuteNonQuery();
+                    }
+                }
+                Execute("CREATE TABLE GDB_ServiceItems (DatasetName TEXT, ItemType INTEGER, ItemInfo TEXT)");
+                foreach (var layer in layers)
+                {
+                    var featureClass = layer.GetFeatureClass();
+                    var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry).ToList();
+                    Execute("INSERT INTO GDB_ServiceItems VALUES (@name, 0, @info)", ("@name", layer.Name),
+                            ("@info", "{\"name\":\"" + layer.Name + "\",\"geometryType\":\"" + layer.ShapeType + "\",\"capabilities\":\"Query\"}"));
+                    Execute($"CREATE TABLE \"{layer.Name}\" (OBJECTID INTEGER PRIMARY KEY, SHAPE TEXT" + string.Concat(fields.Select(f => $", \"{f.Name}\""))+ ")");
+                    foreach (Feature feature in featureClass.Rows)
+                        Execute($"INSERT INTO \"{layer.Name}\" VALUES (@oid, @shape" + string.Concat(fields.Select((f, i) => ", @f" + i)) + ")",
+                                new[] { ("@oid", (object)feature.GetObjectID()), ("@shape", feature.GetShape()?.ToJson()) }.Concat(fields.Select((f, i) => ("@f" + i, feature[f.Name]))).ToArray());
+                }
+            }
+            System.IO.File.WriteAllText(System.IO.Path.Combine(folder, "p20", "map.mmap"),
+                "{\"map\":\"" + map.Name + "\",\"extent\":\"" + (v.Count > 4 ? v[4] : "") + "\",\"layers\":[" + string.Join(",", layers.Select(l => "\"" + l.Name + "\"")) + "]}");
+            if (System.IO.File.Exists(v[1])) System.IO.File.Delete(v[1]);
+            System.IO.Compression.ZipFile.CreateFromDirectory(folder, v[1]);
+            System.IO.Directory.Delete(folder, true);
+            return Done(v[1]);
+        }
+
         /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
         public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
         {
@@ -330,6 +411,9 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
                 ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
                 ["management.CreateFileGDB"] = (v, e) => HostTools.CreateFileGDB(v),
+                ["management.CreateFeatureDataset"] = (v, e) => HostTools.CreateFeatureDataset(v),
+                ["conversion.FeatureClassToGeodatabase"] = (v, e) => HostTools.FeatureClassToGeodatabase(v),
+                ["management.CreateMobileMapPackage"] = (v, e) => HostTools.CreateMobileMapPackage(v),
             };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();

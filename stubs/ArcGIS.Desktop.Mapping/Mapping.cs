@@ -273,10 +273,12 @@ namespace ArcGIS.Desktop.Mapping
 
     public class MapView
     {
-        private MapView(Map map) { Map = map; Extent = map.CalculateFullExtent(); }
+        private Envelope _extent;
+        private MapView(Map map) { Map = map; }
         public static MapView Active { get; private set; }
         public Map Map { get; }
-        public Envelope Extent { get; private set; }
+        /// <summary>What the view shows: where it was zoomed to, else the map's full extent.</summary>
+        public Envelope Extent { get => _extent ?? Map.CalculateFullExtent(); private set => _extent = value; }
         public double Camera => 0;
         public bool ZoomTo(Envelope extent) { Extent = extent; return true; }
         public void Redraw(bool clearCache) { }

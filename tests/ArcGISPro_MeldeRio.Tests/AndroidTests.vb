@@ -52,4 +52,49 @@ Public Class AndroidTests
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() gone.Execute())
     End Function
 
+    <Fact>
+    Public Async Function ExportAndroidMap_TheProjectFileAndItsEditableGeodatabase() As Task
+        Dim map = NewMap()
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, {New ArcGIS.Core.Data.Field("NOM", ArcGIS.Core.Data.FieldType.String, 20)}, Square(0, 0, 100))
+        SetValues(stands, "NOM", "Érablière")
+        Dim output = NewFolder("android")
+        Dim nav = IO.Path.Combine(output, "carte.nav")
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndExportAndroid)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 0)
+                       Assert.True(wnd.ListOfLayers.Single().IsExported)
+                       Element(Of RadioButton)(wnd, "radFichiers").IsChecked = True
+                       Element(Of TextBox)(wnd, "TxtOutputPath").Text = nav
+                       Await Click(Element(Of Button)(wnd, "BtnOK"))
+                   End Function)
+
+        Dim project = ArcGISPro_MeldeRio.GSFNAV.Android.Android.ReadProjectFile(nav)
+        Assert.Equal("carte.geo", project.geodatabase)
+        Assert.Equal({0.0, 0.0, 100.0, 100.0}, project.extent)
+        Using connection As New System.Data.SQLite.SQLiteConnection("Data Source=" & IO.Path.Combine(output, "carte.geo"))
+            connection.Open()
+            Using command As New System.Data.SQLite.SQLiteCommand("SELECT NOM FROM peuplements", connection)
+                Assert.Equal("Érablière", command.ExecuteScalar())
+            End Using
+            ' The handheld may edit the layers.
+            Using command As New System.Data.SQLite.SQLiteCommand("SELECT ItemInfo FROM GDB_ServiceItems", connection)
+                Assert.Contains("""capabilities"":""Create,Delete,Query,Update,Editing,Sync""", CStr(command.ExecuteScalar()))
+            End Using
+        End Using
+
+        ' To the handheld itself (a simulated device), into its maps folder.
+        Dim devices = NewFolder("appareils")
+        Dim storage = Directory.CreateDirectory(IO.Path.Combine(devices, "Tablette", "Stockage interne")).FullName
+        Environment.SetEnvironmentVariable("PORTABLE_DEVICES_ROOT", devices)
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndExportAndroid)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 0)
+                       Element(Of ComboBox)(wnd, "cboMtpDrives").ItemsSource = wnd.ListOfMtpDrives
+                       Await Settle(Sub() Element(Of RadioButton)(wnd, "radMTP").IsChecked = True)
+                       Assert.NotNull(Element(Of ComboBox)(wnd, "cboMtpDrives").SelectedItem)
+                       Element(Of TextBox)(wnd, "TxtOutputName").Text = "terrain"
+                       Await Click(Element(Of Button)(wnd, "BtnOK"))
+                   End Function)
+        Assert.Equal({"terrain.geo", "terrain.nav"}, Directory.GetFiles(IO.Path.Combine(storage, "ValvobexMaps")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
+    End Function
+
 End Class
