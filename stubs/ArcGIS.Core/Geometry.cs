@@ -373,7 +373,36 @@ namespace ArcGIS.Core.Geometry
         {
             if (g == null) return null;
             if (sr == null || g.SpatialReference == null || g.SpatialReference.IsEqual(sr)) return g.WithSpatialReference(sr ?? g.SpatialReference);
-            throw new NotSupportedException("The host stand-in does not reproject between spatial references.");
+            // Between EPSG codes, with GDAL's OSR (x east, y north).
+            using (var source = new OSGeo.OSR.SpatialReference(""))
+            using (var target = new OSGeo.OSR.SpatialReference(""))
+            {
+                source.ImportFromEPSG(g.SpatialReference.Wkid);
+                target.ImportFromEPSG(sr.Wkid);
+                source.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER);
+                target.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER);
+                using (var transformation = new OSGeo.OSR.CoordinateTransformation(source, target))
+                {
+                    List<MapPoint> Transform(IEnumerable<MapPoint> points)
+                    {
+                        var list = points.ToList();
+                        double[] x = list.Select(p => p.X).ToArray(), y = list.Select(p => p.Y).ToArray(), z = new double[list.Count];
+                        transformation.TransformPoints(list.Count, x, y, z);
+                        return Enumerable.Range(0, list.Count).Select(i => new MapPoint(x[i], y[i], sr)).ToList();
+                    }
+                    switch (g)
+                    {
+                        case MapPoint p: return Transform(new[] { p })[0];
+                        case Polygon pg: return new Polygon(pg.PartPoints.Select(Transform), sr);
+                        case Polyline pl: return new Polyline(pl.PartPoints.Select(Transform), sr);
+                        case Multipoint mp: return new Multipoint(Transform(mp.PointList), sr);
+                        case Envelope e:
+                            var corners = Transform(new[] { new MapPoint(e.XMin, e.YMin, null), new MapPoint(e.XMin, e.YMax, null), new MapPoint(e.XMax, e.YMin, null), new MapPoint(e.XMax, e.YMax, null) });
+                            return new Envelope(corners.Min(c => c.X), corners.Min(c => c.Y), corners.Max(c => c.X), corners.Max(c => c.Y), sr);
+                        default: throw new NotSupportedException("The host stand-in projects points, lines, polygons and envelopes.");
+                    }
+                }
+            }
         }
 
         public Polygon Buffer(Geometry g, double distance)

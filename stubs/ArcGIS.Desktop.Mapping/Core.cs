@@ -303,6 +303,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         /// <summary>Input_Features (";" between them: layers of the active map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
         public static IGPResult FeatureClassToGeodatabase(IReadOnlyList<string> v)
         {
+            if (v[1].EndsWith(".gpkg", StringComparison.OrdinalIgnoreCase)) return FeatureClassToGeoPackage(v);
             var target = GeodatabaseOf(v[1]);
             var written = new List<string>();
             foreach (var input in v[0].Split(';'))
@@ -320,6 +321,62 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 written.Add(System.IO.Path.Combine(v[1], name));
             }
             return Done(written.ToArray());
+        }
+
+        /// <summary>out_database_name, spatial_type (GEOPACKAGE): an empty GeoPackage, made with GDAL.</summary>
+        public static IGPResult CreateSQLiteDatabase(IReadOnlyList<string> v)
+        {
+            if (v.Count > 1 && v[1] != "GEOPACKAGE") return Failed("The host stand-in makes GeoPackages only.");
+            OSGeo.OGR.Ogr.RegisterAll();
+            OSGeo.OGR.Ogr.GetDriverByName("GPKG").CreateDataSource(v[0], null).Dispose();
+            return Done(v[0]);
+        }
+
+        /// <summary>The layers (their selection when they have one) written into a GeoPackage with GDAL, through GeoJSON.</summary>
+        private static IGPResult FeatureClassToGeoPackage(IReadOnlyList<string> v)
+        {
+            OSGeo.OGR.Ogr.RegisterAll();
+            var written = new List<string>();
+            using (var geopackage = OSGeo.OGR.Ogr.Open(v[1], 1))
+                foreach (var input in v[0].Split(';'))
+                {
+                    var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                    if (layer == null) return Failed("Layer not found: " + input);
+                    var featureClass = layer.GetFeatureClass();
+                    var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
+                    var ids = layer.SelectionCount > 0 ? new HashSet<long>(layer.GetSelection().GetObjectIDs()) : null;
+                    var json = new System.Text.StringBuilder("{\"type\":\"FeatureCollection\",\"crs\":{\"type\":\"name\",\"properties\":{\"name\":\"EPSG:" + featureClass.SpatialReference?.Wkid + "\"}},\"features\":[");
+                    var first = true;
+                    foreach (Feature feature in featureClass.Rows)
+                    {
+                        if (feature.GetShape() == null || (ids != null && !ids.Contains(feature.GetObjectID()))) continue;
+                        json.Append(first ? "" : ",").Append("{\"type\":\"Feature\",\"geometry\":").Append(GeoJson(Nts.Of(feature.GetShape()))).Append(",\"properties\":{");
+                        json.Append(string.Join(",", fields.Select(f => Newtonsoft.Json.JsonConvert.SerializeObject(f.Name) + ":" + Newtonsoft.Json.JsonConvert.SerializeObject(feature[f.Name])))).Append("}}");
+                        first = false;
+                    }
+                    json.Append("]}");
+                    var geojson = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".geojson");
+                    System.IO.File.WriteAllText(geojson, json.ToString());
+                    using (var source = OSGeo.OGR.Ogr.Open(geojson, 0))
+                        geopackage.CopyLayer(source.GetLayerByIndex(0), layer.Name, null);
+                    System.IO.File.Delete(geojson);
+                    written.Add(v[1] + "/" + layer.Name);
+                }
+            return Done(written.ToArray());
+        }
+
+        private static string GeoJson(NetTopologySuite.Geometries.Geometry g)
+        {
+            string C(NetTopologySuite.Geometries.Coordinate c) => "[" + c.X.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "," + c.Y.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "]";
+            string Cs(IEnumerable<NetTopologySuite.Geometries.Coordinate> cs) => "[" + string.Join(",", cs.Select(C)) + "]";
+            string Rings(NetTopologySuite.Geometries.Polygon p) => "[" + string.Join(",", new[] { p.Shell }.Concat(p.Holes).Select(r => Cs(r.Coordinates))) + "]";
+            switch (g)
+            {
+                case NetTopologySuite.Geometries.Point p: return "{\"type\":\"Point\",\"coordinates\":" + C(p.Coordinate) + "}";
+                case NetTopologySuite.Geometries.MultiLineString m: return "{\"type\":\"MultiLineString\",\"coordinates\":[" + string.Join(",", m.Geometries.Select(l => Cs(l.Coordinates))) + "]}";
+                case NetTopologySuite.Geometries.MultiPolygon m: return "{\"type\":\"MultiPolygon\",\"coordinates\":[" + string.Join(",", m.Geometries.Cast<NetTopologySuite.Geometries.Polygon>().Select(Rings)) + "]}";
+                default: throw new NotSupportedException(g.GeometryType);
+            }
         }
 
         /// <summary>
@@ -414,6 +471,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["management.CreateFeatureDataset"] = (v, e) => HostTools.CreateFeatureDataset(v),
                 ["conversion.FeatureClassToGeodatabase"] = (v, e) => HostTools.FeatureClassToGeodatabase(v),
                 ["management.CreateMobileMapPackage"] = (v, e) => HostTools.CreateMobileMapPackage(v),
+                ["management.CreateSQLiteDatabase"] = (v, e) => HostTools.CreateSQLiteDatabase(v),
             };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();

@@ -68,6 +68,19 @@ Public Class ToolboxManager
         End Function
     End Class
 
+    ''' <summary>An empty GeoPackage at this path.</summary>
+    Public Class CreateSQLiteDatabase
+        Inherits ToolParameters
+        Private ReadOnly _path As String
+        Public Sub New(path As String)
+            _path = path
+        End Sub
+        Public Overrides ReadOnly Property ToolName As String = "management.CreateSQLiteDatabase"
+        Public Overrides Function GetValueArray() As IReadOnlyList(Of String)
+            Return Geoprocessing.MakeValueArray(_path, "GEOPACKAGE")
+        End Function
+    End Class
+
     ''' <summary>Writes each layer's features, with their attributes, as a shapefile named after it in a folder.</summary>
     Public Class FeatureClassToShapefile
         Inherits ToolParameters
