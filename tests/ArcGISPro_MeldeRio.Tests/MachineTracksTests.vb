@@ -52,6 +52,22 @@ Public Class MachineTracksTests
         Assert.All(Values(harvester, "Fonction").Skip(1), Sub(f) Assert.False(String.IsNullOrEmpty(CStr(f))))
         Assert.Equal(2, Values(layers.Values.Single(Function(l) l.Name.StartsWith("Debardeur")), "Machine").Count)
 
+        ' Again, each machine into the layer the correspondence window proposes: the layer of its
+        ' name (the forwarder's), else a new one named after it (the harvester's, with its operator).
+        Windows.OnShown = Sub(w) If TypeOf w Is WndCorrespondance Then w.DialogResult = True
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndImportGPS)("ArcGISPro_MeldeRio_DALNORELGallery", 0)
+                       Element(Of ListBox)(wnd, "lstFiles").Items.Add(file)
+                       Element(Of RadioButton)(wnd, "radCorrespondance").IsChecked = True
+                       For Each setting In {("txtPause", "5"), ("txtVitesse", "1"), ("txtTraction", "300"), ("txtOutput", folder)}
+                           Element(Of TextBox)(wnd, setting.Item1).Text = setting.Item2
+                       Next
+                       Await wnd.RunAsync()
+                   End Function)
+        Windows.OnShown = Nothing
+        Assert.Equal(4, Values(layers.Values.Single(Function(l) l.Name.StartsWith("Debardeur")), "Machine").Count)
+        Assert.Equal(30, Values(map.GetLayersAsFlattenedList().OfType(Of FeatureLayer).Single(Function(l) l.Name = "Abatteuse_7_Luc"), "Machine").Count)
+
         ' No track point, no import.
         Dim empty As New ImportGPSTask(New List(Of DataRow), 5, 1, 300, "vide", folder, Nothing)
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() empty.Execute())

@@ -6,7 +6,8 @@ Imports MessageBox = ArcGIS.Desktop.Framework.Dialogs.MessageBox
 Namespace DALNOREL.GPS
 ''' <summary>
 ''' Machine tracks: the track points of handheld .geogsf files (their Tracklog table) imported as
-''' point layers of a geodatabase (one layer, one by file or one by machine), each point classified
+''' point layers of a geodatabase (one layer, one by file or one by machine) or into the layer chosen
+''' for each machine, each point classified
 ''' (production, pause, traction) from the fixes' distances and times.
 ''' </summary>
 Public Class WndImportGPS
@@ -64,6 +65,24 @@ Public Class WndImportGPS
             Dim vitesse = Number(txtVitesse)
             Dim traction = CInt(Number(txtTraction))
             Dim points = lstFiles.Items.Cast(Of String).SelectMany(AddressOf ReadTracklog).ToList()
+
+            If radCorrespondance.IsChecked = True Then
+                ' The user chooses each machine's layer (an existing one of the map, or a new one).
+                Dim byMachine = points.GroupBy(Function(p) CStr(p.Item2("Machine"))).ToList()
+                Dim correspondance As New WndCorrespondance(byMachine.Select(Function(g) g.Key).ToList(), New List(Of String)) With {.Owner = Me}
+                If correspondance.ShowDialog() <> True Then Throw New OperationCanceledException()
+                IsEnabled = False
+                For Each item In correspondance.CorrespondanceItems
+                    Dim rows = byMachine.Single(Function(g) g.Key = item.RealMachineName).Select(Function(p) p.Item2)
+                    If TypeOf item.SelectedProcessingOutput Is Processing.ProcessingOutputExistingLayer Then
+                        Await New ImportGPSTask(rows, tempsPause, vitesse, traction, CType(item.SelectedProcessingOutput, Processing.ProcessingOutputExistingLayer).FeatureLayer, Me).Execute()
+                    Else
+                        Await New ImportGPSTask(rows, tempsPause, vitesse, traction, CType(item.SelectedProcessingOutput, Processing.ProcessingOutputNewLayer).LayerName, txtOutput.Text, Me).Execute()
+                    End If
+                Next
+                MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
+                Return
+            End If
 
             ' The output layers and their points, as the grouping asks.
             Dim groups As IEnumerable(Of IGrouping(Of String, Tuple(Of String, DataRow)))
