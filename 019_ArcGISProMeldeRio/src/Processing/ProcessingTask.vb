@@ -75,8 +75,9 @@ Namespace Processing
             If CallerWindow Is Nothing Then
                 Await ExecuteHeadless()
             ElseIf Not Application.Current.Dispatcher.CheckAccess() Then
-                ' Off the UI thread, the whole call is re-run on the dispatcher and its task
-                ' awaited, so the windowed path always runs on the UI thread.
+                ' Off the UI thread, the whole call is re-run on the dispatcher (posted to it, which
+                ' every dispatcher does, Mono's too) and its task awaited, so the windowed path
+                ' always runs on the UI thread.
                 Dim started As New TaskCompletionSource(Of Task)()
                 Application.Current.Dispatcher.BeginInvoke(Threading.DispatcherPriority.Normal, New Action(Sub()
                                                                                                              Try
