@@ -36,6 +36,10 @@ Friend Module Host
         For Each setting As Configuration.SettingsProperty In addInSettings.Properties
             Dim value = addInSettings(setting.Name)
         Next
+        ' The add-in's temporary folder (which some jobs empty whole) is this run's own.
+        Dim temp = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "MeldeRio.Tests." & Process.GetCurrentProcess().Id)).FullName
+        addInSettings("tempFolder") = temp
+        addInSettings("isCustomTemp") = True
     End Sub
 
     ''' <summary>Starts the application's thread once (before any window or task needs it).</summary>
