@@ -40,8 +40,8 @@ Public Class WndCalculSupPerim
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim chosen = Layers.Where(Function(l) (l.IsPolygon AndAlso l.Superficie) OrElse l.Perimetre).ToList()
             If chosen.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezSpécifierAuMoinsUneCoucheÀCalculer)
             IsEnabled = False
@@ -49,13 +49,7 @@ Public Class WndCalculSupPerim
                 Await CalculateAsync(entry, chkSelection.IsChecked = True)
             Next
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
     ''' <summary>Adds the missing fields, then writes each feature's measures, rounded to the fields' decimals.</summary>

@@ -46,8 +46,8 @@ Public Class WndImportGpx
     End Function
 
     ''' <summary>Runs the import with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim output = TryCast(cboOutput.SelectedItem, FeatureLayer)
             If lstFiles.Items.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezSélectionnerAuMoinsUnFichierÀImporter)
             If output Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezChoisirUneCouchePourEffectuerLeTraitement)
@@ -56,15 +56,7 @@ Public Class WndImportGpx
             IsEnabled = False
             Await New GpxImportTask(output, files, ImportType(), geometryType, chkLocalTime.IsChecked = True, Me).Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

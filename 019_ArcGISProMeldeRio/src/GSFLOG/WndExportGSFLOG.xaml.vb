@@ -43,8 +43,8 @@ Public Class WndExportGSFLOG
     End Sub
 
     ''' <summary>Runs the export with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim layers = ListOfLayers.Where(Function(l) l.IsExported).ToList()
             If layers.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezSpécifierAuMoinsUneCoucheÀExporter)
             If String.IsNullOrWhiteSpace(txtName.Text) Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLeNomDeLaCarte)
@@ -54,15 +54,7 @@ Public Class WndExportGSFLOG
                 .UseHighPrecision = chkHighPrecision.IsChecked = True}
             Await export.Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

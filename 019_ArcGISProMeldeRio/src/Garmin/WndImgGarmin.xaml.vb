@@ -40,8 +40,8 @@ Public Class WndImgGarmin
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim points = TryCast(cboPoints.SelectedItem, FeatureLayer)
             Dim lines = TryCast(cboLines.SelectedItem, FeatureLayer)
             Dim polygons = TryCast(cboPolygons.SelectedItem, FeatureLayer)
@@ -64,15 +64,7 @@ Public Class WndImgGarmin
             Dim imgPath = IO.Path.Combine(txtOutput.Text, FeatureClassHelper.FeatureClassHelper.GetValidFeatureClassName(txtMapName.Text, True) & ".img")
             Await New ImgFileCreateTask(imgPath, mp.Path, mp.MapID, mp.MapName, chkUseType.IsChecked = True, Me).Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

@@ -28,8 +28,8 @@ Public Class WndCentroid
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             If cboInput.SelectedItem Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezSélectionnerAuMoinsUneCoucheÀTraiter)
             If cboOutput.SelectedItem Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLeNomDeLaCoucheRésultat)
             IsEnabled = False
@@ -40,15 +40,7 @@ Public Class WndCentroid
             Else
                 MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
             End If
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

@@ -24,13 +24,7 @@ Public Class WndChangeGeometryType
 
     ''' <summary>The grouping fields are those of the layer to convert, or none.</summary>
     Private Sub cboInput_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cboInput.SelectionChanged
-        Dim fields As New List(Of String) From {""}
-        Dim input = TryCast(cboInput.SelectedItem, FeatureLayer)
-        If input IsNot Nothing Then
-            fields.AddRange(input.GetTable().GetDefinition().GetFields().
-                            Where(Function(f) f.FieldType <> FieldType.Geometry AndAlso f.FieldType <> FieldType.OID).Select(Function(f) f.Name))
-        End If
-        cboGroupBy.ItemsSource = fields
+        cboGroupBy.ItemsSource = AttributeFieldChoices(TryCast(cboInput.SelectedItem, FeatureLayer))
         cboGroupBy.SelectedIndex = 0
     End Sub
 
@@ -43,8 +37,8 @@ Public Class WndChangeGeometryType
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim input = TryCast(cboInput.SelectedItem, FeatureLayer)
             Dim output = TryCast(cboOutput.SelectedItem, FeatureLayer)
             If input Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezChoisirUneCouchePourEffectuerLeTraitement)
@@ -56,15 +50,7 @@ Public Class WndChangeGeometryType
             Dim conversion As New ChangeGeometryType(input, New Geometry.Geometry(output.ShapeType), output, chkSelection.IsChecked = True, Me, groupBy, maxDistance)
             Await conversion.Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

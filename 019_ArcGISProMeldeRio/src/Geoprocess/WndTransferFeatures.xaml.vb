@@ -36,8 +36,8 @@ Public Class WndTransferFeatures
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim input = TryCast(cboInput.SelectedItem, FeatureLayer)
             Dim output = TryCast(cboOutput.SelectedItem, FeatureLayer)
             If input Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezSélectionnerAuMoinsUneCoucheÀTransférer)
@@ -45,15 +45,7 @@ Public Class WndTransferFeatures
             IsEnabled = False
             Await New Processing.Template(input, output, chkSelection.IsChecked = True, Me).Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

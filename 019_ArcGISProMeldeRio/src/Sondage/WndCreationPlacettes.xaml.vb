@@ -24,13 +24,7 @@ Public Class WndCreationPlacettes
 
     ''' <summary>The grouping fields are those of the stand layer, or none.</summary>
     Private Sub cboPeuplements_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cboPeuplements.SelectionChanged
-        Dim fields As New List(Of String) From {""}
-        Dim layer = TryCast(cboPeuplements.SelectedItem, FeatureLayer)
-        If layer IsNot Nothing Then
-            fields.AddRange(layer.GetTable().GetDefinition().GetFields().
-                            Where(Function(f) f.FieldType <> FieldType.Geometry AndAlso f.FieldType <> FieldType.OID).Select(Function(f) f.Name))
-        End If
-        cboGroupBy.ItemsSource = fields
+        cboGroupBy.ItemsSource = AttributeFieldChoices(TryCast(cboPeuplements.SelectedItem, FeatureLayer))
         cboGroupBy.SelectedIndex = 0
     End Sub
 
@@ -42,31 +36,25 @@ Public Class WndCreationPlacettes
         Await RunAsync()
     End Sub
 
-    Private Shared Function Number(box As TextBox) As Double
-        Dim value As Double
-        If Not Double.TryParse(box.Text, value) Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & box.Text)
-        Return value
-    End Function
-
     ''' <summary>The task's parameters from the window's choices.</summary>
     Private Function BuildParameters(peuplements As FeatureLayer) As PlanSondageTaskParameters
         Dim useSelection = chkSelection.IsChecked = True
         Dim parameters As PlanSondageTaskParameters
         If radNbPlacettes.IsChecked = True Then
-            Dim target = CInt(Number(txtNbPlacettes))
+            Dim target = CInt(ParseNumber(txtNbPlacettes))
             If target <= 0 Then Throw New ApplicationException(My.Resources.NbPlacettesParPolygone & " : " & txtNbPlacettes.Text)
             parameters = New NbPlacettePlanSondageTaskParameters(peuplements, useSelection, target)
         Else
-            Dim gridX = Number(txtGridX)
-            Dim gridY = Number(txtGridY)
+            Dim gridX = ParseNumber(txtGridX)
+            Dim gridY = ParseNumber(txtGridY)
             If gridX <= 0 OrElse gridY <= 0 Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & txtGridX.Text & " " & txtGridY.Text)
             parameters = New GridSizePlanSondageTaskParameters(peuplements, useSelection, gridX, gridY)
         End If
         parameters.GroupByPeuplementFieldName = If(CStr(cboGroupBy.SelectedItem), "")
-        parameters.Angle = Number(txtAngle)
-        parameters.BufferWidth = Number(txtBuffer)
-        parameters.MinimumPolygonArea = Number(txtMinArea)
-        parameters.MinimumGridSize = Number(txtMinGrid)
+        parameters.Angle = ParseNumber(txtAngle)
+        parameters.BufferWidth = ParseNumber(txtBuffer)
+        parameters.MinimumPolygonArea = ParseNumber(txtMinArea)
+        parameters.MinimumGridSize = ParseNumber(txtMinGrid)
         parameters.FormatPE = chkFormatPE.IsChecked = True
         parameters.NumerotationType = If(chkBidirectional.IsChecked = True, SondageManager.NumerotationType.BiDirectionnelle, SondageManager.NumerotationType.UniDirectionnelle)
         parameters.NumerotationDirection = If(chkNordSud.IsChecked = True, SondageManager.NumerotationDirection.NordSud, SondageManager.NumerotationDirection.OuestEst)
@@ -74,8 +62,8 @@ Public Class WndCreationPlacettes
     End Function
 
     ''' <summary>Runs the job with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim peuplements = TryCast(cboPeuplements.SelectedItem, FeatureLayer)
             Dim output = TryCast(cboOutput.SelectedItem, FeatureLayer)
             If peuplements Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezAvoirAuMoinsUneCoucheDePolygonesDansLaCartePourUtiliserCetOutil)
@@ -86,15 +74,7 @@ Public Class WndCreationPlacettes
             Await plan.Execute()
             If chkGrid.IsChecked = True Then Await New GenerateGraphicGridTask(plan, Me).Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

@@ -30,8 +30,8 @@ Public Class WndDetectionSuperposition
     End Sub
 
     ''' <summary>Runs the job with the window's choices; the overlaps found are shown in the output window.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim input = TryCast(cboInput.SelectedItem, FeatureLayer)
             Dim output = TryCast(cboOutput.SelectedItem, FeatureLayer)
             If input Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezChoisirUneCouchePourEffectuerLeTraitement)
@@ -44,15 +44,7 @@ Public Class WndDetectionSuperposition
             End If
             Dim results As New WndDetectionSuperpOutput(If(detection.Messages.Count = 0, New List(Of String) From {My.Resources.OpérationTerminée}, detection.Messages)) With {.Owner = Me, .Title = Title}
             results.Show()
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

@@ -27,23 +27,23 @@ Public Class WndGeometriesZALDABEX
         Await RunAsync()
     End Sub
 
-    Private Shared Function Number(text As String) As Double
-        Dim value As Double
-        If Not Double.TryParse(text, value) OrElse value < 0 Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & text)
+    Private Shared Function Number(box As Controls.TextBox) As Double
+        Dim value = ParseNumber(box)
+        If value < 0 Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & box.Text)
         Return value
     End Function
 
     ''' <summary>Runs the chosen checks in turn and lists what each found.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             Dim layer = TryCast(cboLayer.SelectedItem, FeatureLayer)
             If layer Is Nothing Then Throw New ApplicationException(My.Resources.VousDevezChoisirUneCouchePourEffectuerLeTraitement)
-            Dim small = Number(txtSmall.Text)
+            Dim small = Number(txtSmall)
             Dim graphics = chkGraphics.IsChecked = True
             Dim checks As New List(Of IRATFTask)
-            If chkAngle.IsChecked = True Then checks.Add(New AngleInterneTask(layer, Number(txtAngle.Text), small, graphics, Me))
-            If chkInter.IsChecked = True Then checks.Add(New ProximiteInterGeometrieTask(layer, Number(txtInter.Text), small, graphics, Me))
-            If chkIntra.IsChecked = True Then checks.Add(New ProximiteIntraGeometrieTask(layer, Number(txtIntra.Text), small, graphics, Me))
+            If chkAngle.IsChecked = True Then checks.Add(New AngleInterneTask(layer, Number(txtAngle), small, graphics, Me))
+            If chkInter.IsChecked = True Then checks.Add(New ProximiteInterGeometrieTask(layer, Number(txtInter), small, graphics, Me))
+            If chkIntra.IsChecked = True Then checks.Add(New ProximiteIntraGeometrieTask(layer, Number(txtIntra), small, graphics, Me))
             If checks.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezChoisirUneOptionPourLaCoucheRésultat)
             IsEnabled = False
             txtResults.Text = ""
@@ -51,15 +51,7 @@ Public Class WndGeometriesZALDABEX
                 Await CType(check, Processing.ProcessingTask).Execute()
                 txtResults.Text &= check.Messages & vbNewLine
             Next
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

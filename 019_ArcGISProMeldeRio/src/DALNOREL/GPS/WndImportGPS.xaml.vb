@@ -41,8 +41,8 @@ Public Class WndImportGPS
     End Sub
 
     Private Shared Function Number(box As Controls.TextBox) As Double
-        Dim value As Double
-        If Not Double.TryParse(box.Text, value) OrElse value <= 0 Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & box.Text)
+        Dim value = ParseNumber(box)
+        If value <= 0 Then Throw New ApplicationException(My.Resources.ParamètresGéométriquesDesTraitements & " : " & box.Text)
         Return value
     End Function
 
@@ -56,8 +56,8 @@ Public Class WndImportGPS
     End Function
 
     ''' <summary>Runs the import with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             If lstFiles.Items.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezSpécifierAuMoinsUnFichierÀImporter)
             If txtOutput.Text = "" Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLEmplacementDeLaCoucheRésultat)
             If radRegroup.IsChecked = True AndAlso String.IsNullOrWhiteSpace(txtLayerName.Text) Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLeNomDeLaCoucheRegroupée)
@@ -99,15 +99,7 @@ Public Class WndImportGPS
                 Await New ImportGPSTask(group.Select(Function(p) p.Item2), tempsPause, vitesse, traction, group.Key, txtOutput.Text, Me).Execute()
             Next
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class

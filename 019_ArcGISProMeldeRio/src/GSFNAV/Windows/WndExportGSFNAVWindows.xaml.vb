@@ -44,23 +44,15 @@ Public Class WndExportGSFNAVWindows
     End Sub
 
     ''' <summary>Runs the export with the window's choices; the outcome is told to the user.</summary>
-    Public Async Function RunAsync() As Task
-        Try
+    Public Function RunAsync() As Task
+        Return RunJobAsync(Async Function()
             If String.IsNullOrWhiteSpace(txtName.Text) Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLeNomDeLaCarte)
             Dim map = MapView.Active.Map
             Dim extent = Await QueuedTask.Run(Function() map.CalculateFullExtent())
             IsEnabled = False
             Await New ExportGSFNAVWindowsTask(LayerEntries, txtOutput.Text, txtName.Text, chkSelection.IsChecked = True, map.SpatialReference, extent, Me).Execute()
             MessageBox.Show(Me, My.Resources.OpérationTerminée, Title)
-        Catch ex As ApplicationException
-            MessageBox.Show(Me, ex.Message, Title)
-        Catch ex As OperationCanceledException
-            MessageBox.Show(Me, My.Resources.OpérationInterrompue, Title)
-        Catch ex As Exception
-            Exceptions.WndUnexpectedException.Show(ex, Me, Nothing)
-        Finally
-            IsEnabled = True
-        End Try
+        End Function)
     End Function
 
 End Class
