@@ -45,6 +45,20 @@ Public Class MobileImportTests
         Assert.Equal(New Object() {12.5, 8.0}, Values(imported, "HAUTEUR"))
         Assert.Equal((300.0, 400.0), (CType(Shapes(imported)(1), MapPoint).X, CType(Shapes(imported)(1), MapPoint).Y))
 
+        ' From the handheld itself (a simulated device): the files of its export folder.
+        Dim devices = Directory.CreateDirectory(IO.Path.Combine(folder, "appareils")).FullName
+        Dim export = Directory.CreateDirectory(IO.Path.Combine(devices, "Tablette", "Stockage interne", "ValvobexExport")).FullName
+        WriteGeogsf(IO.Path.Combine(export, "placettes.gsfmobile"), "placettes")
+        Environment.SetEnvironmentVariable("PORTABLE_DEVICES_ROOT", devices)
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndImportVALVOBEXMobile)("ArcGISPro_MeldeRio_VALVOBEXLogGallery", 3)
+                       Element(Of TextBox)(wnd, "txtPath").Text = folder
+                       Await Settle(Sub() Element(Of RadioButton)(wnd, "radMTP").IsChecked = True)
+                       Assert.Equal("placettes.gsfmobile", wnd.LayerEntries.Single().File.Name)
+                       Await Click(Element(Of Button)(wnd, "btnOK"))
+                   End Function)
+        Assert.Equal(New Object() {"sapin", "bouleau"}, Values(map.GetLayersAsFlattenedList().OfType(Of FeatureLayer).Single(Function(l) l.Name = "placettes"), "NOM"))
+
         ' A file that holds no handheld features table is refused.
         Dim other = IO.Path.Combine(folder, "autre.gsfmobile")
         Using connection As New SQLiteConnection("Data Source=" & other)
