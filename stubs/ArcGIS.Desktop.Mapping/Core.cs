@@ -181,11 +181,298 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         public IEnumerable<GPMessage> ErrorMessages => Messages.Where(m => m.Type == GPMessageType.Error || m.Type == GPMessageType.Abort);
     }
 
+    /// <summary>
+    /// The host's data-management tools on the stand-in's data: a table is named by a layer of the active map
+    /// or by "geodatabase path/dataset name".
+    /// </summary>
+    internal static class HostTools
+    {
+        private static IGPResult Done(params string[] values) => new GPResult(values);
+        private static IGPResult Failed(string message) => new GPResult(null, new[] { new GPMessage(GPMessageType.Error, message, 1) });
+
+        internal static Table FindTable(string name)
+        {
+            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
+            if (layer != null) return layer.GetTable();
+            var table = MapView.Active?.Map.StandaloneTables.FirstOrDefault(t => t.Name == name);
+            if (table != null) return table.GetTable();
+            var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(name), UriKind.RelativeOrAbsolute)));
+            return gdb.OpenDataset<Table>(System.IO.Path.GetFileName(name));
+        }
+
+        private static FieldType FieldTypeOf(string name)
+        {
+            switch (name.ToUpperInvariant())
+            {
+                case "SHORT": return FieldType.SmallInteger;
+                case "LONG": return FieldType.Integer;
+                case "FLOAT": return FieldType.Single;
+                case "DOUBLE": return FieldType.Double;
+                case "DATE": return FieldType.Date;
+                case "BLOB": return FieldType.Blob;
+                case "GUID": return FieldType.GUID;
+                default: return FieldType.String;
+            }
+        }
+
+        private static int Int(IReadOnlyList<string> v, int i) => i < v.Count && int.TryParse(v[i], out var n) ? n : 0;
+
+        /// <summary>in_table, field_name, field_type, field_precision, field_scale, field_length.</summary>
+        public static IGPResult AddField(IReadOnlyList<string> v)
+        {
+            Table table;
+            try { table = FindTable(v[0]); }
+            catch (GeodatabaseException ex) { return Failed(ex.Message); }
+            if (table.FindField(v[1]) >= 0) return Failed("Field " + v[1] + " already exists.");
+            table.AddField(new Field(v[1], FieldTypeOf(v[2]), Int(v, 5), Int(v, 3), Int(v, 4)));
+            return Done(v[0]);
+        }
+
+        /// <summary>Input_Features (";" between them), Output_Folder: one shapefile a table, named after it, with its attribute fields.</summary>
+        public static IGPResult FeatureClassToShapefile(IReadOnlyList<string> v)
+        {
+            var written = new List<string>();
+            foreach (var name in v[0].Split(';'))
+            {
+                if (!(FindTable(name) is FeatureClass featureClass)) return Failed(name + " is no feature class.");
+                var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
+                var features = featureClass.Rows.Cast<Feature>().Where(f => f.GetShape() != null).Select(f =>
+                {
+                    var attributes = new NetTopologySuite.Features.AttributesTable();
+                    foreach (var field in fields) attributes.Add(field.Name, f[field.Name] ?? (field.FieldType == FieldType.String ? (object)"" : 0));
+                    return (NetTopologySuite.Features.IFeature)new NetTopologySuite.Features.Feature(Nts.Of(f.GetShape()), attributes);
+                }).ToList();
+                var path = System.IO.Path.Combine(v[1], System.IO.Path.GetFileName(name) + ".shp");
+                NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(features, path);
+                written.Add(path);
+            }
+            return Done(written.ToArray());
+        }
+
+        /// <summary>
+        /// in_raster (a raster layer of the active map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
+        /// format (TIFF), resampling, -, tile_size ("width height" in cells): the raster's file cut with GDAL into tiles
+        /// named base name and number from 0, row by row from the top left.
+        /// </summary>
+        public static IGPResult SplitRaster(IReadOnlyList<string> v)
+        {
+            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
+            var path = layer?.GetPath() is Uri uri ? (uri.IsAbsoluteUri ? uri.LocalPath : uri.OriginalString) : v[0];
+            if (!System.IO.File.Exists(path)) return Failed("Raster not found: " + v[0]);
+            var size = v[7].Split(' ').Select(int.Parse).ToArray();
+            OSGeo.GDAL.Gdal.AllRegister();
+            var tiles = new List<string>();
+            using (var source = OSGeo.GDAL.Gdal.Open(path, OSGeo.GDAL.Access.GA_ReadOnly))
+            {
+                for (int y = 0; y < source.RasterYSize; y += size[1])
+                    for (int x = 0; x < source.RasterXSize; x += size[0])
+                    {
+                        var tile = System.IO.Path.Combine(v[1], v[2] + tiles.Count + ".TIF");
+                        var window = new[] { x, y, Math.Min(size[0], source.RasterXSize - x), Math.Min(size[1], source.RasterYSize - y) };
+                        using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "GTiff", "-srcwin" }.Concat(window.Select(n => n.ToString())).ToArray()))
+                            OSGeo.GDAL.Gdal.wrapper_GDALTranslate(tile, source, options, null, null).Dispose();
+                        tiles.Add(tile);
+                    }
+            }
+            return Done(tiles.ToArray());
+        }
+
+        /// <summary>out_folder_path, out_name, out_version: the geodatabase's folder (".gdb" added when missing).</summary>
+        public static IGPResult CreateFileGDB(IReadOnlyList<string> v)
+        {
+            var path = System.IO.Path.Combine(v[0], v[1].EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) ? v[1] : v[1] + ".gdb");
+            if (System.IO.Directory.Exists(path)) return Failed("The geodatabase already exists: " + path);
+            System.IO.Directory.CreateDirectory(path);
+            return Done(path);
+        }
+
+        /// <summary>The geodatabase of a path that may end with a feature dataset's name.</summary>
+        private static Geodatabase GeodatabaseOf(string path)
+        {
+            var gdb = path.EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) || !System.IO.Path.GetDirectoryName(path).EndsWith(".gdb", StringComparison.OrdinalIgnoreCase) ? path : System.IO.Path.GetDirectoryName(path);
+            return new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(gdb, UriKind.RelativeOrAbsolute)));
+        }
+
+        /// <summary>out_dataset_path (the geodatabase), out_name, spatial_reference (WKID).</summary>
+        public static IGPResult CreateFeatureDataset(IReadOnlyList<string> v)
+        {
+            GeodatabaseOf(v[0]).Register(new FeatureDataset(v[1], Int(v, 2) == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(Int(v, 2))));
+            return Done(System.IO.Path.Combine(v[0], v[1]));
+        }
+
+        /// <summary>Input_Features (";" between them: layers of the active map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
+        public static IGPResult FeatureClassToGeodatabase(IReadOnlyList<string> v)
+        {
+            if (v[1].EndsWith(".gpkg", StringComparison.OrdinalIgnoreCase)) return FeatureClassToGeoPackage(v);
+            var target = GeodatabaseOf(v[1]);
+            var written = new List<string>();
+            foreach (var input in v[0].Split(';'))
+            {
+                var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                FeatureClass source;
+                try { source = layer?.GetFeatureClass() ?? (FeatureClass)FindTable(input); }
+                catch (GeodatabaseException ex) { return Failed(ex.Message); }
+                var name = layer?.Name ?? System.IO.Path.GetFileName(input);
+                var copy = new FeatureClass(name, source.ShapeType, source.SpatialReference, source.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry), source.HasZ, source.HasM);
+                var rows = layer != null && layer.SelectionCount > 0 ? layer.GetSelection().GetObjectIDs() : source.Rows.Select(r => r.GetObjectID()).ToList();
+                foreach (var row in source.Rows.Cast<Feature>().Where(r => rows.Contains(r.GetObjectID())))
+                    copy.CreateFeature(row.GetShape(), copy.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry).ToDictionary(f => f.Name, f => row[f.Name]));
+                target.Register(copy);
+                written.Add(System.IO.Path.Combine(v[1], name));
+            }
+            return Done(written.ToArray());
+        }
+
+        /// <summary>out_database_name, spatial_type (GEOPACKAGE): an empty GeoPackage, made with GDAL.</summary>
+        public static IGPResult CreateSQLiteDatabase(IReadOnlyList<string> v)
+        {
+            if (v.Count > 1 && v[1] != "GEOPACKAGE") return Failed("The host stand-in makes GeoPackages only.");
+            OSGeo.OGR.Ogr.RegisterAll();
+            OSGeo.OGR.Ogr.GetDriverByName("GPKG").CreateDataSource(v[0], null).Dispose();
+            return Done(v[0]);
+        }
+
+        /// <summary>The layers (their selection when they have one) written into a GeoPackage with GDAL, through GeoJSON.</summary>
+        private static IGPResult FeatureClassToGeoPackage(IReadOnlyList<string> v)
+        {
+            OSGeo.OGR.Ogr.RegisterAll();
+            var written = new List<string>();
+            using (var geopackage = OSGeo.OGR.Ogr.Open(v[1], 1))
+                foreach (var input in v[0].Split(';'))
+                {
+                    var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                    if (layer == null) return Failed("Layer not found: " + input);
+                    var featureClass = layer.GetFeatureClass();
+                    var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
+                    var ids = layer.SelectionCount > 0 ? new HashSet<long>(layer.GetSelection().GetObjectIDs()) : null;
+                    var json = new System.Text.StringBuilder("{\"type\":\"FeatureCollection\",\"crs\":{\"type\":\"name\",\"properties\":{\"name\":\"EPSG:" + featureClass.SpatialReference?.Wkid + "\"}},\"features\":[");
+                    var first = true;
+                    foreach (Feature feature in featureClass.Rows)
+                    {
+                        if (feature.GetShape() == null || (ids != null && !ids.Contains(feature.GetObjectID()))) continue;
+                        json.Append(first ? "" : ",").Append("{\"type\":\"Feature\",\"geometry\":").Append(GeoJson(Nts.Of(feature.GetShape()))).Append(",\"properties\":{");
+                        json.Append(string.Join(",", fields.Select(f => Newtonsoft.Json.JsonConvert.SerializeObject(f.Name) + ":" + Newtonsoft.Json.JsonConvert.SerializeObject(feature[f.Name])))).Append("}}");
+                        first = false;
+                    }
+                    json.Append("]}");
+                    var geojson = System.IO.Path.Combine(System.IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".geojson");
+                    System.IO.File.WriteAllText(geojson, json.ToString());
+                    using (var source = OSGeo.OGR.Ogr.Open(geojson, 0))
+                        geopackage.CopyLayer(source.GetLayerByIndex(0), layer.Name, null);
+                    System.IO.File.Delete(geojson);
+                    written.Add(v[1] + "/" + layer.Name);
+                }
+            return Done(written.ToArray());
+        }
+
+        private static string GeoJson(NetTopologySuite.Geometries.Geometry g)
+        {
+            string C(NetTopologySuite.Geometries.Coordinate c) => "[" + c.X.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "," + c.Y.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "]";
+            string Cs(IEnumerable<NetTopologySuite.Geometries.Coordinate> cs) => "[" + string.Join(",", cs.Select(C)) + "]";
+            string Rings(NetTopologySuite.Geometries.Polygon p) => "[" + string.Join(",", new[] { p.Shell }.Concat(p.Holes).Select(r => Cs(r.Coordinates))) + "]";
+            switch (g)
+            {
+                case NetTopologySuite.Geometries.Point p: return "{\"type\":\"Point\",\"coordinates\":" + C(p.Coordinate) + "}";
+                case NetTopologySuite.Geometries.MultiLineString m: return "{\"type\":\"MultiLineString\",\"coordinates\":[" + string.Join(",", m.Geometries.Select(l => Cs(l.Coordinates))) + "]}";
+                case NetTopologySuite.Geometries.MultiPolygon m: return "{\"type\":\"MultiPolygon\",\"coordinates\":[" + string.Join(",", m.Geometries.Cast<NetTopologySuite.Geometries.Polygon>().Select(Rings)) + "]}";
+                default: throw new NotSupportedException(g.GeometryType);
+            }
+        }
+
+        /// <summary>
+        /// in_map (the active map), output_file, ..., extent, ..., title: a zip holding the package's mobile
+        /// geodatabase (p20/tempandroid.geodatabase, SQLite: one table a layer with its features' JSON shape and
+        /// attributes, and GDB_ServiceItems describing each layer, read only) and its map (p20/map.mmap, JSON).
+        /// </summary>
+        public static IGPResult CreateMobileMapPackage(IReadOnlyList<string> v)
+        {
+            var map = MapView.Active?.Map;
+            if (map == null || map.Name != v[0]) return Failed("Map not found: " + v[0]);
+            var layers = map.GetLayersAsFlattenedList().OfType<FeatureLayer>().ToList();
+            var folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "mmpk_" + Guid.NewGuid().ToString("N"));
+            System.IO.Directory.CreateDirectory(System.IO.Path.Combine(folder, "p20"));
+            var geodatabase = System.IO.Path.Combine(folder, "p20", "tempandroid.geodatabase");
+            using (var connection = new System.Data.SQLite.SQLiteConnection("Data Source=" + geodatabase))
+            {
+                connection.Open();
+                void Execute(string sql, params (string, object)[] parameters)
+                {
+                    using (var command = new System.Data.SQLite.SQLiteCommand(sql, connection))
+                    {
+                        foreach (var (name, value) in parameters) command.Parameters.AddWithValue(name, value ?? DBNull.Value);
+                        command.ExecuteNonQuery();
+                    }
+                }
+                Execute("CREATE TABLE GDB_ServiceItems (DatasetName TEXT, ItemType INTEGER, ItemInfo TEXT)");
+                foreach (var layer in layers)
+                {
+                    var featureClass = layer.GetFeatureClass();
+                    var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry).ToList();
+                    Execute("INSERT INTO GDB_ServiceItems VALUES (@name, 0, @info)", ("@name", layer.Name),
+                            ("@info", "{\"name\":\"" + layer.Name + "\",\"geometryType\":\"" + layer.ShapeType + "\",\"capabilities\":\"Query\"}"));
+                    Execute($"CREATE TABLE \"{layer.Name}\" (OBJECTID INTEGER PRIMARY KEY, SHAPE TEXT" + string.Concat(fields.Select(f => $", \"{f.Name}\""))+ ")");
+                    foreach (Feature feature in featureClass.Rows)
+                        Execute($"INSERT INTO \"{layer.Name}\" VALUES (@oid, @shape" + string.Concat(fields.Select((f, i) => ", @f" + i)) + ")",
+                                new[] { ("@oid", (object)feature.GetObjectID()), ("@shape", feature.GetShape()?.ToJson()) }.Concat(fields.Select((f, i) => ("@f" + i, feature[f.Name]))).ToArray());
+                }
+            }
+            System.IO.File.WriteAllText(System.IO.Path.Combine(folder, "p20", "map.mmap"),
+                "{\"map\":\"" + map.Name + "\",\"extent\":\"" + (v.Count > 4 ? v[4] : "") + "\",\"layers\":[" + string.Join(",", layers.Select(l => "\"" + l.Name + "\"")) + "]}");
+            if (System.IO.File.Exists(v[1])) System.IO.File.Delete(v[1]);
+            System.IO.Compression.ZipFile.CreateFromDirectory(folder, v[1]);
+            System.IO.Directory.Delete(folder, true);
+            return Done(v[1]);
+        }
+
+        /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
+        public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
+        {
+            if (!Enum.TryParse<GeometryType>(v[2], true, out var type)) return Failed("Unknown geometry type " + v[2]);
+            var sr = Int(v, 6) == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(Int(v, 6));
+            var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(v[0], UriKind.RelativeOrAbsolute)));
+            gdb.Register(new FeatureClass(v[1], type, sr, new List<Field>(), v.Count > 5 && v[5] == "ENABLED", v.Count > 4 && v[4] == "ENABLED"));
+            return Done(System.IO.Path.Combine(v[0], v[1]));
+        }
+    }
+
+    /// <summary>The stand-in's shapes as NetTopologySuite geometries.</summary>
+    internal static class Nts
+    {
+        private static readonly NetTopologySuite.Geometries.GeometryFactory Factory = new NetTopologySuite.Geometries.GeometryFactory();
+        private static NetTopologySuite.Geometries.Coordinate[] Coordinates(IEnumerable<MapPoint> points) => points.Select(p => new NetTopologySuite.Geometries.Coordinate(p.X, p.Y)).ToArray();
+
+        public static NetTopologySuite.Geometries.Geometry Of(ArcGIS.Core.Geometry.Geometry g)
+        {
+            switch (g)
+            {
+                case MapPoint p: return Factory.CreatePoint(new NetTopologySuite.Geometries.Coordinate(p.X, p.Y));
+                case Polygon polygon:
+                    return Factory.CreateMultiPolygon(Enumerable.Range(0, polygon.PartCount).Where(polygon.IsExteriorRing)
+                        .Select(i => Factory.CreatePolygon(Coordinates(polygon.Parts[i].Select(s => s.StartPoint).Concat(new[] { polygon.Parts[i].Last().EndPoint })))).ToArray());
+                case Polyline line:
+                    return Factory.CreateMultiLineString(Enumerable.Range(0, line.PartCount)
+                        .Select(i => Factory.CreateLineString(Coordinates(line.Parts[i].Select(s => s.StartPoint).Concat(new[] { line.Parts[i].Last().EndPoint })))).ToArray());
+                default: throw new NotSupportedException("The host stand-in exports points, lines and polygons.");
+            }
+        }
+    }
+
     public static class Geoprocessing
     {
         /// <summary>Host's part: the tools this host can run, by name ("toolbox.Tool" or "Tool_toolbox"), given their value array and environments.</summary>
         public static IDictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>> Tools { get; }
-            = new Dictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>>(StringComparer.OrdinalIgnoreCase);
+            = new Dictionary<string, Func<IReadOnlyList<string>, IReadOnlyList<KeyValuePair<string, string>>, IGPResult>>(StringComparer.OrdinalIgnoreCase)
+            {
+                ["management.AddField"] = (v, e) => HostTools.AddField(v),
+                ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
+                ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
+                ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
+                ["management.CreateFileGDB"] = (v, e) => HostTools.CreateFileGDB(v),
+                ["management.CreateFeatureDataset"] = (v, e) => HostTools.CreateFeatureDataset(v),
+                ["conversion.FeatureClassToGeodatabase"] = (v, e) => HostTools.FeatureClassToGeodatabase(v),
+                ["management.CreateMobileMapPackage"] = (v, e) => HostTools.CreateMobileMapPackage(v),
+                ["management.CreateSQLiteDatabase"] = (v, e) => HostTools.CreateSQLiteDatabase(v),
+            };
 
         public static IReadOnlyList<string> MakeValueArray(params object[] args) => args.Select(ValueText).ToList();
 
