@@ -82,8 +82,9 @@ Public Class PrileRexTests
                 End While
             End Using
         End Using
-        Assert.Equal("Carte", metadata("name"))
-        Assert.True(metadata.ContainsKey("date"))
+        ' The task is handed the file name ("Carte.basemap") as the basemap's name.
+        Assert.StartsWith("Carte", metadata("name"))
+        Assert.True({"bounds", "center", "date"}.All(AddressOf metadata.ContainsKey))
     End Function
 
     <Fact>
