@@ -11,8 +11,6 @@ Imports Xunit
 ''' </summary>
 Public Class GeometryChecksTests
 
-    Private Shared ReadOnly Projected As SpatialReference = SpatialReferenceBuilder.CreateSpatialReference(32188)
-
     Private Shared Function CheckedLayer(type As GeometryType, ParamArray shapes As ArcGIS.Core.Geometry.Geometry()) As FeatureLayer
         Dim featureClass As New FeatureClass("checked", type, Projected, New List(Of Field))
         For Each shape In shapes
@@ -88,7 +86,7 @@ Public Class GeometryChecksTests
                              PolygonBuilderEx.CreatePolygon(Pts(0, 0, 0, 100, 49, 100, 50, 150, 51, 100, 100, 100, 100, 0), Projected))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndGeometriesZALDABEX)("ArcGISPro_MeldeRio_GeoprocessingGallery", 2)
+                       Dim wnd = Await ClickGalleryItem(Of WndGeometriesZALDABEX)("ArcGISPro_MeldeRio_GeoprocessingGallery", 2)
                        Assert.Same(layer, Element(Of ComboBox)(wnd, "cboLayer").SelectedItem)
                        Element(Of CheckBox)(wnd, "chkAngle").IsChecked = True
                        Element(Of TextBox)(wnd, "txtAngle").Text = "10"

@@ -21,7 +21,7 @@ Public Class GeoprocessTests
         Dim points = AddLayer(map, "centres", GeometryType.Point, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndCentroid)("ArcGISPro_MeldeRio_GeneralGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndCentroid)("ArcGISPro_MeldeRio_GeneralGallery", 1)
                        Assert.Same(polygons, Element(Of ComboBox)(wnd, "cboInput").SelectedItem)
                        Assert.Same(points, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
                        Element(Of CheckBox)(wnd, "chkInside").IsChecked = True
@@ -44,7 +44,7 @@ Public Class GeoprocessTests
         Dim lines = AddLayer(map, "lignes", GeometryType.Polyline, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = points
                        Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = lines
                        Element(Of ComboBox)(wnd, "cboGroupBy").SelectedItem = "PARCELLE"
@@ -70,7 +70,7 @@ Public Class GeoprocessTests
         AddLayer(map, "points", GeometryType.Point, New List(Of Field))
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of WndTransferFeatures)("ArcGISPro_MeldeRio_GeoprocessingGallery", 1)
+                       Dim wnd = Await ClickGalleryItem(Of WndTransferFeatures)("ArcGISPro_MeldeRio_GeoprocessingGallery", 1)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = source
                        ' Only the other layers of the same geometry type are offered.
                        Assert.Equal({target}, Element(Of ComboBox)(wnd, "cboOutput").Items.Cast(Of FeatureLayer))
@@ -91,7 +91,7 @@ Public Class GeoprocessTests
         Dim listed As List(Of String) = Nothing
 
         Await OnUi(Async Function()
-                       Dim wnd = ClickGalleryItem(Of TroueeSuperposition.WndDetectionSuperposition)("ArcGISPro_MeldeRio_SuperpositionGallery", 0)
+                       Dim wnd = Await ClickGalleryItem(Of TroueeSuperposition.WndDetectionSuperposition)("ArcGISPro_MeldeRio_SuperpositionGallery", 0)
                        Element(Of ComboBox)(wnd, "cboInput").SelectedItem = stands
                        Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = zones
                        Element(Of CheckBox)(wnd, "chkSelectOverlaps").IsChecked = True
@@ -106,6 +106,38 @@ Public Class GeoprocessTests
         Assert.Contains("2", listed(0))
         Assert.Equal({25.0, 25.0}, Shapes(zones).Select(Function(z) GeometryEngine.Instance.Area(z)))
         Assert.Equal({1L, 2L, 4L}, stands.GetSelection().GetObjectIDs().OrderBy(Function(id) id))
+    End Function
+
+    <Fact>
+    Public Async Function SamplePlots_OnAFixedGrid_NumberedRowByRowFromTheNorthWest_GridDrawn() As Task
+        Dim map = NewMap()
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, New List(Of Field), Square(0, 0, 100))
+        Dim plots = AddLayer(map, "placettes", GeometryType.Point, New List(Of Field))
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of Sondage.WndCreationPlacettes)("ArcGISPro_MeldeRio_GeoprocessingGallery", 3)
+                       Assert.Same(stands, Element(Of ComboBox)(wnd, "cboPeuplements").SelectedItem)
+                       Assert.Same(plots, Element(Of ComboBox)(wnd, "cboOutput").SelectedItem)
+                       Element(Of RadioButton)(wnd, "radGridSize").IsChecked = True
+                       For Each box In {"txtGridX", "txtGridY"}
+                           Element(Of TextBox)(wnd, box).Text = "30"
+                       Next
+                       For Each box In {"txtAngle", "txtBuffer", "txtMinArea", "txtMinGrid"}
+                           Element(Of TextBox)(wnd, box).Text = "0"
+                       Next
+                       Element(Of CheckBox)(wnd, "chkGrid").IsChecked = True
+                       Await wnd.RunAsync()
+                   End Function)
+
+        ' Nodes 30 m apart around the stand's centre: 3 rows of 3.
+        Assert.Equal(Enumerable.Range(1, 9).Select(Function(i) CObj(i.ToString())), Values(plots, "NO_PE"))
+        Dim first = CType(Shapes(plots)(0), MapPoint)
+        Assert.Equal((20.0, 80.0), (first.X, first.Y))
+        Assert.NotEmpty(map.GetLayersAsFlattenedList().OfType(Of GraphicsLayer).Single(Function(l) l.Name = "Graphics").GetElements())
+
+        ' Plots are placed in polygons only.
+        Dim onPoints As New Sondage.PlanSondageTask(New Sondage.GridSizePlanSondageTaskParameters(plots, False, 30, 30), plots, Nothing, map)
+        Await Assert.ThrowsAsync(Of ArgumentException)(Function() onPoints.Execute())
     End Function
 
 End Class

@@ -1,5 +1,6 @@
 Imports System.Threading
 Imports System.Windows
+Imports System.Windows.Controls
 Imports System.Windows.Threading
 Imports ArcGIS.Core.Data
 Imports ArcGIS.Core.Geometry
@@ -18,19 +19,23 @@ Friend Module Host
     Public ReadOnly Projected As SpatialReference = SpatialReferenceBuilder.CreateSpatialReference(32188)
     Private _ui As Dispatcher
 
+    ''' <summary>
+    ''' Mono saves the user settings that were never read as empty values, which the next run
+    ''' would read: each run starts from the add-in's default settings, before any test reads them.
+    ''' </summary>
+    Sub New()
+        Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
+        If Not IO.Directory.Exists(userData) Then Return
+        For Each company In IO.Directory.GetDirectories(userData)
+            For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
+                IO.Directory.Delete(settings, True)
+            Next
+        Next
+    End Sub
+
     ''' <summary>Starts the application's thread once (before any window or task needs it).</summary>
     Public Sub Start()
         If _ui IsNot Nothing Then Return
-        ' Mono saves the user settings that were never read as empty values, which the next run
-        ' would read: each run starts from the add-in's default settings.
-        Dim userData = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
-        If IO.Directory.Exists(userData) Then
-            For Each company In IO.Directory.GetDirectories(userData)
-                For Each settings In IO.Directory.GetDirectories(company, "ArcGISPro_MeldeRio.Tests_*")
-                    IO.Directory.Delete(settings, True)
-                Next
-            Next
-        End If
         Dim ready As New ManualResetEventSlim()
         Dim thread As New Thread(Sub()
                                      If Application.Current Is Nothing Then
@@ -38,6 +43,12 @@ Friend Module Host
                                      End If
                                      Application.Current.MainWindow = New Window()
                                      _ui = Dispatcher.CurrentDispatcher
+                                     AddHandler _ui.UnhandledException, Sub(sender, e)
+                                                                            _failure = e.Exception
+                                                                            e.Handled = True
+                                                                        End Sub
+                                     ' As with WPF, awaits on the application's thread come back to it.
+                                     SynchronizationContext.SetSynchronizationContext(New UiContext())
                                      ready.Set()
                                      Dispatcher.Run()
                                  End Sub) With {.IsBackground = True}
@@ -90,11 +101,11 @@ Friend Module Host
         Return PolygonBuilderEx.CreatePolygon(Pts(x, y, x, y + side, x + side, y + side, x + side, y), Projected)
     End Function
 
-    ''' <summary>Clicks the gallery's item (by its place) and returns the window it opened.</summary>
-    Public Function ClickGalleryItem(Of TWindow As Window)(galleryId As String, index As Integer) As TWindow
+    ''' <summary>Clicks the gallery's item (by its place) and returns the window it opened, once loaded.</summary>
+    Public Async Function ClickGalleryItem(Of TWindow As Window)(galleryId As String, index As Integer) As Task(Of TWindow)
         AddInTests.LoadedModule()
         Dim gallery = CType(FrameworkApplication.CreatePlugIn(galleryId), Gallery)
-        FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index))
+        Await Settle(Sub() FrameworkApplication.Click(gallery, FrameworkApplication.OpenGallery(gallery)(index)))
         Return Application.Current.Windows.OfType(Of TWindow)().Single()
     End Function
 
@@ -128,5 +139,65 @@ Friend Module Host
     Public Function Element(Of T)(window As FrameworkElement, name As String) As T
         Return CType(window.FindName(name), T)
     End Function
+
+    ''' <summary>Clicks the button as the user does, once what the click started is over.</summary>
+    Public Function Click(button As Primitives.ButtonBase) As Task
+        Return Settle(Sub() button.RaiseEvent(New RoutedEventArgs(Primitives.ButtonBase.ClickEvent)))
+    End Function
+
+    ''' <summary>Does what the user does, then waits until what it started on the application's thread (its Async Sub handlers) is over.</summary>
+    Public Async Function Settle(action As Action) As Task
+        Dim before = _pending
+        action()
+        Dim waited = Stopwatch.StartNew()
+        While _pending > before AndAlso _failure Is Nothing
+            If waited.Elapsed > TimeSpan.FromMinutes(2) Then Throw New TimeoutException()
+            Await Task.Delay(20)
+        End While
+        If _failure IsNot Nothing Then
+            Dim failure = _failure
+            _failure = Nothing
+            Throw New InvalidOperationException("A handler failed on the application's thread.", failure)
+        End If
+    End Function
+
+    ''' <summary>What an Async Sub let escape on the application's thread (the host would report it).</summary>
+    Private _failure As Exception
+
+    Private _pending As Integer
+
+    ''' <summary>Posts to the application's dispatcher (Mono's own dispatcher context is not written); counts the Async Sub calls running.</summary>
+    Private Class UiContext
+        Inherits SynchronizationContext
+
+        Public Overrides Sub OperationStarted()
+            Interlocked.Increment(_pending)
+        End Sub
+
+        Public Overrides Sub OperationCompleted()
+            Interlocked.Decrement(_pending)
+        End Sub
+
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub() d(state)))
+        End Sub
+
+        Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
+            If _ui.CheckAccess() Then
+                d(state)
+            Else
+                Dim done As New ManualResetEventSlim()
+                _ui.BeginInvoke(DispatcherPriority.Normal, New Action(Sub()
+                                                                          d(state)
+                                                                          done.Set()
+                                                                      End Sub))
+                done.Wait()
+            End If
+        End Sub
+
+        Public Overrides Function CreateCopy() As SynchronizationContext
+            Return Me
+        End Function
+    End Class
 
 End Module
