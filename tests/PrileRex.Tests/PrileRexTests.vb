@@ -45,6 +45,17 @@ Public Class PrileRexTests
         Dim folder = Path.Combine(out, "Carte")
         Assert.True(File.Exists(Path.Combine(folder, "Carte.nav")))
         Assert.Equal({"150", "250"}, File.ReadAllLines(Path.Combine(folder, "LastPosi.valvobex")))
+        ' Every feature layer of the first map is in the cache: one table for each shape type.
+        Using connection As New SQLiteConnection($"Data Source={Path.Combine(folder, "MobileCache.db")}")
+            connection.Open()
+            Using command As New SQLiteCommand("SELECT shape_type, feature_count FROM Layers ORDER BY shape_type", connection), reader = command.ExecuteReader()
+                Dim layers As New List(Of String)
+                While reader.Read()
+                    layers.Add($"{reader.GetInt64(0)}:{reader.GetInt64(1)}")
+                End While
+                Assert.Equal({"1:1", "3:1", "5:1"}, layers)
+            End Using
+        End Using
     End Function
 
     <Fact>
