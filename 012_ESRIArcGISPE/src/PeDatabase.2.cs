@@ -197,7 +197,18 @@ namespace ESRI.ArcGIS.PE
 			PeDatabase.dbList = list;
 		}
 
+		private static readonly object dbInitLock = new object();
+
 		public static void init(string defs, int mask)
+		{
+			// Another thread waits here until the first init has opened the databases.
+			lock (PeDatabase.dbInitLock)
+			{
+				PeDatabase.initLocked(defs, mask);
+			}
+		}
+
+		private static void initLocked(string defs, int mask)
 		{
 			// Runs only once until uninit; the flag is set first so a nested call through Open
 			// does not run it again.
