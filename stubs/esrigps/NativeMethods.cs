@@ -3,7 +3,8 @@
 // from a serial port (System.IO.Ports) or from a file, on a thread of its own, and hands each one
 // to the connection. A port name COMn is looked up in the environment variable ESRIGPS_COMn (a
 // serial device such as /dev/ttyUSB0, or a file of NMEA sentences); without one it is the serial
-// port of that name (on Windows) or /dev/ttyS(n-1) (elsewhere).
+// port of that name (on Windows) or /dev/ttyS(n-1) (elsewhere). A device path (/dev/ttyS0, the
+// names this machine gives its ports) is the port itself.
 using System;
 using System.Globalization;
 using System.IO;
@@ -68,6 +69,10 @@ namespace ESRI.ArcGIS.Mobile.Gps
         /// </summary>
         private static string SourceOf(string name)
         {
+            if (name.StartsWith("/", StringComparison.Ordinal))
+            {
+                return File.Exists(name) ? name : null;
+            }
             string configured = Environment.GetEnvironmentVariable("ESRIGPS_" + name.ToUpperInvariant());
             if (!string.IsNullOrEmpty(configured))
             {
@@ -93,10 +98,16 @@ namespace ESRI.ArcGIS.Mobile.Gps
 
         internal static IntPtr ComPortInfo_Create(string name, ref ComPortParameters parameters)
         {
-            string source = name == null ? null : SourceOf(name.TrimEnd(':'));
-            if (source == null)
+            if (name == null)
             {
                 throw new InvalidOperationException(ERROR_INVALID_OPERATION);
+            }
+            // A port whose device is missing fails as the device file that is not found, which the
+            // connection reports as a port that does not exist.
+            string source = SourceOf(name.TrimEnd(':'));
+            if (source == null)
+            {
+                throw new FileNotFoundException("The port " + name + " does not exist", name);
             }
             return CoreHandles.New(new Port { Name = name.TrimEnd(':'), Source = source, Parameters = parameters });
         }

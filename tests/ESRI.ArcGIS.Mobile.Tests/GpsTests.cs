@@ -211,11 +211,19 @@ namespace ESRI.ArcGIS.Mobile.Tests
                     Assert.False(gps.IsOpen);
                 }
 
+                // A port named by its device path, as this machine names its serial ports, keeps that name.
+                using (SerialPortGpsConnection gps = new SerialPortGpsConnection { PortName = log })
+                {
+                    gps.Open();
+                    Assert.Equal(log, gps.PortName);
+                    Assert.Equal(log, gps.UsedPortName);
+                }
+
                 // A port whose device does not exist cannot be opened.
                 Environment.SetEnvironmentVariable("ESRIGPS_COM8", log + ".missing");
                 using (SerialPortGpsConnection gps = new SerialPortGpsConnection { PortName = "COM8" })
                 {
-                    Assert.Throws<InvalidOperationException>(() => gps.Open());
+                    Assert.Equal("The port COM8 does not exist", Assert.Throws<IOException>(() => gps.Open()).Message);
                     Assert.False(gps.IsOpen);
                 }
             }

@@ -196,7 +196,8 @@ namespace ESRI.ArcGIS.Mobile.Gps
         {
             get
             {
-                return Convert.ToString(_portName.ToUpper(), CultureInfo.InvariantCulture);
+                // A device path (a serial port of a Unix machine, e.g. /dev/ttyS0) keeps its case.
+                return _portName.StartsWith("/") ? _portName : Convert.ToString(_portName.ToUpper(), CultureInfo.InvariantCulture);
             }
             set
             {
@@ -205,6 +206,13 @@ namespace ESRI.ArcGIS.Mobile.Gps
                 if (string.IsNullOrEmpty(value))
                 {
                     value = "AUTO"; // auto == default value
+                }
+
+                if (value.StartsWith("/"))
+                {
+                    _portName = value;
+                    OnPropertyChanged("PortName");
+                    return;
                 }
 
                 string trimmedPortName = Convert.ToString(value.ToUpper(), CultureInfo.InvariantCulture);
@@ -259,7 +267,7 @@ namespace ESRI.ArcGIS.Mobile.Gps
                 {
                     string curName = NativeMethods.ComPortInfo_GetName(this.NativePortHandle);
                     string tempPortName = curName;
-                    if (tempPortName != null)
+                    if (tempPortName != null && !tempPortName.StartsWith("/"))
                     {
                         tempPortName = tempPortName.Replace(" ", "");
                         if (tempPortName.EndsWith(":"))
