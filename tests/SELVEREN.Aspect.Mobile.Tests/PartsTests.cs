@@ -73,6 +73,8 @@ namespace SELVEREN.Aspect.Mobile.Tests
         [Fact]
         public void PartsBrowserLeadsFromPartTypesThroughCategoriesToThePart()
         {
+            // A part type made on the handheld has no icon of its own: the browser shows icon 0.
+            AddPartType("Valves", "Line");
             AddPart("Points", "V-100", "Gate valve");
             AddPart("Points", "V-200", "Ball valve");
 
