@@ -1,7 +1,5 @@
-using System.IO;
 using System.Linq;
 using Ninject;
-using SELVEREN.Aspect.DataStorage.SqlCe.Catalog;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
 using SELVEREN.Aspect.Mobile.UI.Views;
@@ -18,20 +16,7 @@ namespace SELVEREN.Aspect.Mobile.Tests
     [Collection("Settings folder")]
     public class PartsTests
     {
-        private readonly CatalogManager _catalogManager = Runner.NinjectKernel.Get<CatalogManager>();
-
-        public PartsTests()
-        {
-            // The handheld catalog as the program makes it on its first run.
-            _catalogManager.UnloadCurrentCatalog();
-            if (Directory.Exists(Locations.ActiveCatalogsDirectory))
-                Directory.Delete(Locations.ActiveCatalogsDirectory, true);
-            var catalog = new CatalogInfo(ReservedGuids.HandheldPartsCatalog) { Name = "Custom Catalog", CreatedBy = "Aspect" };
-            CatalogFactory.CreateCatalog(catalog, StorageEngine.SqlCe);
-            _catalogManager.RefreshCatalogs();
-            _catalogManager.LoadPartCatalog(CatalogFactory.GetCatalog(catalog, StorageEngine.SqlCe));
-            new CustomCatalogDefaultLoader(_catalogManager.CurrentCatalog.Storage).LoadData();
-        }
+        private readonly CatalogManager _catalogManager = MapScreen.LoadHandheldCatalog();
 
         private static void AddPartType(string name, string geometry)
         {

@@ -1841,6 +1841,19 @@ namespace ESRI.ArcGIS.Mobile.WinForms
 
 
         /// <summary>
+        /// Raises the <see cref="Control.ParentChanged"/> event. A map taken out of its form keeps
+        /// a window, as on the handheld, so its owner may still invoke on it; here the window goes
+        /// with that of a modal form the map was in when the form closed.
+        /// </summary>
+        /// <param name="e">An <see cref="EventArgs"/> that contains the event data.</param>
+        protected override void OnParentChanged(EventArgs e)
+        {
+            base.OnParentChanged(e);
+            if (Parent == null && !base.IsHandleCreated && !IsDisposed && !Disposing)
+                CreateHandle();
+        }
+
+        /// <summary>
         /// Raises the <c>HandleDestroyed</c> event.
         /// </summary>
         /// <param name="e">A <see cref="EventArgs"/> that contains the event data.</param>
