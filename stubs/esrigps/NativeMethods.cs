@@ -227,7 +227,8 @@ namespace ESRI.ArcGIS.Mobile.Gps
             }
             if (IsFile(driver.Port.Source))
             {
-                driver.Reader = new StreamReader(driver.Port.Source);
+                // The file is followed as it grows: whoever writes it may go on appending.
+                driver.Reader = new StreamReader(new FileStream(driver.Port.Source, FileMode.Open, FileAccess.Read, FileShare.ReadWrite));
             }
             else
             {

@@ -1,5 +1,11 @@
+using System;
+using System.Globalization;
+using System.IO;
 using System.Linq;
+using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Gps;
+using Ninject;
 using Resco.Controls.DetailView;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
@@ -66,6 +72,99 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 // The part's layer is on the map, and its type heads the recent part types.
                 Assert.Contains(screen.Layers.Layers, layer => layer.Name == "Points");
                 Assert.Empty(dialogs.Messages);
+            }
+        }
+
+        /// <summary>
+        /// Map It on the map screen's map: the capture form set up, shown modally while the steps
+        /// run, then the map given back to the map screen.
+        /// </summary>
+        private static DialogResult MapIt(MapScreen screen, GeometryType geometryType, Action<GeometryCaptureForm, GeometryCaptureController> steps, out Geometry geometry)
+        {
+            using (var dialogs = new Dialogs())
+            using (var form = new GeometryCaptureForm())
+            {
+                screen.Form.DetachMap();
+                form.AttachMap(screen.Form.Map);
+                var controller = new GeometryCaptureController(screen.Layers) { View = form };
+                controller.SetGeometryType(geometryType);
+                controller.Activate();
+                controller.UpdateEditMenuState();
+                controller.ResetMapAction();
+
+                dialogs.When<GeometryCaptureForm>(shown => steps(shown, controller));
+                var result = form.ShowDialog();
+                geometry = form.CurrentGeometry;
+                controller.Deactivate();
+                form.DetachMap();
+                screen.Form.AttachMap();
+                dialogs.Check();
+                return result;
+            }
+        }
+
+        private static string Nmea(string sentence)
+        {
+            return "$" + sentence + "*" + sentence.Aggregate(0, (sum, c) => sum ^ c).ToString("X2");
+        }
+
+        /// <summary>A fix at the position (degrees), as a GPS sends it: satellites and PDOP, then the position.</summary>
+        private static string[] Fix(double latitude, double longitude)
+        {
+            Func<double, string> minutes = degrees => ((int)degrees).ToString(CultureInfo.InvariantCulture) + ((degrees - (int)degrees) * 60).ToString("00.00000", CultureInfo.InvariantCulture);
+            return new[]
+            {
+                Nmea("GPGSA,A,3,01,02,03,04,05,06,07,08,,,,,1.8,0.9,1.5"),
+                Nmea("GPGGA,123519," + minutes(latitude) + ",N,0" + minutes(-longitude) + ",W,1,08,0.9,400.0,M,-32.0,M,,")
+            };
+        }
+
+        [Fact]
+        public void LineMappedByGpsAveragingHasOneVertexPerAveragedCapture()
+        {
+            var nmea = Path.Combine(Path.GetTempPath(), "gps-" + Guid.NewGuid().ToString("N") + ".nmea");
+            // Five fixes around each vertex: the preferences average five positions per vertex.
+            Func<double, double, string[][]> vertex = (latitude, longitude) => new[] { -2, -1, 0, 1, 2 }.Select(i => Fix(latitude + i * 0.00001, longitude)).ToArray();
+            File.WriteAllLines(nmea, vertex(34.0560, -117.1950).SelectMany(fix => fix));
+            Environment.SetEnvironmentVariable("ESRIGPS_COM6", nmea);
+            try
+            {
+                using (var screen = new MapScreen("COM6"))
+                {
+                    Geometry line;
+                    var result = MapIt(screen, GeometryType.Polyline, (form, controller) =>
+                    {
+                        Assert.True(controller.CapturingEnabled);
+                        Assert.True(Ui.PumpUntil(() => form.CurrentCoordinateCollection.Count == 1 && !controller.CapturingEnabled));
+                        // One vertex a capture: it stops when the vertex is taken, and Capture,
+                        // once at the next place, starts the next from the position there.
+                        var next = vertex(34.0565, -117.1940);
+                        File.AppendAllLines(nmea, next[0]);
+                        var gps = Runner.NinjectKernel.Get<SerialPortGpsConnection>();
+                        Assert.True(Ui.PumpUntil(() => Math.Abs(gps.Latitude - 34.0565) < 0.0001));
+                        Ui.Tap(form, "mapToolbarControl", 0);
+                        Assert.True(controller.CapturingEnabled);
+                        File.AppendAllLines(nmea, next.Skip(1).SelectMany(fix => fix));
+                        Assert.True(Ui.PumpUntil(() => form.CurrentCoordinateCollection.Count == 2 && !controller.CapturingEnabled));
+                        Ui.Choose(form, "mnuFinish");
+                    }, out line);
+
+                    Assert.Equal(DialogResult.OK, result);
+                    var reference = screen.Form.Map.SpatialReference;
+                    var first = reference.FromGps(-117.1950, 34.0560);
+                    var second = reference.FromGps(-117.1940, 34.0565);
+                    Assert.Equal(2, line.Parts[0].Count);
+                    Assert.Equal(first.X, line.Parts[0][0].X, 2);
+                    Assert.Equal(first.Y, line.Parts[0][0].Y, 2);
+                    Assert.Equal(second.X, line.Parts[0][1].X, 2);
+                    Assert.Equal(second.Y, line.Parts[0][1].Y, 2);
+                }
+            }
+            finally
+            {
+                Runner.NinjectKernel.Get<SerialPortGpsConnection>().Close();
+                Environment.SetEnvironmentVariable("ESRIGPS_COM6", null);
+                File.Delete(nmea);
             }
         }
     }

@@ -15,6 +15,7 @@ using SELVEREN.Aspect.Mobile.UI.Views;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Licensing;
+using SELVEREN.Common.Serialization;
 using Timer = System.Windows.Forms.Timer;
 
 namespace SELVEREN.Aspect.Mobile.Tests
@@ -29,9 +30,14 @@ namespace SELVEREN.Aspect.Mobile.Tests
         public readonly RecordingMapViewForm Form;
         public readonly MapViewController Controller;
 
-        public MapScreen()
+        /// <param name="gpsPort">The GPS port of the preferences (a file of NMEA sentences when ESRIGPS_port names one).</param>
+        public MapScreen(string gpsPort = "COM9")
         {
             // The main menu reads the preferences (GPS port, collection settings) when it is made.
+            Directory.CreateDirectory(Locations.Settings);
+            var preferences = Preferences.Default;
+            preferences.GpsConnectionSettings.PortName = gpsPort;
+            preferences.Serialize(new XmlSerializer<Preferences>(), Locations.PreferencesPath);
             GC.KeepAlive(ViewModelLocator.MainMenu);
             LoadHandheldCatalog();
 
