@@ -75,6 +75,62 @@ namespace SELVEREN.Aspect.Mobile.Tests
             }
         }
 
+        [Fact]
+        public void VertexToolsAddInsertMoveAndDeleteTheVerticesTappedOn()
+        {
+            using (var screen = new MapScreen())
+            {
+                var map = screen.Form.Map;
+                Func<Coordinate, string> metres = c => Math.Round(c.X) + " " + Math.Round(c.Y);
+                string[] expected = null;
+                Geometry line;
+                var result = MapIt(screen, GeometryType.Polyline, (form, controller) =>
+                {
+                    expected = new[] { map.ToMap(120, 40), map.ToMap(200, 40), map.ToMap(120, 160), map.ToMap(40, 160) }.Select(metres).ToArray();
+                    Ui.Choose(form, "mnuAddPoint");
+                    Ui.Tap(map, 40, 40);
+                    Ui.Tap(map, 200, 40);
+                    Ui.Tap(map, 200, 160);
+                    // Insert snaps onto the first segment; move takes the last vertex and drops it.
+                    Ui.Choose(form, "mnuInsertPoint");
+                    Ui.Tap(map, 120, 42);
+                    Ui.Choose(form, "mnuMovePoint");
+                    Ui.Tap(map, 199, 158);
+                    Ui.Tap(map, 120, 160);
+                    Ui.Choose(form, "mnuDeletePoint");
+                    Ui.Tap(map, 41, 41);
+                    Ui.Choose(form, "mnuAddPoint");
+                    Ui.Tap(map, 40, 160);
+                    Ui.Choose(form, "mnuFinish");
+                }, out line);
+
+                Assert.Equal(DialogResult.OK, result);
+                Assert.Equal(expected, line.Parts[0].Select(metres));
+            }
+        }
+
+        [Fact]
+        public void FinishWaitsForEnoughVerticesAndCancelTakesNoGeometry()
+        {
+            using (var screen = new MapScreen())
+            {
+                Geometry line;
+                var result = MapIt(screen, GeometryType.Polyline, (form, controller) =>
+                {
+                    var finish = Ui.Field<MenuItem>(form, "mnuFinish");
+                    Assert.False(finish.Enabled);
+                    Ui.Choose(form, "mnuAddPoint");
+                    Ui.Tap(screen.Form.Map, 40, 40);
+                    Assert.False(finish.Enabled);
+                    Ui.Tap(screen.Form.Map, 200, 40);
+                    Assert.True(finish.Enabled);
+                    Ui.Choose(form, "mnuCancel");
+                }, out line);
+
+                Assert.Equal(DialogResult.Cancel, result);
+            }
+        }
+
         /// <summary>
         /// Map It on the map screen's map: the capture form set up, shown modally while the steps
         /// run, then the map given back to the map screen.

@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Globalization;
+using System.Linq;
 using System.Media;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile;
@@ -651,8 +652,25 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
             }
         }
 
+        /// <summary>
+        /// The sketch holds copies of the listed parts (a geometry copies the parts it is given),
+        /// and the vertex tools edit the sketch: the list takes the sketch's parts back, so the
+        /// vertices added next keep those edits. The last part stays the current one.
+        /// </summary>
         public void UpdateCurrentPolyGeometryFromSketchLayer()
         {
+            var geometry = _sketchLayer != null ? _sketchLayer.Geometry : null;
+            if (geometry == null || geometry.GeometryType == GeometryType.Point)
+            {
+                return;
+            }
+
+            ListOfCoordinateCollections = geometry.Parts.Select(part => new CoordinateCollection(part)).ToList();
+            if (ListOfCoordinateCollections.Count == 0)
+            {
+                ListOfCoordinateCollections.Add(new CoordinateCollection());
+            }
+            _geometryCoordinateCollection = ListOfCoordinateCollections[ListOfCoordinateCollections.Count - 1];
         }
 
         #region event handling
