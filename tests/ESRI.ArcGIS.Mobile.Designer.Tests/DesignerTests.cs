@@ -15,7 +15,7 @@ namespace ESRI.ArcGIS.Mobile.Designer.Tests
     {
         private const string Designer = "ESRI.ArcGIS.Mobile.Designer.";
 
-        [Fact(Skip = "The map control needs 001's native core stand-in (ESRIMobileCore), not there yet.")]
+        [Fact]
         public void MapDesignerLinksACacheAndTheScaleBarAndOffersTheCollectionsOnItsSmartTag()
         {
             using (DesignHost host = new DesignHost())
