@@ -1,8 +1,11 @@
 // Stand-in for ESRIMobileCore.dll (the native map renderer and cache engine of ESRI.ArcGIS.Mobile):
-// the features of a server's answer as the sync agents hand them to the cache engine.
+// the features of a server's answer as the sync agents hand them to the cache engine, and as the
+// engine writes them into a data package.
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Text;
 
 namespace ESRI.ArcGIS.Mobile
@@ -47,6 +50,74 @@ namespace ESRI.ArcGIS.Mobile
                 }
             }
             return features;
+        }
+
+        /// <summary>
+        /// Writes features, then the ids of removed ones, in the form ReadFeatures reads.
+        /// </summary>
+        internal static void WriteFeatures(Stream stream, CoreLayer layer, IEnumerable<CoreFeature> features, IEnumerable<int> removed)
+        {
+            List<CoreFeature> kept = features.ToList();
+            List<int> removedIds = removed.ToList();
+            // Strings as the cache classes write them to the server.
+            BinaryWriter writer = new FeatureCaching.Synchronization.ServerBinaryWriter(stream, FeatureCaching.CacheVersion.Version100);
+            writer.Write(kept.Count + removedIds.Count);
+            foreach (CoreFeature feature in kept)
+            {
+                writer.Write(feature.Fid);
+                writer.Write(false);
+                for (int f = 0; f < layer.Schema.Fields.Count; f++)
+                {
+                    object value = f == layer.Schema.FidIndex ? feature.Fid : feature.Values[f];
+                    writer.Write(value != null && value != DBNull.Value);
+                    if (value != null && value != DBNull.Value)
+                    {
+                        WriteValue(writer, layer.Schema.Fields[f].NativeType, value);
+                    }
+                }
+                byte[] geometry = feature.Geometry == null ? new byte[0] : feature.Geometry.ToBytes();
+                writer.Write(geometry.Length);
+                writer.Write(geometry);
+            }
+            foreach (int fid in removedIds)
+            {
+                writer.Write(fid);
+                writer.Write(true);
+            }
+            writer.Flush();
+        }
+
+        private static void WriteValue(BinaryWriter writer, NativeFieldType type, object value)
+        {
+            switch (type)
+            {
+                case NativeFieldType.Int16:
+                    writer.Write(Convert.ToInt16(value, CultureInfo.InvariantCulture));
+                    break;
+                case NativeFieldType.Int32:
+                case NativeFieldType.Oid:
+                    writer.Write(Convert.ToInt32(value, CultureInfo.InvariantCulture));
+                    break;
+                case NativeFieldType.Single:
+                    writer.Write(Convert.ToSingle(value, CultureInfo.InvariantCulture));
+                    break;
+                case NativeFieldType.Double:
+                    writer.Write(Convert.ToDouble(value, CultureInfo.InvariantCulture));
+                    break;
+                case NativeFieldType.Date:
+                case NativeFieldType.DateTime:
+                    writer.Write(Convert.ToDateTime(value, CultureInfo.InvariantCulture).ToOADate());
+                    break;
+                case NativeFieldType.Blob:
+                case NativeFieldType.Raster:
+                    byte[] data = (byte[])CoreValues.ToStored(type, value);
+                    writer.Write(data.Length);
+                    writer.Write(data);
+                    break;
+                default:
+                    writer.Write((string)CoreValues.ToStored(type, value));
+                    break;
+            }
         }
 
         private sealed class ServerReader : BinaryReader

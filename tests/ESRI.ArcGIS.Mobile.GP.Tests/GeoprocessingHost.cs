@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Linq;
+using System.Text;
 using ESRI.ArcGIS.DataSourcesFile;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
@@ -19,7 +21,16 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
 
         public readonly string Folder;
         public readonly string MapDocument;
-        public readonly byte[] MapSchema = { 0x4d, 0x53, 0x01, 0x02, 0x03 };
+        /// <summary>
+        /// The mobile cache schema of the document's map (what the desktop generates for it): one
+        /// point layer, Parcels.
+        /// </summary>
+        public readonly byte[] MapSchema = Encoding.UTF8.GetBytes(
+            "{\"MapName\":\"Parcels\",\"Version\":14,\"CoordinateSystem\":\"GEOGCS[\\\"GCS_WGS_1984\\\",DATUM[\\\"D_WGS_1984\\\"," +
+            "SPHEROID[\\\"WGS_1984\\\",6378137.0,298.257223563]],PRIMEM[\\\"Greenwich\\\",0.0],UNIT[\\\"Degree\\\",0.0174532925199433]]\"," +
+            "\"UnitFactoryCode\":9102,\"FullExtent\":[11,47,12,48],\"Layers\":[{\"Id\":0,\"Name\":\"Parcels\",\"GeometryType\":1,\"EditingType\":3," +
+            "\"FidField\":\"OBJECTID\",\"Fields\":[{\"Name\":\"OBJECTID\",\"Type\":6,\"Editable\":false,\"Nullable\":false}," +
+            "{\"Name\":\"OWNER\",\"Type\":4,\"Length\":40}]}]}");
         public readonly byte[] ProjectTemplate = { 0x3c, 0x61, 0x6d, 0x70, 0x2f, 0x3e };
         public readonly GPEnvironmentManagerClass Environment = new GPEnvironmentManagerClass();
         public readonly StepProgressorClass Progressor = new StepProgressorClass();
@@ -85,6 +96,16 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
         {
             Registry.LocalMachine.DeleteSubKeyTree(InstallKey, false);
             Directory.Delete(Folder, true);
+            // The create tool reads the document's layers from a throw-away cache it leaves in the
+            // temporary folder.
+            foreach (string cache in Directory.GetDirectories(Path.GetTempPath(), "????????.???"))
+            {
+                string schema = Path.Combine(cache, "MapSchema.bin");
+                if (File.Exists(schema) && File.ReadAllBytes(schema).SequenceEqual(MapSchema))
+                {
+                    Directory.Delete(cache, true);
+                }
+            }
         }
     }
 }

@@ -4,7 +4,9 @@ using System.Linq;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Geodatabase;
 using ESRI.ArcGIS.Geoprocessing;
+using ESRI.ArcGIS.Mobile.FeatureCaching;
 using Xunit;
+using Point = ESRI.ArcGIS.Mobile.Geometries.Point;
 
 namespace ESRI.ArcGIS.Mobile.GP.Tests
 {
@@ -41,7 +43,7 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
         }
 
         [Fact]
-        public void CreateMobileMapWritesTheProjectAndTheMapSchemaThenSynchronizeOpensTheCache()
+        public void CreateMobileMapMakesTheCacheThenSynchronizeSendsItsEditsToTheDocument()
         {
             using (GeoprocessingHost host = new GeoprocessingHost())
             {
@@ -50,31 +52,62 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
                 IArray parameters = create.ParameterInfo;
                 GeoprocessingHost.Set(parameters, 0, host.MapDocument);
                 GeoprocessingHost.Set(parameters, 1, output);
-                GeoprocessingHost.Set(parameters, 2, "true");
 
                 GPMessagesClass messages = host.Run(create, parameters);
 
                 Assert.Empty(Errors(messages));
+                // A layer whose data could not be extracted is a warning.
                 Assert.DoesNotContain(All(messages), m => m.Type == esriGPMessageType.esriGPMessageTypeWarning);
                 Assert.Equal(host.ProjectTemplate, File.ReadAllBytes(Path.Combine(output, "Field.amp")));
-                Assert.Equal(host.MapSchema, File.ReadAllBytes(Path.Combine(output, "MobileCache", "MapSchema.bin")));
+                string cacheFolder = Path.Combine(output, "MobileCache");
+                Assert.Equal(host.MapSchema, File.ReadAllBytes(Path.Combine(cacheFolder, "MapSchema.bin")));
                 Assert.Equal(output, GeoprocessingHost.Value(parameters, 6).GetAsText());
 
                 // Run again: the cache is there, and is replaced only when output may be overwritten.
                 Assert.Equal(new[] { OutputAlreadyExists }, Errors(host.Run(create, parameters)));
                 host.Environment.OverwriteOutput = true;
                 Assert.Empty(Errors(host.Run(create, parameters)));
-                Assert.True(File.Exists(Path.Combine(output, "MobileCache", "MapSchema.bin")));
+
+                // Two parcels captured in the field.
+                using (MobileCache cache = new MobileCache(cacheFolder))
+                {
+                    cache.Open();
+                    FeatureSource parcels = cache.FeatureSources["Parcels"];
+                    FeatureDataTable table = parcels.GetDataTable();
+                    foreach (string owner in new[] { "Huber", "Moser" })
+                    {
+                        FeatureDataRow row = table.NewRow();
+                        row.Geometry = new Point(11.5, 47.5);
+                        row["OWNER"] = owner;
+                        table.Rows.Add(row);
+                    }
+                    Assert.Equal(2, parcels.SaveEdits(table));
+                }
 
                 IGPFunction2 synchronize = host.Tool("SynchronizeMobileCache");
                 IArray syncParameters = synchronize.ParameterInfo;
                 GeoprocessingHost.Set(syncParameters, 0, host.MapDocument);
-                GeoprocessingHost.Set(syncParameters, 1, Path.Combine(output, "MobileCache"));
+                GeoprocessingHost.Set(syncParameters, 1, cacheFolder);
                 ((IGPMultiValue)GeoprocessingHost.Value(syncParameters, 4)).AddValue(new GPStringClass { Value = "Parcels" });
 
-                // The cache engine (001's native core) has no stand-in yet: opening the cache is
-                // as far as the synchronization goes.
-                Assert.Equal(new[] { ErrorOpeningMobileCache }, Errors(host.Run(synchronize, syncParameters)));
+                GPMessagesClass synchronized = host.Run(synchronize, syncParameters);
+
+                Assert.Empty(Errors(synchronized));
+                Assert.DoesNotContain(All(synchronized), m => m.Type == esriGPMessageType.esriGPMessageTypeWarning);
+                Assert.Contains(All(synchronized), m => m.Description.StartsWith("Number of new features uploaded") && m.Description.EndsWith(" 2"));
+                // The document took the edits, and has nothing new to send back, then or later.
+                Assert.DoesNotContain(All(synchronized), m => m.Description.StartsWith("Number of features"));
+                synchronized = host.Run(synchronize, syncParameters);
+                Assert.Empty(Errors(synchronized));
+                Assert.DoesNotContain(All(synchronized), m => m.Description.StartsWith("Number of"));
+                using (MobileCache cache = new MobileCache(cacheFolder))
+                {
+                    cache.Open();
+                    FeatureSource parcels = cache.FeatureSources["Parcels"];
+                    Assert.False(parcels.HasEdits);
+                    Assert.Equal(2, parcels.GetFeatureCount(EditState.Original));
+                }
+                Assert.Equal(new[] { "MapSchema.bin", "MobileCache.db" }, Directory.GetFileSystemEntries(cacheFolder).Select(Path.GetFileName).OrderBy(n => n));
             }
         }
 
@@ -101,6 +134,10 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
                 GeoprocessingHost.Set(syncParameters, 1, host.Folder);
                 ((IGPMultiValue)GeoprocessingHost.Value(syncParameters, 4)).AddValue(new GPStringClass { Value = "Parcels" });
                 Assert.Equal(new[] { null, Message(CacheDoesNotExist), null, null, null, null, null }, ParameterErrors(host.Run(synchronize, syncParameters)));
+
+                // A cache whose schema the cache engine can't read.
+                File.WriteAllText(Path.Combine(host.Folder, "MapSchema.bin"), "not a schema");
+                Assert.Equal(new[] { ErrorOpeningMobileCache }, Errors(host.Run(synchronize, syncParameters)));
             }
         }
     }
