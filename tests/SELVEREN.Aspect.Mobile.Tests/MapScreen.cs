@@ -5,9 +5,13 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using ESRI.ArcGIS.Mobile.Geometries;
+using Point = System.Drawing.Point;
 using Ninject;
 using Resco.Controls.CommonControls;
 using SELVEREN.Aspect.DataStorage.SqlCe.Catalog;
+using SELVEREN.Aspect.DataStorage;
+using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Mobile.ArcGIS;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
@@ -27,8 +31,8 @@ namespace SELVEREN.Aspect.Mobile.Tests
     internal sealed class MapScreen : IDisposable
     {
         public readonly ProjectManager Projects = Runner.NinjectKernel.Get<ProjectManager>();
-        public readonly RecordingMapViewForm Form;
-        public readonly MapViewController Controller;
+        public RecordingMapViewForm Form;
+        public MapViewController Controller;
 
         /// <param name="gpsPort">The GPS port of the preferences (a file of NMEA sentences when ESRIGPS_port names one).</param>
         public MapScreen(string gpsPort = "COM9")
@@ -49,12 +53,35 @@ namespace SELVEREN.Aspect.Mobile.Tests
             info.CreatedBy = "Ann";
             ProjectFactory.CreateProject(info, StorageEngine.SqlCe);
             Projects.LoadProject(ProjectFactory.GetProject(info, StorageEngine.SqlCe));
+            Open();
+        }
 
+        private void Open()
+        {
             Form = new RecordingMapViewForm();
             Controller = new MapViewController(Form.Map, Runner.NinjectKernel.Get<LicenseProvider<AspectLicense>>());
             Controller.View = Form;
             Form.Show();
             Application.DoEvents();
+        }
+
+        /// <summary>Closes the map screen and opens it again on the project.</summary>
+        public void Reopen()
+        {
+            Controller.Dispose();
+            Form.Dispose();
+            Open();
+        }
+
+        /// <summary>Stores a point part as the part workflow saves it, with its label.</summary>
+        public SpatialFeature AddPart(string partType, string label, double x, double y)
+        {
+            var type = Storage.GetFeatureLayer(new LayerKey(partType, ReservedGuids.HandheldPartsCatalog))
+                       ?? new SpatialFeatureType(partType, GeometryType.Point, ReservedGuids.HandheldPartsCatalog) { IsNew = true };
+            var feature = new SpatialFeature(type, Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(x, y));
+            feature.Save(Storage);
+            feature.SaveLabel(Storage, new FeatureLabel { Text = label });
+            return feature;
         }
 
         public ProjectStorage Storage

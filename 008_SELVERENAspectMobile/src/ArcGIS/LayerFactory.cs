@@ -256,7 +256,8 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 			}
 
 			// Saved visibility for features and labels is applied on top of the new layer's
-			// defaults, but only when settings exist for this layer id.
+			// defaults (labels shown), but only when settings exist for this layer id.
+			layer.ShowLabels = true;
 			LayerSettings layerSettings = LayerSettings.GetSettings(projectStorage, layer.LayerId);
 			if (layerSettings != null)
 			{

@@ -316,7 +316,6 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
             layer.AttachedGeometryLayers = attachedLayers;
 
             layer.DisableDraw = true;
-            layer.ShowLabels = true;
             InsertLayer(layer);
         }
 

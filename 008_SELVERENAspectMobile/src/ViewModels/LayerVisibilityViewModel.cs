@@ -203,17 +203,10 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
 		{
 			foreach (MapLayerExViewModel layer in ObjectLayers)
 			{
-				// New settings are built from the current check box states only when none are
-				// stored for the layer; stored settings are saved as they were read.
-				LayerSettings settings = LayerSettings.GetSettings( _storage, layer.LayerId );
-				if ( settings == null )
-				{
-					settings = new LayerSettings
-					           	{
-					           		FeaturesVisible = layer.Visible,
-					           		LabelsVisible = layer.ShowLabels
-					           	};
-				}
+				// The stored settings keep their other values and take the current check box states.
+				LayerSettings settings = LayerSettings.GetSettings( _storage, layer.LayerId ) ?? new LayerSettings();
+				settings.FeaturesVisible = layer.Visible;
+				settings.LabelsVisible = layer.ShowLabels;
 
 				settings.Save( _storage, layer.LayerId );
 			}
