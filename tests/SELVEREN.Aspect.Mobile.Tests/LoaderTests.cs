@@ -1,3 +1,5 @@
+using System;
+using System.Diagnostics;
 using System.IO;
 using System.Reflection;
 using SELVEREN.Aspect.Mobile.Loader;
@@ -7,8 +9,8 @@ using Xunit;
 namespace SELVEREN.Aspect.Mobile.Tests
 {
     /// <summary>
-    /// The handheld program's maintenance switches, run through the loader's Main as the command
-    /// line gives them.
+    /// M1 and M2: the handheld program started by its loader, and the loader's maintenance
+    /// switches, run through the loader's Main as the command line gives them.
     /// </summary>
     [Collection("Settings folder")]
     public class LoaderTests
@@ -20,6 +22,69 @@ namespace SELVEREN.Aspect.Mobile.Tests
         private static void RunLoader(params string[] args)
         {
             typeof(Program).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { args });
+        }
+
+        /// <summary>The loader started as the README starts it, with a home, temp folder and display of its own.</summary>
+        private static Process StartProgram(string home)
+        {
+            var start = new ProcessStartInfo("mono", "SELVEREN.Aspect.Mobile.Loader.exe")
+            {
+                WorkingDirectory = Path.GetDirectoryName(typeof(Program).Assembly.Location),
+                UseShellExecute = false
+            };
+            start.EnvironmentVariables["HOME"] = home;
+            start.EnvironmentVariables["XDG_CONFIG_HOME"] = Path.Combine(home, ".config");
+            start.EnvironmentVariables["TMPDIR"] = home;
+            start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            return Process.Start(start);
+        }
+
+        [Fact]
+        public void StartOnAFreshDeviceMakesTheCustomCatalogAndShowsTheMainMenuOnce()
+        {
+            var home = Path.Combine(Path.GetTempPath(), "SELVEREN.Aspect.Mobile.Tests", "start");
+            if (Directory.Exists(home))
+                Directory.Delete(home, true);
+            Directory.CreateDirectory(home);
+            var settings = Path.Combine(home, ".config", Locations.Settings.Substring(Locations.ApplicationData.Length + 1));
+            var log = Path.Combine(settings, "Logs", "Aspect_log.txt");
+
+            using (var program = StartProgram(home))
+            {
+                try
+                {
+                    // The main menu runs once the log tells of the start.
+                    Assert.True(Ui.PumpUntil(() => File.Exists(log) && ReadShared(log).Contains("Application Starting..."), 60000));
+                    Assert.True(File.Exists(Path.Combine(settings, "Catalog", ReservedGuids.HandheldPartsCatalog.ToString(), "Custom Catalog.jac")));
+                    Assert.False(program.HasExited);
+
+                    // A second start while the first runs ends at once without a second main menu.
+                    using (var second = StartProgram(home))
+                    {
+                        Assert.True(second.WaitForExit(30000));
+                        Assert.Equal(0, second.ExitCode);
+                    }
+                    Assert.Equal(1, CountOf(ReadShared(log), "Application Starting..."));
+                    Assert.False(program.HasExited);
+                }
+                finally
+                {
+                    if (!program.HasExited)
+                        program.Kill();
+                }
+            }
+        }
+
+        private static string ReadShared(string path)
+        {
+            using (var stream = new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            using (var reader = new StreamReader(stream))
+                return reader.ReadToEnd();
+        }
+
+        private static int CountOf(string text, string part)
+        {
+            return text.Split(new[] { part }, StringSplitOptions.None).Length - 1;
         }
 
         [Fact]
