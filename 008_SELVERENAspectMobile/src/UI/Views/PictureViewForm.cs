@@ -209,8 +209,9 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                 using (var picture = ResizePicture(thumbnail, resizedBounds, imageBounds))
 		        {
                     // The list item refers to this picture by its index, so images must be added
-                    // in the same order as items.
-                    imageList1.Images.Add(picture);
+                    // in the same order as items. The list keeps a copy: it draws its images
+                    // after this picture is disposed.
+                    imageList1.Images.Add(new System.Drawing.Bitmap(picture));
                     
                     listView1.View = View.LargeIcon;
                     var imageItem = new ListViewItem
