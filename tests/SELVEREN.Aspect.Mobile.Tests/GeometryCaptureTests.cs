@@ -190,7 +190,8 @@ namespace SELVEREN.Aspect.Mobile.Tests
                     Geometry line;
                     var result = MapIt(screen, GeometryType.Polyline, (form, controller) =>
                     {
-                        Assert.True(controller.CapturingEnabled);
+                        // Map It starts capturing from the GPS (the first vertex may be taken before
+                        // this step runs).
                         Assert.True(Ui.PumpUntil(() => form.CurrentCoordinateCollection.Count == 1 && !controller.CapturingEnabled));
                         // One vertex a capture: it stops when the vertex is taken, and Capture,
                         // once at the next place, starts the next from the position there.
