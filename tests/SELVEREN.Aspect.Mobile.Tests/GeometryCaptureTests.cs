@@ -165,7 +165,7 @@ namespace SELVEREN.Aspect.Mobile.Tests
         }
 
         /// <summary>A fix at the position (degrees), as a GPS sends it: satellites and PDOP, then the position.</summary>
-        private static string[] Fix(double latitude, double longitude)
+        internal static string[] Fix(double latitude, double longitude)
         {
             Func<double, string> minutes = degrees => ((int)degrees).ToString(CultureInfo.InvariantCulture) + ((degrees - (int)degrees) * 60).ToString("00.00000", CultureInfo.InvariantCulture);
             return new[]

@@ -1,8 +1,12 @@
 using System;
+using System.Globalization;
+using System.IO;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.Gps;
+using Ninject;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
 using Xunit;
@@ -111,6 +115,47 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 changeAndSave(viewModel => viewModel.AllLayersVisible = true);
                 screen.Reopen();
                 Assert.True(screen.Layers.Layers.Single(layer => layer.Name == "Points").Visible);
+            }
+        }
+
+        [Fact]
+        public void NavigateToAPartShowsTheDistanceFromTheGpsPosition()
+        {
+            var nmea = Path.Combine(Path.GetTempPath(), "gps-" + Guid.NewGuid().ToString("N") + ".nmea");
+            File.WriteAllLines(nmea, GeometryCaptureTests.Fix(34.0565, -117.1950));
+            Environment.SetEnvironmentVariable("ESRIGPS_COM6", nmea);
+            try
+            {
+                using (var screen = new MapScreen("COM6"))
+                {
+                    var part = screen.Form.Map.SpatialReference.FromGps(-117.1950, 34.0560);
+                    screen.AddPart("Points", "Valve 1", part.X, part.Y);
+                    screen.Reopen();
+                    var map = screen.Form.Map;
+                    // The GPS is turned on from the menu and has its fix.
+                    Ui.Choose(screen.Form, "toggleGps");
+                    var gps = Runner.NinjectKernel.Get<SerialPortGpsConnection>();
+                    Assert.True(Ui.PumpUntil(() => Math.Abs(gps.Latitude - 34.0565) < 0.00001));
+                    Ui.Tap(screen.Form, "mapToolbar", 0);
+                    var at = map.ToClient(part);
+                    Ui.Tap(map, at.X, at.Y);
+
+                    screen.Form.ShownMenu.MenuItems[2].PerformClick();
+
+                    // Each new position the GPS sends shows the distance: here 0.001 degrees of
+                    // latitude (about 111 metres) north of the part.
+                    File.AppendAllLines(nmea, GeometryCaptureTests.Fix(34.0570, -117.1950).Skip(1));
+                    var distance = Ui.Field<TextBox>(screen.Form, "textBoxDistance");
+                    Assert.True(Ui.PumpUntil(() => distance.Text.EndsWith(" feet")));
+                    var feet = double.Parse(distance.Text.Split(' ')[0], CultureInfo.CurrentCulture);
+                    Assert.InRange(feet, 360, 368);
+                }
+            }
+            finally
+            {
+                Runner.NinjectKernel.Get<SerialPortGpsConnection>().Close();
+                Environment.SetEnvironmentVariable("ESRIGPS_COM6", null);
+                File.Delete(nmea);
             }
         }
     }

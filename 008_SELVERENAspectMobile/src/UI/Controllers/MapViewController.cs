@@ -438,6 +438,9 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
         {
             if (disposing)
             {
+                // a map screen closed while navigating leaves the GPS connection, which outlives it
+                this.StopCollectingPoints();
+
                 // clean up the part context menu
                 if (this._partContextMenu != null)
                 {
