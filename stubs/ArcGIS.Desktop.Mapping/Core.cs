@@ -182,19 +182,24 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
     }
 
     /// <summary>
-    /// The host's data-management tools on the stand-in's data: a table is named by a layer of the active map
+    /// The host's data-management tools on the stand-in's data: a table is named by a layer of a map (the active view's or the project's)
     /// or by "geodatabase path/dataset name".
     /// </summary>
     internal static class HostTools
     {
         private static IGPResult Done(params string[] values) => new GPResult(values);
+
+        /// <summary>The maps a tool finds its layers in: the active view's, then the project's (a command-line run opens no view).</summary>
+        private static IEnumerable<Map> Maps => new[] { MapView.Active?.Map }
+            .Concat(ArcGIS.Desktop.Core.Project.Current?.GetItems<MapProjectItem>().Select(i => i.GetMap()) ?? Enumerable.Empty<Map>())
+            .Where(m => m != null).Distinct();
         private static IGPResult Failed(string message) => new GPResult(null, new[] { new GPMessage(GPMessageType.Error, message, 1) });
 
         internal static Table FindTable(string name)
         {
-            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
+            var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
             if (layer != null) return layer.GetTable();
-            var table = MapView.Active?.Map.StandaloneTables.FirstOrDefault(t => t.Name == name);
+            var table = Maps.SelectMany(m => m.StandaloneTables).FirstOrDefault(t => t.Name == name);
             if (table != null) return table.GetTable();
             var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(name), UriKind.RelativeOrAbsolute)));
             return gdb.OpenDataset<Table>(System.IO.Path.GetFileName(name));
@@ -250,13 +255,13 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         }
 
         /// <summary>
-        /// in_raster (a raster layer of the active map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
+        /// in_raster (a raster layer of a map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
         /// format (TIFF), resampling, -, tile_size ("width height" in cells): the raster's file cut with GDAL into tiles
         /// named base name and number from 0, row by row from the top left.
         /// </summary>
         public static IGPResult SplitRaster(IReadOnlyList<string> v)
         {
-            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
+            var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
             var path = layer?.GetPath() is Uri uri ? (uri.IsAbsoluteUri ? uri.LocalPath : uri.OriginalString) : v[0];
             if (!System.IO.File.Exists(path)) return Failed("Raster not found: " + v[0]);
             var size = v[7].Split(' ').Select(int.Parse).ToArray();
@@ -300,7 +305,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(System.IO.Path.Combine(v[0], v[1]));
         }
 
-        /// <summary>Input_Features (";" between them: layers of the active map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
+        /// <summary>Input_Features (";" between them: layers of a map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
         public static IGPResult FeatureClassToGeodatabase(IReadOnlyList<string> v)
         {
             if (v[1].EndsWith(".gpkg", StringComparison.OrdinalIgnoreCase)) return FeatureClassToGeoPackage(v);
@@ -308,7 +313,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             var written = new List<string>();
             foreach (var input in v[0].Split(';'))
             {
-                var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
                 FeatureClass source;
                 try { source = layer?.GetFeatureClass() ?? (FeatureClass)FindTable(input); }
                 catch (GeodatabaseException ex) { return Failed(ex.Message); }
@@ -340,7 +345,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             using (var geopackage = OSGeo.OGR.Ogr.Open(v[1], 1))
                 foreach (var input in v[0].Split(';'))
                 {
-                    var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                    var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
                     if (layer == null) return Failed("Layer not found: " + input);
                     var featureClass = layer.GetFeatureClass();
                     var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
@@ -380,14 +385,14 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         }
 
         /// <summary>
-        /// in_map (the active map), output_file, ..., extent, ..., title: a zip holding the package's mobile
+        /// in_map (a map of the project), output_file, ..., extent, ..., title: a zip holding the package's mobile
         /// geodatabase (p20/tempandroid.geodatabase, SQLite: one table a layer with its features' JSON shape and
         /// attributes, and GDB_ServiceItems describing each layer, read only) and its map (p20/map.mmap, JSON).
         /// </summary>
         public static IGPResult CreateMobileMapPackage(IReadOnlyList<string> v)
         {
-            var map = MapView.Active?.Map;
-            if (map == null || map.Name != v[0]) return Failed("Map not found: " + v[0]);
+            var map = Maps.FirstOrDefault(m => m.Name == v[0]);
+            if (map == null) return Failed("Map not found: " + v[0]);
             var layers = map.GetLayersAsFlattenedList().OfType<FeatureLayer>().ToList();
             var folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "mmpk_" + Guid.NewGuid().ToString("N"));
             System.IO.Directory.CreateDirectory(System.IO.Path.Combine(folder, "p20"));

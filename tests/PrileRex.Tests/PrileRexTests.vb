@@ -58,7 +58,7 @@ Public Class PrileRexTests
         End Using
     End Function
 
-    <Fact(Skip:="Blocked in the host stand-in: its geoprocessing tools (stubs/ArcGIS.Desktop.Mapping, HostTools) find layers and maps only in the active map view, and a command-line run opens none.")>
+    <Fact>
     Public Async Function AndroidMap_WritesNavAndEditableGeodatabase() As Task
         Dim out = NewFolder()
         OpenProjectBehindTheCheck(out)
