@@ -489,6 +489,19 @@ namespace ArcGIS.Core.Geometry
         /// <summary>The common part of two polygons (NetTopologySuite's overlay); empty when they only touch.</summary>
         public Geometry Intersection(Geometry a, Geometry b) => Nts.ToPolygon(Nts.Of(a).Intersection(Nts.Of(b)), a.SpatialReference);
 
+        /// <summary>What of the geometry lies outside the other (NetTopologySuite's overlay), of the geometry's own type; empty when nothing is left.</summary>
+        public Geometry Difference(Geometry a, Geometry b) => Nts.ToGeometry(Nts.Of(a).Difference(Nts.Of(b)), a);
+
+        /// <summary>The geometry with the vertices removed that lie within the deviation of the line through their neighbours (Douglas-Peucker, part by part).</summary>
+        public Geometry Generalize(Geometry g, double maxDeviation, bool removeDegenerateParts = false, bool preserveCurves = false)
+        {
+            if (!(g is Multipart m)) return g;
+            var parts = m.PartPoints.Select(p => Nts.Line(p)).Select(l => NetTopologySuite.Simplify.DouglasPeuckerSimplifier.Simplify(l, maxDeviation))
+                .Select(l => l.Coordinates.Select(c => new MapPoint(c.X, c.Y, g.SpatialReference)).ToList())
+                .Where(p => !removeDegenerateParts || p.Count >= (g is Polygon ? 4 : 2));
+            return g is Polygon ? (Geometry)new Polygon(parts, g.SpatialReference) : new Polyline(parts, g.SpatialReference);
+        }
+
         /// <summary>Polygons overlap when their common part has an area.</summary>
         public bool Overlaps(Geometry a, Geometry b) => a.Extent.Intersects(b.Extent) && Nts.Of(a).Intersection(Nts.Of(b)).Area > 0;
 
@@ -553,13 +566,32 @@ namespace ArcGIS.Core.Geometry
         private static NetTopologySuite.Geometries.Coordinate[] Ring(IEnumerable<MapPoint> ring)
             => ring.Select(p => new NetTopologySuite.Geometries.Coordinate(p.X, p.Y)).ToArray();
 
+        public static NetTopologySuite.Geometries.LineString Line(IEnumerable<MapPoint> points) => Factory.CreateLineString(Ring(points));
+
         public static NetTopologySuite.Geometries.Geometry Of(Geometry g)
         {
-            if (!(g is Polygon polygon)) throw new NotSupportedException("The host stand-in overlays polygons only.");
+            if (g is MapPoint point) return Factory.CreatePoint(new NetTopologySuite.Geometries.Coordinate(point.X, point.Y));
+            if (g is Multipoint multipoint) return Factory.CreateMultiPointFromCoords(Ring(multipoint.PointList));
+            if (g is Polyline polyline) return Factory.CreateMultiLineString(polyline.PartPoints.Select(p => Line(p)).ToArray());
+            if (!(g is Polygon polygon)) throw new NotSupportedException("The host stand-in overlays points, lines and polygons only.");
             NetTopologySuite.Geometries.Geometry outer = Factory.CreatePolygon();
             foreach (var ring in polygon.PartPoints.Where(r => Planar.RingArea(r) > 0)) outer = outer.Union(Factory.CreatePolygon(Ring(ring)));
             foreach (var hole in polygon.PartPoints.Where(r => Planar.RingArea(r) < 0)) outer = outer.Difference(Factory.CreatePolygon(Ring(hole)));
             return outer;
+        }
+
+        /// <summary>An overlay's result as a geometry of the same type as the model (its parts of that dimension).</summary>
+        public static Geometry ToGeometry(NetTopologySuite.Geometries.Geometry g, Geometry model)
+        {
+            var sr = model.SpatialReference;
+            var parts = Enumerable.Range(0, g.NumGeometries).Select(g.GetGeometryN).Where(p => !p.IsEmpty).ToList();
+            switch (model)
+            {
+                case Polygon _: return ToPolygon(g, sr);
+                case Polyline _: return new Polyline(parts.OfType<NetTopologySuite.Geometries.LineString>().Select(l => l.Coordinates.Select(c => new MapPoint(c.X, c.Y, sr))), sr);
+                case Multipoint _: return new Multipoint(parts.OfType<NetTopologySuite.Geometries.Point>().Select(p => new MapPoint(p.X, p.Y, sr)), sr);
+                default: return parts.OfType<NetTopologySuite.Geometries.Point>().Select(p => new MapPoint(p.X, p.Y, sr)).FirstOrDefault() ?? new MapPoint(double.NaN, double.NaN, sr);
+            }
         }
 
         public static Polygon ToPolygon(NetTopologySuite.Geometries.Geometry g, SpatialReference sr)

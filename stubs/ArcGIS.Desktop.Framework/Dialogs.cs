@@ -11,13 +11,19 @@ namespace ArcGIS.Desktop.Framework.Dialogs
 {
     public static class MessageBox
     {
-        public static MessageBoxResult Show(string text) => System.Windows.MessageBox.Show(text);
-        public static MessageBoxResult Show(string text, string caption) => System.Windows.MessageBox.Show(text, caption);
-        public static MessageBoxResult Show(string text, string caption, MessageBoxButton button) => System.Windows.MessageBox.Show(text, caption, button);
+        /// <summary>Host's part: the user's answer to a question (text, buttons); when not set, WPF's message box answers.</summary>
+        public static Func<string, MessageBoxButton, MessageBoxResult> Answer { get; set; }
+
+        public static MessageBoxResult Show(string text) => Show(null, text);
+        public static MessageBoxResult Show(string text, string caption) => Show(null, text, caption);
+        public static MessageBoxResult Show(string text, string caption, MessageBoxButton button) => Show(null, text, caption, button);
         public static MessageBoxResult Show(string text, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult = MessageBoxResult.None)
-            => System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult);
+            => Show(null, text, caption, button, icon, defaultResult);
         public static MessageBoxResult Show(Window owner, string text, string caption = "", MessageBoxButton button = MessageBoxButton.OK, MessageBoxImage icon = MessageBoxImage.None, MessageBoxResult defaultResult = MessageBoxResult.None)
-            => owner == null ? System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult) : System.Windows.MessageBox.Show(owner, text, caption, button, icon, defaultResult);
+        {
+            if (Answer != null) return Answer(text, button);
+            return owner == null ? System.Windows.MessageBox.Show(text, caption, button, icon, defaultResult) : System.Windows.MessageBox.Show(owner, text, caption, button, icon, defaultResult);
+        }
     }
 }
 

@@ -33,6 +33,25 @@ Namespace Processing
             _useSelection = useSelection
         End Sub
 
+        ''' <summary>Writes into a new feature class (outputName in the geodatabase outputLocation), of the input's geometry and spatial reference unless a task says otherwise.</summary>
+        Public Sub New(inputFeatureLayer As FeatureLayer, outputName As String, outputLocation As String, useSelection As Boolean, callerWindow As Window)
+            MyBase.New(outputName, outputLocation, callerWindow)
+            _inputFeatureLayer = inputFeatureLayer
+            _useSelection = useSelection
+        End Sub
+
+        Protected Overrides ReadOnly Property OutputGeometry As Geometry.Geometry
+            Get
+                Return If(OutputFeatureLayer IsNot Nothing OrElse _inputFeatureLayer Is Nothing, MyBase.OutputGeometry, New Geometry.Geometry(_inputFeatureLayer.ShapeType))
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property SpatialReference As ArcGIS.Core.Geometry.SpatialReference
+            Get
+                Return If(_inputFeatureLayer?.GetSpatialReference(), MyBase.SpatialReference)
+            End Get
+        End Property
+
         Protected Overrides Sub Validate()
             If _inputFeatureLayer Is Nothing Then Throw New ArgumentNullException("inputFeatureLayer")
             MyBase.Validate()
@@ -61,6 +80,18 @@ Namespace Processing
             Using inputCursor
                 Return Await BuildListOfOutputFeaturesFromInputFeatures(inputCursor, inputCount)
             End Using
+        End Function
+
+        ''' <summary>An output feature: the input feature's values of the fields written (those the output has), and the shape.</summary>
+        Protected Function OutputFeatureOf(inputFeature As Feature, shape As ArcGIS.Core.Geometry.Geometry) As Dictionary(Of String, Object)
+            Dim inputFields = _inputFeatureLayer.GetTable().GetDefinition().GetFields()
+            Dim attributes As New Dictionary(Of String, Object)
+            For Each field In FeatureClassHelper.FeatureClassHelper.GetFieldsToWrite(ValidatedFields, OutputFeatureLayer)
+                If Not inputFields.Any(Function(f) f.Name = field.InputFieldName) Then Continue For
+                attributes(field.OutputFieldName) = inputFeature.ItemNotNull(field.InputFieldName, field.FieldType)
+            Next
+            attributes(OutputFeatureClass.GetDefinition().GetShapeField()) = shape
+            Return attributes
         End Function
 
     End Class

@@ -39,5 +39,10 @@ Partial Public Class LayerWindow
         Return fields
     End Function
 
+    ''' <summary>Where a new layer goes unless the user names another geodatabase: the project's default one.</summary>
+    Protected Shared Function DefaultOutputLocation() As String
+        Return If(ArcGIS.Desktop.Core.Project.Current?.DefaultGeodatabasePath, "")
+    End Function
+
 End Class
 End Namespace
