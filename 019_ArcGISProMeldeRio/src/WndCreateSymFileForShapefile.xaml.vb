@@ -1,6 +1,8 @@
 Imports System.Windows
 Imports ArcGIS.Desktop.Framework
+Imports ArcGIS.Core.CIM
 Imports ArcGIS.Desktop.Mapping
+Imports ArcGISPro_MeldeRio.ValvobexAndroid.JSON
 Imports ArcGISPro_MeldeRio.FileHelper
 Imports ArcGISPro_MeldeRio.GSFNAV.Android
 Imports System.Collections.ObjectModel
@@ -87,6 +89,10 @@ Public Class WndCreateSymFileForShapefile
             Me.IsEnabled = False
 
             Dim outputFolder As String = Me.TxtOutputPath.Text
+            If Not IO.Directory.Exists(outputFolder) Then Throw New ApplicationException(My.Resources.ImpossibleDeTrouverLeRépertoirePourLeRésultat & vbNewLine & outputFolder)
+            For Each shapefileLayer In ListOfLayers.Where(Function(l) l.IsExported)
+                WriteSymFile(shapefileLayer.FeatureLayer, outputFolder, chkUseSelection.IsChecked = True)
+            Next
 
             MessageBox.Show(Me, "Opération terminée.", Me.Title, MessageBoxButton.OK, MessageBoxImage.Information)
             ' Saved only after success, so a failed or cancelled run keeps the previous folder.
@@ -104,6 +110,69 @@ Public Class WndCreateSymFileForShapefile
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Writes the symbology of a shapefile's layer as its .sym file (the shapefile's name) in the
+    ''' folder: the layer's renderer as JSON (unique values of one field, or one symbol), each symbol
+    ''' a simple marker, line or fill symbol with its RGBA colour. With useSelection, only the values
+    ''' found in the selected features are written. Returns the file's path.
+    ''' </summary>
+    Public Shared Function WriteSymFile(layer As FeatureLayer, outputFolder As String, useSelection As Boolean) As String
+        Dim renderer = layer.GetRenderer()
+        Dim sym As New JsonUniqueValueRenderer With {.fieldDelimiter = ","}
+        sym.type = If(layer.ShapeType = esriGeometryType.esriGeometryPolygon, "esriSFS", If(layer.ShapeType = esriGeometryType.esriGeometryPolyline, "esriSLS", "esriSMS"))
+        If TypeOf renderer Is CIMUniqueValueRenderer Then
+            Dim uniqueValues = CType(renderer, CIMUniqueValueRenderer)
+            sym.field1 = uniqueValues.Fields.FirstOrDefault()
+            sym.defaultLabel = uniqueValues.DefaultLabel
+            sym.defaultSymbol = ToJsonSymbol(uniqueValues.DefaultSymbol?.Symbol)
+            Dim present As HashSet(Of String) = Nothing
+            If useSelection AndAlso sym.field1 IsNot Nothing Then
+                present = New HashSet(Of String)
+                Using cursor = layer.GetSelection().Search()
+                    While cursor.MoveNext()
+                        present.Add(Convert.ToString(cursor.Current(sym.field1), Globalization.CultureInfo.InvariantCulture))
+                    End While
+                End Using
+            End If
+            For Each valueClass In uniqueValues.Groups.SelectMany(Function(g) g.Classes)
+                For Each value In valueClass.Values.Select(Function(v) String.Join(sym.fieldDelimiter, v.FieldValues))
+                    If present IsNot Nothing AndAlso Not present.Contains(value) Then Continue For
+                    sym.uniqueValueInfos.Add(New JsonUniqueValueInfo With {.value = value, .label = valueClass.Label, .description = "", .symbol = ToJsonSymbol(valueClass.Symbol?.Symbol)})
+                Next
+            Next
+        ElseIf TypeOf renderer Is CIMSimpleRenderer Then
+            sym.defaultLabel = CType(renderer, CIMSimpleRenderer).Label
+            sym.defaultSymbol = ToJsonSymbol(CType(renderer, CIMSimpleRenderer).Symbol?.Symbol)
+        End If
+        Dim path = IO.Path.Combine(outputFolder, IO.Path.GetFileNameWithoutExtension(layer.URI) & ".sym")
+        IO.File.WriteAllText(path, Newtonsoft.Json.JsonConvert.SerializeObject(sym, Newtonsoft.Json.Formatting.Indented))
+        Return path
+    End Function
+
+    ''' <summary>A host symbol as a simple marker, line or fill symbol (a fill's outline as its line); Nothing for none.</summary>
+    Private Shared Function ToJsonSymbol(symbol As CIMSymbol) As JsonSymbol
+        Dim layers = If(TryCast(symbol, CIMMultiLayerSymbol)?.SymbolLayers, New CIMSymbolLayer() {})
+        Dim stroke = layers.OfType(Of CIMStroke).FirstOrDefault()
+        Dim line = If(stroke Is Nothing, Nothing, New JsonSimpleLineSymbol With {.style = "esriSLSSolid", .color = Rgba(stroke.Color), .width = CSng(stroke.Width)})
+        If TypeOf symbol Is CIMPointSymbol Then
+            Dim marker = layers.OfType(Of CIMMarker).FirstOrDefault()
+            Return New JsonSimpleMarkerSymbol With {.style = "esriSMSCircle", .color = Rgba(marker?.Color), .size = CInt(If(marker?.Size, 0))}
+        ElseIf TypeOf symbol Is CIMLineSymbol Then
+            Return line
+        ElseIf TypeOf symbol Is CIMPolygonSymbol Then
+            Dim fill = layers.OfType(Of CIMFill).FirstOrDefault()
+            Return New JsonSimpleFillSymbol With {.style = If(fill?.Color Is Nothing, "esriSFSNull", "esriSFSSolid"), .color = Rgba(fill?.Color), .outline = line}
+        End If
+        Return Nothing
+    End Function
+
+    ''' <summary>(R, G, B, A) from 0 to 255; no colour gives (0, 0, 0, 0).</summary>
+    Private Shared Function Rgba(color As CIMColor) As Integer()
+        Dim rgb = TryCast(color, CIMRGBColor)
+        If rgb Is Nothing Then Return New Integer() {0, 0, 0, 0}
+        Return New Integer() {CInt(rgb.R), CInt(rgb.G), CInt(rgb.B), CInt(Math.Round(rgb.Alpha * 255 / 100))}
+    End Function
 
     Private Function Validate() As Task
 

@@ -23,7 +23,7 @@ namespace ArcGIS.Desktop.Mapping
     {
         protected MapMember(string name) { Name = name; URI = "CIMPATH=" + Guid.NewGuid().ToString("N"); }
         public string Name { get; private set; }
-        public string URI { get; }
+        public string URI { get; internal set; }
         public Map Map { get; internal set; }
         public void SetName(string name) => Name = name;
         public override string ToString() => Name;
@@ -331,6 +331,12 @@ namespace ArcGIS.Desktop.Mapping
         public Layer CreateLayer(Uri dataUri, ILayerContainerEdit container, int index = 0, string layerName = null)
         {
             var path = dataUri.IsAbsoluteUri ? dataUri.LocalPath : dataUri.OriginalString;
+            if (path.EndsWith(".shp", StringComparison.OrdinalIgnoreCase))
+            {
+                var shapefileLayer = CreateFeatureLayer(Shapefile.Read(path), container, index, layerName);
+                shapefileLayer.URI = path;
+                return shapefileLayer;
+            }
             var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(path), UriKind.RelativeOrAbsolute)));
             return CreateFeatureLayer(gdb.OpenDataset<FeatureClass>(System.IO.Path.GetFileName(path)), container, index, layerName);
         }
@@ -347,6 +353,38 @@ namespace ArcGIS.Desktop.Mapping
         {
             if (container is GroupLayer g) { layer.Map = map; layer.Parent = g; g.Children.Insert(Math.Min(index, g.Children.Count), layer); }
             else { layer.Parent = map; map.AddLayer(layer, index); }
+        }
+    }
+
+    /// <summary>A shapefile read with NetTopologySuite into a feature class (text, integer and real fields), its shapes through their JSON.</summary>
+    internal static class Shapefile
+    {
+        public static FeatureClass Read(string path)
+        {
+            var features = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(path);
+            var first = features.FirstOrDefault();
+            var names = first?.Attributes.GetNames() ?? new string[0];
+            FieldType TypeOf(object v) => v is string ? FieldType.String : v is int || v is long ? FieldType.Integer : FieldType.Double;
+            var fields = names.Select(n => new Field(n, TypeOf(first.Attributes[n]), 254)).ToList();
+            var geometry = first?.Geometry;
+            var type = geometry is NetTopologySuite.Geometries.IPolygonal ? GeometryType.Polygon : geometry is NetTopologySuite.Geometries.ILineal ? GeometryType.Polyline : GeometryType.Point;
+            var featureClass = new FeatureClass(System.IO.Path.GetFileNameWithoutExtension(path), type, null, fields);
+            foreach (var feature in features)
+                featureClass.CreateFeature(GeometryEngine.Instance.ImportFromJSON(JsonImportFlags.JsonImportDefaults, Json(feature.Geometry)), names.ToDictionary(n => n, n => feature.Attributes[n]));
+            return featureClass;
+        }
+
+        private static string Json(NetTopologySuite.Geometries.Geometry g)
+        {
+            string C(NetTopologySuite.Geometries.Coordinate c) => "[" + c.X.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "," + c.Y.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "]";
+            string Path(IEnumerable<NetTopologySuite.Geometries.Coordinate> cs) => "[" + string.Join(",", cs.Select(C)) + "]";
+            // Outer rings clockwise, holes the other way, as the host's polygons hold them.
+            string Ring(NetTopologySuite.Geometries.LineString r, bool outer) => Path(NetTopologySuite.Algorithm.Orientation.IsCCW(r.Coordinates) == outer ? r.Coordinates.Reverse() : r.Coordinates);
+            var parts = Enumerable.Range(0, g.NumGeometries).Select(g.GetGeometryN).ToList();
+            if (g is NetTopologySuite.Geometries.IPolygonal)
+                return "{\"rings\":[" + string.Join(",", parts.Cast<NetTopologySuite.Geometries.Polygon>().SelectMany(p => new[] { Ring(p.Shell, true) }.Concat(p.Holes.Select(h => Ring(h, false))))) + "]}";
+            if (g is NetTopologySuite.Geometries.ILineal) return "{\"paths\":[" + string.Join(",", parts.Select(p => Path(p.Coordinates))) + "]}";
+            return "{\"x\":" + C(g.Coordinate).Trim('[', ']').Replace(",", ",\"y\":") + "}";
         }
     }
 
