@@ -42,7 +42,7 @@ Public Class FTPDownloadTask
             TaskProgress.Status = entry.FileName
             Dim localPath = IO.Path.Combine(_outputFolder, entry.FileName)
             Try
-                Await FTPManager.DownloadFileFromFTP(_pwd, entry, localPath, If(TaskProgress.CancellationTokenSource?.Token, Nothing))
+                Await FTPManager.DownloadFileFromFTP(_pwd, entry, localPath, If(TaskProgress.CancellationTokenSource?.Token, Global.System.Threading.CancellationToken.None))
                 OutputPaths(entry.FullName) = localPath
             Catch ex As Exception When Not TypeOf ex Is OperationCanceledException
                 DownloadErrors(entry.FullName) = ex

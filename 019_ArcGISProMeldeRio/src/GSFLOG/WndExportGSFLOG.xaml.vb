@@ -48,7 +48,8 @@ Public Class WndExportGSFLOG
             Dim layers = ListOfLayers.Where(Function(l) l.IsExported).ToList()
             If layers.Count = 0 Then Throw New ApplicationException(My.Resources.VousDevezSpécifierAuMoinsUneCoucheÀExporter)
             If String.IsNullOrWhiteSpace(txtName.Text) Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLeNomDeLaCarte)
-            Dim settings As New FieldBasemapManager.FieldBasemapSettings With {.KeepLocalCopy = True, .LocalCopyPath = txtOutput.Text}
+            Dim settings As New FieldBasemapManager.FieldBasemapSettings With {.KeepLocalCopy = True, .LocalCopyPath = txtOutput.Text,
+                .CategoryID = PortailVALVOBEX.WndPortailVALVOBEXConfiguration.CategoryID, .SectorID = PortailVALVOBEX.WndPortailVALVOBEXConfiguration.SectorID}
             IsEnabled = False
             Dim export As New ExportGSFLOGTask(txtName.Text, txtOutput.Text, layers, settings, chkSelection.IsChecked = True, Me, MapView.Active.Map, chkLocalOnly.IsChecked = True) With {
                 .UseHighPrecision = chkHighPrecision.IsChecked = True}

@@ -294,6 +294,114 @@ Namespace My
                 Me("useDefQueryForFeatureCount") = value
             End Set
         End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8645")>
+        Public Property portailVALVOBEXAddress() As String
+            Get
+                Return CType(Me("portailVALVOBEXAddress"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("portailVALVOBEXAddress") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8645")>
+        Public Property portailVALVOBEXDevAddress() As String
+            Get
+                Return CType(Me("portailVALVOBEXDevAddress"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("portailVALVOBEXDevAddress") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("localhost")>
+        Public Property FTPHost() As String
+            Get
+                Return CType(Me("FTPHost"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("FTPHost") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("8646")>
+        Public Property FTPPort() As Integer
+            Get
+                Return CType(Me("FTPPort"), Integer)
+            End Get
+            Set(ByVal value As Integer)
+                Me("FTPPort") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public Property FTPUser() As String
+            Get
+                Return CType(Me("FTPUser"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("FTPUser") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        Public Property FTPKeyFile() As String
+            Get
+                Return CType(Me("FTPKeyFile"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("FTPKeyFile") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("http://localhost:8647/wms")>
+        Public Property WMSAddress() As String
+            Get
+                Return CType(Me("WMSAddress"), String)
+            End Get
+            Set(ByVal value As String)
+                Me("WMSAddress") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property portailCategoryID() As Integer
+            Get
+                Return CType(Me("portailCategoryID"), Integer)
+            End Get
+            Set(ByVal value As Integer)
+                Me("portailCategoryID") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        Public Property portailSectorID() As Integer
+            Get
+                Return CType(Me("portailSectorID"), Integer)
+            End Get
+            Set(ByVal value As Integer)
+                Me("portailSectorID") = value
+            End Set
+        End Property
+
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),

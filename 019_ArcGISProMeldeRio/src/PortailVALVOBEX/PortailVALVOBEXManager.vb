@@ -122,16 +122,25 @@ Public Class PortailVALVOBEXManager
     Private Shared _entropy As Byte() = Text.Encoding.Unicode.GetBytes("MeldeRioPro")
 
     ''' <summary>
-    ''' Read again on every call, so changing isPortailDev sends later requests to the other host. A
-    ''' token passed in is sent to whichever host is current.
+    ''' The portal's address (scheme, host and port: the portailVALVOBEXAddress setting, or
+    ''' portailVALVOBEXDevAddress with isPortailDev). Read again on every call, so changing
+    ''' isPortailDev sends later requests to the other portal. A token passed in is sent to
+    ''' whichever portal is current.
     ''' </summary>
-    Public Shared ReadOnly Property Host As String
+    Public Shared ReadOnly Property Address As String
         Get
             If My.Settings.isPortailDev = True Then
-                Return "portal-dev.example"
+                Return My.Settings.portailVALVOBEXDevAddress.TrimEnd("/"c)
             Else
-                Return "portal.example"
+                Return My.Settings.portailVALVOBEXAddress.TrimEnd("/"c)
             End If
+        End Get
+    End Property
+
+    ''' <summary>The portal's host (and port) of its address.</summary>
+    Public Shared ReadOnly Property Host As String
+        Get
+            Return New Uri(Address).Authority
         End Get
     End Property
 
@@ -183,7 +192,7 @@ Public Class PortailVALVOBEXManager
         parameters.Add("client", client)
         ' The client value goes through GetUrl, so spaces and reserved characters are encoded.
         ' Example: client "a&b" is sent as client=a%26b.
-        Dim requestClientUrl As Uri = New Uri(GetUrl($"https://{Host}/api/Auth/requestClient", parameters))
+        Dim requestClientUrl As Uri = New Uri(GetUrl($"{Address}/api/Auth/requestClient", parameters))
         Using requestClientRequestMessage As New HttpRequestMessage(HttpMethod.Get, requestClientUrl)
             requestClientRequestMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
             Dim requestClientResponseMessage As HttpResponseMessage = Await _httpClient.SendAsync(requestClientRequestMessage)
@@ -202,7 +211,7 @@ Public Class PortailVALVOBEXManager
 
     Public Shared Async Function GetPWD(accessToken As String) As Task(Of String)
 
-        Dim getPWDUrl As Uri = New Uri($"https://{Host}/api/Auth/getPWD")
+        Dim getPWDUrl As Uri = New Uri($"{Address}/api/Auth/getPWD")
 
         Using getPWDMessage As New HttpRequestMessage(HttpMethod.Get, getPWDUrl)
             getPWDMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -224,7 +233,7 @@ Public Class PortailVALVOBEXManager
 
     Public Shared Async Function GetClients(superAdminAccessToken As String) As Task(Of List(Of Client))
 
-        Dim getClientsUrl As Uri = New Uri($"https://{Host}/api/Clients/getClients")
+        Dim getClientsUrl As Uri = New Uri($"{Address}/api/Clients/getClients")
 
         Using getClientsMessage As New HttpRequestMessage(HttpMethod.Get, getClientsUrl)
             getClientsMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", superAdminAccessToken)
@@ -248,7 +257,7 @@ Public Class PortailVALVOBEXManager
     ''' 401.
     ''' </summary>
     Private Shared Async Function GetToken(username As String, password As String) As Task(Of String)
-        Dim authUrl As Uri = New Uri($"https://{Host}/api/Auth/login")
+        Dim authUrl As Uri = New Uri($"{Address}/api/Auth/login")
         Dim formContent = New Dictionary(Of String, String)
         formContent.Add("email", username)
         formContent.Add("password", password)
@@ -279,7 +288,7 @@ Public Class PortailVALVOBEXManager
         ' Debug.Print is conditional on DEBUG, so this line does nothing in Release builds.
         Debug.Print($"Token request for client: {client}")
 
-        Dim requestClientUrl As Uri = New Uri($"https://{Host}/api/Auth/requestClient?client=" & client)
+        Dim requestClientUrl As Uri = New Uri($"{Address}/api/Auth/requestClient?client=" & client)
 
         Using requestClientRequestMessage As New HttpRequestMessage(HttpMethod.Get, requestClientUrl)
             requestClientRequestMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", token)
@@ -304,7 +313,7 @@ Public Class PortailVALVOBEXManager
     ''' message.
     ''' </summary>
     Public Shared Async Function GetActiveMachines(token As String) As Task(Of List(Of Machine))
-        Dim activeMachinesUrl As Uri = New Uri($"https://{Host}/api/Machines/getActiveMachines")
+        Dim activeMachinesUrl As Uri = New Uri($"{Address}/api/Machines/getActiveMachines")
 
         Using requestClientRequestMessage As New HttpRequestMessage(HttpMethod.Get, activeMachinesUrl)
             requestClientRequestMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", token)
@@ -333,7 +342,7 @@ Public Class PortailVALVOBEXManager
     ''' An empty JSON array yields an empty list. A body of null yields Nothing.
     ''' </summary>
     Public Shared Async Function GetBasemaps(accessToken As String) As Task(Of List(Of Basemap))
-        Dim getBasemapsUrl As Uri = New Uri($"https://{Host}/api/Basemap/getBasemaps")
+        Dim getBasemapsUrl As Uri = New Uri($"{Address}/api/Basemap/getBasemaps")
 
         Using getBasemapsMessage As New HttpRequestMessage(HttpMethod.Get, getBasemapsUrl)
             getBasemapsMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -364,7 +373,7 @@ Public Class PortailVALVOBEXManager
         If sectorID.HasValue Then
             parameters.Add("sectorID", CStr(sectorID.Value))
         End If
-        Dim processBasemapsUrl As Uri = New Uri(GetUrl($"https://{Host}/api/Basemap/processBasemap", parameters))
+        Dim processBasemapsUrl As Uri = New Uri(GetUrl($"{Address}/api/Basemap/processBasemap", parameters))
 
         ' POST with every parameter in the query string and no request body.
         Using processBasemapMessage As New HttpRequestMessage(HttpMethod.Post, processBasemapsUrl)
@@ -384,7 +393,7 @@ Public Class PortailVALVOBEXManager
     Public Shared Async Function DeleteBasemap(accessToken As String, basemapName As String) As Task
         Dim parameters As New Dictionary(Of String, String)
         parameters.Add("name", basemapName)
-        Dim deleteBasemapUrl As Uri = New Uri(GetUrl($"https://{Host}/api/Basemap/deleteBasemap", parameters))
+        Dim deleteBasemapUrl As Uri = New Uri(GetUrl($"{Address}/api/Basemap/deleteBasemap", parameters))
 
         ' Also a POST with the name only in the query string and no body.
         Using deleteBasemapMessage As New HttpRequestMessage(HttpMethod.Post, deleteBasemapUrl)
@@ -403,7 +412,7 @@ Public Class PortailVALVOBEXManager
 
 #Region "Methods Terrain"
     Public Shared Async Function IsCategoriesSectorsActive(accessToken As String) As Task(Of Boolean)
-        Dim isActiveUrl As Uri = New Uri($"https://{Host}/api/Terrain/isActive")
+        Dim isActiveUrl As Uri = New Uri($"{Address}/api/Terrain/isActive")
 
         Using isActiveMessage As New HttpRequestMessage(HttpMethod.Get, isActiveUrl)
             isActiveMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -424,7 +433,7 @@ Public Class PortailVALVOBEXManager
     End Function
 
     Public Shared Async Function GetCategories(accessToken As String) As Task(Of List(Of Category))
-        Dim getCategoriesUrl As Uri = New Uri($"https://{Host}/api/Terrain/getCategories")
+        Dim getCategoriesUrl As Uri = New Uri($"{Address}/api/Terrain/getCategories")
 
         Using getCategoriesMessage As New HttpRequestMessage(HttpMethod.Get, getCategoriesUrl)
             getCategoriesMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -443,7 +452,7 @@ Public Class PortailVALVOBEXManager
     End Function
 
     Public Shared Async Function GetSectors(accessToken As String) As Task(Of List(Of Sector))
-        Dim getSectorsUrl As Uri = New Uri($"https://{Host}/api/Terrain/getSectors")
+        Dim getSectorsUrl As Uri = New Uri($"{Address}/api/Terrain/getSectors")
 
         Using getSectorsMessage As New HttpRequestMessage(HttpMethod.Get, getSectorsUrl)
             getSectorsMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -463,7 +472,7 @@ Public Class PortailVALVOBEXManager
 #End Region
 
     Public Shared Async Function GetDevices(accessToken As String) As Task(Of List(Of Device))
-        Dim getDevicesUrl As Uri = New Uri($"https://{Host}/api/devices/getDevices")
+        Dim getDevicesUrl As Uri = New Uri($"{Address}/api/devices/getDevices")
 
         Using getDevicesMessage As New HttpRequestMessage(HttpMethod.Get, getDevicesUrl)
             getDevicesMessage.Headers.Authorization = New AuthenticationHeaderValue("Bearer", accessToken)
@@ -497,7 +506,7 @@ Public Class PortailVALVOBEXManager
     ''' </summary>
     Public Shared Async Function GetAccessToken(username As String, password As String) As Task(Of String)
 
-        Dim authUrl As Uri = New Uri($"https://{Host}/api/Auth/login")
+        Dim authUrl As Uri = New Uri($"{Address}/api/Auth/login")
 
         Dim formContent = New Dictionary(Of String, String)
         formContent.Add("email", username)

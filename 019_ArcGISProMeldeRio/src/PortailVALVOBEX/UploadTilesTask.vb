@@ -43,7 +43,7 @@ Namespace PortailVALVOBEX
             Await FTPManager.ExportMapToFTP(FilePath, FileType, PWD, TaskProgress.CancellationTokenSource.Token, Sub(i) TaskProgress.SetStep(i))
             ' Runs only after the upload has finished, and passes the portal only the file name,
             ' without its folder.
-            Await PortailVALVOBEXManager.StartBasemapProcessing(token, IO.Path.GetFileName(FilePath))
+            Await PortailVALVOBEXManager.StartBasemapProcessing(token, IO.Path.GetFileName(FilePath), WndPortailVALVOBEXConfiguration.CategoryID, WndPortailVALVOBEXConfiguration.SectorID)
         End Function
 
     End Class
