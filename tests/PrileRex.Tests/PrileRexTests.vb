@@ -77,10 +77,12 @@ Public Class PrileRexTests
         End Using
     End Function
 
-    <Fact(Skip:="Blocked in 019: the portal's address is a fixed name with no local replacement (PortailVALVOBEXManager.Host) and FTPManager.ExportBasemapToFTP is not written; and the host tools' active-view lookup as for ANDROID_MAP.")>
+    <Fact>
     Public Async Function GsflogMap_WritesTheBasemapWithItsMetadata() As Task
         Dim out = NewFolder()
         OpenProjectBehindTheCheck(out)
+        ' The portal's account of the command line's user, on this machine's portal and file server.
+        Servers.Portal().Users.Add(New PortailVALVOBEX.PortalUser With {.Email = "utilisateur", .Password = "motdepasse", .ClientID = "7"})
 
         Await Run.CreationCarteVALVOBEXLog(out, "Carte", "utilisateur", "motdepasse")
 
@@ -96,6 +98,9 @@ Public Class PrileRexTests
         ' The task is handed the file name ("Carte.basemap") as the basemap's name.
         Assert.StartsWith("Carte", metadata("name"))
         Assert.True({"bounds", "center", "date"}.All(AddressOf metadata.ContainsKey))
+        ' Sent to the client's folder of the file server, and handed to the portal.
+        Assert.True(File.Exists(Path.Combine(Servers.FilesRoot, "foretsnord", "basemaps", "Carte.basemap")))
+        Assert.Equal("Pending", Servers.Client().Basemaps.Single(Function(b) b.name = "Carte").status)
     End Function
 
     <Fact>

@@ -63,7 +63,7 @@ Namespace MVT
                                                                                    ' The status always shows the most recent message
                                                                                    ' from the wrapper.
                                                                                    Me.TaskProgress.Status = data
-                                                                               End Sub, Me.TaskProgress.CancellationTokenSource?.Token)
+                                                                               End Sub, If(Me.TaskProgress.CancellationTokenSource?.Token, Global.System.Threading.CancellationToken.None))
 
             ' After the wrapper returns, a requested cancellation makes the task end as cancelled,
             ' not completed. The check is skipped when there is no cancellation source.
