@@ -100,6 +100,12 @@ namespace ArcGIS.Desktop.Framework.Threading.Tasks
 
 namespace ArcGIS.Desktop.Framework.DragDrop
 {
+    /// <summary>One thing dropped (a file's path for files dragged from the desktop).</summary>
+    public class DropDataItem
+    {
+        public object Data { get; set; }
+    }
+
     public class DropInfo
     {
         public object Data { get; set; }

@@ -6,9 +6,10 @@ Imports ArcGIS.Desktop.Core.Geoprocessing
 Imports ArcGIS.Desktop.Framework
 Imports ArcGIS.Desktop.Mapping
 Imports Newtonsoft.Json.Linq
+Imports System.Windows.Controls
 Imports Xunit
 
-''' <summary>The add-in's jobs on files: the .sym file of a shapefile.</summary>
+''' <summary>The add-in's jobs on files: the .sym file of a shapefile, the import of a handheld layer file.</summary>
 Public Class FileItemsTests
 
     Private Shared Function NewFolder() As String
@@ -46,6 +47,41 @@ Public Class FileItemsTests
         shapefileLayer.Select(New QueryFilter With {.ObjectIDs = {2L}})
         sym = JObject.Parse(File.ReadAllText(ArcGISPro_MeldeRio.WndCreateSymFileForShapefile.WriteSymFile(shapefileLayer, folder, True)))
         Assert.Equal({"Épinette"}, sym("uniqueValueInfos").Select(Function(v) v("label").ToString()))
+    End Function
+
+    <Fact>
+    Public Async Function ImportAndroidLayer_TheDroppedGeogsfIntoANewLayer_WithThePhotosItsFeaturesName() As Task
+        Dim map = NewMap()
+        Dim folder = NewFolder()
+        Dim geogsf = MobileImportTests.WriteGeogsf(Path.Combine(folder, "releves.geogsf"), "releves")
+        Using connection As New System.Data.SQLite.SQLiteConnection("Data Source=" & geogsf)
+            connection.Open()
+            Using command As New System.Data.SQLite.SQLiteCommand("UPDATE features SET valvobex_photos = 'p1.jpg;absente.jpg' WHERE NOM = 'sapin'", connection)
+                command.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim photos = Directory.CreateDirectory(Path.Combine(folder, "photos")).FullName
+        File.WriteAllText(Path.Combine(photos, "p1.jpg"), "jpeg")
+        Dim output = Directory.CreateDirectory(Path.Combine(folder, "sortie")).FullName
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of ArcGISPro_MeldeRio.GSFNAV.Android.WndImportGSFNAVAndroid)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 1)
+                       ' What the drop handler hands the window a file dropped on it.
+                       CType(wnd, ArcGISPro_MeldeRio.IDragDropHandler).OnPathDrop(New List(Of String) From {geogsf})
+                       Assert.Equal(geogsf, Element(Of TextBox)(wnd, "txtFile").Text)
+                       Element(Of TextBox)(wnd, "txtOutputLocation").Text = Path.Combine(folder, "import.gdb")
+                       Element(Of TextBox)(wnd, "txtPhotos").Text = photos
+                       Element(Of TextBox)(wnd, "txtPhotoAudioOutput").Text = output
+                       Await wnd.RunAsync()
+                   End Function)
+
+        Dim imported = map.GetLayersAsFlattenedList().OfType(Of FeatureLayer).Single(Function(l) l.Name = "releves")
+        Assert.Equal(New Object() {"sapin", "bouleau"}, Values(imported, "NOM"))
+        Assert.Equal({"p1.jpg"}, Directory.GetFiles(output).Select(AddressOf Path.GetFileName))
+
+        ' A photo folder that does not exist is refused before anything is imported.
+        Dim noFolder As New ArcGISPro_MeldeRio.GSFNAV.Android.ImportAndroidTask(New ArcGISPro_MeldeRio.GSFNAV.Android.ImportAndroidTaskFileParameters(geogsf, Path.Combine(folder, "absent"), "", output), "x", Path.Combine(folder, "import.gdb"), Nothing)
+        Await Assert.ThrowsAsync(Of ApplicationException)(Function() noFolder.Execute())
     End Function
 
 End Class

@@ -65,6 +65,44 @@ Public Class ImportAndroidTask
         MyBase.CleanUpAfterException()
     End Sub
 
+    ''' <summary>The photo and audio folders asked for must exist, and the folder they are copied to.</summary>
+    Protected Overrides Sub Validate()
+        MyBase.Validate()
+        Dim files = TryCast(TaskParameters, ImportAndroidTaskFileParameters)
+        If files Is Nothing OrElse Not (files.ImportPhoto OrElse files.ImportAudio) Then Return
+        If files.ImportPhoto AndAlso Not IO.Directory.Exists(files.PhotoImportPath) Then Throw New ApplicationException(My.Resources.LeRépertoireDesPhotosSpécifiéNExistePas)
+        If files.ImportAudio AndAlso Not IO.Directory.Exists(files.AudioImportPath) Then Throw New ApplicationException(My.Resources.LeRépertoireDesEnregistrementsAudioSpécifiéNExistePas)
+        If Not IO.Directory.Exists(files.PhotoAudioOutputPath) Then Throw New ApplicationException(My.Resources.LeRépertoireDeSortiePhotoAudioSpécifiéNExistePas)
+    End Sub
+
+    ''' <summary>The features, then the photos and audio recordings they name (valvobex_photos, valvobex_audio), copied from their folders.</summary>
+    Protected Overrides Async Function ExecuteProcessAsync() As Task
+        Await MyBase.ExecuteProcessAsync()
+        Dim files = TryCast(TaskParameters, ImportAndroidTaskFileParameters)
+        If files Is Nothing Then Return
+        If files.ImportPhoto Then CopyAttachments("valvobex_photos", files.PhotoImportPath, files.PhotoAudioOutputPath)
+        If files.ImportAudio Then CopyAttachments("valvobex_audio", files.AudioImportPath, files.PhotoAudioOutputPath)
+    End Function
+
+    ''' <summary>Copies each file a feature names in the column (names separated by ";" or ",") from the folder; a name not found is noted in Errors.</summary>
+    Private Sub CopyAttachments(column As String, sourceFolder As String, outputFolder As String)
+        If Not _features.Columns.Contains(column) Then Return
+        For Each row As DataRow In _features.Rows
+            If IsDBNull(row(column)) Then Continue For
+            For Each name In CStr(row(column)).Split({";"c, ","c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(n) n.Trim())
+                Dim source = IO.Path.Combine(sourceFolder, IO.Path.GetFileName(name))
+                If IO.File.Exists(source) Then
+                    IO.File.Copy(source, IO.Path.Combine(outputFolder, IO.Path.GetFileName(name)), True)
+                Else
+                    Errors.Add(name)
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>The photos and recordings named by the features but not found.</summary>
+    Public ReadOnly Property Errors As New List(Of String)
+
     Protected Overrides Function BuildListOfOutputFeatures() As Task(Of ConcurrentQueue(Of Dictionary(Of String, Object)))
         Dim shapeField = OutputFeatureClass.GetDefinition().GetShapeField()
         Dim fields = FeatureClassHelper.FeatureClassHelper.GetFieldsToWrite(ValidatedFields, OutputFeatureLayer)
