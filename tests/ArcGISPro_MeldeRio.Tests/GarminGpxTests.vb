@@ -5,7 +5,7 @@ Imports ArcGIS.Core.Geometry
 Imports ArcGIS.Desktop.Mapping
 Imports Xunit
 
-''' <summary>The Garmin gallery's jobs: GPX import, IMG map.</summary>
+''' <summary>The Garmin gallery's jobs: GPX import, IMG map, IMG transfer to a GPS.</summary>
 Public Class GarminGpxTests
 
     Private Const Gpx As String = "<?xml version=""1.0""?>
@@ -72,6 +72,29 @@ Public Class GarminGpxTests
         Dim missing As New Garmin.ImgFileCreateTask(IO.Path.Combine(output, "autre.img"), IO.Path.Combine(output, "absent.mp"), "1", "Autre", False, Nothing)
         Dim failure = Await Assert.ThrowsAnyAsync(Of Exception)(Function() missing.Execute())
         Assert.Contains("absent.mp", failure.Message)
+    End Function
+
+    <Fact>
+    Public Async Function TransferImg_TheDroppedImgFilesIntoTheGarminFolderOfTheGps() As Task
+        NewMap()
+        Dim folder = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "gps_" & Guid.NewGuid().ToString("N"))).FullName
+        Dim storage = Directory.CreateDirectory(IO.Path.Combine(folder, "appareils", "GPSMAP", "Stockage interne")).FullName
+        Environment.SetEnvironmentVariable("PORTABLE_DEVICES_ROOT", IO.Path.Combine(folder, "appareils"))
+        Dim imgs = {"nord.img", "sud.img"}.Select(Function(n) IO.Path.Combine(folder, n)).ToList()
+        imgs.ForEach(Sub(i) File.WriteAllText(i, "img"))
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of Garmin.WndTransferImg)("ArcGISPro_MeldeRio_GarminGallery", 2)
+                       CType(wnd, ArcGISPro_MeldeRio.IDragDropHandler).OnPathDrop(imgs.Concat({IO.Path.Combine(folder, "notes.txt")}).ToList())
+                       Assert.Equal(imgs, wnd.Files)
+                       Await wnd.RunAsync()
+                       ' Sent again: the GPS already holds maps of these names, nothing is copied over them.
+                       File.WriteAllText(imgs(0), "autre")
+                       Await wnd.RunAsync()
+                   End Function)
+
+        Assert.Equal({"nord.img", "sud.img"}, Directory.GetFiles(IO.Path.Combine(storage, "Garmin")).Select(AddressOf IO.Path.GetFileName).OrderBy(Function(f) f))
+        Assert.Equal("img", File.ReadAllText(IO.Path.Combine(storage, "Garmin", "nord.img")))
     End Function
 
 End Class
