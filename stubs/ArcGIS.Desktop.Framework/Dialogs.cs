@@ -109,7 +109,7 @@ namespace ArcGIS.Desktop.Framework.DragDrop
     public class DropInfo
     {
         public object Data { get; set; }
-        public IList<object> Items { get; set; } = new List<object>();
+        public IList<DropDataItem> Items { get; set; } = new List<DropDataItem>();
         public DragDropEffects Effects { get; set; }
         public bool Handled { get; set; }
         public UIElement VisualTarget { get; set; }

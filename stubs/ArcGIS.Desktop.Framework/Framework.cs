@@ -63,7 +63,34 @@ namespace ArcGIS.Desktop.Framework
                     PlugIns[c.Attribute("id").Value] = FullName(c.Attribute("className").Value);
                 if (!module.Initialize()) throw new InvalidOperationException("Module " + module.ID + " did not initialize.");
             }
+            // The add-in's project item types (by file extension) and drop handlers.
+            foreach (var c in daml.Descendants(ns + "updateCategory").Where(u => u.Attribute("refID")?.Value == "esri_customItems").Elements(ns + "insertComponent"))
+                CustomItems["." + c.Element(ns + "content").Attribute("fileExtension").Value.ToLowerInvariant()] = Tuple.Create(c.Attribute("id").Value, addIn.GetType(FullName(c.Attribute("className").Value), true));
+            foreach (var c in daml.Descendants(ns + "updateCategory").Where(u => u.Attribute("refID")?.Value == "esri_dropHandlers").Elements(ns + "insertComponent"))
+                DropHandlers.Add(addIn.GetType(FullName(c.Attribute("className").Value), true));
             return module;
+        }
+
+        private static readonly Dictionary<string, Tuple<string, Type>> CustomItems = new Dictionary<string, Tuple<string, Type>>();
+        private static readonly List<Type> DropHandlers = new List<Type>();
+
+        /// <summary>Host's part: the id and class of the add-in's project item declared for a file's extension (null when none is).</summary>
+        public static Tuple<string, Type> FindCustomItem(string path)
+            => CustomItems.TryGetValue(System.IO.Path.GetExtension(path ?? "").ToLowerInvariant(), out var item) ? item : null;
+
+        /// <summary>Host's part: the user drops files on an element; each drop handler the add-ins declare gets them (each path an item) while none has handled them.</summary>
+        public static DragDrop.DropInfo Drop(UIElement target, params string[] paths)
+        {
+            var info = new DragDrop.DropInfo { VisualTarget = target, Data = paths };
+            foreach (var p in paths) info.Items.Add(new DragDrop.DropDataItem { Data = p });
+            foreach (var type in DropHandlers)
+            {
+                var handler = (DragDrop.DropHandlerBase)Activator.CreateInstance(type, true);
+                handler.OnDragOver(info);
+                if (info.Effects != DragDropEffects.None) handler.OnDrop(info);
+                if (info.Handled) break;
+            }
+            return info;
         }
 
         /// <summary>Host's part: creates the gallery or button declared under this id.</summary>

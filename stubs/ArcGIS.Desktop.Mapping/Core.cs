@@ -114,6 +114,9 @@ namespace ArcGIS.Desktop.Core
         public static void RemoveRecentProject(string path) { lock (Recent) Recent.Remove(path); }
         public static IProjectWindow GetCatalogPane(bool createIfNecessary = true) => Pane;
 
+        /// <summary>Host's part: the user selects these items in the catalog pane.</summary>
+        public static void SelectInCatalog(params Item[] items) { Pane.Selection.Clear(); Pane.Selection.AddRange(items); }
+
         public IEnumerable<T> GetItems<T>() where T : Item => _items.OfType<T>();
         public bool AddItem(Item item) { if (_items.Contains(item)) return false; _items.Add(item); IsDirty = true; return true; }
         public bool RemoveItem(Item item) => _items.Remove(item);
@@ -132,7 +135,14 @@ namespace ArcGIS.Desktop.Core
     public class ItemFactory
     {
         public static ItemFactory Instance { get; } = new ItemFactory();
-        public Item Create(string path, ItemType type = ItemType.PathItem) => new Item(System.IO.Path.GetFileName(path), path, type.ToString());
+        /// <summary>The item of a file: the add-in's project item declared for its extension, else a plain one.</summary>
+        public Item Create(string path, ItemType type = ItemType.PathItem)
+        {
+            var custom = ArcGIS.Desktop.Framework.FrameworkApplication.FindCustomItem(path);
+            if (custom == null) return new Item(System.IO.Path.GetFileName(path), path, type.ToString());
+            var info = new ItemInfoValue { name = System.IO.Path.GetFileName(path), path = path, catalogPath = path, typeID = custom.Item1 };
+            return (Item)Activator.CreateInstance(custom.Item2, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic, null, new object[] { info }, null);
+        }
         public enum ItemType { PathItem, ProjectItem }
     }
 }

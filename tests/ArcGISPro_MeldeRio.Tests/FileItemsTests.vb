@@ -9,7 +9,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Windows.Controls
 Imports Xunit
 
-''' <summary>The add-in's jobs on files: the .sym file of a shapefile, the import of a handheld layer file.</summary>
+''' <summary>The add-in's jobs on files: the .sym file of a shapefile, the import of a handheld layer file, the project's IMG items and the files dropped.</summary>
 Public Class FileItemsTests
 
     Private Shared Function NewFolder() As String
@@ -82,6 +82,34 @@ Public Class FileItemsTests
         ' A photo folder that does not exist is refused before anything is imported.
         Dim noFolder As New ArcGISPro_MeldeRio.GSFNAV.Android.ImportAndroidTask(New ArcGISPro_MeldeRio.GSFNAV.Android.ImportAndroidTaskFileParameters(geogsf, Path.Combine(folder, "absent"), "", output), "x", Path.Combine(folder, "import.gdb"), Nothing)
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() noFolder.Execute())
+    End Function
+
+    <Fact>
+    Public Async Function ImgItem_AddedToTheProject_AndDropsOfImgOrOneGeogsfOnly() As Task
+        NewMap()
+        AddInTests.LoadedModule()
+        Dim folder = NewFolder()
+        Dim file = Function(name As String)
+                       Dim p = Path.Combine(folder, name)
+                       System.IO.File.WriteAllText(p, "")
+                       Return p
+                   End Function
+        Dim img = file("nord.img")
+
+        ' The catalog's item of an .img file is the add-in's; selected, "Ajouter au projet" adds it to the project.
+        ArcGIS.Desktop.Core.Project.SelectInCatalog(ArcGIS.Desktop.Core.ItemFactory.Instance.Create(img))
+        FrameworkApplication.Click(CType(FrameworkApplication.CreatePlugIn("ArcGISPro_MeldeRio_AddToImg"), ArcGIS.Desktop.Framework.Contracts.Button))
+        Await ArcGIS.Desktop.Framework.Threading.Tasks.QueuedTask.Run(Sub()
+                                                                      End Sub)
+        Dim added = ArcGIS.Desktop.Core.Project.Current.GetItems(Of ArcGIS.Desktop.Core.CustomProjectItemBase)().Single()
+        Assert.Equal({"nord.img", img, "ImgContainer"}, {added.OnGetInfo().Name, added.OnGetInfo().Path, added.OnGetInfo().Type})
+
+        ' Several .img files, or one .geogsf, are taken by the drop handler; two .geogsf, or a mix, are not.
+        Dim target As New TextBox()
+        Assert.True(FrameworkApplication.Drop(target, img, file("sud.img")).Handled)
+        Assert.True(FrameworkApplication.Drop(target, file("a.geogsf")).Handled)
+        Assert.False(FrameworkApplication.Drop(target, file("a.geogsf"), file("b.geogsf")).Handled)
+        Assert.False(FrameworkApplication.Drop(target, img, file("a.geogsf")).Handled)
     End Function
 
 End Class
