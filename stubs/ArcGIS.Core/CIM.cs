@@ -9,6 +9,22 @@ namespace ArcGIS.Core.CIM
 
     public abstract class CIMObject { }
 
+    public abstract class CIMDataConnection : CIMObject { }
+
+    /// <summary>A web service's address.</summary>
+    public class CIMInternetServerConnection : CIMObject
+    {
+        public string URL { get; set; }
+    }
+
+    /// <summary>The layers of a WMS service that a layer draws.</summary>
+    public class CIMWMSServiceConnection : CIMDataConnection
+    {
+        public CIMInternetServerConnection ServerConnection { get; set; }
+        public string[] LayerNames { get; set; }
+        public string Version { get; set; }
+    }
+
     public abstract class CIMColor : CIMObject
     {
         public double Alpha { get; set; } = 100;

@@ -439,6 +439,123 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(v[1]);
         }
 
+        /// <summary>A raster file's cells (rows from the top, null for no data), read through GDAL's ASCII grid.</summary>
+        private sealed class Grid
+        {
+            public double XMin, YMax, Dx, Dy;
+            public int Wkid;
+            public double?[,] Values;
+
+            public static Grid Read(string path)
+            {
+                OSGeo.GDAL.Gdal.AllRegister();
+                var folder = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "grid_" + Guid.NewGuid().ToString("N"))).FullName;
+                try
+                {
+                    var asc = System.IO.Path.Combine(folder, "grid.asc");
+                    string projection;
+                    using (var source = OSGeo.GDAL.Gdal.Open(path, OSGeo.GDAL.Access.GA_ReadOnly))
+                    using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "AAIGrid", "-co", "FORCE_CELLSIZE=NO" }))
+                    {
+                        projection = source.GetProjection();
+                        OSGeo.GDAL.Gdal.wrapper_GDALTranslate(asc, source, options, null, null).Dispose();
+                    }
+                    var lines = System.IO.File.ReadAllLines(asc);
+                    var head = lines.TakeWhile(l => char.IsLetter(l.TrimStart().FirstOrDefault())).Select(l => l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries))
+                        .ToDictionary(w => w[0].ToLowerInvariant(), w => double.Parse(w[1], System.Globalization.CultureInfo.InvariantCulture));
+                    int cols = (int)head["ncols"], rows = (int)head["nrows"];
+                    var grid = new Grid { Dx = head.ContainsKey("dx") ? head["dx"] : head["cellsize"], Dy = head.ContainsKey("dy") ? head["dy"] : head["cellsize"], Values = new double?[rows, cols] };
+                    grid.XMin = head["xllcorner"];
+                    grid.YMax = head["yllcorner"] + rows * grid.Dy;
+                    var epsg = System.Text.RegularExpressions.Regex.Matches(projection, "AUTHORITY\\[\"EPSG\",\"(\\d+)\"\\]");
+                    grid.Wkid = epsg.Count == 0 ? 0 : int.Parse(epsg[epsg.Count - 1].Groups[1].Value);
+                    var noData = head.TryGetValue("nodata_value", out var n) ? n : (double?)null;
+                    var cells = lines.Skip(head.Count).SelectMany(l => l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries)).Select(v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture)).ToList();
+                    for (int r = 0; r < rows; r++)
+                        for (int c = 0; c < cols; c++)
+                            grid.Values[r, c] = cells[r * cols + c] == noData ? (double?)null : cells[r * cols + c];
+                    return grid;
+                }
+                finally { System.IO.Directory.Delete(folder, true); }
+            }
+
+            public void Write(string path)
+            {
+                int rows = Values.GetLength(0), cols = Values.GetLength(1);
+                var text = new System.Text.StringBuilder(FormattableString.Invariant($"ncols {cols}\nnrows {rows}\nxllcorner {XMin}\nyllcorner {YMax - rows * Dy}\ndx {Dx}\ndy {Dy}\nNODATA_value -9999\n"));
+                for (int r = 0; r < rows; r++)
+                    text.Append(string.Join(" ", Enumerable.Range(0, cols).Select(c => (Values[r, c] ?? -9999).ToString(System.Globalization.CultureInfo.InvariantCulture)))).Append('\n');
+                var asc = System.IO.Path.ChangeExtension(path, ".tmp.asc");
+                System.IO.File.WriteAllText(asc, text.ToString());
+                using (var source = OSGeo.GDAL.Gdal.Open(asc, OSGeo.GDAL.Access.GA_ReadOnly))
+                using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "GTiff" }.Concat(Wkid == 0 ? new string[0] : new[] { "-a_srs", "EPSG:" + Wkid }).ToArray()))
+                    OSGeo.GDAL.Gdal.wrapper_GDALTranslate(path, source, options, null, null).Dispose();
+                System.IO.File.Delete(asc);
+            }
+        }
+
+        /// <summary>in_conditional_raster, in_false_raster_or_constant (unused: the cells keep their value), out_raster, where_clause ("VALUE &lt; n", with &lt;, &lt;=, &gt;, &gt;=, = or &lt;&gt;): the cells the clause holds for get no data.</summary>
+        public static IGPResult SetNull(IReadOnlyList<string> v)
+        {
+            if (!System.IO.File.Exists(v[0])) return Failed("Raster not found: " + v[0]);
+            var clause = System.Text.RegularExpressions.Regex.Match(v[3], "^\\s*VALUE\\s*(<=|>=|<>|<|>|=)\\s*(-?[0-9.]+)\\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            if (!clause.Success) return Failed("Invalid expression: " + v[3]);
+            var limit = double.Parse(clause.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture);
+            Func<double, bool> holds;
+            switch (clause.Groups[1].Value)
+            {
+                case "<": holds = x => x < limit; break;
+                case "<=": holds = x => x <= limit; break;
+                case ">": holds = x => x > limit; break;
+                case ">=": holds = x => x >= limit; break;
+                case "=": holds = x => x == limit; break;
+                default: holds = x => x != limit; break;
+            }
+            var grid = Grid.Read(v[0]);
+            for (int r = 0; r < grid.Values.GetLength(0); r++)
+                for (int c = 0; c < grid.Values.GetLength(1); c++)
+                    if (grid.Values[r, c] is double x && holds(x)) grid.Values[r, c] = null;
+            grid.Write(v[2]);
+            return Done(v[2]);
+        }
+
+        /// <summary>in_raster, out_polygon_features (geodatabase path and name): one polygon per area of equal value (cells with data), its value in gridcode.</summary>
+        public static IGPResult RasterToPolygon(IReadOnlyList<string> v)
+        {
+            if (!System.IO.File.Exists(v[0])) return Failed("Raster not found: " + v[0]);
+            var grid = Grid.Read(v[0]);
+            var factory = new NetTopologySuite.Geometries.GeometryFactory();
+            var sr = grid.Wkid == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(grid.Wkid);
+            var output = new FeatureClass(System.IO.Path.GetFileName(v[1]), GeometryType.Polygon, sr, new List<Field> { new Field("gridcode", FieldType.Integer) });
+            var cells = new Dictionary<double, List<NetTopologySuite.Geometries.Geometry>>();
+            for (int r = 0; r < grid.Values.GetLength(0); r++)
+                for (int c = 0; c < grid.Values.GetLength(1); c++)
+                    if (grid.Values[r, c] is double x)
+                    {
+                        if (!cells.ContainsKey(x)) cells[x] = new List<NetTopologySuite.Geometries.Geometry>();
+                        double x0 = grid.XMin + c * grid.Dx, y0 = grid.YMax - (r + 1) * grid.Dy;
+                        cells[x].Add(factory.ToGeometry(new NetTopologySuite.Geometries.Envelope(x0, x0 + grid.Dx, y0, y0 + grid.Dy)));
+                    }
+            List<MapPoint> Ring(NetTopologySuite.Geometries.LineString ring, bool clockwise)
+            {
+                var points = ring.Coordinates.Select(p => MapPointBuilderEx.CreateMapPoint(p.X, p.Y, sr)).ToList();
+                if (NetTopologySuite.Algorithm.Orientation.IsCCW(ring.CoordinateSequence) == clockwise) points.Reverse();
+                return points;
+            }
+            foreach (var value in cells.Keys.OrderBy(k => k))
+            {
+                var union = NetTopologySuite.Operation.Union.CascadedPolygonUnion.Union(cells[value]);
+                for (int i = 0; i < union.NumGeometries; i++)
+                {
+                    var part = (NetTopologySuite.Geometries.Polygon)union.GetGeometryN(i);
+                    var rings = new[] { Ring(part.Shell, true) }.Concat(part.Holes.Select(h => Ring(h, false)));
+                    output.CreateFeature(PolygonBuilderEx.CreatePolygon(rings, sr), new Dictionary<string, object> { ["gridcode"] = (int)Math.Round(value) });
+                }
+            }
+            GeodatabaseOf(System.IO.Path.GetDirectoryName(v[1])).Register(output);
+            return Done(v[1]);
+        }
+
         /// <summary>out_path, out_name, geometry_type, template, has_m, has_z, spatial_reference (WKID).</summary>
         public static IGPResult CreateFeatureclass(IReadOnlyList<string> v)
         {
@@ -482,6 +599,8 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
                 ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
                 ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
+                ["sa.SetNull"] = (v, e) => HostTools.SetNull(v),
+                ["conversion.RasterToPolygon"] = (v, e) => HostTools.RasterToPolygon(v),
                 ["management.CreateFileGDB"] = (v, e) => HostTools.CreateFileGDB(v),
                 ["management.CreateFeatureDataset"] = (v, e) => HostTools.CreateFeatureDataset(v),
                 ["conversion.FeatureClassToGeodatabase"] = (v, e) => HostTools.FeatureClassToGeodatabase(v),

@@ -163,6 +163,14 @@ namespace ArcGIS.Desktop.Mapping
         public override Envelope QueryExtent(bool includeSelected = false) => _raster?.GetExtent();
     }
 
+    /// <summary>A layer drawn by a WMS service (the host draws it; the stand-in keeps its connection).</summary>
+    public class WMSLayer : Layer
+    {
+        private readonly CIMWMSServiceConnection _connection;
+        public WMSLayer(string name, CIMWMSServiceConnection connection) : base(name) { _connection = connection; }
+        public CIMDataConnection GetDataConnection() => _connection;
+    }
+
     public class GraphicElement
     {
         internal GraphicElement(CIMGraphic graphic) { Graphic = graphic; }
@@ -198,8 +206,11 @@ namespace ArcGIS.Desktop.Mapping
         public void ClearSelection() { }
     }
 
-    public abstract class LayerCreationParams
+    public class LayerCreationParams
     {
+        protected LayerCreationParams() { }
+        public LayerCreationParams(CIMDataConnection dataConnection) { DataConnection = dataConnection; }
+        public CIMDataConnection DataConnection { get; }
         public string Name { get; set; }
         public MapMemberPosition MapMemberPosition { get; set; } = MapMemberPosition.AutoArrange;
         public bool IsVisible { get; set; } = true;
@@ -313,6 +324,7 @@ namespace ArcGIS.Desktop.Mapping
             Layer layer;
             if (typeof(T) == typeof(GraphicsLayer)) layer = new GraphicsLayer(parameters.Name ?? "Graphics Layer");
             else if (parameters is FeatureLayerCreationParams fp) layer = new FeatureLayer(parameters.Name ?? fp.FeatureClass.GetName(), fp.FeatureClass);
+            else if (parameters.DataConnection is CIMWMSServiceConnection wms) layer = new WMSLayer(parameters.Name ?? string.Join(",", wms.LayerNames ?? new string[0]), wms);
             else throw new NotSupportedException("The host stand-in creates graphics and feature layers only.");
             if (!parameters.IsVisible) layer.SetVisibility(false);
             AddTo(container, map, layer, Index(parameters, map));

@@ -2,12 +2,14 @@ Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
 Imports PortailVALVOBEX
+Imports ServiceWMS
 
 ''' <summary>
 ''' The servers the add-in calls, on this machine: the portal's local replacement (stubs/PortailVALVOBEX)
 ''' and its file server, Debian's OpenSSH server (its sftp subsystem, as the user running, signed in
 ''' with a key made here, started in a folder of its own). Both are started once, on free ports,
-''' and the add-in's settings pointed at them; the file server is stopped when the tests end.
+''' and the add-in's settings pointed at them; the file server is stopped when the tests end. The LIDAR
+''' WMS service's local replacement (stubs/ServiceWMS) is started the same way.
 ''' </summary>
 Friend Module Servers
 
@@ -62,6 +64,18 @@ Friend Module Servers
         _portal.Users.Add(New PortalUser With {.Email = "technicien@foretsnord.example", .Password = "motdepasse", .ClientID = "7"})
         SignIn("technicien@foretsnord.example", "motdepasse")
         Return _portal
+    End Function
+
+    Private _wms As LocalWms
+
+    ''' <summary>The WMS service (started when first asked for), the add-in's WMSAddress pointed at it.</summary>
+    Public Function Wms() As LocalWms
+        If _wms Is Nothing Then
+            Dim address = $"http://localhost:{FreePort()}"
+            _wms = New LocalWms(address & "/")
+            AddInSettings("WMSAddress") = address & "/wms"
+        End If
+        Return _wms
     End Function
 
     ''' <summary>The portal account of the add-in's settings (its password kept encrypted, as the settings window keeps it).</summary>
