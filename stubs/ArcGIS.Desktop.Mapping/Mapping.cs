@@ -290,7 +290,8 @@ namespace ArcGIS.Desktop.Mapping
         public Map Map { get; }
         /// <summary>What the view shows: where it was zoomed to, else the map's full extent.</summary>
         public Envelope Extent { get => _extent ?? Map.CalculateFullExtent(); private set => _extent = value; }
-        public double Camera => 0;
+        /// <summary>Where the view looks from: its scale is that of the extent on a view 1000 pixels wide at 96 dpi.</summary>
+        public Camera Camera => new Camera { Scale = Extent == null ? 0 : Extent.Width / (1000 * 0.0254 / 96) };
         public bool ZoomTo(Envelope extent) { Extent = extent; return true; }
         public void Redraw(bool clearCache) { }
         public IReadOnlyList<Layer> GetSelectedLayers() => new List<Layer>();
@@ -303,6 +304,11 @@ namespace ArcGIS.Desktop.Mapping
             Events.ActiveMapViewChangedEvent.Raise(new Events.ActiveMapViewChangedEventArgs(Active, previous));
             return Active;
         }
+    }
+
+    public class Camera
+    {
+        public double Scale { get; set; }
     }
 
     public class MapFactory

@@ -37,6 +37,11 @@ Public Class LidarTests
                        Dim pentes As New WndExtractPentes()
                        pentes.Show()
                        Element(Of TextBox)(pentes, "txtOutputLocation").Text = gdb
+                       ' Not over a view of 200 km (1:756 000): the user is asked to zoom in.
+                       MapView.Active.ZoomTo(EnvelopeBuilderEx.CreateEnvelope(0, 0, 200000, 150000, Projected))
+                       Await pentes.RunAsync()
+                       Assert.Empty(map.FindLayers("Pentes_fortes"))
+                       MapView.Active.ZoomTo(EnvelopeBuilderEx.CreateEnvelope(0, 0, 4, 3, Projected))
                        Await pentes.RunAsync()
                        Dim canopy As New WndExtractCanopy()
                        canopy.Show()

@@ -4,8 +4,9 @@ Imports MessageBox = ArcGIS.Desktop.Framework.Dialogs.MessageBox
 
 Namespace WMS
 ''' <summary>
-''' Steep slopes: the numeric slope classes of the LIDAR service over the view's extent, as polygons of
-''' each class (gridcode) in a new layer "Pentes_fortes" of the geodatabase.
+''' Steep slopes: the numeric slope classes of the LIDAR service over the view's extent (zoomed in to
+''' 1:100 000 at least), as polygons of each class (gridcode) in a new layer "Pentes_fortes" of the
+''' geodatabase.
 ''' </summary>
 Public Class WndExtractPentes
     Inherits WpfHelpers.LayerWindow
@@ -23,6 +24,9 @@ Public Class WndExtractPentes
         Await RunAsync()
     End Sub
 
+    ''' <summary>The largest scale (1:100 000) the slopes are extracted at.</summary>
+    Public Const MAX_SCALE As Double = 100000
+
     ''' <summary>The output geodatabase must be given and exist.</summary>
     Friend Shared Sub ValidateOutputLocation(location As String)
         If String.IsNullOrWhiteSpace(location) Then Throw New ApplicationException(My.Resources.VousDevezSpécifierLEmplacementDeLaCoucheRésultat)
@@ -32,6 +36,7 @@ Public Class WndExtractPentes
     ''' <summary>Runs the extraction with the window's choices; the outcome is told to the user.</summary>
     Public Function RunAsync() As Task
         Return RunJobAsync(Async Function()
+            If MapView.Active.Camera.Scale > MAX_SCALE Then Throw New ApplicationException(My.Resources.VeuillezZoomerEnDessousDe1100000PourPouvoirExtraireLesPentes)
             ValidateOutputLocation(txtOutputLocation.Text)
             IsEnabled = False
             Await WmsManager.ExtractToLayerAsync(WmsManager.PentesNumeriques(), MapView.Active.Extent, Nothing, txtOutputLocation.Text, FeatureClassHelper.FeatureClassHelper.GetValidFeatureClassName(My.Resources.Pentes_fortes, True))
