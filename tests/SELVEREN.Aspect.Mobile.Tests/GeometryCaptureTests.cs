@@ -181,7 +181,9 @@ namespace SELVEREN.Aspect.Mobile.Tests
             var nmea = Path.Combine(Path.GetTempPath(), "gps-" + Guid.NewGuid().ToString("N") + ".nmea");
             // Five fixes around each vertex: the preferences average five positions per vertex.
             Func<double, double, string[][]> vertex = (latitude, longitude) => new[] { -2, -1, 0, 1, 2 }.Select(i => Fix(latitude + i * 0.00001, longitude)).ToArray();
-            File.WriteAllLines(nmea, vertex(34.0560, -117.1950).SelectMany(fix => fix));
+            // The fixes come once capture has started: the averaging tool counts the position it
+            // starts on, then the fixes it is told of, so fixes read while it starts would be lost.
+            File.WriteAllLines(nmea, new string[0]);
             Environment.SetEnvironmentVariable("ESRIGPS_COM6", nmea);
             try
             {
@@ -191,6 +193,7 @@ namespace SELVEREN.Aspect.Mobile.Tests
                     var result = MapIt(screen, GeometryType.Polyline, (form, controller) =>
                     {
                         Assert.True(controller.CapturingEnabled);
+                        File.AppendAllLines(nmea, vertex(34.0560, -117.1950).SelectMany(fix => fix));
                         Assert.True(Ui.PumpUntil(() => form.CurrentCoordinateCollection.Count == 1 && !controller.CapturingEnabled));
                         // One vertex a capture: it stops when the vertex is taken, and Capture,
                         // once at the next place, starts the next from the position there.
