@@ -1,5 +1,6 @@
 // Stand-in of WPF (PresentationCore, System.Windows.Media and below) for test runs under Mono: images,
 // brushes, colours, transforms and animations hold their values; nothing is decoded, drawn or animated.
+// An element's parent is the one the framework's stand-in placed it under (Application.LoadComponent).
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -7,11 +8,14 @@ using System.IO;
 
 namespace System.Windows.Media
 {
-    public abstract class Visual : DependencyObject { }
+    public abstract class Visual : DependencyObject
+    {
+        internal DependencyObject VisualParent { get; set; }
+    }
 
     public static class VisualTreeHelper
     {
-        public static DependencyObject GetParent(DependencyObject reference) => null;
+        public static DependencyObject GetParent(DependencyObject reference) => (reference as Visual)?.VisualParent;
         public static int GetChildrenCount(DependencyObject reference) => 0;
         public static DependencyObject GetChild(DependencyObject reference, int childIndex) => throw new ArgumentOutOfRangeException(nameof(childIndex));
     }

@@ -4,7 +4,8 @@
 // as soon as the Loaded handlers are done, with the DialogResult they left. There is no native window, so
 // SourceInitialized (the native window is made) never comes. Application.LoadComponent
 // reads no markup: it gives each named element field of the component a new element of its type,
-// named after the field (FindName finds it), so the code behind the markup can run.
+// named after the field (FindName finds it) and placed right under the component (its parent), so the
+// code behind the markup can run.
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -232,6 +233,7 @@ namespace System.Windows
                     if (property != null && property.CanWrite) property.SetValue(component, element);
                     else field.SetValue(component, element);
                     root?.RegisterName(name, element);
+                    if (element != component && element is Visual visual) visual.VisualParent = root;
                 }
             }
         }

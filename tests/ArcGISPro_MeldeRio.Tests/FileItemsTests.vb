@@ -66,8 +66,7 @@ Public Class FileItemsTests
 
         Await OnUi(Async Function()
                        Dim wnd = Await ClickGalleryItem(Of ArcGISPro_MeldeRio.GSFNAV.Android.WndImportGSFNAVAndroid)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 1)
-                       ' What the drop handler hands the window a file dropped on it.
-                       CType(wnd, ArcGISPro_MeldeRio.IDragDropHandler).OnPathDrop(New List(Of String) From {geogsf})
+                       FrameworkApplication.Drop(Element(Of TextBox)(wnd, "txtFile"), geogsf)
                        Assert.Equal(geogsf, Element(Of TextBox)(wnd, "txtFile").Text)
                        Element(Of TextBox)(wnd, "txtOutputLocation").Text = Path.Combine(folder, "import.gdb")
                        Element(Of TextBox)(wnd, "txtPhotos").Text = photos

@@ -85,7 +85,7 @@ Public Class GarminGpxTests
 
         Await OnUi(Async Function()
                        Dim wnd = Await ClickGalleryItem(Of Garmin.WndTransferImg)("ArcGISPro_MeldeRio_GarminGallery", 2)
-                       CType(wnd, ArcGISPro_MeldeRio.IDragDropHandler).OnPathDrop(imgs.Concat({IO.Path.Combine(folder, "notes.txt")}).ToList())
+                       ArcGIS.Desktop.Framework.FrameworkApplication.Drop(Element(Of ListBox)(wnd, "lstFiles"), imgs.ToArray())
                        Assert.Equal(imgs, wnd.Files)
                        Await wnd.RunAsync()
                        ' Sent again: the GPS already holds maps of these names, nothing is copied over them.

@@ -41,13 +41,13 @@ Friend Module Servers
             "Subsystem sftp internal-sftp", $"ForceCommand internal-sftp -d {_FilesRoot}"})
         ' sshd run by root wants its privilege separation folder.
         If Environment.UserName = "root" Then Directory.CreateDirectory("/run/sshd")
-        ' sshd lives as long as this test process: a shell stops it when the process is gone.
+        ' sshd lives as long as this test process (a shell stops it when the process is gone) and logs into sshd.log.
         Dim tests = Process.GetCurrentProcess().Id
-        Dim command = $"/usr/sbin/sshd -D -e -f '{folder}/sshd_config' & s=$!; while kill -0 {tests} 2>/dev/null && kill -0 $s 2>/dev/null; do sleep 1; done; kill $s"
-        _sshd = Process.Start(New ProcessStartInfo("/bin/sh") With {.UseShellExecute = False, .RedirectStandardError = True, .Arguments = "-c """ & command & """"})
+        Dim command = $"/usr/sbin/sshd -D -e -f '{folder}/sshd_config' 2>'{folder}/sshd.log' & s=$!; while kill -0 {tests} 2>/dev/null && kill -0 $s 2>/dev/null; do sleep 1; done; kill $s"
+        _sshd = Process.Start(New ProcessStartInfo("/bin/sh") With {.UseShellExecute = False, .Arguments = "-c """ & command & """"})
         Dim waited = Stopwatch.StartNew()
         While Not Listening(sftpPort)
-            If _sshd.HasExited OrElse waited.Elapsed > TimeSpan.FromSeconds(10) Then Throw New InvalidOperationException("sshd did not start: " & _sshd.StandardError.ReadToEnd())
+            If _sshd.HasExited OrElse waited.Elapsed > TimeSpan.FromSeconds(10) Then Throw New InvalidOperationException("sshd did not start: " & File.ReadAllText(Path.Combine(folder, "sshd.log")))
             Threading.Thread.Sleep(50)
         End While
         AddInSettings("FTPHost") = "127.0.0.1"
