@@ -114,6 +114,9 @@ namespace ArcGIS.Desktop.Core
         public static void RemoveRecentProject(string path) { lock (Recent) Recent.Remove(path); }
         public static IProjectWindow GetCatalogPane(bool createIfNecessary = true) => Pane;
 
+        /// <summary>Host's part: the user selects these items in the catalog pane.</summary>
+        public static void SelectInCatalog(params Item[] items) { Pane.Selection.Clear(); Pane.Selection.AddRange(items); }
+
         public IEnumerable<T> GetItems<T>() where T : Item => _items.OfType<T>();
         public bool AddItem(Item item) { if (_items.Contains(item)) return false; _items.Add(item); IsDirty = true; return true; }
         public bool RemoveItem(Item item) => _items.Remove(item);
@@ -132,7 +135,14 @@ namespace ArcGIS.Desktop.Core
     public class ItemFactory
     {
         public static ItemFactory Instance { get; } = new ItemFactory();
-        public Item Create(string path, ItemType type = ItemType.PathItem) => new Item(System.IO.Path.GetFileName(path), path, type.ToString());
+        /// <summary>The item of a file: the add-in's project item declared for its extension, else a plain one.</summary>
+        public Item Create(string path, ItemType type = ItemType.PathItem)
+        {
+            var custom = ArcGIS.Desktop.Framework.FrameworkApplication.FindCustomItem(path);
+            if (custom == null) return new Item(System.IO.Path.GetFileName(path), path, type.ToString());
+            var info = new ItemInfoValue { name = System.IO.Path.GetFileName(path), path = path, catalogPath = path, typeID = custom.Item1 };
+            return (Item)Activator.CreateInstance(custom.Item2, System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic, null, new object[] { info }, null);
+        }
         public enum ItemType { PathItem, ProjectItem }
     }
 }
@@ -182,19 +192,24 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
     }
 
     /// <summary>
-    /// The host's data-management tools on the stand-in's data: a table is named by a layer of the active map
+    /// The host's data-management tools on the stand-in's data: a table is named by a layer of a map (the active view's or the project's)
     /// or by "geodatabase path/dataset name".
     /// </summary>
     internal static class HostTools
     {
         private static IGPResult Done(params string[] values) => new GPResult(values);
+
+        /// <summary>The maps a tool finds its layers in: the active view's, then the project's (a command-line run opens no view).</summary>
+        private static IEnumerable<Map> Maps => new[] { MapView.Active?.Map }
+            .Concat(ArcGIS.Desktop.Core.Project.Current?.GetItems<MapProjectItem>().Select(i => i.GetMap()) ?? Enumerable.Empty<Map>())
+            .Where(m => m != null).Distinct();
         private static IGPResult Failed(string message) => new GPResult(null, new[] { new GPMessage(GPMessageType.Error, message, 1) });
 
         internal static Table FindTable(string name)
         {
-            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
+            var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == name);
             if (layer != null) return layer.GetTable();
-            var table = MapView.Active?.Map.StandaloneTables.FirstOrDefault(t => t.Name == name);
+            var table = Maps.SelectMany(m => m.StandaloneTables).FirstOrDefault(t => t.Name == name);
             if (table != null) return table.GetTable();
             var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(name), UriKind.RelativeOrAbsolute)));
             return gdb.OpenDataset<Table>(System.IO.Path.GetFileName(name));
@@ -250,13 +265,13 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         }
 
         /// <summary>
-        /// in_raster (a raster layer of the active map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
+        /// in_raster (a raster layer of a map, or a path), out_folder, out_base_name, split_method (SIZE_OF_TILE),
         /// format (TIFF), resampling, -, tile_size ("width height" in cells): the raster's file cut with GDAL into tiles
         /// named base name and number from 0, row by row from the top left.
         /// </summary>
         public static IGPResult SplitRaster(IReadOnlyList<string> v)
         {
-            var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
+            var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<RasterLayer>().FirstOrDefault(l => l.Name == v[0]);
             var path = layer?.GetPath() is Uri uri ? (uri.IsAbsoluteUri ? uri.LocalPath : uri.OriginalString) : v[0];
             if (!System.IO.File.Exists(path)) return Failed("Raster not found: " + v[0]);
             var size = v[7].Split(' ').Select(int.Parse).ToArray();
@@ -300,7 +315,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             return Done(System.IO.Path.Combine(v[0], v[1]));
         }
 
-        /// <summary>Input_Features (";" between them: layers of the active map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
+        /// <summary>Input_Features (";" between them: layers of a map, their selection when they have one, or paths), Output_Geodatabase (or a feature dataset in it).</summary>
         public static IGPResult FeatureClassToGeodatabase(IReadOnlyList<string> v)
         {
             if (v[1].EndsWith(".gpkg", StringComparison.OrdinalIgnoreCase)) return FeatureClassToGeoPackage(v);
@@ -308,7 +323,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             var written = new List<string>();
             foreach (var input in v[0].Split(';'))
             {
-                var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
                 FeatureClass source;
                 try { source = layer?.GetFeatureClass() ?? (FeatureClass)FindTable(input); }
                 catch (GeodatabaseException ex) { return Failed(ex.Message); }
@@ -340,7 +355,7 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             using (var geopackage = OSGeo.OGR.Ogr.Open(v[1], 1))
                 foreach (var input in v[0].Split(';'))
                 {
-                    var layer = MapView.Active?.Map.GetLayersAsFlattenedList().OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
+                    var layer = Maps.SelectMany(m => m.GetLayersAsFlattenedList()).OfType<FeatureLayer>().FirstOrDefault(l => l.Name == input);
                     if (layer == null) return Failed("Layer not found: " + input);
                     var featureClass = layer.GetFeatureClass();
                     var fields = featureClass.Fields.Where(f => f.FieldType != FieldType.OID && f.FieldType != FieldType.Geometry && f.FieldType != FieldType.Blob && f.FieldType != FieldType.Raster).ToList();
@@ -380,14 +395,14 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
         }
 
         /// <summary>
-        /// in_map (the active map), output_file, ..., extent, ..., title: a zip holding the package's mobile
+        /// in_map (a map of the project), output_file, ..., extent, ..., title: a zip holding the package's mobile
         /// geodatabase (p20/tempandroid.geodatabase, SQLite: one table a layer with its features' JSON shape and
         /// attributes, and GDB_ServiceItems describing each layer, read only) and its map (p20/map.mmap, JSON).
         /// </summary>
         public static IGPResult CreateMobileMapPackage(IReadOnlyList<string> v)
         {
-            var map = MapView.Active?.Map;
-            if (map == null || map.Name != v[0]) return Failed("Map not found: " + v[0]);
+            var map = Maps.FirstOrDefault(m => m.Name == v[0]);
+            if (map == null) return Failed("Map not found: " + v[0]);
             var layers = map.GetLayersAsFlattenedList().OfType<FeatureLayer>().ToList();
             var folder = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "mmpk_" + Guid.NewGuid().ToString("N"));
             System.IO.Directory.CreateDirectory(System.IO.Path.Combine(folder, "p20"));
@@ -421,6 +436,123 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
             if (System.IO.File.Exists(v[1])) System.IO.File.Delete(v[1]);
             System.IO.Compression.ZipFile.CreateFromDirectory(folder, v[1]);
             System.IO.Directory.Delete(folder, true);
+            return Done(v[1]);
+        }
+
+        /// <summary>A raster file's cells (rows from the top, null for no data), read through GDAL's ASCII grid.</summary>
+        private sealed class Grid
+        {
+            public double XMin, YMax, Dx, Dy;
+            public int Wkid;
+            public double?[,] Values;
+
+            public static Grid Read(string path)
+            {
+                OSGeo.GDAL.Gdal.AllRegister();
+                var folder = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath(), "grid_" + Guid.NewGuid().ToString("N"))).FullName;
+                try
+                {
+                    var asc = System.IO.Path.Combine(folder, "grid.asc");
+                    string projection;
+                    using (var source = OSGeo.GDAL.Gdal.Open(path, OSGeo.GDAL.Access.GA_ReadOnly))
+                    using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "AAIGrid", "-co", "FORCE_CELLSIZE=NO" }))
+                    {
+                        projection = source.GetProjection();
+                        OSGeo.GDAL.Gdal.wrapper_GDALTranslate(asc, source, options, null, null).Dispose();
+                    }
+                    var lines = System.IO.File.ReadAllLines(asc);
+                    var head = lines.TakeWhile(l => char.IsLetter(l.TrimStart().FirstOrDefault())).Select(l => l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries))
+                        .ToDictionary(w => w[0].ToLowerInvariant(), w => double.Parse(w[1], System.Globalization.CultureInfo.InvariantCulture));
+                    int cols = (int)head["ncols"], rows = (int)head["nrows"];
+                    var grid = new Grid { Dx = head.ContainsKey("dx") ? head["dx"] : head["cellsize"], Dy = head.ContainsKey("dy") ? head["dy"] : head["cellsize"], Values = new double?[rows, cols] };
+                    grid.XMin = head["xllcorner"];
+                    grid.YMax = head["yllcorner"] + rows * grid.Dy;
+                    var epsg = System.Text.RegularExpressions.Regex.Matches(projection, "AUTHORITY\\[\"EPSG\",\"(\\d+)\"\\]");
+                    grid.Wkid = epsg.Count == 0 ? 0 : int.Parse(epsg[epsg.Count - 1].Groups[1].Value);
+                    var noData = head.TryGetValue("nodata_value", out var n) ? n : (double?)null;
+                    var cells = lines.Skip(head.Count).SelectMany(l => l.Split((char[])null, StringSplitOptions.RemoveEmptyEntries)).Select(v => double.Parse(v, System.Globalization.CultureInfo.InvariantCulture)).ToList();
+                    for (int r = 0; r < rows; r++)
+                        for (int c = 0; c < cols; c++)
+                            grid.Values[r, c] = cells[r * cols + c] == noData ? (double?)null : cells[r * cols + c];
+                    return grid;
+                }
+                finally { System.IO.Directory.Delete(folder, true); }
+            }
+
+            public void Write(string path)
+            {
+                int rows = Values.GetLength(0), cols = Values.GetLength(1);
+                var text = new System.Text.StringBuilder(FormattableString.Invariant($"ncols {cols}\nnrows {rows}\nxllcorner {XMin}\nyllcorner {YMax - rows * Dy}\ndx {Dx}\ndy {Dy}\nNODATA_value -9999\n"));
+                for (int r = 0; r < rows; r++)
+                    text.Append(string.Join(" ", Enumerable.Range(0, cols).Select(c => (Values[r, c] ?? -9999).ToString(System.Globalization.CultureInfo.InvariantCulture)))).Append('\n');
+                var asc = System.IO.Path.ChangeExtension(path, ".tmp.asc");
+                System.IO.File.WriteAllText(asc, text.ToString());
+                using (var source = OSGeo.GDAL.Gdal.Open(asc, OSGeo.GDAL.Access.GA_ReadOnly))
+                using (var options = new OSGeo.GDAL.GDALTranslateOptions(new[] { "-of", "GTiff" }.Concat(Wkid == 0 ? new string[0] : new[] { "-a_srs", "EPSG:" + Wkid }).ToArray()))
+                    OSGeo.GDAL.Gdal.wrapper_GDALTranslate(path, source, options, null, null).Dispose();
+                System.IO.File.Delete(asc);
+            }
+        }
+
+        /// <summary>in_conditional_raster, in_false_raster_or_constant (unused: the cells keep their value), out_raster, where_clause ("VALUE &lt; n", with &lt;, &lt;=, &gt;, &gt;=, = or &lt;&gt;): the cells the clause holds for get no data.</summary>
+        public static IGPResult SetNull(IReadOnlyList<string> v)
+        {
+            if (!System.IO.File.Exists(v[0])) return Failed("Raster not found: " + v[0]);
+            var clause = System.Text.RegularExpressions.Regex.Match(v[3], "^\\s*VALUE\\s*(<=|>=|<>|<|>|=)\\s*(-?[0-9.]+)\\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+            if (!clause.Success) return Failed("Invalid expression: " + v[3]);
+            var limit = double.Parse(clause.Groups[2].Value, System.Globalization.CultureInfo.InvariantCulture);
+            Func<double, bool> holds;
+            switch (clause.Groups[1].Value)
+            {
+                case "<": holds = x => x < limit; break;
+                case "<=": holds = x => x <= limit; break;
+                case ">": holds = x => x > limit; break;
+                case ">=": holds = x => x >= limit; break;
+                case "=": holds = x => x == limit; break;
+                default: holds = x => x != limit; break;
+            }
+            var grid = Grid.Read(v[0]);
+            for (int r = 0; r < grid.Values.GetLength(0); r++)
+                for (int c = 0; c < grid.Values.GetLength(1); c++)
+                    if (grid.Values[r, c] is double x && holds(x)) grid.Values[r, c] = null;
+            grid.Write(v[2]);
+            return Done(v[2]);
+        }
+
+        /// <summary>in_raster, out_polygon_features (geodatabase path and name): one polygon per area of equal value (cells with data), its value in gridcode.</summary>
+        public static IGPResult RasterToPolygon(IReadOnlyList<string> v)
+        {
+            if (!System.IO.File.Exists(v[0])) return Failed("Raster not found: " + v[0]);
+            var grid = Grid.Read(v[0]);
+            var factory = new NetTopologySuite.Geometries.GeometryFactory();
+            var sr = grid.Wkid == 0 ? null : SpatialReferenceBuilder.CreateSpatialReference(grid.Wkid);
+            var output = new FeatureClass(System.IO.Path.GetFileName(v[1]), GeometryType.Polygon, sr, new List<Field> { new Field("gridcode", FieldType.Integer) });
+            var cells = new Dictionary<double, List<NetTopologySuite.Geometries.Geometry>>();
+            for (int r = 0; r < grid.Values.GetLength(0); r++)
+                for (int c = 0; c < grid.Values.GetLength(1); c++)
+                    if (grid.Values[r, c] is double x)
+                    {
+                        if (!cells.ContainsKey(x)) cells[x] = new List<NetTopologySuite.Geometries.Geometry>();
+                        double x0 = grid.XMin + c * grid.Dx, y0 = grid.YMax - (r + 1) * grid.Dy;
+                        cells[x].Add(factory.ToGeometry(new NetTopologySuite.Geometries.Envelope(x0, x0 + grid.Dx, y0, y0 + grid.Dy)));
+                    }
+            List<MapPoint> Ring(NetTopologySuite.Geometries.LineString ring, bool clockwise)
+            {
+                var points = ring.Coordinates.Select(p => MapPointBuilderEx.CreateMapPoint(p.X, p.Y, sr)).ToList();
+                if (NetTopologySuite.Algorithm.Orientation.IsCCW(ring.CoordinateSequence) == clockwise) points.Reverse();
+                return points;
+            }
+            foreach (var value in cells.Keys.OrderBy(k => k))
+            {
+                var union = NetTopologySuite.Operation.Union.CascadedPolygonUnion.Union(cells[value]);
+                for (int i = 0; i < union.NumGeometries; i++)
+                {
+                    var part = (NetTopologySuite.Geometries.Polygon)union.GetGeometryN(i);
+                    var rings = new[] { Ring(part.Shell, true) }.Concat(part.Holes.Select(h => Ring(h, false)));
+                    output.CreateFeature(PolygonBuilderEx.CreatePolygon(rings, sr), new Dictionary<string, object> { ["gridcode"] = (int)Math.Round(value) });
+                }
+            }
+            GeodatabaseOf(System.IO.Path.GetDirectoryName(v[1])).Register(output);
             return Done(v[1]);
         }
 
@@ -467,6 +599,8 @@ namespace ArcGIS.Desktop.Core.Geoprocessing
                 ["management.CreateFeatureclass"] = (v, e) => HostTools.CreateFeatureclass(v),
                 ["conversion.FeatureClassToShapefile"] = (v, e) => HostTools.FeatureClassToShapefile(v),
                 ["management.SplitRaster"] = (v, e) => HostTools.SplitRaster(v),
+                ["sa.SetNull"] = (v, e) => HostTools.SetNull(v),
+                ["conversion.RasterToPolygon"] = (v, e) => HostTools.RasterToPolygon(v),
                 ["management.CreateFileGDB"] = (v, e) => HostTools.CreateFileGDB(v),
                 ["management.CreateFeatureDataset"] = (v, e) => HostTools.CreateFeatureDataset(v),
                 ["conversion.FeatureClassToGeodatabase"] = (v, e) => HostTools.FeatureClassToGeodatabase(v),

@@ -23,7 +23,7 @@ namespace ArcGIS.Desktop.Mapping
     {
         protected MapMember(string name) { Name = name; URI = "CIMPATH=" + Guid.NewGuid().ToString("N"); }
         public string Name { get; private set; }
-        public string URI { get; }
+        public string URI { get; internal set; }
         public Map Map { get; internal set; }
         public void SetName(string name) => Name = name;
         public override string ToString() => Name;
@@ -163,6 +163,14 @@ namespace ArcGIS.Desktop.Mapping
         public override Envelope QueryExtent(bool includeSelected = false) => _raster?.GetExtent();
     }
 
+    /// <summary>A layer drawn by a WMS service (the host draws it; the stand-in keeps its connection).</summary>
+    public class WMSLayer : Layer
+    {
+        private readonly CIMWMSServiceConnection _connection;
+        public WMSLayer(string name, CIMWMSServiceConnection connection) : base(name) { _connection = connection; }
+        public CIMDataConnection GetDataConnection() => _connection;
+    }
+
     public class GraphicElement
     {
         internal GraphicElement(CIMGraphic graphic) { Graphic = graphic; }
@@ -198,8 +206,11 @@ namespace ArcGIS.Desktop.Mapping
         public void ClearSelection() { }
     }
 
-    public abstract class LayerCreationParams
+    public class LayerCreationParams
     {
+        protected LayerCreationParams() { }
+        public LayerCreationParams(CIMDataConnection dataConnection) { DataConnection = dataConnection; }
+        public CIMDataConnection DataConnection { get; }
         public string Name { get; set; }
         public MapMemberPosition MapMemberPosition { get; set; } = MapMemberPosition.AutoArrange;
         public bool IsVisible { get; set; } = true;
@@ -279,7 +290,8 @@ namespace ArcGIS.Desktop.Mapping
         public Map Map { get; }
         /// <summary>What the view shows: where it was zoomed to, else the map's full extent.</summary>
         public Envelope Extent { get => _extent ?? Map.CalculateFullExtent(); private set => _extent = value; }
-        public double Camera => 0;
+        /// <summary>Where the view looks from: its scale is that of the extent on a view 1000 pixels wide at 96 dpi.</summary>
+        public Camera Camera => new Camera { Scale = Extent == null ? 0 : Extent.Width / (1000 * 0.0254 / 96) };
         public bool ZoomTo(Envelope extent) { Extent = extent; return true; }
         public void Redraw(bool clearCache) { }
         public IReadOnlyList<Layer> GetSelectedLayers() => new List<Layer>();
@@ -292,6 +304,11 @@ namespace ArcGIS.Desktop.Mapping
             Events.ActiveMapViewChangedEvent.Raise(new Events.ActiveMapViewChangedEventArgs(Active, previous));
             return Active;
         }
+    }
+
+    public class Camera
+    {
+        public double Scale { get; set; }
     }
 
     public class MapFactory
@@ -313,6 +330,7 @@ namespace ArcGIS.Desktop.Mapping
             Layer layer;
             if (typeof(T) == typeof(GraphicsLayer)) layer = new GraphicsLayer(parameters.Name ?? "Graphics Layer");
             else if (parameters is FeatureLayerCreationParams fp) layer = new FeatureLayer(parameters.Name ?? fp.FeatureClass.GetName(), fp.FeatureClass);
+            else if (parameters.DataConnection is CIMWMSServiceConnection wms) layer = new WMSLayer(parameters.Name ?? string.Join(",", wms.LayerNames ?? new string[0]), wms);
             else throw new NotSupportedException("The host stand-in creates graphics and feature layers only.");
             if (!parameters.IsVisible) layer.SetVisibility(false);
             AddTo(container, map, layer, Index(parameters, map));
@@ -331,6 +349,12 @@ namespace ArcGIS.Desktop.Mapping
         public Layer CreateLayer(Uri dataUri, ILayerContainerEdit container, int index = 0, string layerName = null)
         {
             var path = dataUri.IsAbsoluteUri ? dataUri.LocalPath : dataUri.OriginalString;
+            if (path.EndsWith(".shp", StringComparison.OrdinalIgnoreCase))
+            {
+                var shapefileLayer = CreateFeatureLayer(Shapefile.Read(path), container, index, layerName);
+                shapefileLayer.URI = path;
+                return shapefileLayer;
+            }
             var gdb = new Geodatabase(new FileGeodatabaseConnectionPath(new Uri(System.IO.Path.GetDirectoryName(path), UriKind.RelativeOrAbsolute)));
             return CreateFeatureLayer(gdb.OpenDataset<FeatureClass>(System.IO.Path.GetFileName(path)), container, index, layerName);
         }
@@ -347,6 +371,38 @@ namespace ArcGIS.Desktop.Mapping
         {
             if (container is GroupLayer g) { layer.Map = map; layer.Parent = g; g.Children.Insert(Math.Min(index, g.Children.Count), layer); }
             else { layer.Parent = map; map.AddLayer(layer, index); }
+        }
+    }
+
+    /// <summary>A shapefile read with NetTopologySuite into a feature class (text, integer and real fields), its shapes through their JSON.</summary>
+    internal static class Shapefile
+    {
+        public static FeatureClass Read(string path)
+        {
+            var features = NetTopologySuite.IO.Esri.Shapefile.ReadAllFeatures(path);
+            var first = features.FirstOrDefault();
+            var names = first?.Attributes.GetNames() ?? new string[0];
+            FieldType TypeOf(object v) => v is string ? FieldType.String : v is int || v is long ? FieldType.Integer : FieldType.Double;
+            var fields = names.Select(n => new Field(n, TypeOf(first.Attributes[n]), 254)).ToList();
+            var geometry = first?.Geometry;
+            var type = geometry is NetTopologySuite.Geometries.IPolygonal ? GeometryType.Polygon : geometry is NetTopologySuite.Geometries.ILineal ? GeometryType.Polyline : GeometryType.Point;
+            var featureClass = new FeatureClass(System.IO.Path.GetFileNameWithoutExtension(path), type, null, fields);
+            foreach (var feature in features)
+                featureClass.CreateFeature(GeometryEngine.Instance.ImportFromJSON(JsonImportFlags.JsonImportDefaults, Json(feature.Geometry)), names.ToDictionary(n => n, n => feature.Attributes[n]));
+            return featureClass;
+        }
+
+        private static string Json(NetTopologySuite.Geometries.Geometry g)
+        {
+            string C(NetTopologySuite.Geometries.Coordinate c) => "[" + c.X.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "," + c.Y.ToString("R", System.Globalization.CultureInfo.InvariantCulture) + "]";
+            string Path(IEnumerable<NetTopologySuite.Geometries.Coordinate> cs) => "[" + string.Join(",", cs.Select(C)) + "]";
+            // Outer rings clockwise, holes the other way, as the host's polygons hold them.
+            string Ring(NetTopologySuite.Geometries.LineString r, bool outer) => Path(NetTopologySuite.Algorithm.Orientation.IsCCW(r.Coordinates) == outer ? r.Coordinates.Reverse() : r.Coordinates);
+            var parts = Enumerable.Range(0, g.NumGeometries).Select(g.GetGeometryN).ToList();
+            if (g is NetTopologySuite.Geometries.IPolygonal)
+                return "{\"rings\":[" + string.Join(",", parts.Cast<NetTopologySuite.Geometries.Polygon>().SelectMany(p => new[] { Ring(p.Shell, true) }.Concat(p.Holes.Select(h => Ring(h, false))))) + "]}";
+            if (g is NetTopologySuite.Geometries.ILineal) return "{\"paths\":[" + string.Join(",", parts.Select(p => Path(p.Coordinates))) + "]}";
+            return "{\"x\":" + C(g.Coordinate).Trim('[', ']').Replace(",", ",\"y\":") + "}";
         }
     }
 
