@@ -42,11 +42,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         private ICommand _cancelCommand;
         private IList<AttributeValueViewModel> _editableAttributes = new List<AttributeValueViewModel>();
         private SpatialFeature _feature;
-        private IList<FeatureAttribute> _geometryAttributes = new List<FeatureAttribute>();
+        private IList<AttributeValueViewModel> _geometryAttributes = new List<AttributeValueViewModel>();
         private bool _isEditable;
         private PartLabelViewModel _label;
         private ILayerManager _layerManager;
-        private IList<FeatureAttribute> _readOnlyAttributes = new List<FeatureAttribute>();
+        private IList<AttributeValueViewModel> _readOnlyAttributes = new List<AttributeValueViewModel>();
         private ICommand _saveCommand;
         private IList<SelectableAttributesViewModel> _selectableAttributes = new List<SelectableAttributesViewModel>();
         private IProjectStorage _storage;
@@ -76,7 +76,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             }
         }
 
-        public IList<FeatureAttribute> GeometryAttributes
+        public IList<AttributeValueViewModel> GeometryAttributes
         {
             get { return _geometryAttributes; }
             private set
@@ -111,7 +111,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             get { return _feature == null ? string.Empty : _feature.FeatureType.Name; }
         }
 
-        public IList<FeatureAttribute> ReadOnlyAttributes
+        public IList<AttributeValueViewModel> ReadOnlyAttributes
         {
             get { return _readOnlyAttributes; }
             private set
@@ -191,9 +191,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 
             ReadOnlyAttributes = attributes
                 .Where(a => a.AttributeType == AttributeType.Category || a.AttributeType == AttributeType.Descriptive)
+                .Select(a => new AttributeValueViewModel(a))
                 .ToList();
 
-            GeometryAttributes = GetGeometryMeasures();
+            GeometryAttributes = GetGeometryMeasures().Select(a => new AttributeValueViewModel(a)).ToList();
 
             RaisePropertyChanged("PartTypeName");
         }

@@ -17,12 +17,6 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     public class ViewModelLocator
     {
         /// <summary>
-        /// Static but reassigned by every locator constructor, so all instances share whichever
-        /// kernel was built last.
-        /// </summary>
-        private static StandardKernel _kernel;
-
-        /// <summary>
         /// Static, so the main view model outlives any single locator instance, unlike the other
         /// cached fields.
         /// </summary>
@@ -53,16 +47,6 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         private LayerFilterEditorViewModel _layerFilterEditor;
         private FilterCopierViewModel _filterCopier;
         private PreferencesViewModel _preferences;
-
-        /// <summary>
-        /// Initializes a new instance of the ViewModelLocator class.
-        /// </summary>
-        public ViewModelLocator()
-        {
-            // Every locator instance builds a new kernel from AspectModule, replacing the shared
-            // one used by GetInstance.
-            _kernel = new StandardKernel(new AspectModule());
-        }
 
         /// <summary>
         /// Gets the Main property.
@@ -460,7 +444,9 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         {
             try
             {
-                return _kernel.Get<T>();
+                // The application's kernel, so the view models share its singletons (project and
+                // catalog managers) with the windows that resolve from App.Kernel.
+                return App.Kernel.Get<T>();
             }
             catch (System.Exception ex)
             {

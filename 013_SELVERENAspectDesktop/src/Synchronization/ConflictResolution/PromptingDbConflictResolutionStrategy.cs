@@ -22,10 +22,10 @@ namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
         {
         }
 
-        // lazy-loaded instantiate once.
         private string _currentMessage;
         /// <summary>
-        /// A single window is created on the first prompt and reused for every later conflict.
+        /// The window of the latest prompt; a closed window cannot be shown again, so each
+        /// conflict gets a new one.
         /// </summary>
         private SyncConflictResolutionSelectionWindow _prompt;
 
@@ -58,16 +58,12 @@ namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
 
         private void InvokePrompt()
         {
-            if (_prompt == null)
+            Window mainWindow = Application.Current.MainWindow;
+            _prompt = new SyncConflictResolutionSelectionWindow
             {
-                Window mainWindow = Application.Current.MainWindow;
-                _prompt = new SyncConflictResolutionSelectionWindow
-                {
-                    WindowStartupLocation = WindowStartupLocation.CenterOwner,
-                    Owner = mainWindow
-                };
-
-            }
+                WindowStartupLocation = WindowStartupLocation.CenterOwner,
+                Owner = mainWindow
+            };
             _prompt.DataContext = new TextBlockViewModel((_currentMessage));
             _prompt.ShowDialog();
         }
