@@ -356,24 +356,11 @@ namespace SELVEREN.Aspect.Desktop
 
 
         /// <summary>
-        /// Converts IconSize into int
-        /// <remarks>Small=10, Normal=16, Large=24, ExtraLarge=48</remarks>
+        /// Converts IconSize into int, on the library's scale (see ExtensionMethod.ParseIconSize).
         /// </summary>
         public static int ConvertIconSizeToInt(this IconSize iconSize)
         {
-            switch (iconSize)
-            {
-                case IconSize.Small:
-                    return 10;
-                case IconSize.Normal:
-                    return 16;
-                case IconSize.Large:
-                    return 24;
-                case IconSize.ExtraLarge:
-                    return 48;
-            }
-            // Any value not listed falls back to the Normal size of 16.
-            return 16;
+            return iconSize.ParseIconSize();
         }
 
         public static Bitmap GetIconForLayer(AttachedGeometryLayer layer)

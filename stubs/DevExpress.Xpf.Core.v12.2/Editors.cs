@@ -123,6 +123,15 @@ namespace DevExpress.Xpf.Editors
 
     public class TextEdit : TextEditBase
     {
+        public static readonly DependencyProperty NullTextProperty =
+            DependencyProperty.Register("NullText", typeof(string), typeof(TextEdit), new PropertyMetadata(null));
+
+        /// <summary>The hint shown while the editor holds no value.</summary>
+        public string NullText
+        {
+            get { return (string)GetValue(NullTextProperty); }
+            set { SetValue(NullTextProperty, value); }
+        }
     }
 
     /// <summary>A numeric editor: EditValue is a number stepped by Increment.</summary>
@@ -157,7 +166,30 @@ namespace DevExpress.Xpf.Editors
     /// <summary>A text editor with a list of items to pick from.</summary>
     public class ComboBoxEdit : TextEdit
     {
+        public static readonly DependencyProperty ItemsSourceProperty =
+            DependencyProperty.Register("ItemsSource", typeof(System.Collections.IEnumerable), typeof(ComboBoxEdit), new PropertyMetadata(null));
+
+        public static readonly DependencyProperty SelectedItemProperty =
+            DependencyProperty.Register("SelectedItem", typeof(object), typeof(ComboBoxEdit),
+                new FrameworkPropertyMetadata(null, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((ComboBoxEdit)d).EditValue = e.NewValue));
+
         public event RoutedEventHandler SelectedIndexChanged;
+
+        public System.Collections.IEnumerable ItemsSource
+        {
+            get { return (System.Collections.IEnumerable)GetValue(ItemsSourceProperty); }
+            set { SetValue(ItemsSourceProperty, value); }
+        }
+
+        /// <summary>The item picked; picking one makes it the edit value.</summary>
+        public object SelectedItem
+        {
+            get { return GetValue(SelectedItemProperty); }
+            set { SetValue(SelectedItemProperty, value); }
+        }
+
+        /// <summary>The items' property shown as their text.</summary>
+        public string DisplayMember { get; set; }
 
         protected override void OnEditValueChanged(object oldValue, object newValue)
         {

@@ -12,10 +12,10 @@ namespace SELVEREN.Aspect.Desktop.Tests
     public class ConverterTests
     {
         [Theory]
-        [InlineData(IconSize.Small, 10, "Small")]
-        [InlineData(IconSize.Medium, 16, "Medium")]
-        [InlineData(IconSize.Large, 24, "Large")]
-        [InlineData(IconSize.ExtraLarge, 48, "Extra Large")]
+        [InlineData(IconSize.Tiny, 10, "Extra Small")]
+        [InlineData(IconSize.Small, 16, "Small")]
+        [InlineData(IconSize.Medium, 24, "Medium")]
+        [InlineData(IconSize.Large, 48, "Large")]
         public void Symbol_size_shown_as_pixels_or_text_comes_back_as_the_same_size(IconSize size, int pixels, string text)
         {
             var sizeConverter = new SymbolSizeConverter();
@@ -27,6 +27,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.Equal(size, textConverter.ConvertBack(text, typeof(IconSize), null, CultureInfo.InvariantCulture));
             // The size picker's pixel values are read back by the text converter too.
             Assert.Equal(size, textConverter.ConvertBack(pixels, typeof(IconSize), null, CultureInfo.InvariantCulture));
+            // The map draws the symbol at the size the picker shows.
+            Assert.Equal(pixels, LegendIconMaker.ConvertIconSizeToInt(size));
         }
 
         [Fact]

@@ -20,6 +20,8 @@ namespace SELVEREN.Aspect.Desktop.Converters
                 var size = (IconSize)value;
                 switch (size)
                 {
+                    case IconSize.Tiny:
+                        return "Extra Small";
                     case IconSize.Small:
                         return "Small";
                     case IconSize.Medium:
@@ -46,13 +48,13 @@ namespace SELVEREN.Aspect.Desktop.Converters
                 switch (size)
                 {
                     case 10:
-                        return IconSize.Small;
+                        return IconSize.Tiny;
                     case 16:
-                        return IconSize.Medium;
+                        return IconSize.Small;
                     case 24:
-                        return IconSize.Large;
+                        return IconSize.Medium;
                     case 48:
-                        return IconSize.ExtraLarge;
+                        return IconSize.Large;
                 }
             }
 
@@ -63,6 +65,8 @@ namespace SELVEREN.Aspect.Desktop.Converters
                 var size = value as string;
                 switch (size)
                 {
+                    case "Extra Small":
+                        return IconSize.Tiny;
                     case "Small":
                         return IconSize.Small;
                     case "Large":

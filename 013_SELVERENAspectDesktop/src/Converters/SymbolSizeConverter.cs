@@ -4,6 +4,7 @@ namespace SELVEREN.Aspect.Desktop.Converters
     using System.Globalization;
     using System.Windows.Data;
     using Symbology;
+    using ViewModels;
 
     public class SymbolSizeConverter : IValueConverter
     {
@@ -16,20 +17,7 @@ namespace SELVEREN.Aspect.Desktop.Converters
         {
             if (value is IconSize)
             {
-                var size = (IconSize)value;
-                switch (size)
-                {
-                    case IconSize.Small:
-                        return 10;
-                    case IconSize.Medium:
-                        return 16;
-                    case IconSize.Large:
-                        return 24;
-                    case IconSize.ExtraLarge:
-                        return 48;
-                    default:
-                        return 16;
-                }
+                return ((IconSize)value).ParseIconSize();
             }
 
             return 16;
@@ -46,13 +34,13 @@ namespace SELVEREN.Aspect.Desktop.Converters
                 switch (size)
                 {
                     case 10:
-                        return IconSize.Small;
+                        return IconSize.Tiny;
                     case 16:
-                        return IconSize.Medium;
+                        return IconSize.Small;
                     case 24:
-                        return IconSize.Large;
+                        return IconSize.Medium;
                     case 48:
-                        return IconSize.ExtraLarge;
+                        return IconSize.Large;
                 }
             }
 

@@ -746,6 +746,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                         // Any other state needs activation; the registration number the server
                         // sent is kept for CanActivate and the four display groups.
                         RegistrationNumber = licenseProvision.RegistrationNumber;
+                        RaisePropertyChanged("RegistrationNumber1");
+                        RaisePropertyChanged("RegistrationNumber2");
+                        RaisePropertyChanged("RegistrationNumber3");
+                        RaisePropertyChanged("RegistrationNumber4");
 
                         SetPage((int) ActivationPage.Activation);
                     }

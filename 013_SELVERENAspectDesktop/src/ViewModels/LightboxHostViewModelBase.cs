@@ -94,6 +94,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                                                _lightboxContent != null, _lightboxContent));
                 }
                 RaisePropertyChanged("LightboxContent");
+                RaisePropertyChanged("IsLightboxVisible");
             }
         }
 

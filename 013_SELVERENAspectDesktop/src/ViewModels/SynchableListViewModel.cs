@@ -158,9 +158,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             set
             {
                 this._editingItemInfoViewModel = value;
-                // Raises "CurrentItemInfoViewModel", not the property's own name, so bindings must
-                // use that name to see the change.
-                this.RaisePropertyChanged("CurrentItemInfoViewModel");
+                this.RaisePropertyChanged("EditingItemInfoViewModel");
             }
         }
 
@@ -463,8 +461,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         {
             this.StartSearchForProjects();
 
-            // Raises "DeviceAvailable", while the property here is named DevicePresent.
-            this.RaisePropertyChanged("DeviceAvailable");
+            this.RaisePropertyChanged("DevicePresent");
         }
     }
 }
