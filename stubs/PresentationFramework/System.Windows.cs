@@ -37,7 +37,7 @@ namespace System.Windows
         public double Bottom { get; set; }
     }
 
-    public class FrameworkElement : UIElement
+    public partial class FrameworkElement : UIElement
     {
         public static readonly RoutedEvent LoadedEvent = EventManager.RegisterRoutedEvent("Loaded", RoutingStrategy.Direct, typeof(RoutedEventHandler), typeof(FrameworkElement));
         public static readonly RoutedEvent UnloadedEvent = EventManager.RegisterRoutedEvent("Unloaded", RoutingStrategy.Direct, typeof(RoutedEventHandler), typeof(FrameworkElement));
@@ -81,7 +81,7 @@ namespace System.Windows
         }
     }
 
-    public class Window : ContentControl
+    public partial class Window : ContentControl
     {
         private bool _modal, _closed;
         private bool? _dialogResult;
@@ -118,7 +118,7 @@ namespace System.Windows
             if (_closed) throw new InvalidOperationException("Cannot show a window that was closed.");
             if (!IsLoaded)
             {
-                SourceInitialized?.Invoke(this, EventArgs.Empty);
+                OnSourceInitialized(EventArgs.Empty);
                 RaiseLoaded();
                 ContentRendered?.Invoke(this, EventArgs.Empty);
             }
@@ -164,7 +164,7 @@ namespace System.Windows
         public IEnumerator GetEnumerator() => _windows.ToList().GetEnumerator();
     }
 
-    public class Application : DispatcherObject
+    public partial class Application : DispatcherObject
     {
         internal readonly List<Window> WindowList = new List<Window>();
 
@@ -185,9 +185,9 @@ namespace System.Windows
         public static Application Current { get; private set; }
         public Window MainWindow { get; set; }
         public WindowCollection Windows => new WindowCollection(WindowList);
-        public void Shutdown() { foreach (var w in WindowList.ToList()) w.Close(); }
+        public void Shutdown() { foreach (var w in WindowList.ToList()) w.Close(); OnShutdown(); }
 
-        /// <summary>Reads no markup: each null field of an element type gets a new element named after the field.</summary>
+        /// <summary>Reads no markup: each null field of an element type gets a new element named after the field (the root's own name, the component).</summary>
         public static void LoadComponent(object component, Uri resourceLocator)
         {
             var root = component as FrameworkElement;
@@ -201,7 +201,8 @@ namespace System.Windows
                         || elementType.IsAbstract || elementType.GetConstructor(Type.EmptyTypes) == null) continue;
                     var accessor = field.GetCustomAttribute<AccessedThroughPropertyAttribute>()?.PropertyName;
                     var name = accessor ?? field.Name;
-                    var element = Activator.CreateInstance(elementType);
+                    // A name given to the root itself names the component.
+                    var element = elementType == component.GetType() ? component : Activator.CreateInstance(elementType);
                     if (element is FrameworkElement fe) fe.Name = name;
                     var property = accessor == null ? null : type.GetProperty(accessor, flags);
                     if (property != null && property.CanWrite) property.SetValue(component, element);
@@ -209,6 +210,7 @@ namespace System.Windows
                     root?.RegisterName(name, element);
                 }
             }
+            ConnectEvents(component);
         }
     }
 

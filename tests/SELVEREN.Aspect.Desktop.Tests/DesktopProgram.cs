@@ -1,0 +1,193 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Threading;
+using System.Windows;
+using System.Windows.Threading;
+using GalaSoft.MvvmLight.Messaging;
+using Microsoft.Win32;
+using SELVEREN.Aspect.Desktop.Messages;
+using SELVEREN.Common.Serialization;
+using Xunit;
+
+namespace System.Runtime.CompilerServices
+{
+    [AttributeUsage(AttributeTargets.Method)]
+    internal sealed class ModuleInitializerAttribute : Attribute
+    {
+    }
+}
+
+namespace SELVEREN.Aspect.Desktop.Tests
+{
+    /// <summary>
+    /// The desktop program started once for all the job tests, as its Main does: App built and
+    /// started with no arguments on a thread of its own whose dispatcher runs. Its settings lie in
+    /// a folder of its own (the user's application data folder) and its projects in another (the
+    /// project data folder of its preferences); this machine has the handheld sync software (its
+    /// registry key).
+    /// </summary>
+    public sealed class DesktopProgram
+    {
+        public static readonly string Root = Path.Combine(Path.GetTempPath(), "aspect-desktop-" + Guid.NewGuid().ToString("N"));
+        private static readonly Lazy<DesktopProgram> Started = new Lazy<DesktopProgram>(() => new DesktopProgram());
+        private readonly List<NavigationRequest> _navigations = new List<NavigationRequest>();
+        private Dispatcher _dispatcher;
+
+        /// <summary>Runs before any of the program's classes read where the settings lie.</summary>
+        [ModuleInitializer]
+        internal static void PlaceSettings()
+        {
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Root, "config"));
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"));
+        }
+
+        private DesktopProgram()
+        {
+            // The installed program's folders (Mono can't set a folder's access rules, as the
+            // program does for a folder it makes).
+            Projects = Path.Combine(Root, "Projects");
+            Directory.CreateDirectory(Projects);
+            Directory.CreateDirectory(Locations.Settings);
+            Directory.CreateDirectory(Locations.DesktopCatalogs);
+            Directory.CreateDirectory(Locations.DemoPath);
+            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows CE Services"))
+            {
+                key.SetValue("MajorVersion", 6);
+                key.SetValue("MinorVersion", 1);
+                key.SetValue("BuildNumber", 6965);
+            }
+
+            var preferences = Preferences.Default;
+            preferences.ProjectDataPath = Projects;
+            preferences.Serialize(new XmlSerializer<Preferences>(), Locations.PreferencesPath);
+
+            var started = new ManualResetEvent(false);
+            Exception failure = null;
+            var thread = new Thread(() =>
+            {
+                try
+                {
+                    _dispatcher = Dispatcher.CurrentDispatcher;
+                    SynchronizationContext.SetSynchronizationContext(new UiContext(_dispatcher));
+                    App = new App();
+                    App.InitializeComponent();
+                    var startup = (StartupEventArgs)Activator.CreateInstance(typeof(StartupEventArgs), BindingFlags.Instance | BindingFlags.NonPublic, null, new object[] { new string[0] }, null);
+                    typeof(App).GetMethod("OnApplicationStartup", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(App, new object[] { App, startup });
+                    Messenger.Default.Register<NavigationRequest>(this, NavigationRequest.TOKEN, request => { lock (_navigations) _navigations.Add(request); });
+                }
+                catch (Exception ex)
+                {
+                    failure = ex;
+                }
+                started.Set();
+                if (failure == null)
+                {
+                    Dispatcher.Run();
+                }
+            });
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.IsBackground = true;
+            thread.Start();
+            started.WaitOne();
+            if (failure != null)
+            {
+                throw new InvalidOperationException("The program did not start.", failure);
+            }
+        }
+
+        public static DesktopProgram Instance
+        {
+            get { return Started.Value; }
+        }
+
+        public App App { get; private set; }
+
+        /// <summary>The project data folder of the program's preferences.</summary>
+        public string Projects { get; private set; }
+
+        /// <summary>Runs on the program's UI thread, as its handlers do.</summary>
+        public void Ui(Action action)
+        {
+            Exception failure = null;
+            _dispatcher.Invoke(DispatcherPriority.Normal, new Action(() =>
+            {
+                try
+                {
+                    action();
+                }
+                catch (Exception ex)
+                {
+                    failure = ex;
+                }
+            }));
+            if (failure != null)
+            {
+                System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw();
+            }
+        }
+
+        public T Ui<T>(Func<T> function)
+        {
+            var result = default(T);
+            Ui(() => { result = function(); });
+            return result;
+        }
+
+        /// <summary>Waits (the UI thread running meanwhile) until the condition, read on the UI thread, holds.</summary>
+        public void WaitFor(Func<bool> condition, string what)
+        {
+            var until = DateTime.Now.AddSeconds(30);
+            while (!Ui(condition))
+            {
+                Assert.True(DateTime.Now < until, "Timed out waiting for " + what);
+                Thread.Sleep(20);
+            }
+        }
+
+        /// <summary>The pages the program was asked to show since the last call.</summary>
+        public NavigationRequest[] TakeNavigations()
+        {
+            lock (_navigations)
+            {
+                var requests = _navigations.ToArray();
+                _navigations.Clear();
+                return requests;
+            }
+        }
+
+        /// <summary>Posts to the dispatcher, as WPF's own context for its UI thread does (Mono's is not implemented).</summary>
+        private sealed class UiContext : SynchronizationContext
+        {
+            private readonly Dispatcher _dispatcher;
+
+            public UiContext(Dispatcher dispatcher)
+            {
+                _dispatcher = dispatcher;
+            }
+
+            public override void Post(SendOrPostCallback d, object state)
+            {
+                _dispatcher.BeginInvoke(DispatcherPriority.Normal, d, state);
+            }
+
+            public override void Send(SendOrPostCallback d, object state)
+            {
+                _dispatcher.Invoke(DispatcherPriority.Normal, d, state);
+            }
+
+            public override SynchronizationContext CreateCopy()
+            {
+                return new UiContext(_dispatcher);
+            }
+        }
+    }
+
+    [CollectionDefinition("Desktop program")]
+    public class DesktopProgramCollection
+    {
+    }
+}
