@@ -9,6 +9,7 @@ using System.Windows;
 using System.Windows.Threading;
 using GalaSoft.MvvmLight.Messaging;
 using Microsoft.Win32;
+using Ninject;
 using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Common.Serialization;
 using Xunit;
@@ -146,6 +147,20 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Assert.True(DateTime.Now < until, "Timed out waiting for " + what);
                 Thread.Sleep(20);
             }
+        }
+
+        /// <summary>Forgets the licence and the demo's start, as on a machine the program never ran on.</summary>
+        public void Unlicensed()
+        {
+            File.Delete(Locations.ActivationFile);
+            File.Delete(Locations.DemoSettingsFile);
+            TakeNavigations();
+        }
+
+        /// <summary>The licence the program keeps (the "Volume" provider's).</summary>
+        public AspectLicense StoredLicense()
+        {
+            return App.Kernel.Get<SELVEREN.Common.Licensing.LicenseProvider<AspectLicense>>("Volume").GetStoredLicense();
         }
 
         /// <summary>The pages the program was asked to show since the last call.</summary>

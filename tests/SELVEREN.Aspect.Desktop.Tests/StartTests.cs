@@ -19,20 +19,29 @@ namespace SELVEREN.Aspect.Desktop.Tests
         public void Start_loads_the_main_window_whose_loading_page_prepares_folders_and_catalog_then_asks_for_a_licence()
         {
             var program = DesktopProgram.Instance;
+            program.Unlicensed();
             Assert.Equal(@"Views\MainWindow.xaml", program.App.StartupUri.OriginalString);
 
+            MainWindow window = null;
+            LoadingViewModel loading = null;
             program.Ui(() =>
             {
                 // What the main window's markup builds: its view model, its loading page's view
                 // model (both from the locator in App.xaml), then the window is shown.
                 var locator = new ViewModelLocator();
                 Assert.NotNull(locator.Main);
-                var window = new MainWindow();
-                Assert.NotNull(locator.Loading);
+                window = new MainWindow();
+                loading = locator.Loading;
                 window.Show();
             });
 
             program.WaitFor(() => program.TakeNavigations().Contains(NavigationRequest.Licensing), "the licensing page");
+            program.Ui(() =>
+            {
+                window.Close();
+                GalaSoft.MvvmLight.Messaging.Messenger.Default.Unregister(window);
+                loading.Cleanup();
+            });
 
             // The folders, the preferences' project data folder and the default catalog (made once,
             // from the parts list the library ships).
