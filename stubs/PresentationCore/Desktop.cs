@@ -12,3 +12,19 @@ namespace System.Windows
             : base(defaultValue, propertyChangedCallback, coerceValueCallback) { }
     }
 }
+
+namespace System.Windows.Input
+{
+    /// <summary>Asking for the commands' states to be read again tells RequerySuggested's handlers at once.</summary>
+    public sealed class CommandManager
+    {
+        private CommandManager() { }
+
+        public static event EventHandler RequerySuggested;
+
+        public static void InvalidateRequerySuggested()
+        {
+            RequerySuggested?.Invoke(null, EventArgs.Empty);
+        }
+    }
+}

@@ -63,14 +63,13 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             // that work is still running.
             Messenger.Default.Register<NotificationMessageAction<bool>>(this, HandleNotificationMessageAction);
 
+            // Read before the check starts, since the check's task reads it.
+            _runningVersion = JsVersion.FromFileVersion(Assembly.GetExecutingAssembly());
+
             if (!IsInDesignMode)
             {
-                // The check starts a task that reads _runningVersion, which is assigned only after
-                // this call returns.
                 CheckForUpdate();
             }
-
-            _runningVersion = JsVersion.FromFileVersion(Assembly.GetExecutingAssembly());
         }
 
         public string AvailableVersion
