@@ -28,3 +28,25 @@ namespace System.Windows.Input
         }
     }
 }
+
+namespace System.Windows
+{
+    public interface IInputElement
+    {
+    }
+
+    public class ContentElement : DependencyObject, IInputElement
+    {
+    }
+}
+
+namespace System.Windows.Input
+{
+    /// <summary>Keeps the element each scope gives the focus to.</summary>
+    public static class FocusManager
+    {
+        public static readonly DependencyProperty FocusedElementProperty = DependencyProperty.RegisterAttached("FocusedElement", typeof(IInputElement), typeof(FocusManager), new PropertyMetadata(null));
+        public static void SetFocusedElement(DependencyObject element, IInputElement value) => element.SetValue(FocusedElementProperty, value);
+        public static IInputElement GetFocusedElement(DependencyObject element) => (IInputElement)element.GetValue(FocusedElementProperty);
+    }
+}

@@ -44,9 +44,9 @@ namespace System.Windows
                     else TryConnect(connector, id, component);
                 }
             }
-            catch (MissingMemberException)
+            catch (Exception ex) when (ex is MissingMemberException || ex is TypeLoadException)
             {
-                // The markup names an event this stand-in lacks: none of its handlers are wired.
+                // The markup names an element or event this stand-in lacks: none of its handlers are wired.
             }
         }
 

@@ -11,6 +11,8 @@ using GalaSoft.MvvmLight.Messaging;
 using Microsoft.Win32;
 using Ninject;
 using SELVEREN.Aspect.Desktop.Messages;
+using SELVEREN.Aspect.Desktop.ViewModels;
+using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Common.Serialization;
 using Xunit;
 
@@ -26,7 +28,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
 {
     /// <summary>
     /// The desktop program started once for all the job tests, as its Main does: App built and
-    /// started with no arguments on a thread of its own whose dispatcher runs. Its settings lie in
+    /// started with no arguments on a thread of its own whose dispatcher runs, then its main window
+    /// shown, whose loading page leads on. Its settings lie in
     /// a folder of its own (the user's application data folder) and its projects in another (the
     /// project data folder of its preferences); this machine has the handheld sync software (its
     /// registry key).
@@ -98,7 +101,29 @@ namespace SELVEREN.Aspect.Desktop.Tests
             {
                 throw new InvalidOperationException("The program did not start.", failure);
             }
+
+            // The window the start names, as its markup builds it: its view model and its loading
+            // page's (from the locator in App.xaml); shown, it runs the loading checks, which end
+            // on the next page.
+            LoadingViewModel loading = null;
+            Ui(() =>
+            {
+                var locator = new ViewModelLocator();
+                Assert.NotNull(locator.Main);
+                MainWindow = new MainWindow();
+                App.MainWindow = MainWindow;
+                loading = locator.Loading;
+                MainWindow.Show();
+            });
+            WaitFor(() => _navigations.Count > 0, "the page after the loading page");
+            StartPages = TakeNavigations();
+            Ui(loading.Cleanup);
         }
+
+        /// <summary>The pages the loading page led to at the start.</summary>
+        public NavigationRequest[] StartPages { get; private set; }
+
+        public MainWindow MainWindow { get; private set; }
 
         public static DesktopProgram Instance
         {
@@ -146,6 +171,36 @@ namespace SELVEREN.Aspect.Desktop.Tests
             {
                 Assert.True(DateTime.Now < until, "Timed out waiting for " + what);
                 Thread.Sleep(20);
+            }
+        }
+
+        private static readonly Dictionary<Type, Queue<string>> Answers = new Dictionary<Type, Queue<string>>();
+
+        /// <summary>
+        /// The next dialog of the given kind shown is answered by clicking its named button (no one
+        /// sits at the machine: a dialog not answered so closes at once, unconfirmed).
+        /// </summary>
+        public void Answer<TWindow>(string buttonName) where TWindow : Window
+        {
+            lock (Answers)
+            {
+                if (!Answers.ContainsKey(typeof(TWindow)))
+                {
+                    Answers[typeof(TWindow)] = new Queue<string>();
+                    EventManager.RegisterClassHandler(typeof(TWindow), FrameworkElement.LoadedEvent, new RoutedEventHandler((sender, e) =>
+                    {
+                        string button = null;
+                        lock (Answers)
+                        {
+                            var pending = Answers[sender.GetType()];
+                            if (pending.Count > 0)
+                                button = pending.Dequeue();
+                        }
+                        if (button != null)
+                            ((System.Windows.Controls.Button)((FrameworkElement)sender).FindName(button)).RaiseEvent(new RoutedEventArgs(System.Windows.Controls.Primitives.ButtonBase.ClickEvent));
+                    }));
+                }
+                Answers[typeof(TWindow)].Enqueue(buttonName);
             }
         }
 

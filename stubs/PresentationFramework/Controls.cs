@@ -1,0 +1,181 @@
+// Stand-in of WPF (PresentationFramework) for test runs under Mono: the further controls the desktop
+// program's views name. Like the others they hold what is set on them; a list's selection is its own
+// (a list box selects all or none of its items at once).
+using System.Collections;
+using System.Collections.ObjectModel;
+using System.Windows.Controls.Primitives;
+using System.Windows.Input;
+using System.Windows.Media;
+
+namespace System.Windows.Controls
+{
+    public enum SelectionMode { Single, Multiple, Extended }
+
+    public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
+
+    public delegate void ContextMenuEventHandler(object sender, ContextMenuEventArgs e);
+
+    public class SelectionChangedEventArgs : RoutedEventArgs
+    {
+    }
+
+    public sealed class ContextMenuEventArgs : RoutedEventArgs
+    {
+        private ContextMenuEventArgs() { }
+    }
+
+    public class ItemsControl : Control
+    {
+        public ItemsControl() { Items = new ObservableCollection<object>(); }
+        public IEnumerable ItemsSource { get; set; }
+        public ObservableCollection<object> Items { get; }
+        public string DisplayMemberPath { get; set; }
+        public DataTemplate ItemTemplate { get; set; }
+    }
+
+    public class HeaderedItemsControl : ItemsControl
+    {
+        public object Header { get; set; }
+    }
+
+    public class ListBox : Selector
+    {
+        private readonly ObservableCollection<object> _selectedItems = new ObservableCollection<object>();
+        public SelectionMode SelectionMode { get; set; }
+        public IList SelectedItems => _selectedItems;
+        public void SelectAll() { _selectedItems.Clear(); foreach (var item in ItemsSource ?? Items) _selectedItems.Add(item); }
+        public void UnselectAll() => _selectedItems.Clear();
+    }
+
+    public class ListView : ListBox { }
+
+    public class ComboBox : Selector
+    {
+        public string Text { get; set; } = "";
+        public bool IsEditable { get; set; }
+    }
+
+    public class TabControl : Selector { }
+
+    public class TabItem : ContentControl
+    {
+        public object Header { get; set; }
+    }
+
+    public class DockPanel : Panel { }
+
+    public class WrapPanel : Panel { }
+
+    public class Canvas : Panel
+    {
+        public static readonly DependencyProperty LeftProperty = DependencyProperty.RegisterAttached("Left", typeof(double), typeof(Canvas), new PropertyMetadata(double.NaN));
+        public static readonly DependencyProperty TopProperty = DependencyProperty.RegisterAttached("Top", typeof(double), typeof(Canvas), new PropertyMetadata(double.NaN));
+        public static void SetLeft(UIElement element, double length) => element.SetValue(LeftProperty, length);
+        public static void SetTop(UIElement element, double length) => element.SetValue(TopProperty, length);
+    }
+
+    public class Decorator : FrameworkElement
+    {
+        public UIElement Child { get; set; }
+    }
+
+    public class Border : Decorator
+    {
+        public Brush Background { get; set; }
+        public Brush BorderBrush { get; set; }
+        public Thickness BorderThickness { get; set; }
+        public Thickness Padding { get; set; }
+    }
+
+    public class ScrollViewer : ContentControl { }
+
+    public class ToolBar : HeaderedItemsControl { }
+
+    public class MenuItem : HeaderedItemsControl
+    {
+        public ICommand Command { get; set; }
+        public object CommandParameter { get; set; }
+        public object Icon { get; set; }
+    }
+
+    public class ContextMenu : ItemsControl
+    {
+        public bool IsOpen { get; set; }
+        public UIElement PlacementTarget { get; set; }
+    }
+
+    public class Separator : Control { }
+
+    public class Slider : RangeBase { }
+
+    public class DataTemplate : FrameworkTemplate
+    {
+        public object DataType { get; set; }
+    }
+
+    public abstract class FrameworkTemplate : DependencyObject { }
+}
+
+namespace System.Windows.Controls.Primitives
+{
+    public abstract class Selector : ItemsControl
+    {
+        public object SelectedItem { get; set; }
+        public int SelectedIndex { get; set; } = -1;
+        public event SelectionChangedEventHandler SelectionChanged;
+    }
+}
+
+namespace System.Windows
+{
+    public partial class FrameworkElement
+    {
+        public Controls.ContextMenu ContextMenu { get; set; }
+        public event Controls.ContextMenuEventHandler ContextMenuClosing;
+        public void BringIntoView() { }
+    }
+}
+
+namespace System.Windows.Documents
+{
+    public abstract class TextElement : FrameworkContentElement { }
+
+    public abstract class Inline : TextElement { }
+
+    public class Run : Inline
+    {
+        public string Text { get; set; }
+    }
+
+    public class Span : Inline { }
+
+    public class Hyperlink : Span
+    {
+        public static readonly RoutedEvent RequestNavigateEvent = EventManager.RegisterRoutedEvent("RequestNavigate", RoutingStrategy.Bubble, typeof(Navigation.RequestNavigateEventHandler), typeof(Hyperlink));
+        public Uri NavigateUri { get; set; }
+        public event Navigation.RequestNavigateEventHandler RequestNavigate;
+    }
+}
+
+namespace System.Windows.Navigation
+{
+    public delegate void RequestNavigateEventHandler(object sender, RequestNavigateEventArgs e);
+
+    public class RequestNavigateEventArgs : RoutedEventArgs
+    {
+        public RequestNavigateEventArgs(Uri uri, string target) { Uri = uri; Target = target; }
+        public Uri Uri { get; private set; }
+        public string Target { get; private set; }
+    }
+}
+
+namespace System.Windows
+{
+    public class FrameworkContentElement : ContentElement
+    {
+        public string Name { get; set; } = "";
+        public object DataContext { get; set; }
+        public object ToolTip { get; set; }
+        public object Tag { get; set; }
+    }
+}
