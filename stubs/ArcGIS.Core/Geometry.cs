@@ -347,6 +347,8 @@ namespace ArcGIS.Core.Geometry
 
     public enum LabelPointMode { Default }
 
+    [Flags] public enum JsonImportFlags { JsonImportDefaults = 0, JsonImportNonTrusted = 1 }
+
     /// <summary>Planar geometry operations on the stand-in's geometries.</summary>
     public class GeometryEngine
     {
@@ -371,7 +373,36 @@ namespace ArcGIS.Core.Geometry
         {
             if (g == null) return null;
             if (sr == null || g.SpatialReference == null || g.SpatialReference.IsEqual(sr)) return g.WithSpatialReference(sr ?? g.SpatialReference);
-            throw new NotSupportedException("The host stand-in does not reproject between spatial references.");
+            // Between EPSG codes, with GDAL's OSR (x east, y north).
+            using (var source = new OSGeo.OSR.SpatialReference(""))
+            using (var target = new OSGeo.OSR.SpatialReference(""))
+            {
+                source.ImportFromEPSG(g.SpatialReference.Wkid);
+                target.ImportFromEPSG(sr.Wkid);
+                source.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER);
+                target.SetAxisMappingStrategy(OSGeo.OSR.AxisMappingStrategy.OAMS_TRADITIONAL_GIS_ORDER);
+                using (var transformation = new OSGeo.OSR.CoordinateTransformation(source, target))
+                {
+                    List<MapPoint> Transform(IEnumerable<MapPoint> points)
+                    {
+                        var list = points.ToList();
+                        double[] x = list.Select(p => p.X).ToArray(), y = list.Select(p => p.Y).ToArray(), z = new double[list.Count];
+                        transformation.TransformPoints(list.Count, x, y, z);
+                        return Enumerable.Range(0, list.Count).Select(i => new MapPoint(x[i], y[i], sr)).ToList();
+                    }
+                    switch (g)
+                    {
+                        case MapPoint p: return Transform(new[] { p })[0];
+                        case Polygon pg: return new Polygon(pg.PartPoints.Select(Transform), sr);
+                        case Polyline pl: return new Polyline(pl.PartPoints.Select(Transform), sr);
+                        case Multipoint mp: return new Multipoint(Transform(mp.PointList), sr);
+                        case Envelope e:
+                            var corners = Transform(new[] { new MapPoint(e.XMin, e.YMin, null), new MapPoint(e.XMin, e.YMax, null), new MapPoint(e.XMax, e.YMin, null), new MapPoint(e.XMax, e.YMax, null) });
+                            return new Envelope(corners.Min(c => c.X), corners.Min(c => c.Y), corners.Max(c => c.X), corners.Max(c => c.Y), sr);
+                        default: throw new NotSupportedException("The host stand-in projects points, lines, polygons and envelopes.");
+                    }
+                }
+            }
         }
 
         public Polygon Buffer(Geometry g, double distance)
@@ -441,6 +472,26 @@ namespace ArcGIS.Core.Geometry
 
         public bool Within(Geometry inner, Geometry outer) => Contains(outer, inner);
 
+        /// <summary>A geometry from its JSON ("x"/"y", "points", "paths" or "rings", and "spatialReference" with its "wkid").</summary>
+        public Geometry ImportFromJSON(JsonImportFlags flags, string json)
+        {
+            var o = Newtonsoft.Json.Linq.JObject.Parse(json);
+            var wkid = (int?)o["spatialReference"]?["latestWkid"] ?? (int?)o["spatialReference"]?["wkid"];
+            var sr = wkid.HasValue ? SpatialReferenceBuilder.CreateSpatialReference(wkid.Value) : null;
+            IEnumerable<MapPoint> Points(Newtonsoft.Json.Linq.JToken path) => path.Select(p => new MapPoint((double)p[0], (double)p[1], sr));
+            if (o["x"] != null) return new MapPoint((double)o["x"], (double)o["y"], sr);
+            if (o["points"] != null) return new Multipoint(Points(o["points"]), sr);
+            if (o["paths"] != null) return new Polyline(o["paths"].Select(Points), sr);
+            if (o["rings"] != null) return new Polygon(o["rings"].Select(Points), sr);
+            throw new ArgumentException("No geometry in this JSON.");
+        }
+
+        /// <summary>The common part of two polygons (NetTopologySuite's overlay); empty when they only touch.</summary>
+        public Geometry Intersection(Geometry a, Geometry b) => Nts.ToPolygon(Nts.Of(a).Intersection(Nts.Of(b)), a.SpatialReference);
+
+        /// <summary>Polygons overlap when their common part has an area.</summary>
+        public bool Overlaps(Geometry a, Geometry b) => a.Extent.Intersects(b.Extent) && Nts.Of(a).Intersection(Nts.Of(b)).Area > 0;
+
         public bool Intersects(Geometry a, Geometry b)
         {
             if (!a.Extent.Intersects(b.Extent)) return false;
@@ -491,6 +542,43 @@ namespace ArcGIS.Core.Geometry
             if (g is Multipart m)
                 foreach (var r in m.PartPoints)
                     for (int i = 0; i + 1 < r.Count; i++) yield return Tuple.Create(r[i], r[i + 1]);
+        }
+    }
+
+    /// <summary>Polygons to and from NetTopologySuite: clockwise rings are outer rings, the others holes.</summary>
+    internal static class Nts
+    {
+        private static readonly NetTopologySuite.Geometries.GeometryFactory Factory = new NetTopologySuite.Geometries.GeometryFactory();
+
+        private static NetTopologySuite.Geometries.Coordinate[] Ring(IEnumerable<MapPoint> ring)
+            => ring.Select(p => new NetTopologySuite.Geometries.Coordinate(p.X, p.Y)).ToArray();
+
+        public static NetTopologySuite.Geometries.Geometry Of(Geometry g)
+        {
+            if (!(g is Polygon polygon)) throw new NotSupportedException("The host stand-in overlays polygons only.");
+            NetTopologySuite.Geometries.Geometry outer = Factory.CreatePolygon();
+            foreach (var ring in polygon.PartPoints.Where(r => Planar.RingArea(r) > 0)) outer = outer.Union(Factory.CreatePolygon(Ring(ring)));
+            foreach (var hole in polygon.PartPoints.Where(r => Planar.RingArea(r) < 0)) outer = outer.Difference(Factory.CreatePolygon(Ring(hole)));
+            return outer;
+        }
+
+        public static Polygon ToPolygon(NetTopologySuite.Geometries.Geometry g, SpatialReference sr)
+        {
+            var rings = new List<IEnumerable<MapPoint>>();
+            for (int i = 0; i < g.NumGeometries; i++)
+            {
+                if (!(g.GetGeometryN(i) is NetTopologySuite.Geometries.Polygon p) || p.IsEmpty) continue;
+                rings.Add(Oriented(p.Shell, true, sr));
+                rings.AddRange(p.Holes.Select(h => Oriented(h, false, sr)));
+            }
+            return new Polygon(rings, sr);
+        }
+
+        private static IEnumerable<MapPoint> Oriented(NetTopologySuite.Geometries.LineString ring, bool clockwise, SpatialReference sr)
+        {
+            var points = ring.Coordinates.Select(c => new MapPoint(c.X, c.Y, sr)).ToList();
+            if (Planar.RingArea(points) > 0 != clockwise) points.Reverse();
+            return points;
         }
     }
 

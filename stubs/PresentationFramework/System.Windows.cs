@@ -1,7 +1,8 @@
 // Stand-in of WPF (PresentationFramework, namespace System.Windows) for test runs under Mono, which has
 // no WPF. A window records that it is shown and closed and never renders: Show and ShowDialog raise
 // Loaded (so a class handler registered with EventManager sees each window shown), ShowDialog returns
-// as soon as the Loaded handlers are done, with the DialogResult they left. Application.LoadComponent
+// as soon as the Loaded handlers are done, with the DialogResult they left. There is no native window, so
+// SourceInitialized (the native window is made) never comes. Application.LoadComponent
 // reads no markup: it gives each named element field of the component a new element of its type,
 // named after the field (FindName finds it), so the code behind the markup can run.
 using System.Collections;
@@ -26,6 +27,31 @@ namespace System.Windows
     public enum MessageBoxImage { None = 0, Hand = 16, Stop = 16, Error = 16, Question = 32, Exclamation = 48, Warning = 48, Asterisk = 64, Information = 64 }
     public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2, Yes = 6, No = 7 }
     [Flags] public enum MessageBoxOptions { None = 0, DefaultDesktopOnly = 0x20000, RightAlign = 0x80000, RtlReading = 0x100000, ServiceNotification = 0x200000 }
+
+    [Flags]
+    public enum FrameworkPropertyMetadataOptions { None = 0, AffectsMeasure = 1, AffectsArrange = 2, AffectsParentMeasure = 4, AffectsParentArrange = 8, AffectsRender = 16, Inherits = 32, OverridesInheritanceBehavior = 64, NotDataBindable = 128, BindsTwoWayByDefault = 256, Journal = 1024, SubPropertiesDoNotAffectRender = 2048 }
+
+    public class FrameworkPropertyMetadata : PropertyMetadata
+    {
+        public FrameworkPropertyMetadata() { }
+        public FrameworkPropertyMetadata(object defaultValue) : base(defaultValue) { }
+        public FrameworkPropertyMetadata(object defaultValue, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
+        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags) : base(defaultValue) { }
+        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
+    }
+
+    public enum GridUnitType { Auto, Pixel, Star }
+
+    public struct GridLength
+    {
+        public GridLength(double pixels) : this(pixels, GridUnitType.Pixel) { }
+        public GridLength(double value, GridUnitType type) { Value = value; GridUnitType = type; }
+        public double Value { get; }
+        public GridUnitType GridUnitType { get; }
+        public bool IsAuto => GridUnitType == GridUnitType.Auto;
+        public bool IsStar => GridUnitType == GridUnitType.Star;
+        public static GridLength Auto => new GridLength(1, GridUnitType.Auto);
+    }
 
     public struct Thickness
     {
@@ -107,7 +133,7 @@ namespace System.Windows
             set { _dialogResult = value; if (_modal) Close(); }
         }
 
-        public event EventHandler SourceInitialized;
+        public event EventHandler SourceInitialized { add { } remove { } }
         public event EventHandler Activated;
         public event EventHandler ContentRendered;
         public event CancelEventHandler Closing;
@@ -229,5 +255,25 @@ namespace System.Windows
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon) => MessageBoxResult.None;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult) => defaultResult;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult, MessageBoxOptions options) => defaultResult;
+    }
+}
+
+namespace System.Windows.Interop
+{
+    /// <summary>The stand-in's windows have no native handle.</summary>
+    public sealed class WindowInteropHelper
+    {
+        public WindowInteropHelper(Window window) { }
+        public IntPtr Handle => IntPtr.Zero;
+        public IntPtr Owner { get; set; }
+    }
+}
+
+namespace System.Windows.Markup
+{
+    /// <summary>Implemented by code generated from markup whose styles set events.</summary>
+    public interface IStyleConnector
+    {
+        void Connect(int connectionId, object target);
     }
 }

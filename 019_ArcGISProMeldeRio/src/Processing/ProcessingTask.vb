@@ -75,14 +75,23 @@ Namespace Processing
             If CallerWindow Is Nothing Then
                 Await ExecuteHeadless()
             ElseIf Not Application.Current.Dispatcher.CheckAccess() Then
-                ' Off the UI thread, the whole call is re-run on the dispatcher and its task
-                ' awaited, so the windowed path always runs on the UI thread.
-                Await CType(Application.Current.Dispatcher.Invoke(New Func(Of Task)(AddressOf Execute), New Object() {}), Task)
+                ' Off the UI thread, the whole call is re-run on the dispatcher (posted to it, which
+                ' every dispatcher does, Mono's too) and its task awaited, so the windowed path
+                ' always runs on the UI thread.
+                Dim started As New TaskCompletionSource(Of Task)()
+                Application.Current.Dispatcher.BeginInvoke(Threading.DispatcherPriority.Normal, New Action(Sub()
+                                                                                                             Try
+                                                                                                                 started.SetResult(Execute())
+                                                                                                             Catch ex As Exception
+                                                                                                                 started.SetException(ex)
+                                                                                                             End Try
+                                                                                                         End Sub))
+                Await Await started.Task
             Else
                 Try
                     ' The caller cannot be closed while the job runs; the main window is never
                     ' blocked.
-                    If Not Application.Current.MainWindow.Equals(CallerWindow) Then AddHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
+                    If Application.Current.MainWindow IsNot CallerWindow Then AddHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
 
                     Await BeforeValidation()
                     Await ValidateAsync()
@@ -103,7 +112,7 @@ Namespace Processing
                 Finally
                     Finish()
                     ' Removed in Finally so the caller can close again after success or failure.
-                    If Not Application.Current.MainWindow.Equals(CallerWindow) Then RemoveHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
+                    If Application.Current.MainWindow IsNot CallerWindow Then RemoveHandler CallerWindow.Closing, AddressOf CallerWindow_Closing
                 End Try
             End If
         End Function
