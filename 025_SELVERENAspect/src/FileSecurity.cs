@@ -32,7 +32,7 @@ namespace SELVEREN.Aspect
 					// Reading the access control list first makes a caller without
 					// read-permissions rights fail here with UnauthorizedAccessException, before
 					// the file is opened.
-					File.GetAccessControl(path);
+					ReadAccessControl(() => File.GetAccessControl(path));
 					// Opening for read and write and closing at once proves write access without
 					// changing the file's contents.
 					using (File.Open(path, FileMode.Open, FileAccess.ReadWrite)) { }
@@ -46,7 +46,7 @@ namespace SELVEREN.Aspect
 				{
 					// Reading the access control list of the directory fails early with
 					// UnauthorizedAccessException when the caller cannot read its permissions.
-					Directory.GetAccessControl(path);
+					ReadAccessControl(() => Directory.GetAccessControl(path));
 
 					// Write a temp directory to test the write rights
 					string filePath = Path.Combine(path, Path.GetRandomFileName());
@@ -66,6 +66,21 @@ namespace SELVEREN.Aspect
 			}
 
 			return access;
+		}
+
+		/// <summary>
+		/// Reads an access control list; where the platform keeps none (Mono on Unix), the write
+		/// probe alone decides.
+		/// </summary>
+		private static void ReadAccessControl(Func<object> read)
+		{
+			try
+			{
+				read();
+			}
+			catch (PlatformNotSupportedException)
+			{
+			}
 		}
 
 		/// <summary>

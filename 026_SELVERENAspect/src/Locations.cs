@@ -70,8 +70,8 @@ namespace SELVEREN.Aspect
 		public static readonly String MobileGpsSettings = Path.Combine( MobileSettings, GpsSettingsFileName );
 		public static readonly String MobileCollectionSettings = Path.Combine( MobileSettings, CollectionSettingsFileName );
 		public static readonly String PreferencesPath = Path.Combine( Settings, PreferenceSettingsFileName );
-		public static String DesktopProjects = Path.Combine( Path.Combine( UserDocuments, FullProductPath ), "Projects" );
-		public static readonly String DesktopCatalogs = Path.Combine( Path.Combine( UserDocuments, FullProductPath ), "Catalogs" );
+		public static String DesktopProjects = MobileProjects;
+		public static readonly String DesktopCatalogs = MobileCatalogs;
 		public static readonly String DesktopErrorLog = Path.Combine( Settings, LogsFolderName );
 		public static readonly String DesktopManual = Path.Combine( Path.Combine( RunningDirectory, "Help" ), "Aspect-Manual.pdf" );
 		/// <summary>
@@ -94,13 +94,13 @@ namespace SELVEREN.Aspect
 		/// Gets the active project directory.
 		/// </summary>
 		/// <value>The active project directory.</value>
-		public static string ActiveProjectDirectory { get { return MobileProjects; } }
+		public static string ActiveProjectDirectory { get { return DesktopProjects; } }
 
 		/// <summary>
 		/// Gets the active catalogs directory.
 		/// </summary>
 		/// <value>The active catalogs directory.</value>
-		public static string ActiveCatalogsDirectory { get { return MobileCatalogs; } }
+		public static string ActiveCatalogsDirectory { get { return DesktopCatalogs; } }
 
 		/// <summary>
 		/// Gets the shell folder path.

@@ -9,51 +9,14 @@ using System.Windows.Media;
 
 namespace System.Windows.Controls
 {
-    public enum SelectionMode { Single, Multiple, Extended }
-
-    public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
-
     public delegate void ContextMenuEventHandler(object sender, ContextMenuEventArgs e);
-
-    public class SelectionChangedEventArgs : RoutedEventArgs
-    {
-    }
 
     public sealed class ContextMenuEventArgs : RoutedEventArgs
     {
         private ContextMenuEventArgs() { }
     }
 
-    public class ItemsControl : Control
-    {
-        public ItemsControl() { Items = new ObservableCollection<object>(); }
-        public IEnumerable ItemsSource { get; set; }
-        public ObservableCollection<object> Items { get; }
-        public string DisplayMemberPath { get; set; }
-        public DataTemplate ItemTemplate { get; set; }
-    }
-
-    public class HeaderedItemsControl : ItemsControl
-    {
-        public object Header { get; set; }
-    }
-
-    public class ListBox : Selector
-    {
-        private readonly ObservableCollection<object> _selectedItems = new ObservableCollection<object>();
-        public SelectionMode SelectionMode { get; set; }
-        public IList SelectedItems => _selectedItems;
-        public void SelectAll() { _selectedItems.Clear(); foreach (var item in ItemsSource ?? Items) _selectedItems.Add(item); }
-        public void UnselectAll() => _selectedItems.Clear();
-    }
-
     public class ListView : ListBox { }
-
-    public class ComboBox : Selector
-    {
-        public string Text { get; set; } = "";
-        public bool IsEditable { get; set; }
-    }
 
     public class TabControl : Selector { }
 
@@ -61,8 +24,6 @@ namespace System.Windows.Controls
     {
         public object Header { get; set; }
     }
-
-    public class DockPanel : Panel { }
 
     public class WrapPanel : Panel { }
 
@@ -108,22 +69,6 @@ namespace System.Windows.Controls
 
     public class Slider : RangeBase { }
 
-    public class DataTemplate : FrameworkTemplate
-    {
-        public object DataType { get; set; }
-    }
-
-    public abstract class FrameworkTemplate : DependencyObject { }
-}
-
-namespace System.Windows.Controls.Primitives
-{
-    public abstract class Selector : ItemsControl
-    {
-        public object SelectedItem { get; set; }
-        public int SelectedIndex { get; set; } = -1;
-        public event SelectionChangedEventHandler SelectionChanged;
-    }
 }
 
 namespace System.Windows

@@ -14,6 +14,12 @@ namespace System.Windows
 
         public Uri StartupUri { get; set; }
 
+        /// <summary>
+        /// Told of each component whose markup is loaded, with the markup's address: a test run
+        /// that reads the markup itself sets here what it gives (a view's data context).
+        /// </summary>
+        internal static Action<object, Uri> MarkupLoaded;
+
         private void OnShutdown()
         {
             Exit?.Invoke(this, new ExitEventArgs(0));
@@ -101,9 +107,9 @@ namespace System.Windows
         /// <summary>Never raised: a window stays where it is.</summary>
         public event EventHandler LocationChanged;
 
+        /// <summary>Called as the window is first shown; the SourceInitialized event's handlers (which reach for the native window) are not.</summary>
         protected virtual void OnSourceInitialized(EventArgs e)
         {
-            SourceInitialized?.Invoke(this, e);
         }
     }
 }
@@ -120,6 +126,7 @@ namespace System.Windows.Interop
         public WindowInteropHelper(Window window) { _window = window; }
 
         public IntPtr Handle => (IntPtr)Handles.GetValue(_window, w => new IntPtr(System.Threading.Interlocked.Increment(ref _next)));
+        public IntPtr Owner { get; set; }
     }
 }
 

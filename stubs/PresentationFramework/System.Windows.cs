@@ -28,18 +28,6 @@ namespace System.Windows
     public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2, Yes = 6, No = 7 }
     [Flags] public enum MessageBoxOptions { None = 0, DefaultDesktopOnly = 0x20000, RightAlign = 0x80000, RtlReading = 0x100000, ServiceNotification = 0x200000 }
 
-    [Flags]
-    public enum FrameworkPropertyMetadataOptions { None = 0, AffectsMeasure = 1, AffectsArrange = 2, AffectsParentMeasure = 4, AffectsParentArrange = 8, AffectsRender = 16, Inherits = 32, OverridesInheritanceBehavior = 64, NotDataBindable = 128, BindsTwoWayByDefault = 256, Journal = 1024, SubPropertiesDoNotAffectRender = 2048 }
-
-    public class FrameworkPropertyMetadata : PropertyMetadata
-    {
-        public FrameworkPropertyMetadata() { }
-        public FrameworkPropertyMetadata(object defaultValue) : base(defaultValue) { }
-        public FrameworkPropertyMetadata(object defaultValue, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
-        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags) : base(defaultValue) { }
-        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
-    }
-
     public enum GridUnitType { Auto, Pixel, Star }
 
     public struct GridLength
@@ -237,6 +225,7 @@ namespace System.Windows
                 }
             }
             ConnectEvents(component);
+            MarkupLoaded?.Invoke(component, resourceLocator);
         }
     }
 
@@ -255,17 +244,6 @@ namespace System.Windows
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon) => MessageBoxResult.None;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult) => defaultResult;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult, MessageBoxOptions options) => defaultResult;
-    }
-}
-
-namespace System.Windows.Interop
-{
-    /// <summary>The stand-in's windows have no native handle.</summary>
-    public sealed class WindowInteropHelper
-    {
-        public WindowInteropHelper(Window window) { }
-        public IntPtr Handle => IntPtr.Zero;
-        public IntPtr Owner { get; set; }
     }
 }
 

@@ -7,6 +7,7 @@ using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows;
 using System.Windows.Threading;
+using System.Xml.Linq;
 using GalaSoft.MvvmLight.Messaging;
 using Microsoft.Win32;
 using Ninject;
@@ -29,7 +30,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// <summary>
     /// The desktop program started once for all the job tests, as its Main does: App built and
     /// started with no arguments on a thread of its own whose dispatcher runs, then its main window
-    /// shown, whose loading page leads on. Its settings lie in
+    /// shown, whose loading page leads on. The views get the view models their markup names. Its settings lie in
     /// a folder of its own (the user's application data folder) and its projects in another (the
     /// project data folder of its preferences); this machine has the handheld sync software (its
     /// registry key).
@@ -65,6 +66,17 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 key.SetValue("BuildNumber", 6965);
             }
 
+            // The handheld helper the installed program ships beside itself (its version file and
+            // its package).
+            Directory.CreateDirectory(Path.GetDirectoryName(Locations.JSRapiCab));
+            SELVEREN.MobileBridge.DeployableApplication.Serialize(new SELVEREN.MobileBridge.DeployableApplication
+            {
+                Name = "JSRapi",
+                Version = "1.0.0.0",
+                Cab = new SELVEREN.MobileBridge.SmartDeviceCab(null, "Device helper", "JSRapi.cab", true)
+            }, Locations.JSRapiCab);
+            File.WriteAllText(Path.Combine(Path.GetDirectoryName(Locations.JSRapiCab), "JSRapi.cab"), "helper package");
+
             var preferences = Preferences.Default;
             preferences.ProjectDataPath = Projects;
             preferences.Serialize(new XmlSerializer<Preferences>(), Locations.PreferencesPath);
@@ -77,8 +89,10 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 {
                     _dispatcher = Dispatcher.CurrentDispatcher;
                     SynchronizationContext.SetSynchronizationContext(new UiContext(_dispatcher));
+                    typeof(Application).GetField("MarkupLoaded", BindingFlags.Static | BindingFlags.NonPublic).SetValue(null, new Action<object, Uri>(SetMarkupDataContext));
                     App = new App();
                     App.InitializeComponent();
+                    Locator = new ViewModelLocator();
                     var startup = (StartupEventArgs)Activator.CreateInstance(typeof(StartupEventArgs), BindingFlags.Instance | BindingFlags.NonPublic, null, new object[] { new string[0] }, null);
                     typeof(App).GetMethod("OnApplicationStartup", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(App, new object[] { App, startup });
                     Messenger.Default.Register<NavigationRequest>(this, NavigationRequest.TOKEN, request => { lock (_navigations) _navigations.Add(request); });
@@ -105,19 +119,53 @@ namespace SELVEREN.Aspect.Desktop.Tests
             // The window the start names, as its markup builds it: its view model and its loading
             // page's (from the locator in App.xaml); shown, it runs the loading checks, which end
             // on the next page.
-            LoadingViewModel loading = null;
             Ui(() =>
             {
-                var locator = new ViewModelLocator();
-                Assert.NotNull(locator.Main);
                 MainWindow = new MainWindow();
                 App.MainWindow = MainWindow;
-                loading = locator.Loading;
                 MainWindow.Show();
             });
             WaitFor(() => _navigations.Count > 0, "the page after the loading page");
             StartPages = TakeNavigations();
-            Ui(loading.Cleanup);
+            Ui(Locator.Loading.Cleanup);
+        }
+
+        /// <summary>The locator App.xaml holds, which the views' markup takes their view models from.</summary>
+        public ViewModelLocator Locator { get; private set; }
+
+        /// <summary>
+        /// What a view's markup sets that the test run's stand-in of WPF does not read: the view
+        /// model its root takes from the locator ("{Binding X, Source={StaticResource Locator}}").
+        /// </summary>
+        private void SetMarkupDataContext(object component, Uri markup)
+        {
+            var element = component as FrameworkElement;
+            var path = markup.OriginalString.Split(new[] { ";component/" }, StringSplitOptions.None);
+            if (element == null || path.Length != 2)
+                return;
+            var file = Directory.GetFiles(SourceFolder, "*.xaml", SearchOption.AllDirectories)
+                .FirstOrDefault(f => f.Substring(SourceFolder.Length + 1).Replace('\\', '/').Equals(path[1], StringComparison.OrdinalIgnoreCase));
+            if (file == null)
+                return;
+            var dataContext = XDocument.Load(file).Root.Attribute("DataContext");
+            var binding = dataContext == null ? null : System.Text.RegularExpressions.Regex.Match(dataContext.Value, @"^\{Binding (\w+), Source=\{StaticResource Locator\}\}$");
+            if (binding != null && binding.Success)
+                element.DataContext = typeof(ViewModelLocator).GetProperty(binding.Groups[1].Value).GetValue(Locator);
+        }
+
+        /// <summary>The desktop program's source folder (its markup).</summary>
+        public static string SourceFolder
+        {
+            get
+            {
+                for (var folder = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); folder != null; folder = folder.Parent)
+                {
+                    var source = Path.Combine(folder.FullName, "013_SELVERENAspectDesktop", "src");
+                    if (Directory.Exists(source))
+                        return source;
+                }
+                throw new DirectoryNotFoundException("013_SELVERENAspectDesktop/src");
+            }
         }
 
         /// <summary>The pages the loading page led to at the start.</summary>
@@ -209,6 +257,14 @@ namespace SELVEREN.Aspect.Desktop.Tests
         {
             File.Delete(Locations.ActivationFile);
             File.Delete(Locations.DemoSettingsFile);
+            TakeNavigations();
+        }
+
+        /// <summary>Skips activation, as a user who goes on with the free version does.</summary>
+        public void FreeVersion()
+        {
+            var activation = Ui(() => new ViewModelLocator().Activation);
+            Ui(() => activation.SkipCommand.Execute(null));
             TakeNavigations();
         }
 

@@ -88,7 +88,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
             using (new RefusingLicenseServer("http://localhost:8642/"))
             {
                 var update = _program.Ui(() => new ViewModelLocator().Update);
-                _program.WaitFor(() => !update.VersionCheckInProgress && update.ErrorText != null, "the version check");
+                _program.WaitFor(() => !update.VersionCheckInProgress && update.AvailableVersion != null, "the version check");
 
                 Assert.Equal("The update server is unavailable.", update.ErrorText);
                 Assert.Equal(update.CurrentVersion, update.AvailableVersion);

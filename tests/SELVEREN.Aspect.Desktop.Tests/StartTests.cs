@@ -19,6 +19,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
             var program = DesktopProgram.Instance;
 
             Assert.Equal(@"Views\MainWindow.xaml", program.App.StartupUri.OriginalString);
+            Assert.IsType<MainViewModel>(program.Ui(() => program.MainWindow.DataContext));
             // No licence on this machine yet: licensing.
             Assert.Equal(new[] { NavigationRequest.Licensing }, program.StartPages);
 

@@ -124,6 +124,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     if (!f.ToLower().Equals(CatalogCsvExporter.ObjectTypeFilename.ToLower()))
                     {
                         Filename = f;
+                        ImportObjectsFile = true;
                         break;
                     }
                 }
