@@ -16,7 +16,11 @@ namespace System.Windows.Media
         public static DependencyObject GetChild(DependencyObject reference, int childIndex) => throw new ArgumentOutOfRangeException(nameof(childIndex));
     }
 
-    public abstract class ImageSource : Animation.Animatable { }
+    public abstract class ImageSource : Animation.Animatable
+    {
+        /// <summary>The image's width: none for an image the stand-in does not decode.</summary>
+        public virtual double Width => 0;
+    }
 
     public abstract class Brush : Animation.Animatable { }
 
@@ -151,11 +155,50 @@ namespace System.Windows.Media.Imaging
             return new StreamFrame(copy.ToArray());
         }
 
-        private sealed class StreamFrame : BitmapFrame
+        internal sealed class StreamFrame : BitmapFrame
         {
             internal StreamFrame(byte[] data) { Data = data; }
             internal byte[] Data { get; }
+
+            /// <summary>The width the image's header gives (read by System.Drawing).</summary>
+            public override double Width
+            {
+                get
+                {
+                    try
+                    {
+                        using (var image = System.Drawing.Image.FromStream(new MemoryStream(Data)))
+                            return image.Width;
+                    }
+                    catch (ArgumentException ex)
+                    {
+                        throw new FileFormatException(ex.Message, ex);
+                    }
+                }
+            }
             protected override Freezable CreateInstanceCore() => new StreamFrame(new byte[0]);
+        }
+    }
+}
+
+namespace System.Windows.Media.Imaging
+{
+    /// <summary>Reads an image file into its frames (the stand-in: the whole file as one frame).</summary>
+    public abstract class BitmapDecoder
+    {
+        public static BitmapDecoder Create(Uri bitmapUri, BitmapCreateOptions createOptions, BitmapCacheOption cacheOption)
+        {
+            return new FileDecoder(File.ReadAllBytes(bitmapUri.LocalPath));
+        }
+
+        public System.Collections.ObjectModel.ReadOnlyCollection<BitmapFrame> Frames { get; protected set; }
+
+        private sealed class FileDecoder : BitmapDecoder
+        {
+            internal FileDecoder(byte[] data)
+            {
+                Frames = new System.Collections.ObjectModel.ReadOnlyCollection<BitmapFrame>(new BitmapFrame[] { new BitmapFrame.StreamFrame(data) });
+            }
         }
     }
 }
