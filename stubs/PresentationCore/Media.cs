@@ -65,6 +65,11 @@ namespace System.Windows.Media
             get { return Color.FromArgb(255, 255, 255, 255); }
         }
 
+        public static Color CornflowerBlue
+        {
+            get { return Color.FromArgb(255, 100, 149, 237); }
+        }
+
         public static Color Transparent
         {
             get { return Color.FromArgb(0, 255, 255, 255); }

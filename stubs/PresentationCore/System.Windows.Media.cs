@@ -22,7 +22,10 @@ namespace System.Windows.Media
         public virtual double Width => 0;
     }
 
-    public abstract class Brush : Animation.Animatable { }
+    public abstract class Brush : Animation.Animatable
+    {
+        public double Opacity { get; set; } = 1.0;
+    }
 
     public sealed class SolidColorBrush : Brush
     {
@@ -203,6 +206,32 @@ namespace System.Windows.Media.Imaging
     }
 }
 
+namespace System.Windows.Media.Imaging
+{
+    public class BitmapSizeOptions
+    {
+        private BitmapSizeOptions() { }
+        public static BitmapSizeOptions FromEmptyOptions() => new BitmapSizeOptions();
+    }
+}
+
+namespace System.Windows.Interop
+{
+    /// <summary>Makes an image from a GDI bitmap handle (read through System.Drawing, kept as PNG bytes).</summary>
+    public static class Imaging
+    {
+        public static Media.Imaging.BitmapSource CreateBitmapSourceFromHBitmap(IntPtr bitmap, IntPtr palette, Int32Rect sourceRect, Media.Imaging.BitmapSizeOptions sizeOptions)
+        {
+            using (var image = System.Drawing.Image.FromHbitmap(bitmap))
+            using (var png = new MemoryStream())
+            {
+                image.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+                return new Media.Imaging.BitmapFrame.StreamFrame(png.ToArray());
+            }
+        }
+    }
+}
+
 namespace System.Windows.Input
 {
     public sealed class Cursor
@@ -223,4 +252,19 @@ namespace System.Windows.Input
     {
         public static Cursor OverrideCursor { get; set; }
     }
+
+    /// <summary>Input events: declared for the handlers that take them; no input device raises them.</summary>
+    public class InputEventArgs : RoutedEventArgs { }
+
+    public class MouseEventArgs : InputEventArgs { }
+
+    public class MouseButtonEventArgs : MouseEventArgs { }
+
+    public class KeyEventArgs : InputEventArgs { }
+
+    public delegate void MouseEventHandler(object sender, MouseEventArgs e);
+
+    public delegate void MouseButtonEventHandler(object sender, MouseButtonEventArgs e);
+
+    public delegate void KeyEventHandler(object sender, KeyEventArgs e);
 }

@@ -69,6 +69,13 @@ namespace System.Windows.Controls
 
     public class Slider : RangeBase { }
 
+    public class ControlTemplate : FrameworkTemplate
+    {
+        public ControlTemplate() { }
+        public ControlTemplate(Type targetType) { TargetType = targetType; }
+        public Type TargetType { get; set; }
+    }
+
 }
 
 namespace System.Windows

@@ -83,6 +83,25 @@ namespace SELVEREN.Aspect.Desktop.Tests
         }
 
         [Fact]
+        public void A_project_opens_in_the_project_map_window_and_is_unloaded_when_it_closes()
+        {
+            var project = Create("Field O " + Guid.NewGuid().ToString("N").Substring(0, 6));
+            object map = null;
+            string opened = null;
+            System.Windows.EventManager.RegisterClassHandler(typeof(ProjectViewWindow), System.Windows.FrameworkElement.LoadedEvent, new System.Windows.RoutedEventHandler((sender, e) =>
+            {
+                map = ((ProjectViewWindow)sender).DataContext;
+                opened = Ninject.ResolutionExtensions.Get<SELVEREN.Aspect.Projects.ProjectManager>(App.Kernel).CurrentProject.Storage.GetProjectInfo().Name;
+            }));
+
+            _program.Ui(() => _list.OpenItemCommand.Execute(project));
+
+            Assert.IsType<ManageProjectViewModel>(map);
+            Assert.Equal(project.ItemName, opened);
+            Assert.Null(Ninject.ResolutionExtensions.Get<SELVEREN.Aspect.Projects.ProjectManager>(App.Kernel).CurrentProject);
+        }
+
+        [Fact]
         public void A_name_in_use_is_refused_and_an_unconfirmed_delete_keeps_the_project()
         {
             var project = Create("Field B " + Guid.NewGuid().ToString("N").Substring(0, 6));
