@@ -20,9 +20,16 @@ namespace System.Windows.Media
         public static DependencyObject GetChild(DependencyObject reference, int childIndex) => throw new ArgumentOutOfRangeException(nameof(childIndex));
     }
 
-    public abstract class ImageSource : Animation.Animatable { }
+    public abstract class ImageSource : Animation.Animatable
+    {
+        /// <summary>The image's width: none for an image the stand-in does not decode.</summary>
+        public virtual double Width => 0;
+    }
 
-    public abstract class Brush : Animation.Animatable { }
+    public abstract class Brush : Animation.Animatable
+    {
+        public double Opacity { get; set; } = 1.0;
+    }
 
     public sealed class SolidColorBrush : Brush
     {
@@ -155,11 +162,76 @@ namespace System.Windows.Media.Imaging
             return new StreamFrame(copy.ToArray());
         }
 
-        private sealed class StreamFrame : BitmapFrame
+        internal sealed class StreamFrame : BitmapFrame
         {
             internal StreamFrame(byte[] data) { Data = data; }
             internal byte[] Data { get; }
+
+            /// <summary>The width the image's header gives (read by System.Drawing).</summary>
+            public override double Width
+            {
+                get
+                {
+                    try
+                    {
+                        using (var image = System.Drawing.Image.FromStream(new MemoryStream(Data)))
+                            return image.Width;
+                    }
+                    catch (ArgumentException ex)
+                    {
+                        throw new FileFormatException(ex.Message, ex);
+                    }
+                }
+            }
             protected override Freezable CreateInstanceCore() => new StreamFrame(new byte[0]);
+        }
+    }
+}
+
+namespace System.Windows.Media.Imaging
+{
+    /// <summary>Reads an image file into its frames (the stand-in: the whole file as one frame).</summary>
+    public abstract class BitmapDecoder
+    {
+        public static BitmapDecoder Create(Uri bitmapUri, BitmapCreateOptions createOptions, BitmapCacheOption cacheOption)
+        {
+            return new FileDecoder(File.ReadAllBytes(bitmapUri.LocalPath));
+        }
+
+        public System.Collections.ObjectModel.ReadOnlyCollection<BitmapFrame> Frames { get; protected set; }
+
+        private sealed class FileDecoder : BitmapDecoder
+        {
+            internal FileDecoder(byte[] data)
+            {
+                Frames = new System.Collections.ObjectModel.ReadOnlyCollection<BitmapFrame>(new BitmapFrame[] { new BitmapFrame.StreamFrame(data) });
+            }
+        }
+    }
+}
+
+namespace System.Windows.Media.Imaging
+{
+    public class BitmapSizeOptions
+    {
+        private BitmapSizeOptions() { }
+        public static BitmapSizeOptions FromEmptyOptions() => new BitmapSizeOptions();
+    }
+}
+
+namespace System.Windows.Interop
+{
+    /// <summary>Makes an image from a GDI bitmap handle (read through System.Drawing, kept as PNG bytes).</summary>
+    public static class Imaging
+    {
+        public static Media.Imaging.BitmapSource CreateBitmapSourceFromHBitmap(IntPtr bitmap, IntPtr palette, Int32Rect sourceRect, Media.Imaging.BitmapSizeOptions sizeOptions)
+        {
+            using (var image = System.Drawing.Image.FromHbitmap(bitmap))
+            using (var png = new MemoryStream())
+            {
+                image.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+                return new Media.Imaging.BitmapFrame.StreamFrame(png.ToArray());
+            }
         }
     }
 }
@@ -184,4 +256,19 @@ namespace System.Windows.Input
     {
         public static Cursor OverrideCursor { get; set; }
     }
+
+    /// <summary>Input events: declared for the handlers that take them; no input device raises them.</summary>
+    public class InputEventArgs : RoutedEventArgs { }
+
+    public class MouseEventArgs : InputEventArgs { }
+
+    public class MouseButtonEventArgs : MouseEventArgs { }
+
+    public class KeyEventArgs : InputEventArgs { }
+
+    public delegate void MouseEventHandler(object sender, MouseEventArgs e);
+
+    public delegate void MouseButtonEventHandler(object sender, MouseButtonEventArgs e);
+
+    public delegate void KeyEventHandler(object sender, KeyEventArgs e);
 }

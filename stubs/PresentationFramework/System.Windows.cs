@@ -29,18 +29,6 @@ namespace System.Windows
     public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2, Yes = 6, No = 7 }
     [Flags] public enum MessageBoxOptions { None = 0, DefaultDesktopOnly = 0x20000, RightAlign = 0x80000, RtlReading = 0x100000, ServiceNotification = 0x200000 }
 
-    [Flags]
-    public enum FrameworkPropertyMetadataOptions { None = 0, AffectsMeasure = 1, AffectsArrange = 2, AffectsParentMeasure = 4, AffectsParentArrange = 8, AffectsRender = 16, Inherits = 32, OverridesInheritanceBehavior = 64, NotDataBindable = 128, BindsTwoWayByDefault = 256, Journal = 1024, SubPropertiesDoNotAffectRender = 2048 }
-
-    public class FrameworkPropertyMetadata : PropertyMetadata
-    {
-        public FrameworkPropertyMetadata() { }
-        public FrameworkPropertyMetadata(object defaultValue) : base(defaultValue) { }
-        public FrameworkPropertyMetadata(object defaultValue, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
-        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags) : base(defaultValue) { }
-        public FrameworkPropertyMetadata(object defaultValue, FrameworkPropertyMetadataOptions flags, PropertyChangedCallback propertyChangedCallback) : base(defaultValue, propertyChangedCallback) { }
-    }
-
     public enum GridUnitType { Auto, Pixel, Star }
 
     public struct GridLength
@@ -64,7 +52,7 @@ namespace System.Windows
         public double Bottom { get; set; }
     }
 
-    public class FrameworkElement : UIElement
+    public partial class FrameworkElement : UIElement
     {
         public static readonly RoutedEvent LoadedEvent = EventManager.RegisterRoutedEvent("Loaded", RoutingStrategy.Direct, typeof(RoutedEventHandler), typeof(FrameworkElement));
         public static readonly RoutedEvent UnloadedEvent = EventManager.RegisterRoutedEvent("Unloaded", RoutingStrategy.Direct, typeof(RoutedEventHandler), typeof(FrameworkElement));
@@ -108,7 +96,7 @@ namespace System.Windows
         }
     }
 
-    public class Window : ContentControl
+    public partial class Window : ContentControl
     {
         private bool _modal, _closed;
         private bool? _dialogResult;
@@ -145,6 +133,7 @@ namespace System.Windows
             if (_closed) throw new InvalidOperationException("Cannot show a window that was closed.");
             if (!IsLoaded)
             {
+                OnSourceInitialized(EventArgs.Empty);
                 RaiseLoaded();
                 ContentRendered?.Invoke(this, EventArgs.Empty);
             }
@@ -190,7 +179,7 @@ namespace System.Windows
         public IEnumerator GetEnumerator() => _windows.ToList().GetEnumerator();
     }
 
-    public class Application : DispatcherObject
+    public partial class Application : DispatcherObject
     {
         internal readonly List<Window> WindowList = new List<Window>();
 
@@ -211,9 +200,9 @@ namespace System.Windows
         public static Application Current { get; private set; }
         public Window MainWindow { get; set; }
         public WindowCollection Windows => new WindowCollection(WindowList);
-        public void Shutdown() { foreach (var w in WindowList.ToList()) w.Close(); }
+        public void Shutdown() { foreach (var w in WindowList.ToList()) w.Close(); OnShutdown(); }
 
-        /// <summary>Reads no markup: each null field of an element type gets a new element named after the field.</summary>
+        /// <summary>Reads no markup: each null field of an element type gets a new element named after the field (the root's own name, the component).</summary>
         public static void LoadComponent(object component, Uri resourceLocator)
         {
             var root = component as FrameworkElement;
@@ -227,7 +216,8 @@ namespace System.Windows
                         || elementType.IsAbstract || elementType.GetConstructor(Type.EmptyTypes) == null) continue;
                     var accessor = field.GetCustomAttribute<AccessedThroughPropertyAttribute>()?.PropertyName;
                     var name = accessor ?? field.Name;
-                    var element = Activator.CreateInstance(elementType);
+                    // A name given to the root itself names the component.
+                    var element = elementType == component.GetType() ? component : Activator.CreateInstance(elementType);
                     if (element is FrameworkElement fe) fe.Name = name;
                     var property = accessor == null ? null : type.GetProperty(accessor, flags);
                     if (property != null && property.CanWrite) property.SetValue(component, element);
@@ -236,6 +226,8 @@ namespace System.Windows
                     if (element != component && element is Visual visual) visual.VisualParent = root;
                 }
             }
+            ConnectEvents(component);
+            MarkupLoaded?.Invoke(component, resourceLocator);
         }
     }
 
@@ -254,17 +246,6 @@ namespace System.Windows
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon) => MessageBoxResult.None;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult) => defaultResult;
         public static MessageBoxResult Show(Window owner, string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult, MessageBoxOptions options) => defaultResult;
-    }
-}
-
-namespace System.Windows.Interop
-{
-    /// <summary>The stand-in's windows have no native handle.</summary>
-    public sealed class WindowInteropHelper
-    {
-        public WindowInteropHelper(Window window) { }
-        public IntPtr Handle => IntPtr.Zero;
-        public IntPtr Owner { get; set; }
     }
 }
 
