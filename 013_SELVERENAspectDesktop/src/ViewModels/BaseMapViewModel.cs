@@ -95,7 +95,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 
             _confXmlPath = Path.Combine(_desktopCacheDirectory, "conf.xml");
             _confCdiPath = Path.Combine(_desktopCacheDirectory, "conf.cdi");
-            _layersPath = Path.Combine(_desktopCacheDirectory, "_allLayers");
+            _layersPath = Path.Combine(_desktopCacheDirectory, "_alllayers");
 
             // Without a map, DownloadExtent stays null until set, and downloading remains
             // disabled.

@@ -35,7 +35,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
         /// <summary>
         /// This is the root tile path that is written out when tiles are saved to disk
         /// </summary>
-        private const string TileRootPath = "_allLayers";
+        private const string TileRootPath = "_alllayers";
 
         private readonly IDirectory _directorySystem;
         private readonly IFile _fileSystem;
