@@ -619,11 +619,17 @@ namespace ESRI.ArcGIS.Mobile
 
         /// <summary>
         /// Copies the image into rows at the address: 32-bit ARGB, or 24-bit blue-green-red (the
-        /// WPF map's back buffer).
+        /// WPF map's back buffer). Without drawing, the image as drawn last is copied and a drawing
+        /// still due is posted: drawing reports progress to the control, whose repaint would come
+        /// back into this copy while the caller holds the rows locked.
         /// </summary>
-        internal bool CopyTo(IntPtr scan0, int stride, int width, int height, PixelFormat format = PixelFormat.Format32bppArgb)
+        internal bool CopyTo(IntPtr scan0, int stride, int width, int height, PixelFormat format = PixelFormat.Format32bppArgb, bool draw = true)
         {
-            Bitmap image = Image;
+            Bitmap image = draw ? Image : _image;
+            if (!draw && _dirty)
+            {
+                Invalidate();
+            }
             if (image == null)
             {
                 return false;

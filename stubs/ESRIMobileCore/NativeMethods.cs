@@ -556,7 +556,7 @@ namespace ESRI.ArcGIS.Mobile
 
         internal static bool Map_FetchOffscreenImage(IntPtr nativeMap, IntPtr scan0, int stride, int width, int height, bool includeGraphicLayers)
         {
-            return MapOf(nativeMap).CopyTo(scan0, stride, width, height);
+            return MapOf(nativeMap).CopyTo(scan0, stride, width, height, PixelFormat.Format32bppArgb, false);
         }
 
         internal static void Map_ReplaceOffscreenImage(IntPtr nativeMap, IntPtr scan0, int stride, int width, int height, int transparency)

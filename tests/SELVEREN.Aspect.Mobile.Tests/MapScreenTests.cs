@@ -9,6 +9,7 @@ using ESRI.ArcGIS.Mobile.Gps;
 using Ninject;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
+using SELVEREN.Aspect.Projects;
 using Xunit;
 using Point = System.Drawing.Point;
 
@@ -115,6 +116,54 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 changeAndSave(viewModel => viewModel.AllLayersVisible = true);
                 screen.Reopen();
                 Assert.True(screen.Layers.Layers.Single(layer => layer.Name == "Points").Visible);
+            }
+        }
+
+        [Fact]
+        public void CachedTileBasemapInTheProjectIsShownAndCanBeHidden()
+        {
+            using (var screen = new MapScreen())
+            {
+                // An exploded cache of one 256 pixel red tile, 1 map unit a pixel, from (0, 744).
+                var basemap = Path.Combine(new SynchableItemLocatorService<ProjectInfo>().GetItemDirectoryPath(
+                    Locations.ActiveProjectDirectory, screen.Storage.GetProjectInfo().Id), Locations.BasemapFolderName);
+                var row = Path.Combine(basemap, "_alllayers", "L00", "R00000000");
+                Directory.CreateDirectory(row);
+                using (var tile = new Bitmap(256, 256))
+                using (var graphics = Graphics.FromImage(tile))
+                {
+                    graphics.Clear(Color.Red);
+                    tile.Save(Path.Combine(row, "C00000000.png"), System.Drawing.Imaging.ImageFormat.Png);
+                }
+                File.WriteAllText(Path.Combine(basemap, "conf.cdi"), "<EnvelopeN><XMin>0</XMin><YMin>744</YMin><XMax>256</XMax><YMax>1000</YMax></EnvelopeN>");
+                File.WriteAllText(Path.Combine(basemap, "conf.xml"), "<CacheInfo><TileCacheInfo><SpatialReference><WKID>102100</WKID></SpatialReference>" +
+                    "<TileOrigin><X>0</X><Y>1000</Y></TileOrigin><TileCols>256</TileCols><TileRows>256</TileRows><DPI>96</DPI><LODInfos>" +
+                    "<LODInfo><LevelID>0</LevelID><Scale>3779.5275590551</Scale><Resolution>1</Resolution></LODInfo></LODInfos></TileCacheInfo>" +
+                    "<TileImageInfo><CacheTileFormat>PNG</CacheTileFormat></TileImageInfo>" +
+                    "<CacheStorageInfo><StorageFormat>esriMapCacheStorageModeExploded</StorageFormat></CacheStorageInfo></CacheInfo>");
+                screen.Reopen();
+                var map = screen.Form.Map;
+                Assert.True(Ui.PumpUntil(() => screen.Layers.BasemapLayers.Count == 1));
+                var layer = screen.Layers.BasemapLayers[0];
+                Assert.Equal("Cached Basemap", layer.Name);
+                Assert.Contains(layer, map.MapLayers.Cast<object>());
+                Assert.True(map.Extent.Contains(new Coordinate(128, 872)));
+
+                var viewModel = new LayerVisibilityViewModel(screen.Layers, screen.Storage);
+                using (new LayerVisibilityView { ViewModel = viewModel })
+                {
+                    viewModel.BasemapLayers.Single().Visible = false;
+                    Assert.False(layer.Visible);
+                    viewModel.BasemapLayers.Single().Visible = true;
+                    Assert.True(layer.Visible);
+                    viewModel.SaveLayerVisiblityCommand.Execute(null);
+                }
+                Application.DoEvents();
+                using (var image = map.ToBitmap())
+                {
+                    var at = map.ToClient(new Coordinate(128, 872));
+                    Assert.Equal(Color.Red.ToArgb(), image.GetPixel(at.X, at.Y).ToArgb());
+                }
             }
         }
 

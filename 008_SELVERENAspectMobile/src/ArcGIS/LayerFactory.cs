@@ -455,9 +455,9 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 			{
 				string confXmlPath = Path.Combine(basemapDirectoryPath, "conf.xml");
 				string confCdiPath = Path.Combine(basemapDirectoryPath, "conf.cdi");
-				string allLayerPath = Path.Combine(basemapDirectoryPath, "_allLayers");
+				string allLayerPath = Path.Combine(basemapDirectoryPath, "_alllayers");
 				// All three items must exist in the basemap folder, the two conf files and the
-				// _allLayers folder; if any is missing, null is returned and no layer is created.
+				// _alllayers folder; if any is missing, null is returned and no layer is created.
 				if (File.Exists(confXmlPath) && File.Exists(confCdiPath) && Directory.Exists(allLayerPath))
 				{
 					return new TileCacheMapLayer(basemapDirectoryPath) { Name = layerName };
