@@ -24,6 +24,7 @@ namespace System.Windows.Media
     {
         /// <summary>The image's width: none for an image the stand-in does not decode.</summary>
         public virtual double Width => 0;
+        public virtual double Height => 0;
     }
 
     public abstract class Brush : Animation.Animatable
@@ -167,15 +168,18 @@ namespace System.Windows.Media.Imaging
             internal StreamFrame(byte[] data) { Data = data; }
             internal byte[] Data { get; }
 
-            /// <summary>The width the image's header gives (read by System.Drawing).</summary>
-            public override double Width
+            /// <summary>The width and height the image's header gives (read by System.Drawing).</summary>
+            public override double Width => Size.Width;
+            public override double Height => Size.Height;
+
+            private System.Drawing.Size Size
             {
                 get
                 {
                     try
                     {
                         using (var image = System.Drawing.Image.FromStream(new MemoryStream(Data)))
-                            return image.Width;
+                            return image.Size;
                     }
                     catch (ArgumentException ex)
                     {
@@ -271,4 +275,19 @@ namespace System.Windows.Input
     public delegate void MouseButtonEventHandler(object sender, MouseButtonEventArgs e);
 
     public delegate void KeyEventHandler(object sender, KeyEventArgs e);
+
+    /// <summary>Whether a command can run, as a command binding's handler answers it.</summary>
+    public sealed class CanExecuteRoutedEventArgs : RoutedEventArgs
+    {
+        public bool CanExecute { get; set; }
+    }
+
+    public delegate void CanExecuteRoutedEventHandler(object sender, CanExecuteRoutedEventArgs e);
+
+    /// <summary>A command's handlers, as the markup gives them.</summary>
+    public class CommandBinding
+    {
+        public ICommand Command { get; set; }
+        public event CanExecuteRoutedEventHandler CanExecute;
+    }
 }

@@ -6,6 +6,18 @@ using System.Windows.Threading;
 
 namespace System.Windows
 {
+    /// <summary>Keyed resources; as in WPF, a key not held gives null.</summary>
+    public class ResourceDictionary
+    {
+        private readonly Collections.Generic.Dictionary<object, object> _items = new Collections.Generic.Dictionary<object, object>();
+
+        public object this[object key]
+        {
+            get { object value; return _items.TryGetValue(key, out value) ? value : null; }
+            set { _items[key] = value; }
+        }
+    }
+
     public partial class Application
     {
         public event StartupEventHandler Startup;
@@ -13,6 +25,9 @@ namespace System.Windows
         public event DispatcherUnhandledExceptionEventHandler DispatcherUnhandledException;
 
         public Uri StartupUri { get; set; }
+
+        /// <summary>The application's resources; no markup is read, so it holds only what code adds.</summary>
+        public ResourceDictionary Resources { get; set; } = new ResourceDictionary();
 
         /// <summary>
         /// Told of each component whose markup is loaded, with the markup's address: a test run
