@@ -27,6 +27,9 @@ namespace System.Windows.Media
         public virtual double Height => 0;
     }
 
+    /// <summary>A font's family, as a text symbol keeps it; the stand-in draws no text.</summary>
+    public class FontFamily { }
+
     public abstract class Brush : Animation.Animatable
     {
         public double Opacity { get; set; } = 1.0;
@@ -289,5 +292,16 @@ namespace System.Windows.Input
     {
         public ICommand Command { get; set; }
         public event CanExecuteRoutedEventHandler CanExecute;
+    }
+}
+
+namespace System.Windows.Media.Effects
+{
+    /// <summary>A drawing effect; the stand-in draws nothing.</summary>
+    public abstract class Effect : Animation.Animatable { }
+
+    public sealed class DropShadowEffect : Effect
+    {
+        protected override Freezable CreateInstanceCore() => new DropShadowEffect();
     }
 }

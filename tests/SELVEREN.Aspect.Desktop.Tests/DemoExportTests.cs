@@ -1,0 +1,185 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Threading;
+using GalaSoft.MvvmLight.Messaging;
+using LicenseServer;
+using Ninject;
+using SELVEREN.Aspect.Desktop.Messages;
+using SELVEREN.Aspect.Desktop.ViewModels;
+using SELVEREN.Aspect.Desktop.Views;
+using SELVEREN.Aspect.Features;
+using SELVEREN.Aspect.Projects;
+using SELVEREN.Aspect.Symbology;
+using GdbExporter = SELVEREN.Aspect.GdbExporterApp.GdbExporter;
+using ListSerializer = SELVEREN.Aspect.GdbExporterApp.ListSerializer;
+using Xunit;
+
+namespace SELVEREN.Aspect.Desktop.Tests
+{
+    /// <summary>
+    /// D8 exports beyond the free version's KML, under the 15-day demo. To a file geodatabase: the project map writes the visible
+    /// part types and coverages to the temp folder and starts 004's GdbExporter.exe (beside the
+    /// program, as built) with the project's name, id and folder, waiting for it to end. The
+    /// exporter's own window can't run here (its Main calls Application.Run, which the test run's
+    /// stand-in of WPF lacks, so the process ends at once); what it does is in GdbExporter.Tests.
+    /// To CSV: the map's export lightbox writes one row a part.
+    /// </summary>
+    [Collection("Desktop program")]
+    public class DemoExportTests
+    {
+        private readonly DesktopProgram _program = DesktopProgram.Instance;
+
+        /// <summary>
+        /// Under the 15-day demo, a new project holding a part type ("Poles") and one pole, opened
+        /// from the project list: once its map window is shown (its own Loaded handler has laid out
+        /// the map's layers) the action runs on it, the window open meanwhile.
+        /// </summary>
+        private void InTheDemoProjectMap(Action<ManageProjectViewModel> action)
+        {
+            _program.Unlicensed();
+            using (new RefusingLicenseServer("http://localhost:8642/"))
+            {
+                var activation = _program.Ui(() => new ViewModelLocator().Activation);
+                _program.Ui(() =>
+                {
+                    activation.SerialNumber = "DEMO";
+                    activation.GoNextCommand.Execute(null);
+                });
+            }
+            _program.TakeNavigations();
+
+            var list = _program.Ui(() => new ViewModelLocator().ProjectList);
+            _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
+            _program.WaitFor(() => list.SynchableItemListState == SynchableItemListState.ItemsLoaded || list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
+            var name = "Field G " + Guid.NewGuid().ToString("N").Substring(0, 6);
+            _program.Ui(() =>
+            {
+                list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
+                list.EditingItemInfoViewModel.ItemName = name;
+                list.EditingItemInfoViewModel.Location = "North field";
+                list.EditingItemInfoViewModel.CreatedBy = "J. Doe";
+                list.CommitItemInfoEditCommand.Execute(null);
+            });
+            var project = list.Items.Single(item => item.ItemName == name);
+            // A part type and a part in the project (as a part of a catalog type added on the map brings them).
+            var projects = App.Kernel.Get<ProjectManager>();
+            _program.Ui(() =>
+            {
+                projects.LoadProject(ProjectFactory.GetProject(project.ItemInfo, StorageEngine.SqlCE));
+                var storage = projects.CurrentProject.Storage;
+                var symbol = SymbolSettings.New();
+                storage.Add(symbol);
+                var poles = new SpatialFeatureType("Poles", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, Guid.NewGuid()) { SymbolSettingsKey = symbol.Key };
+                storage.Add(poles);
+                storage.Add(new SpatialFeature(poles, SELVEREN.Aspect.DataStorage.Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(-9016878, 5169235)));
+                projects.UnloadCurrentProject();
+            });
+
+            var armed = true;
+            Exception failure = null;
+            System.Windows.EventManager.RegisterClassHandler(typeof(ProjectViewWindow), System.Windows.FrameworkElement.LoadedEvent, new System.Windows.RoutedEventHandler((sender, e) =>
+            {
+                if (!armed)
+                    return;
+                armed = false;
+                var window = (ProjectViewWindow)sender;
+                window.ContentRendered += (shown, args) =>
+                {
+                    try
+                    {
+                        action((ManageProjectViewModel)window.DataContext);
+                    }
+                    catch (Exception ex)
+                    {
+                        failure = ex;
+                    }
+                };
+            }));
+            try
+            {
+                _program.Ui(() => list.OpenItemCommand.Execute(project));
+            }
+            finally
+            {
+                armed = false;
+                _program.Ui(list.Cleanup);
+            }
+            if (failure != null)
+                System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw();
+        }
+
+        /// <summary>Runs the program's dispatcher (on its UI thread) until the condition holds.</summary>
+        private static void RunUntil(Func<bool> condition)
+        {
+            for (var until = DateTime.Now.AddSeconds(30); !condition() && DateTime.Now < until; System.Threading.Thread.Sleep(5))
+            {
+                var frame = new DispatcherFrame();
+                Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, new Action(() => frame.Continue = false));
+                Dispatcher.PushFrame(frame);
+            }
+        }
+
+        [Fact]
+        public void Under_the_demo_the_project_map_hands_GdbExporter_the_visible_part_types_and_waits_for_it()
+        {
+            File.Delete(GdbExporter.GetVisiblePartTypesPath());
+            File.Delete(GdbExporter.GetVisibleCoveragespath());
+            bool? allowed = null;
+            bool? ribbonWhileExporting = null;
+            var partTypes = new System.Collections.Generic.List<string>();
+            ManageProjectViewModel map = null;
+            // What the program logs (its log4net logger), kept in memory.
+            var log = new log4net.Appender.MemoryAppender();
+            var logs = (log4net.Repository.Hierarchy.Hierarchy)log4net.LogManager.GetRepository(typeof(App).Assembly);
+            log4net.Config.BasicConfigurator.Configure(logs, log);
+            try
+            {
+                InTheDemoProjectMap(shown =>
+                {
+                    map = shown;
+                    allowed = map.ExportProjectCommand.CanExecute("to File Geodatabase");
+                    map.ExportProjectCommand.Execute("to File Geodatabase");
+                    ribbonWhileExporting = map.IsRibbonEnabled;
+                    RunUntil(() => map.IsRibbonEnabled);
+                    ListSerializer.Deserialize(partTypes, GdbExporter.GetVisiblePartTypesPath());
+                });
+            }
+            finally
+            {
+                logs.Root.RemoveAppender(log);
+            }
+
+            Assert.True(allowed);
+            Assert.Equal(new[] { "Poles" }, partTypes);
+            Assert.True(File.Exists(GdbExporter.GetVisibleCoveragespath()));
+            // The exporter beside the program was started (nothing failed), and the ribbon was off until its process ended.
+            Assert.False(ribbonWhileExporting);
+            Assert.True(map.IsRibbonEnabled);
+            Assert.DoesNotContain(log.GetEvents(), e => e.Level >= log4net.Core.Level.Error);
+        }
+
+        [Fact]
+        public void Under_the_demo_the_project_map_exports_its_parts_to_csv()
+        {
+            var folder = Path.Combine(DesktopProgram.Root, "csv-" + Guid.NewGuid().ToString("N").Substring(0, 6));
+            Directory.CreateDirectory(folder);
+            string log = null;
+            InTheDemoProjectMap(map =>
+            {
+                map.ExportProjectCommand.Execute("to CSV file");
+                var export = (ExportProjectViewModel)map.CurrentLightbox.ViewModel;
+                export.FolderPath = folder;
+                export.BeginWorkCommand.Execute(null);
+                RunUntil(() => export.CancelCloseLabel == "Close");
+                log = export.ExportLog;
+            });
+
+            var csv = Directory.GetFiles(folder, "*.csv");
+            Assert.True(csv.Length == 1, log);
+            var lines = File.ReadAllLines(csv[0]);
+            Assert.Equal(2, lines.Length);
+            Assert.Contains("Poles", lines[1]);
+        }
+    }
+}
