@@ -182,5 +182,28 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.Equal(2, lines.Length);
             Assert.Contains("Poles", lines[1]);
         }
+
+        [Fact]
+        public void Under_the_demo_the_project_map_exports_its_parts_to_a_shapefile()
+        {
+            var folder = Path.Combine(DesktopProgram.Root, "shp-" + Guid.NewGuid().ToString("N").Substring(0, 6));
+            Directory.CreateDirectory(folder);
+            string log = null;
+            InTheDemoProjectMap(map =>
+            {
+                map.ExportProjectCommand.Execute(map.ShapeExport);
+                var export = (ExportProjectViewModel)map.CurrentLightbox.ViewModel;
+                export.FolderPath = folder;
+                export.BeginWorkCommand.Execute(null);
+                RunUntil(() => export.CancelCloseLabel == "Close");
+                log = export.ExportLog;
+            });
+
+            // One folder named for the project, holding the poles' shapefile, its table and their zip.
+            var shp = Directory.GetFiles(folder, "Poles.shp", SearchOption.AllDirectories);
+            Assert.True(shp.Length == 1, log);
+            Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".dbf")), log);
+            Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".zip")), log);
+        }
     }
 }
