@@ -50,3 +50,21 @@ namespace System.Windows.Input
         public static IInputElement GetFocusedElement(DependencyObject element) => (IInputElement)element.GetValue(FocusedElementProperty);
     }
 }
+
+namespace System.Windows
+{
+    /// <summary>A font's weight by its OpenType number; the stand-in draws no text.</summary>
+    public struct FontWeight
+    {
+        private readonly int _weight;
+        private FontWeight(int weight) { _weight = weight; }
+        public static FontWeight FromOpenTypeWeight(int weight) => new FontWeight(weight);
+        public int ToOpenTypeWeight() => _weight == 0 ? 400 : _weight;
+    }
+
+    public static class FontWeights
+    {
+        public static FontWeight Normal => FontWeight.FromOpenTypeWeight(400);
+        public static FontWeight Bold => FontWeight.FromOpenTypeWeight(700);
+    }
+}

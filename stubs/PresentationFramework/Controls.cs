@@ -85,6 +85,19 @@ namespace System.Windows
         public Controls.ContextMenu ContextMenu { get; set; }
         public event Controls.ContextMenuEventHandler ContextMenuClosing;
         public void BringIntoView() { }
+
+        /// <summary>Takes the bound value from the binding's source once (the stand-in follows no changes).</summary>
+        public Data.BindingExpressionBase SetBinding(DependencyProperty dp, Data.BindingBase binding)
+        {
+            var bound = binding as Data.Binding;
+            var property = bound?.Source?.GetType().GetProperty(bound.Path?.Path ?? "");
+            var value = property?.GetValue(bound.Source);
+            if (value != null && !dp.PropertyType.IsInstanceOfType(value))
+                value = dp.PropertyType == typeof(string) ? Convert.ToString(value) : null;
+            if (value != null)
+                SetValue(dp, value);
+            return null;
+        }
     }
 }
 

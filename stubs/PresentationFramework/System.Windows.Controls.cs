@@ -43,7 +43,8 @@ namespace System.Windows.Controls
 
     public class TextBox : Primitives.TextBoxBase
     {
-        public string Text { get; set; } = "";
+        public static readonly DependencyProperty TextProperty = DependencyProperty.Register("Text", typeof(string), typeof(TextBox), new PropertyMetadata(""));
+        public string Text { get => (string)GetValue(TextProperty); set => SetValue(TextProperty, value ?? ""); }
         public int MaxLength { get; set; }
     }
 
@@ -54,7 +55,9 @@ namespace System.Windows.Controls
 
     public class TextBlock : FrameworkElement
     {
-        public string Text { get; set; } = "";
+        public static readonly DependencyProperty TextProperty = DependencyProperty.Register("Text", typeof(string), typeof(TextBlock), new PropertyMetadata(""));
+        public string Text { get => (string)GetValue(TextProperty); set => SetValue(TextProperty, value ?? ""); }
+        public FontWeight FontWeight { get; set; } = FontWeights.Normal;
     }
 
     public class Image : FrameworkElement
@@ -355,7 +358,13 @@ namespace System.Windows.Data
         public Binding() { }
         public Binding(string path) { Path = new PropertyPath(path); }
         public PropertyPath Path { get; set; }
+        public object Source { get; set; }
+        public UpdateSourceTrigger UpdateSourceTrigger { get; set; }
     }
+
+    public enum UpdateSourceTrigger { Default, PropertyChanged, LostFocus, Explicit }
+
+    public abstract class BindingExpressionBase { }
 }
 
 namespace System.Windows

@@ -5,10 +5,12 @@ using System.Windows.Threading;
 using GalaSoft.MvvmLight.Messaging;
 using LicenseServer;
 using Ninject;
+using SELVEREN.Aspect.Desktop.ArcGIS;
 using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Aspect.Features;
+using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Symbology;
 using GdbExporter = SELVEREN.Aspect.GdbExporterApp.GdbExporter;
@@ -31,7 +33,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
         private readonly DesktopProgram _program = DesktopProgram.Instance;
 
         /// <summary>
-        /// Under the 15-day demo, a new project holding a part type ("Poles") and one pole, opened
+        /// Under the 15-day demo, a new project holding a part type ("Poles") and one pole (owned by "City"), opened
         /// from the project list: once its map window is shown (its own Loaded handler has laid out
         /// the map's layers) the action runs on it, the window open meanwhile.
         /// </summary>
@@ -72,7 +74,9 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 storage.Add(symbol);
                 var poles = new SpatialFeatureType("Poles", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, Guid.NewGuid()) { SymbolSettingsKey = symbol.Key };
                 storage.Add(poles);
-                storage.Add(new SpatialFeature(poles, SELVEREN.Aspect.DataStorage.Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(-9016878, 5169235)));
+                var pole = new SpatialFeature(poles, SELVEREN.Aspect.DataStorage.Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(-9016878, 5169235));
+                storage.Add(pole);
+                storage.Add(pole, new StringAttribute("Owner", "City"));
                 projects.UnloadCurrentProject();
             });
 
@@ -204,6 +208,30 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.True(shp.Length == 1, log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".dbf")), log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".zip")), log);
+        }
+
+        [Fact]
+        public void A_layer_filter_on_the_project_map_hides_the_parts_that_do_not_match_until_it_is_removed()
+        {
+            InTheDemoProjectMap(map =>
+            {
+                var poles = map.LayerManager.ObjectLayers.Single(layer => layer.LayerName == "Poles");
+                var graphics = (SpatialFeatureLayer)poles.FeaturesLayer;
+                poles.ShowFilterOptionsCommand.Execute(null);
+                var editor = (LayerFilterEditorViewModel)map.CurrentLightbox.ViewModel;
+                var condition = (EditableAttributeFilter)editor.Filter.Filters.Single();
+                Assert.Equal("Owner", condition.Attribute.Name);
+                condition.Value = "Coop";
+                editor.ApplyCommand.Execute(null);
+
+                Assert.Equal("Poles filter (0/1)", poles.FilterHeader);
+                Assert.Empty(graphics.Graphics);
+
+                editor.RemoveFilterCommand.Execute(null);
+
+                Assert.Equal("Poles filter (1/1)", poles.FilterHeader);
+                Assert.Single(graphics.Graphics);
+            });
         }
     }
 }
