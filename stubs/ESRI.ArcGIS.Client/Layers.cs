@@ -184,6 +184,11 @@ namespace ESRI.ArcGIS.Client
                 }
                 _graphics = value ?? new GraphicCollection();
                 _graphics.CollectionChanged += OnGraphicsChanged;
+                foreach (var graphic in _graphics)
+                {
+                    graphic.PropertyChanged -= OnGraphicPropertyChanged;
+                    graphic.PropertyChanged += OnGraphicPropertyChanged;
+                }
                 OnPropertyChanged("Graphics");
             }
         }
@@ -237,7 +242,24 @@ namespace ESRI.ArcGIS.Client
 
         private void OnGraphicsChanged(object sender, NotifyCollectionChangedEventArgs e)
         {
+            foreach (Graphic graphic in e.OldItems ?? new Graphic[0])
+                graphic.PropertyChanged -= OnGraphicPropertyChanged;
+            foreach (Graphic graphic in e.NewItems ?? new Graphic[0])
+            {
+                graphic.PropertyChanged -= OnGraphicPropertyChanged;
+                graphic.PropertyChanged += OnGraphicPropertyChanged;
+            }
             OnPropertyChanged("FullExtent");
+        }
+
+        /// <summary>A graphic of the layer selected or unselected changes the layer's selection.</summary>
+        private void OnGraphicPropertyChanged(object sender, PropertyChangedEventArgs e)
+        {
+            if (e.PropertyName == "Selected")
+            {
+                OnPropertyChanged("SelectedGraphics");
+                OnPropertyChanged("SelectionCount");
+            }
         }
     }
 

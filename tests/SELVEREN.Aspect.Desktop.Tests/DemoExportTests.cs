@@ -233,5 +233,27 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Assert.Single(graphics.Graphics);
             });
         }
+
+        [Fact]
+        public void A_part_deleted_on_the_project_map_comes_back_on_undo_and_goes_again_on_redo()
+        {
+            InTheDemoProjectMap(map =>
+            {
+                var poles = (SpatialFeatureLayer)map.LayerManager.ObjectLayers.Single(layer => layer.LayerName == "Poles").FeaturesLayer;
+                map.ToggleEditModeCommand.Execute(null);
+                poles.Graphics.Single().Select();
+                Assert.True(map.DeleteSelectedCommand.CanExecute(null));
+                map.DeleteSelectedCommand.Execute(null);
+                Assert.Empty(poles.Graphics);
+
+                Assert.True(map.UndoCommand.CanExecute(null));
+                map.UndoCommand.Execute(null);
+                Assert.Single(poles.Graphics);
+
+                Assert.True(map.RedoCommand.CanExecute(null));
+                map.RedoCommand.Execute(null);
+                Assert.Empty(poles.Graphics);
+            });
+        }
     }
 }
