@@ -26,6 +26,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// exporter's own window can't run here (its Main calls Application.Run, which the test run's
     /// stand-in of WPF lacks, so the process ends at once); what it does is in GdbExporter.Tests.
     /// To CSV: the map's export lightbox writes one row a part.
+    /// To a shapefile: the same lightbox writes the part type's .shp, .dbf and their zip. On the same
+    /// demo map, a layer's filter and the undo/redo of a deleted part.
     /// </summary>
     [Collection("Desktop program")]
     public class DemoExportTests
