@@ -153,6 +153,15 @@ namespace ESRI.ArcGIS.Mobile.Tests
         }
 
         [Fact]
+        public void ZoomInOutDragUpMovesEachSideIn()
+        {
+            _map.MapAction = new ZoomInOutMapAction();
+            _map.Drag(MouseButtons.Left, new Point(128, 128), new Point(130, 64));
+            // 64 pixels up on a 256 pixel map: each side of the 512 m view moves in by a quarter of it.
+            AssertEnvelope(128, 616, 384, 872, _map.Extent);
+        }
+
+        [Fact]
         public void SketchToolsAddInsertAndMoveVertices()
         {
             SketchGraphicLayer sketch = new SketchGraphicLayer();

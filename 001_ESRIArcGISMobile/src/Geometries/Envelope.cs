@@ -394,20 +394,20 @@ namespace ESRI.ArcGIS.Mobile.Geometries
         /// </summary>
         public Envelope Resize(double factor)
         {
-            return Resize(Width * factor, Height * factor);
+            return Resize(Width * (factor - 1) / 2, Height * (factor - 1) / 2);
         }
 
         /// <summary>
-        /// Gives the envelope the width and height, keeping its center.
+        /// Moves the left and right edges outwards by dx and the bottom and top edges by dy
+        /// (inwards when negative).
         /// </summary>
-        public Envelope Resize(double width, double height)
+        public Envelope Resize(double dx, double dy)
         {
             if (IsEmpty)
             {
                 return this;
             }
-            Initialize(GetCenter(), width, height);
-            return this;
+            return Inflate(dx, dy);
         }
 
         /// <summary>
