@@ -1,18 +1,26 @@
 using System;
+using System.Collections.Generic;
 using System.Devices;
 using System.IO;
 using System.Linq;
+using System.Windows;
 using GalaSoft.MvvmLight.Messaging;
+using SELVEREN.Aspect.DataStorage;
+using SELVEREN.Aspect.DataStorage.SqlCe.Project;
 using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
+using SELVEREN.Aspect.Features;
+using SELVEREN.Aspect.Features.Attributes;
+using SELVEREN.Aspect.Projects;
+using SELVEREN.Common.Serialization;
 using Xunit;
 
 namespace SELVEREN.Aspect.Desktop.Tests
 {
     /// <summary>
     /// D7: the project list with the simulated handheld plugged in: a desktop project is
-    /// synchronized onto the handheld.
+    /// synchronized onto the handheld; a part edited on both sides is synchronized again.
     /// </summary>
     [Collection("Desktop program")]
     public class HandheldSyncTests : IDisposable
@@ -41,11 +49,11 @@ namespace SELVEREN.Aspect.Desktop.Tests
             _program.WaitFor(() => _list.Items.All(item => item.LoadState != SynchableItemLoadState.Loading), "the projects' states");
         }
 
-        [Fact]
-        public void A_desktop_project_is_synchronized_onto_the_handheld()
+        /// <summary>A new desktop project, its file filled, then synchronized onto the handheld from the list.</summary>
+        private ProjectViewModel NewProjectOnBothSides(string prefix, Action<ProjectStorage> fill)
         {
             Reload();
-            var name = "Field H " + Guid.NewGuid().ToString("N").Substring(0, 6);
+            var name = prefix + Guid.NewGuid().ToString("N").Substring(0, 6);
             _program.Ui(() =>
             {
                 _list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
@@ -58,15 +66,82 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Reload();
             var project = _list.Items.Single(item => item.ItemName == name);
             Assert.Equal(SynchableItemStorageLocation.Desktop, project.StorageLocation);
+            Edit(Directory.GetFiles(_program.Projects, name + ".jam", SearchOption.AllDirectories).Single(), fill);
+            Sync(project);
+            Assert.Equal(SynchableItemStorageLocation.Both, project.StorageLocation);
+            return project;
+        }
 
+        private void Sync(ProjectViewModel project)
+        {
             Assert.True(_program.Ui(() => _list.SyncItemCommand.CanExecute(project)), project.SyncState + " " + project.LoadState);
             _program.Ui(() => _list.SyncItemCommand.Execute(project));
-            _program.WaitFor(() => project.StorageLocation == SynchableItemStorageLocation.Both && project.LoadState == SynchableItemLoadState.Loaded, "the sync");
+            _program.WaitFor(() => project.SyncState == SynchableItemSyncState.Synchronized && project.LoadState == SynchableItemLoadState.Loaded, "the sync");
+        }
+
+        private static void Edit(string projectFile, Action<ProjectStorage> edit)
+        {
+            using (var project = new SqlCeProject(projectFile))
+            {
+                project.Open();
+                edit(project.Storage);
+            }
+        }
+
+        private string OnHandheld(ProjectViewModel project, string extension)
+        {
+            return Directory.GetFiles(Path.Combine(_handheld, "Files"), project.ItemName + "." + extension, SearchOption.AllDirectories).Single();
+        }
+
+        [Fact]
+        public void A_desktop_project_is_synchronized_onto_the_handheld()
+        {
+            var project = NewProjectOnBothSides("Field H ", storage => { });
 
             Assert.Equal(SynchableItemSyncState.Synchronized, project.SyncState);
-            var onHandheld = Directory.GetFiles(Path.Combine(_handheld, "Files"), name + ".jam", SearchOption.AllDirectories);
-            Assert.Single(onHandheld);
-            Assert.Contains(project.ItemId.ToString(), onHandheld[0]);
+            Assert.Contains(project.ItemId.ToString(), OnHandheld(project, "jam"));
+        }
+
+        [Fact]
+        public void A_part_edited_on_both_sides_prompts_once_and_the_handhelds_value_is_kept_on_both()
+        {
+            Key oak = null;
+            var project = NewProjectOnBothSides("Field C ", storage =>
+            {
+                var trees = new SpatialFeatureType("Trees", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, Guid.NewGuid());
+                storage.Add(trees);
+                var tree = new SpatialFeature(trees, Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(-9016878, 5169235));
+                oak = storage.Add(tree);
+                storage.Add(tree, new StringAttribute("Species", "Chene"));
+            });
+            var desktopFile = Directory.GetFiles(_program.Projects, project.ItemName + ".jam", SearchOption.AllDirectories).Single();
+            Action<string, string> setSpecies = (file, species) => Edit(file, storage =>
+            {
+                var attribute = storage.GetAttributeByName<StringAttribute>(oak, "Species");
+                attribute.SetValue(species, false);
+                storage.Modify(attribute);
+            });
+            setSpecies(desktopFile, "Chene rouge");
+            setSpecies(OnHandheld(project, "jam"), "Chene blanc");
+            // The handheld stamps its edit in the project's info file.
+            var serializer = new XmlSerializer<ProjectInfo>();
+            var info = serializer.Deserialize(OnHandheld(project, "info"));
+            info.LastEditedDate = info.LastEditedDate.AddMinutes(1);
+            info.Serialize(serializer, OnHandheld(project, "info"));
+            Reload();
+            project = _list.Items.Single(item => item.ItemName == project.ItemName);
+
+            var prompts = new List<string>();
+            EventManager.RegisterClassHandler(typeof(SyncConflictResolutionSelectionWindow), FrameworkElement.LoadedEvent, new RoutedEventHandler((sender, e) =>
+                prompts.Add(((TextBlockViewModel)((FrameworkElement)sender).DataContext).Text)));
+            _program.Answer<SyncConflictResolutionSelectionWindow>("AcceptMobileChangeButton");
+            Sync(project);
+
+            Assert.Single(prompts);
+            Assert.Contains("Mobile \"Species\" Attribute Value: Chene blanc", prompts[0]);
+            Assert.Contains("Desktop \"Species\" Attribute Value: Chene rouge", prompts[0]);
+            foreach (var file in new[] { desktopFile, OnHandheld(project, "jam") })
+                Edit(file, storage => Assert.Equal("Chene blanc", storage.GetAttributeByName<StringAttribute>(oak, "Species").Value));
         }
     }
 }

@@ -21,7 +21,7 @@ namespace SELVEREN.Aspect.Tests
     public class SyncTests
     {
         /// <summary>
-        /// Writes the desktop's row over the handheld's for attribute values and keeps the handheld's
+        /// Writes the handheld's row over the desktop's for attribute values and keeps the desktop's
         /// row otherwise, recording each conflict.
         /// </summary>
         private sealed class RecordingResolverFactory : IConflictResolverFactory
@@ -111,7 +111,7 @@ namespace SELVEREN.Aspect.Tests
                 {
                     Edit(file, storage =>
                     {
-                        Assert.Equal("Closed", storage.GetAttributeByName<StringAttribute>(valveKey, "State").Value);
+                        Assert.Equal("Broken", storage.GetAttributeByName<StringAttribute>(valveKey, "State").Value);
                         Assert.NotNull(storage.GetFeature(addedKey));
                     });
                 }

@@ -65,9 +65,9 @@ namespace SELVEREN.Aspect.Synchronization
             // before the sync providers attach.
             PreSync();
 
-            // DownloadAndUpload pulls desktop changes to the mobile side first, then pushes mobile
-            // changes to the desktop.
-            _orchestrator = new SyncOrchestrator { Direction = SyncDirectionOrder.DownloadAndUpload };
+            // UploadAndDownload pushes mobile changes to the desktop first, so a conflict is
+            // detected on the desktop (its rows are the LocalChange), then pulls desktop changes.
+            _orchestrator = new SyncOrchestrator { Direction = SyncDirectionOrder.UploadAndDownload };
 
             // provision
             _scopeProvisioner.Provision(MobileProject);

@@ -8,8 +8,8 @@ using SELVEREN.Common.Logging;
 namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
 {
     /// <summary>
-    /// Picks a conflict resolution strategy per conflict type and table. Only SqlCeProject
-    /// databases get table-specific strategies; every other database type just continues.
+    /// Picks a conflict resolution strategy per conflict type and table. Only project storages
+    /// get table-specific strategies; every other database type just continues.
     /// </summary>
     public class ConflictResolverFactory : IConflictResolverFactory
     {
@@ -31,7 +31,7 @@ namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
         public IDbConflictResolutionStrategy<T> GetDbConflictResolutionStrategy<T>(
             DbSyncConflict conflict) where T : SqlCeDatabase
         {
-            if (typeof (T) == typeof (SqlCeProject))
+            if (typeof (T) == typeof (SqlCeProjectStorage))
             {
                 switch (conflict.Type)
                 {
@@ -56,7 +56,7 @@ namespace SELVEREN.Aspect.Desktop.Synchronization.ConflictResolution
 
                             case "Labels":
                                 // These concrete strategies are cast with 'as'; because T was just
-                                // checked to be SqlCeProject, the cast matches the interface they
+                                // checked to be SqlCeProjectStorage, the cast matches the interface they
                                 // implement for that type.
                                 return new LabelDbConflictResolutionStrategy() as IDbConflictResolutionStrategy<T>;
 
