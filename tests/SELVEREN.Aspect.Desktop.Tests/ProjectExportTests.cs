@@ -1,19 +1,24 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
 using GalaSoft.MvvmLight.Messaging;
 using Ninject;
 using SELVEREN.Aspect.Desktop.Messages;
+using ESRI.ArcGIS.Mobile.Geometries;
+using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Desktop.ViewModels;
+using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Projects;
+using SELVEREN.Aspect.Symbology;
 using Xunit;
 
 namespace SELVEREN.Aspect.Desktop.Tests
 {
     /// <summary>
     /// D8 export: the project map's export lightbox (KML, the format the free version keeps) over
-    /// the opened project, through 004's exporter.
+    /// the opened project (two poles and a fence), through 004's exporter.
     /// </summary>
     [Collection("Desktop program")]
     public class ProjectExportTests : IDisposable
@@ -27,7 +32,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
         }
 
         [Fact]
-        public void The_opened_project_is_exported_to_kml_into_the_chosen_folder()
+        public void The_opened_projects_parts_are_exported_to_kml_into_the_chosen_folder()
         {
             _program.FreeVersion();
             var list = _program.Ui(() => new ViewModelLocator().ProjectList);
@@ -45,14 +50,34 @@ namespace SELVEREN.Aspect.Desktop.Tests
             var project = list.Items.Single(item => item.ItemName == name);
             _program.Ui(list.Cleanup);
 
-            // Opened as the project list opens it, then the lightbox the map's KML export shows.
+            // Opened as the project list opens it, then the lightbox the map's KML export shows (both part types visible).
             var folder = Path.Combine(DesktopProgram.Root, "kml-" + Guid.NewGuid().ToString("N").Substring(0, 6));
             Directory.CreateDirectory(folder);
-            _program.Ui(() => _projects.LoadProject(ProjectFactory.GetProject(project.ItemInfo, StorageEngine.SqlCE)));
+            _program.Ui(() =>
+            {
+                _projects.LoadProject(ProjectFactory.GetProject(project.ItemInfo, StorageEngine.SqlCE));
+                var storage = _projects.CurrentProject.Storage;
+                var symbol = SymbolSettings.New();
+                storage.Add(symbol);
+                Action<string, GeometryType, Geometry[]> add = (type, geometryType, geometries) =>
+                {
+                    var layer = new SpatialFeatureType(type, geometryType, Guid.NewGuid()) { SymbolSettingsKey = symbol.Key };
+                    storage.Add(layer);
+                    for (var i = 0; i < geometries.Length; i++)
+                    {
+                        var part = new SpatialFeature(layer, Key.Empty, geometries[i]);
+                        storage.Add(part);
+                        storage.Add(part, new FeatureLabel { Text = type[0] + (i + 1).ToString(), Color = "#000000", FontSize = 8 });
+                    }
+                };
+                // Web Mercator metres of 1°E 1°N, 2°E 2°N and 1°W 1°S.
+                add("Poles", GeometryType.Point, new Geometry[] { new Point(111319.49, 111325.14), new Point(222638.98, 222684.21) });
+                add("Fences", GeometryType.Polyline, new Geometry[] { new Polyline(new CoordinateCollection { new Coordinate(-111319.49, -111325.14), new Coordinate(111319.49, 111325.14) }) });
+            });
             var export = _program.Ui(() => _program.Locator.ExportProjectViewModel);
             _program.Ui(() =>
             {
-                export.OnLightboxLoad(ExportProjectViewModel.GetLightboxBundle(ExportFileType.Kml, new System.Collections.Generic.List<string>(), new System.Collections.Generic.List<string>()));
+                export.OnLightboxLoad(ExportProjectViewModel.GetLightboxBundle(ExportFileType.Kml, new System.Collections.Generic.List<string> { "Poles", "Fences" }, new System.Collections.Generic.List<string>()));
                 export.FolderPath = folder;
                 export.BeginWorkCommand.Execute(null);
             });
@@ -61,7 +86,13 @@ namespace SELVEREN.Aspect.Desktop.Tests
             var kml = Directory.GetFiles(folder, "*.kml", SearchOption.AllDirectories);
             Assert.True(kml.Length == 1, export.ExportLog);
             Assert.Equal(name + ".kml", Path.GetFileName(kml[0]));
-            Assert.Equal("kml", XDocument.Load(kml[0]).Root.Name.LocalName);
+            var placemarks = XDocument.Load(kml[0]).Descendants().Where(e => e.Name.LocalName == "Placemark").ToDictionary(
+                placemark => placemark.Elements().Single(e => e.Name.LocalName == "name").Value,
+                placemark => placemark.Descendants().Single(e => e.Name.LocalName == "coordinates").Value.Split(' ', ',').Select(v => Math.Round(double.Parse(v, CultureInfo.InvariantCulture), 5)));
+            Assert.Equal(new[] { "F1", "P1", "P2" }, placemarks.Keys.OrderBy(key => key));
+            Assert.Equal(new[] { 1.0, 1.0 }, placemarks["P1"]);
+            Assert.Equal(new[] { 2.0, 2.0 }, placemarks["P2"]);
+            Assert.Equal(new[] { -1.0, -1.0, 1.0, 1.0 }, placemarks["F1"]);
         }
     }
 }
