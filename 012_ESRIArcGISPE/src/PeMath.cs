@@ -169,11 +169,11 @@ namespace ESRI.ArcGIS.PE
 			return Math.Atan((1.0 - e2) * Math.Tan(phi));
 		}
 
-		/// <summary>Geocentric to geodetic latitude.</summary>
+		/// <summary>Geocentric to geodetic latitude; an angle past a pole (up to ±π) keeps its quadrant.</summary>
 		internal static double phig_to_phi(double e2, double phig)
 		{
-			if (Math.Abs(phig) >= PeDefs.PE_PI2) return phig;
-			return Math.Atan(Math.Tan(phig) / (1.0 - e2));
+			if (Math.Abs(phig) == PeDefs.PE_PI2) return phig;
+			return Math.Atan2(Math.Sin(phig), (1.0 - e2) * Math.Cos(phig));
 		}
 
 		/// <summary>Geodetic latitude, longitude and height to earth-centred X, Y, Z.</summary>

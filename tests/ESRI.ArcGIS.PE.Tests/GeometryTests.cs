@@ -100,5 +100,14 @@ namespace ESRI.ArcGIS.PE.Tests
             PeLineType.geodesic_longitude_intersect(A, E2, 0.0, 0.0, 45 * D2R, 0.2, phi, dist, azx, azx1);
             Assert.Equal(11.30941493, phi.val / D2R, 7);
         }
+
+        [Fact]
+        public void GeodesicOverThePole()
+        {
+            // 180 degrees apart the line runs over the pole; the value is an independent geodesic solver's.
+            PeDouble d = new PeDouble();
+            PeLineType.geodesic_distance(A, E2, 0.0, 60 * D2R, Math.PI, 60 * D2R, d, null, null);
+            Assert.Equal(6695785.82, d.val, 2);
+        }
     }
 }
