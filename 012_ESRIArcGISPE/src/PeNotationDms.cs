@@ -13,7 +13,7 @@ namespace ESRI.ArcGIS.PE{
 		/// </summary>
 		static string rep(int n) {
 			string start="0";
- 			return start.PadRight(Math.Max(n-1,0),'#');
+ 			return start.PadRight(Math.Max(n,0),'#');
 		}
 
 		static public int geog_to_dms(

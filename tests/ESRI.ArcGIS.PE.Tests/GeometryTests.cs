@@ -66,6 +66,14 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Fact]
+        public void DecimalDegreesKeepTheDigitsAsked()
+        {
+            string[] s = new string[1];
+            PeNotationDms.geog_to_dd(PeFactory.geogcs(4326), 1, new double[,] { { 2.2945, 48.8584 } }, 4, s);
+            Assert.Equal("48.8584N 2.2945E", s[0]);
+        }
+
+        [Fact]
         public void NotationRejectsBadStrings()
         {
             PeGeogcs wgs = PeFactory.geogcs(4326);
