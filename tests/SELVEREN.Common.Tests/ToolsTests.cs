@@ -80,6 +80,22 @@ namespace SELVEREN.Common.Tests
         }
 
         [Fact]
+        public void CsvFieldsWithLineBreaksRoundTrip()
+        {
+            var payload = new CsvPayload(new List<string> { "Notes", "Name", "Remark" });
+            payload.AddData(new List<string> { "first" + Environment.NewLine + "second", "Valve", "up" + Environment.NewLine + "down" });
+            payload.AddData(new List<string> { "plain", "Pipe", "none" });
+            var stream = new MemoryStream();
+            var writer = new StreamWriter(stream);
+            new CsvExporter(writer, ",").ExportCsvPayload(payload);
+
+            stream.Position = 0;
+            var extraction = new CsvImporter(new StreamReader(stream), ",").ExtractCsvPayload();
+            Assert.Equal(payload.Data, extraction.CsvPayload.Data);
+            Assert.Empty(extraction.ParseErrors);
+        }
+
+        [Fact]
         public void FolderCopyAndFileHelpersKeepContentsAndHashes()
         {
             var root = Path.GetDirectoryName(TestDatabase.NewFile());

@@ -146,6 +146,9 @@ namespace SELVEREN.Common.Csv
                     }
                     csvPayload.AddData(currentRowData);
                     OnProgressChanged(currentRow, totalRows);
+                    currentRowContents.Length = 0;
+                    currentRowNumbers = new List<int>();
+                    rowHasIssue = false;
                 }
                 else if (!rowHasIssue)
                 {
@@ -237,15 +240,17 @@ namespace SELVEREN.Common.Csv
         }
 
         /// <summary>
-        /// The closer is a quote followed by the separator, and the opener is the separator
-        /// followed by a quote. Both are built on first use. With ",", the line end",next continues
-        /// an open field because it holds a closer and no opener.
+        /// The closer is a quote followed by the separator (or a quote ending the line), and the
+        /// opener is the separator followed by a quote. Both are built on first use. With ",", the
+        /// line end",next continues an open field because it holds a closer and no opener.
         /// </summary>
         private bool IsContinuation(string row)
         {
             if (string.IsNullOrEmpty(_fieldCloser))
                 _fieldCloser = string.Format(FIELD_CLOSER_FORMAT, ListSeperator);
             var indexOfFieldCloser = row.IndexOf(_fieldCloser);
+            if (indexOfFieldCloser == -1 && row.EndsWith("\""))
+                indexOfFieldCloser = row.Length - 1;
             if (indexOfFieldCloser == -1)
                 return false;
 
