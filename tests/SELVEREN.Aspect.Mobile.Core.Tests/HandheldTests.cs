@@ -64,6 +64,24 @@ namespace SELVEREN.Aspect.Mobile.Core.Tests
         }
 
         [Fact]
+        public void ASecondOpenOfAnOpenProjectIsRefused()
+        {
+            var projectInfo = new ProjectInfo(Guid.NewGuid()) { Name = "Locked", CreatedBy = "tester" };
+            try
+            {
+                ProjectFactory.CreateProject(projectInfo, StorageEngine.SqlCe);
+                using (ProjectFactory.GetProject(projectInfo, StorageEngine.SqlCe))
+                {
+                    Assert.Throws<ItemLockedException>(() => ProjectFactory.GetProject(projectInfo, StorageEngine.SqlCe));
+                }
+            }
+            finally
+            {
+                Directory.Delete(Path.Combine(Locations.ActiveProjectDirectory, projectInfo.Id.ToString()), true);
+            }
+        }
+
+        [Fact]
         public void PhotoKeepsItsSizeThroughTheProjectAndGivesAThumbnail()
         {
             var photo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".jpg");

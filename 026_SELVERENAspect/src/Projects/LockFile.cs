@@ -57,24 +57,21 @@ namespace SELVEREN.Aspect.Projects {
             try {
                 // FileShare.Read lets other processes read who holds the lock while blocking them
                 // from writing it.
-                using(Stream stream = fileProvider.Open(path, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.Read)) {
-                    var reader = new StreamReader(stream);
-                    String user = reader.ReadToEnd();
+                Stream stream = fileProvider.Open(path, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.Read);
+                var reader = new StreamReader(stream);
+                String user = reader.ReadToEnd();
 
-                    if(!String.IsNullOrEmpty(user)) {
-                        if(String.Compare(user, GetCurrentUser(), StringComparison.OrdinalIgnoreCase) == 0) {
-                            // The stream is handed to the LockFile here, but the enclosing using
-                            // still disposes it on exit.
-                            lockResult.MarkReclaimed(user, new LockFile(stream, fileProvider, path));
-                        } else {
-                            lockResult.MarkAbandoned(user);
-                            stream.Dispose();
-                        }
+                if(!String.IsNullOrEmpty(user)) {
+                    if(String.Compare(user, GetCurrentUser(), StringComparison.OrdinalIgnoreCase) == 0) {
+                        lockResult.MarkReclaimed(user, new LockFile(stream, fileProvider, path));
                     } else {
-                        LockFile lockFile = new LockFile(stream, fileProvider, path);
-                        lockFile.WriteUser();
-                        lockResult.MarkOwned(GetCurrentUser(), lockFile);
+                        lockResult.MarkAbandoned(user);
+                        stream.Dispose();
                     }
+                } else {
+                    LockFile lockFile = new LockFile(stream, fileProvider, path);
+                    lockFile.WriteUser();
+                    lockResult.MarkOwned(GetCurrentUser(), lockFile);
                 }
             } catch(IOException) {
                 try {
