@@ -66,6 +66,14 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Fact]
+        public void DecimalDegreesKeepTheDigitsAsked()
+        {
+            string[] s = new string[1];
+            PeNotationDms.geog_to_dd(PeFactory.geogcs(4326), 1, new double[,] { { 2.2945, 48.8584 } }, 4, s);
+            Assert.Equal("48.8584N 2.2945E", s[0]);
+        }
+
+        [Fact]
         public void NotationRejectsBadStrings()
         {
             PeGeogcs wgs = PeFactory.geogcs(4326);
@@ -99,6 +107,15 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(25.47820976, lamx.val / D2R, 7);
             PeLineType.geodesic_longitude_intersect(A, E2, 0.0, 0.0, 45 * D2R, 0.2, phi, dist, azx, azx1);
             Assert.Equal(11.30941493, phi.val / D2R, 7);
+        }
+
+        [Fact]
+        public void GeodesicOverThePole()
+        {
+            // 180 degrees apart the line runs over the pole; the value is an independent geodesic solver's.
+            PeDouble d = new PeDouble();
+            PeLineType.geodesic_distance(A, E2, 0.0, 60 * D2R, Math.PI, 60 * D2R, d, null, null);
+            Assert.Equal(6695785.82, d.val, 2);
         }
     }
 }
