@@ -7,6 +7,7 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
 using Ninject;
 using Resco.Controls.DetailView;
+using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Mobile.UI.Controllers;
 using SELVEREN.Aspect.Mobile.UI.Views;
@@ -72,6 +73,22 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 // The part's layer is on the map, and its type heads the recent part types.
                 Assert.Contains(screen.Layers.Layers, layer => layer.Name == "Points");
                 Assert.Empty(dialogs.Messages);
+            }
+        }
+
+        [Fact]
+        public void LabelTypedOnThePartScreenIsSaved()
+        {
+            using (var screen = new MapScreen())
+            using (var form = new PartWorkflowForm())
+            {
+                var viewModel = new PartWorkflowViewModel(screen.Projects.CurrentProject, screen.Layers, new RecordingPrompter());
+                var type = new SpatialFeatureType("Points", GeometryType.Point, ReservedGuids.HandheldPartsCatalog) { IsNew = true };
+                viewModel.LoadPart(new SpatialFeature(type, SELVEREN.Aspect.DataStorage.Key.Empty, new Point(10, 20)), null);
+                form.ViewModel = viewModel;
+                Ui.Field<DetailView>(form, "detailView1").Controls.Cast<Control>().SelectMany(row => row.Controls.OfType<TextBox>()).Single().Text = "Fence North";
+                viewModel.SaveCommand.Execute(null);
+                Assert.Equal("Fence North", screen.Storage.GetFeatureLabel(screen.Storage.GetFeatureList().Single().Key).Text);
             }
         }
 

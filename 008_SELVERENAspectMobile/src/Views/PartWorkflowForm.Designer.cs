@@ -310,7 +310,7 @@ namespace SELVEREN.Aspect.Mobile.Views {
             //
             // controls
             //
-            labelTextBox.BindToText(this, BindingMode.OneWay, "Label", true);
+            labelTextBox.BindToText(this, BindingMode.TwoWay, "Label", true);
 			//
             // images
             //
