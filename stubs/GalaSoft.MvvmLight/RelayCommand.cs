@@ -1,5 +1,7 @@
 // Stand-in for GalaSoft.MvvmLight.Command.RelayCommand and RelayCommand<T> of the Compact Framework
-// port of MvvmLight: a command that relays Execute and CanExecute to delegates.
+// port of MvvmLight: a command that relays Execute and CanExecute to delegates. Execute runs the
+// action whatever CanExecute says: the bound controls follow CanExecute, and callers such as the new
+// project screen check their condition in the action itself.
 using System;
 
 namespace GalaSoft.MvvmLight.Command
@@ -35,8 +37,7 @@ namespace GalaSoft.MvvmLight.Command
 
         public void Execute(object parameter)
         {
-            if (CanExecute(parameter))
-                _execute();
+            _execute();
         }
     }
 
@@ -71,8 +72,7 @@ namespace GalaSoft.MvvmLight.Command
 
         public void Execute(object parameter)
         {
-            if (CanExecute(parameter))
-                _execute(parameter == null ? default(T) : (T)parameter);
+            _execute(parameter == null ? default(T) : (T)parameter);
         }
     }
 }

@@ -82,6 +82,7 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 viewModel.CreateProjectCommand.Execute(null);
             }
 
+            Assert.Equal(new[] { "A project with that name already exists." }, prompter.Messages);
             Assert.Null(_projectManager.CurrentProject);
             Assert.Single(ProjectFactory.FindLocalProjects());
         }
