@@ -474,7 +474,12 @@ namespace ESRI.ArcGIS.Mobile
                 if (HasView)
                 {
                     double scale = Scale;
-                    foreach (CoreMapLayer layer in Layers.ToArray())
+                    // Index 0 of the map's layers is the top one, as 001 means it (it asks for their
+                    // data from the last layer up) and 008 adds its basemaps last: the last is drawn
+                    // first.
+                    CoreMapLayer[] layers = Layers.ToArray();
+                    Array.Reverse(layers);
+                    foreach (CoreMapLayer layer in layers)
                     {
                         if (Canceled)
                         {

@@ -84,6 +84,33 @@ namespace SELVEREN.Aspect.Mobile.Tests
             return feature;
         }
 
+        /// <summary>
+        /// Puts a cached basemap in the project's folder and opens the map screen again, until the
+        /// basemap is on: an exploded cache of one 256 pixel red tile, 1 map unit a pixel, from
+        /// (0, 744) to (256, 1000).
+        /// </summary>
+        public bool AddCachedBasemap()
+        {
+            var basemap = Path.Combine(new SynchableItemLocatorService<ProjectInfo>().GetItemDirectoryPath(
+                Locations.ActiveProjectDirectory, Storage.GetProjectInfo().Id), Locations.BasemapFolderName);
+            var row = Path.Combine(basemap, "_alllayers", "L00", "R00000000");
+            Directory.CreateDirectory(row);
+            using (var tile = new Bitmap(256, 256))
+            using (var graphics = Graphics.FromImage(tile))
+            {
+                graphics.Clear(Color.Red);
+                tile.Save(Path.Combine(row, "C00000000.png"), System.Drawing.Imaging.ImageFormat.Png);
+            }
+            File.WriteAllText(Path.Combine(basemap, "conf.cdi"), "<EnvelopeN><XMin>0</XMin><YMin>744</YMin><XMax>256</XMax><YMax>1000</YMax></EnvelopeN>");
+            File.WriteAllText(Path.Combine(basemap, "conf.xml"), "<CacheInfo><TileCacheInfo><SpatialReference><WKID>102100</WKID></SpatialReference>" +
+                "<TileOrigin><X>0</X><Y>1000</Y></TileOrigin><TileCols>256</TileCols><TileRows>256</TileRows><DPI>96</DPI><LODInfos>" +
+                "<LODInfo><LevelID>0</LevelID><Scale>3779.5275590551</Scale><Resolution>1</Resolution></LODInfo></LODInfos></TileCacheInfo>" +
+                "<TileImageInfo><CacheTileFormat>PNG</CacheTileFormat></TileImageInfo>" +
+                "<CacheStorageInfo><StorageFormat>esriMapCacheStorageModeExploded</StorageFormat></CacheStorageInfo></CacheInfo>");
+            Reopen();
+            return Ui.PumpUntil(() => Layers.BasemapLayers.Count == 1);
+        }
+
         public ProjectStorage Storage
         {
             get { return Projects.CurrentProject.Storage; }

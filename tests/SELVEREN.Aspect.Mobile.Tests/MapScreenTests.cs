@@ -124,26 +124,8 @@ namespace SELVEREN.Aspect.Mobile.Tests
         {
             using (var screen = new MapScreen())
             {
-                // An exploded cache of one 256 pixel red tile, 1 map unit a pixel, from (0, 744).
-                var basemap = Path.Combine(new SynchableItemLocatorService<ProjectInfo>().GetItemDirectoryPath(
-                    Locations.ActiveProjectDirectory, screen.Storage.GetProjectInfo().Id), Locations.BasemapFolderName);
-                var row = Path.Combine(basemap, "_alllayers", "L00", "R00000000");
-                Directory.CreateDirectory(row);
-                using (var tile = new Bitmap(256, 256))
-                using (var graphics = Graphics.FromImage(tile))
-                {
-                    graphics.Clear(Color.Red);
-                    tile.Save(Path.Combine(row, "C00000000.png"), System.Drawing.Imaging.ImageFormat.Png);
-                }
-                File.WriteAllText(Path.Combine(basemap, "conf.cdi"), "<EnvelopeN><XMin>0</XMin><YMin>744</YMin><XMax>256</XMax><YMax>1000</YMax></EnvelopeN>");
-                File.WriteAllText(Path.Combine(basemap, "conf.xml"), "<CacheInfo><TileCacheInfo><SpatialReference><WKID>102100</WKID></SpatialReference>" +
-                    "<TileOrigin><X>0</X><Y>1000</Y></TileOrigin><TileCols>256</TileCols><TileRows>256</TileRows><DPI>96</DPI><LODInfos>" +
-                    "<LODInfo><LevelID>0</LevelID><Scale>3779.5275590551</Scale><Resolution>1</Resolution></LODInfo></LODInfos></TileCacheInfo>" +
-                    "<TileImageInfo><CacheTileFormat>PNG</CacheTileFormat></TileImageInfo>" +
-                    "<CacheStorageInfo><StorageFormat>esriMapCacheStorageModeExploded</StorageFormat></CacheStorageInfo></CacheInfo>");
-                screen.Reopen();
+                Assert.True(screen.AddCachedBasemap());
                 var map = screen.Form.Map;
-                Assert.True(Ui.PumpUntil(() => screen.Layers.BasemapLayers.Count == 1));
                 var layer = screen.Layers.BasemapLayers[0];
                 Assert.Equal("Cached Basemap", layer.Name);
                 Assert.Contains(layer, map.MapLayers.Cast<object>());
@@ -163,6 +145,22 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 {
                     var at = map.ToClient(new Coordinate(128, 872));
                     Assert.Equal(Color.Red.ToArgb(), image.GetPixel(at.X, at.Y).ToArgb());
+                }
+            }
+        }
+
+        [Fact]
+        public void APartShowsAboveTheCachedBasemap()
+        {
+            using (var screen = new MapScreen())
+            {
+                screen.AddPart("Points", "Valve 1", 128, 872);
+                Assert.True(screen.AddCachedBasemap());
+                Application.DoEvents();
+                using (var image = screen.Form.Map.ToBitmap())
+                {
+                    var at = screen.Form.Map.ToClient(new Coordinate(128, 872));
+                    Assert.NotEqual(Color.Red.ToArgb(), image.GetPixel(at.X, at.Y).ToArgb());
                 }
             }
         }
