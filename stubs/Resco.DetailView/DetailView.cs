@@ -230,7 +230,7 @@ namespace Resco.Controls.DetailView
             var lineHeight = 0;
             foreach (var item in _items)
             {
-                if (!item.Visible || item.IsDisposed)
+                if (!item.Visible)
                     continue;
                 var itemWidth = item.ItemWidth > 0 ? item.ItemWidth : width - x;
                 if (item.NewLine || x + itemWidth > width)
@@ -265,7 +265,8 @@ namespace Resco.Controls.DetailView
 
     /// <summary>
     /// A line of the detail view: a label and a value. A plain item shows its text (or its value)
-    /// as static text.
+    /// as static text. Its controls are the view's: a disposed item stays shown while it is in
+    /// the list, as the layer screen keeps the rows it disposes before adding the basemap rows.
     /// </summary>
     public class Item : System.ComponentModel.Component
     {
@@ -374,8 +375,6 @@ namespace Resco.Controls.DetailView
 
         internal DetailView Owner { get; set; }
 
-        internal bool IsDisposed { get; private set; }
-
         public void SetFocus()
         {
             if (_editor != null)
@@ -482,18 +481,6 @@ namespace Resco.Controls.DetailView
         {
             if (Owner != null)
                 Owner.RequestLayout();
-        }
-
-        protected override void Dispose(bool disposing)
-        {
-            if (disposing && !IsDisposed)
-            {
-                IsDisposed = true;
-                if (_host != null)
-                    _host.Dispose();
-                Relayout();
-            }
-            base.Dispose(disposing);
         }
     }
 

@@ -7,6 +7,7 @@ using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
 using Ninject;
+using Resco.Controls.DetailView;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
 using SELVEREN.Aspect.Projects;
@@ -161,6 +162,31 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 {
                     var at = screen.Form.Map.ToClient(new Coordinate(128, 872));
                     Assert.NotEqual(Color.Red.ToArgb(), image.GetPixel(at.X, at.Y).ToArgb());
+                }
+            }
+        }
+
+        [Fact]
+        public void LayerScreenWithABasemapShowsThePartLayersStateAndSwitchesIt()
+        {
+            using (var screen = new MapScreen())
+            {
+                screen.AddPart("Points", "Valve 1", X, Y);
+                Assert.True(screen.AddCachedBasemap());
+                var layer = screen.Layers.Layers.Single();
+                using (var view = new LayerVisibilityView { ViewModel = new LayerVisibilityViewModel(screen.Layers, screen.Storage) })
+                {
+                    view.Show();
+                    // Shown: the part layer's visibility and labels boxes, then the basemap's.
+                    var boxes = Ui.Field<DetailView>(view, "detailViewMapLayers").Controls.Cast<Control>().SelectMany(row => row.Controls.OfType<CheckBox>()).ToList();
+                    Assert.Equal(new[] { true, true, true }, boxes.Select(box => box.Checked));
+                    // One tap each, as a click sets the box (Mono's Checked setter raises no CheckStateChanged).
+                    boxes[1].CheckState = CheckState.Unchecked;
+                    Assert.False(layer.ShowLabels);
+                    boxes[1].CheckState = CheckState.Checked;
+                    Assert.True(layer.ShowLabels);
+                    boxes[0].CheckState = CheckState.Unchecked;
+                    Assert.False(layer.Visible);
                 }
             }
         }

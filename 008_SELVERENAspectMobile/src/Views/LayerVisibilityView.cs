@@ -114,12 +114,14 @@ namespace SELVEREN.Aspect.Mobile.Views
 				// The width of 51 matches the "Visible" column header, so the labels check box
 				// that follows on the same line sits under "Labels".
 				visibilityCheckBox.ItemWidth = 51;
+				visibilityCheckBox.Checked = layer.Visible;
 				
 				var labelCheckBox = GetCheckBox();
 				labelCheckBox.Name = string.Format("{0}_{1}", layer.Name, LabelsTag);
 				// The leading spaces push the layer name toward the "Name" column.
 				labelCheckBox.Text = string.Format("     {0}", layer.Name);
 				labelCheckBox.NewLine = false;
+				labelCheckBox.Checked = layer.ShowLabels;
 				
 				detailViewMapLayers.Items.Add(visibilityCheckBox);
 				detailViewMapLayers.Items.Add(labelCheckBox);
