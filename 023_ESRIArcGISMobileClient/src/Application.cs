@@ -1,6 +1,5 @@
-// Stand-in for the client application framework (the rest of the client library, compiled
-// with its skeleton, 023): the bases of its tasks, extensions, project and data sources, with
-// the members the skeleton overrides. Nothing here runs; the host application is not rebuilt.
+// The client library's framework bases that the repository lacks, written from the skeleton's
+// files: tasks, extensions, project and data sources, with the members the skeleton overrides.
 using System.Collections.ObjectModel;
 using System.Xml;
 

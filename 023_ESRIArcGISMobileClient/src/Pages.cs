@@ -1,6 +1,5 @@
-// Stand-in for the client application framework (the rest of the client library, compiled
-// with its skeleton, 023): the forms its pages and dialogs derive from and the action items of
-// list pages. Nothing here runs; the host application is not rebuilt.
+// The client library's page bases that the repository lacks, written from the skeleton's
+// files: the forms its pages and dialogs derive from and the action items of list pages.
 using System;
 using System.Windows.Forms;
 using ESRI.ArcGIS.Mobile.Client.Controls;

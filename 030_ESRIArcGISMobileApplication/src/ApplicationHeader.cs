@@ -1,5 +1,5 @@
-// Stand-in for the project-editor application's header control and settings (the window, 030,
-// names them as its own; the repository holds neither). Nothing here runs (WPF).
+// The project-editor application's header control and settings, which the window names as its
+// own and the repository lacks.
 using System.Configuration;
 using System.Windows.Controls;
 

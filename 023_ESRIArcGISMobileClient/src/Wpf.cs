@@ -1,6 +1,5 @@
-// Stand-in for the client library's WPF pieces (the rest of the client library, compiled with
-// its skeleton, 023) that the project-editor window (030) uses: a command over delegates and
-// the content control that switches the window's page. Nothing here runs under Mono (WPF).
+// The client library's WPF pieces that the project-editor window (030) uses and the repository
+// lacks: a command over delegates and the content control that switches the window's page.
 using System;
 using System.Windows;
 using System.Windows.Controls;

@@ -1,6 +1,5 @@
-// Stand-in for the client application framework's controls (the rest of the client library,
-// compiled with its skeleton, 023): the bases of its owner-drawn controls, list views and
-// attribute groups. Nothing here runs; the host application is not rebuilt.
+// The client library's control bases that the repository lacks, written from the skeleton's
+// files: owner-drawn controls, list views and attribute groups.
 using System;
 using System.Drawing;
 using System.Windows.Forms;
