@@ -96,9 +96,9 @@ namespace ESRI.ArcGIS.Mobile
         /// <summary>
         /// The features in the edit state that lie in the extent, fit the where clause and have one
         /// of the ids (each condition only when given). The original versions are the unedited
-        /// features with the originals of the edited ones.
+        /// features with the originals of the edited ones. A where clause given a value names it @w.
         /// </summary>
-        internal List<CoreFeature> Select(EditState state, Envelope extent, string whereClause, int[] fids)
+        internal List<CoreFeature> Select(EditState state, Envelope extent, string whereClause, int[] fids, object whereValue = null)
         {
             List<object> values = new List<object>();
             StringBuilder filter = new StringBuilder();
@@ -116,6 +116,11 @@ namespace ESRI.ArcGIS.Mobile
                     values.Add(fids[i]);
                 }
                 filter.Append(")");
+            }
+            if (whereValue != null)
+            {
+                whereClause = whereClause.Replace("@w", "@p" + values.Count);
+                values.Add(whereValue);
             }
             if (!string.IsNullOrEmpty(whereClause))
             {

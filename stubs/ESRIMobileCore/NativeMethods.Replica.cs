@@ -500,8 +500,8 @@ namespace ESRI.ArcGIS.Mobile
                 return -1;
             }
             string stored = (string)CoreValues.ToStored(NativeFieldType.GlobalID, globalId);
-            string where = "\"" + layer.Schema.GlobalIdField.Replace("\"", "\"\"") + "\" = '" + stored.Replace("'", "''") + "'";
-            CoreFeature feature = layer.Select(EditState.Original, null, where, null).FirstOrDefault();
+            string where = "\"" + layer.Schema.GlobalIdField.Replace("\"", "\"\"") + "\" = @w";
+            CoreFeature feature = layer.Select(EditState.Original, null, where, null, stored).FirstOrDefault();
             return feature == null ? -1 : feature.Fid;
         }
 
