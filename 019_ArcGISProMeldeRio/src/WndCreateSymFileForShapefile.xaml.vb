@@ -1,8 +1,6 @@
 Imports System.Windows
 Imports ArcGIS.Desktop.Framework
-Imports ArcGIS.Core.CIM
 Imports ArcGIS.Desktop.Mapping
-Imports ArcGISPro_MeldeRio.ValvobexAndroid.JSON
 Imports ArcGISPro_MeldeRio.FileHelper
 Imports ArcGISPro_MeldeRio.GSFNAV.Android
 Imports System.Collections.ObjectModel
