@@ -10,8 +10,8 @@ namespace C1.WPF.TreeView
 
 	/// <summary>
 	/// Represents a control that displays hierarchical data as a tree of <see cref="C1TreeViewItem"/>
-	/// nodes: selection, check boxes, expansion, keyboard navigation, auto search, editing and drag
-	/// and drop of nodes. Items are laid out by virtualizing <see cref="C1TreeViewPanel"/>s.
+	/// nodes, laid out by virtualizing <see cref="C1TreeViewPanel"/>s: the members its items and
+	/// panels call.
 	/// </summary>
 	[TemplatePart(Name = "ScrollViewer", Type = typeof(ScrollViewer))]
 	[TemplatePart(Name = "SearchTextBox", Type = typeof(TextBox))]
@@ -22,10 +22,8 @@ namespace C1.WPF.TreeView
 		private readonly List<C1TreeViewItem> _selectedItems = new List<C1TreeViewItem>();
 		private readonly List<C1TreeViewItem> _expandedItems = new List<C1TreeViewItem>();
 		private C1TreeViewPanel _panel;
-		private ScrollViewer _scrollViewer;
 		private TextBox _searchTextBox;
 		private C1TreeViewItem _anchorItem;
-		private Point? _dragStart;
 
 		static C1TreeView()
 		{
@@ -51,10 +49,6 @@ namespace C1.WPF.TreeView
 		#region Events
 		/// <summary>Occurs before the selection changes; a handler may cancel it.</summary>
 		public event SelectionChangingEventHandler SelectionChanging;
-		/// <summary>Occurs after items were selected or unselected.</summary>
-		public event SelectionChangedEventHandler SelectionChanged;
-		/// <summary>Occurs when the auto search text changes.</summary>
-		public event EventHandler<AutoSearchBufferChangedEventArgs> AutoSearchBufferChanged;
 		/// <summary>Occurs when an item of the tree is expanding.</summary>
 		public event EventHandler<SourcedEventArgs> ItemExpanding;
 		/// <summary>Occurs when an item of the tree is expanded.</summary>
@@ -74,104 +68,26 @@ namespace C1.WPF.TreeView
 		#endregion
 
 		#region Properties
-		/// <summary>Identifies the <see cref="SelectionMode"/> dependency property.</summary>
-		public static readonly DependencyProperty SelectionModeProperty =
-			DependencyPropertyEx.Register<C1TreeView, C1SelectionMode>("SelectionMode", C1SelectionMode.Single);
-
 		/// <summary>Gets or sets how items are selected and checked.</summary>
-		public C1SelectionMode SelectionMode
-		{
-			get { return (C1SelectionMode)GetValue(SelectionModeProperty); }
-			set { SetValue(SelectionModeProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="ExpandMode"/> dependency property.</summary>
-		public static readonly DependencyProperty ExpandModeProperty =
-			DependencyPropertyEx.Register<C1TreeView, TreeViewExpandMode>("ExpandMode", TreeViewExpandMode.Multiple);
+		public C1SelectionMode SelectionMode { get; set; } = C1SelectionMode.Single;
 
 		/// <summary>Gets or sets whether one node or any number of nodes can be expanded.</summary>
-		public TreeViewExpandMode ExpandMode
-		{
-			get { return (TreeViewExpandMode)GetValue(ExpandModeProperty); }
-			set { SetValue(ExpandModeProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="AutoScrollMode"/> dependency property.</summary>
-		public static readonly DependencyProperty AutoScrollModeProperty =
-			DependencyPropertyEx.Register<C1TreeView, AutoScrollMode>("AutoScrollMode", AutoScrollMode.Vertical);
+		public TreeViewExpandMode ExpandMode { get; set; } = TreeViewExpandMode.Multiple;
 
 		/// <summary>Gets or sets the directions in which the tree scrolls to show a selected item.</summary>
-		public AutoScrollMode AutoScrollMode
-		{
-			get { return (AutoScrollMode)GetValue(AutoScrollModeProperty); }
-			set { SetValue(AutoScrollModeProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="ExpandOnClick"/> dependency property.</summary>
-		public static readonly DependencyProperty ExpandOnClickProperty =
-			DependencyPropertyEx.Register<C1TreeView, bool>("ExpandOnClick", false);
+		public AutoScrollMode AutoScrollMode { get; set; } = AutoScrollMode.Vertical;
 
 		/// <summary>Gets or sets whether a click toggles an item; otherwise a double click does.</summary>
-		public bool ExpandOnClick
-		{
-			get { return (bool)GetValue(ExpandOnClickProperty); }
-			set { SetValue(ExpandOnClickProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="ShowCheckboxes"/> dependency property.</summary>
-		public static readonly DependencyProperty ShowCheckboxesProperty =
-			DependencyPropertyEx.Register<C1TreeView, bool>("ShowCheckboxes", false);
+		public bool ExpandOnClick { get; set; }
 
 		/// <summary>Gets or sets whether the items show check boxes.</summary>
-		public bool ShowCheckboxes
-		{
-			get { return (bool)GetValue(ShowCheckboxesProperty); }
-			set { SetValue(ShowCheckboxesProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="ShowLines"/> dependency property.</summary>
-		public static readonly DependencyProperty ShowLinesProperty =
-			DependencyPropertyEx.Register<C1TreeView, bool>("ShowLines", false);
-
-		/// <summary>Gets or sets whether lines join the items to their parents.</summary>
-		public bool ShowLines
-		{
-			get { return (bool)GetValue(ShowLinesProperty); }
-			set { SetValue(ShowLinesProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="IsVirtualizing"/> dependency property.</summary>
-		public static readonly DependencyProperty IsVirtualizingProperty =
-			DependencyPropertyEx.Register<C1TreeView, bool>("IsVirtualizing", true);
+		public bool ShowCheckboxes { get; set; }
 
 		/// <summary>Gets or sets whether only the items near the viewport are realized.</summary>
-		public bool IsVirtualizing
-		{
-			get { return (bool)GetValue(IsVirtualizingProperty); }
-			set { SetValue(IsVirtualizingProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="EditTemplate"/> dependency property.</summary>
-		public static readonly DependencyProperty EditTemplateProperty =
-			DependencyPropertyEx.Register<C1TreeView, DataTemplate>("EditTemplate", null);
+		public bool IsVirtualizing { get; set; } = true;
 
 		/// <summary>Gets or sets the template an item's header takes while it is edited.</summary>
-		public DataTemplate EditTemplate
-		{
-			get { return (DataTemplate)GetValue(EditTemplateProperty); }
-			set { SetValue(EditTemplateProperty, value); }
-		}
-
-		/// <summary>Identifies the <see cref="AllowDragDrop"/> dependency property.</summary>
-		public static readonly DependencyProperty AllowDragDropProperty =
-			DependencyPropertyEx.Register<C1TreeView, bool>("AllowDragDrop", false, fOnChanged: (c, o, n) => c.AllowDrop = n);
-
-		/// <summary>Gets or sets whether items can be dragged onto other items; Ctrl copies.</summary>
-		public bool AllowDragDrop
-		{
-			get { return (bool)GetValue(AllowDragDropProperty); }
-			set { SetValue(AllowDragDropProperty, value); }
-		}
+		public DataTemplate EditTemplate { get; set; }
 
 		/// <summary>
 		/// Gets or sets the size of one item row. When unset, the first item measured sets it.
@@ -181,24 +97,11 @@ namespace C1.WPF.TreeView
 		/// <summary>Gets the most recently selected item.</summary>
 		public C1TreeViewItem SelectedItem { get; private set; }
 
-		/// <summary>Gets the selected items, in the order they were selected.</summary>
-		public IList<C1TreeViewItem> SelectedItems => _selectedItems.AsReadOnly();
-
 		/// <summary>Gets the panel that hosts the top-level items.</summary>
-		public C1TreeViewPanel Panel
-		{
-			get
-			{
-				if (_panel == null)
-				{
-					_panel = this.GetItemsHost(true) as C1TreeViewPanel;
-				}
-				return _panel;
-			}
-		}
+		public C1TreeViewPanel Panel => _panel ?? (_panel = this.GetItemsHost(true) as C1TreeViewPanel);
 
 		/// <summary>Gets the scroll viewer of the template.</summary>
-		public ScrollViewer ScrollViewer => _scrollViewer;
+		public ScrollViewer ScrollViewer { get; private set; }
 
 		/// <summary>Gets the visible part of the items, in scroll content coordinates.</summary>
 		public Rect Viewport
@@ -217,30 +120,18 @@ namespace C1.WPF.TreeView
 		/// </summary>
 		public override void OnApplyTemplate()
 		{
-			if (_scrollViewer != null)
+			if (ScrollViewer != null)
 			{
-				_scrollViewer.ScrollChanged -= OnScrollChanged;
+				ScrollViewer.ScrollChanged -= OnScrollChanged;
 			}
-			if (_searchTextBox != null)
-			{
-				_searchTextBox.TextChanged -= OnSearchTextChanged;
-				_searchTextBox.LostKeyboardFocus -= OnSearchTextBoxLostFocus;
-			}
-
 			base.OnApplyTemplate();
 			_panel = null;
-			_scrollViewer = GetTemplateChild("ScrollViewer") as ScrollViewer;
+			ScrollViewer = GetTemplateChild("ScrollViewer") as ScrollViewer;
 			_searchTextBox = GetTemplateChild("SearchTextBox") as TextBox;
-
-			if (_scrollViewer != null)
+			if (ScrollViewer != null)
 			{
 				// The panels realize the rows around the scroll offset, so a scroll measures them again.
-				_scrollViewer.ScrollChanged += OnScrollChanged;
-			}
-			if (_searchTextBox != null)
-			{
-				_searchTextBox.TextChanged += OnSearchTextChanged;
-				_searchTextBox.LostKeyboardFocus += OnSearchTextBoxLostFocus;
+				ScrollViewer.ScrollChanged += OnScrollChanged;
 			}
 		}
 
@@ -267,24 +158,18 @@ namespace C1.WPF.TreeView
 			{
 				return;
 			}
-
-			RegisterDragSource(container);
 			if (container.IsNullOfPanel())
 			{
 				CreateItemsPanelTemplate(container);
 			}
-			// Top-level items take the tree's line setting; each item hands it on to its children.
-			container.SetBinding(C1TreeViewItem.ShowLinesProperty, this, "ShowLines");
 			container.Position = ItemPosition.Root;
 		}
 
 		protected override void ClearContainerForItemOverride(DependencyObject element, object item)
 		{
 			base.ClearContainerForItemOverride(element, item);
-			var container = element as C1TreeViewItem;
-			if (container != null)
+			if (element is C1TreeViewItem container)
 			{
-				UnregisterDragSource(container);
 				container.IsPrepared = false;
 			}
 		}
@@ -295,6 +180,17 @@ namespace C1.WPF.TreeView
 		internal void CreateItemsPanelTemplate(C1TreeViewItem container)
 		{
 			container.ItemsPanel = PanelTemplate;
+		}
+
+		/// <summary>
+		/// Items are not dragged here (no drop target is offered): an item's children register nothing.
+		/// </summary>
+		internal void RegisterDragSource(C1TreeViewItem item)
+		{
+		}
+
+		internal void UnregisterDragSource(C1TreeViewItem item)
+		{
 		}
 
 		/// <summary>
@@ -394,14 +290,11 @@ namespace C1.WPF.TreeView
 		/// </summary>
 		internal void HandleSelectionChange(C1TreeViewItem item, bool isSelected, bool isCtrlPressed, bool isShiftPressed)
 		{
-			var added = new List<C1TreeViewItem>();
-			var removed = new List<C1TreeViewItem>();
 			if (isSelected)
 			{
 				if (!_selectedItems.Contains(item))
 				{
 					_selectedItems.Add(item);
-					added.Add(item);
 				}
 				var mode = SelectionMode;
 				if (mode == C1SelectionMode.Single || mode == C1SelectionMode.Tree || (mode == C1SelectionMode.Extended && !isCtrlPressed && !isShiftPressed))
@@ -413,18 +306,9 @@ namespace C1.WPF.TreeView
 				}
 				SelectedItem = item;
 			}
-			else if (_selectedItems.Remove(item))
+			else if (_selectedItems.Remove(item) && SelectedItem == item)
 			{
-				removed.Add(item);
-				if (SelectedItem == item)
-				{
-					SelectedItem = _selectedItems.LastOrDefault();
-				}
-			}
-
-			if (added.Count > 0 || removed.Count > 0)
-			{
-				SelectionChanged?.Invoke(this, new SelectionChangedEventArgs(System.Windows.Controls.Primitives.Selector.SelectionChangedEvent, removed, added));
+				SelectedItem = _selectedItems.LastOrDefault();
 			}
 		}
 
@@ -455,7 +339,7 @@ namespace C1.WPF.TreeView
 		}
 		#endregion
 
-		#region Expansion
+		#region Expansion and scrolling
 		/// <summary>
 		/// Records an expanded item. In Single expand mode the other expanded items collapse,
 		/// except the item's own ancestors.
@@ -479,9 +363,7 @@ namespace C1.WPF.TreeView
 		{
 			_expandedItems.Remove(item);
 		}
-		#endregion
 
-		#region Scrolling
 		/// <summary>
 		/// Scrolls so that the item's top (isUp) or bottom edge is in view, with the header of the
 		/// node before or after it.
@@ -506,11 +388,11 @@ namespace C1.WPF.TreeView
 		}
 		#endregion
 
-		#region Keyboard and search
+		#region Keyboard
 		/// <summary>
 		/// Keyboard navigation from the selected item: arrows move and expand or collapse, Home
 		/// and End go to the ends, Space toggles the check box, F2 edits, Enter ends and Escape
-		/// cancels an edit.
+		/// cancels an edit. Other keys are left to the search box.
 		/// </summary>
 		internal void OnKeyDown(C1KeyEventArgs e)
 		{
@@ -595,119 +477,11 @@ namespace C1.WPF.TreeView
 		}
 
 		/// <summary>
-		/// Moves the focus to the search box, so that typed text goes to the auto search.
+		/// Moves the focus to the search box, where keys the tree leaves go.
 		/// </summary>
 		internal void SetSearchTextBoxFocus()
 		{
 			_searchTextBox?.Focus();
-		}
-
-		private void OnSearchTextChanged(object sender, TextChangedEventArgs e)
-		{
-			var buffer = _searchTextBox.Text;
-			var args = new AutoSearchBufferChangedEventArgs(buffer);
-			AutoSearchBufferChanged?.Invoke(this, args);
-			if (string.IsNullOrEmpty(buffer))
-			{
-				return;
-			}
-
-			// Positions a handler gave are positions among the visible items; without them the
-			// first visible item whose header starts with the text is chosen.
-			var visible = GetVisibleItems().ToList();
-			var match = args.Indexes != null && args.Indexes.Count > 0
-				? visible.ElementAtOrDefault(args.Indexes[0])
-				: visible.FirstOrDefault(i => i.Header != null && i.Header.ToString().StartsWith(buffer, StringComparison.CurrentCultureIgnoreCase));
-			if (match != null && SelectionMode != C1SelectionMode.None)
-			{
-				HandleSelectionChanging(match, true, false, false);
-				match.EnsureVisible();
-			}
-		}
-
-		private void OnSearchTextBoxLostFocus(object sender, KeyboardFocusChangedEventArgs e)
-		{
-			// A new search starts with the next typed text.
-			_searchTextBox.Text = string.Empty;
-		}
-		#endregion
-
-		#region Drag and drop
-		/// <summary>
-		/// Lets the item be dragged: a press and a move by the system drag distance starts a drag
-		/// of the item while AllowDragDrop is set.
-		/// </summary>
-		internal void RegisterDragSource(C1TreeViewItem item)
-		{
-			if (item != null)
-			{
-				UnregisterDragSource(item);
-				item.PreviewMouseLeftButtonDown += DragSource_PreviewMouseLeftButtonDown;
-				item.MouseMove += DragSource_MouseMove;
-			}
-		}
-
-		internal void UnregisterDragSource(C1TreeViewItem item)
-		{
-			if (item != null)
-			{
-				item.PreviewMouseLeftButtonDown -= DragSource_PreviewMouseLeftButtonDown;
-				item.MouseMove -= DragSource_MouseMove;
-			}
-		}
-
-		private void DragSource_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
-		{
-			_dragStart = e.GetPosition(this);
-		}
-
-		private void DragSource_MouseMove(object sender, MouseEventArgs e)
-		{
-			// MouseMove bubbles, so the innermost item under the mouse starts the drag.
-			if (!AllowDragDrop || _dragStart == null || e.LeftButton != MouseButtonState.Pressed || e.Handled)
-			{
-				return;
-			}
-			var moved = e.GetPosition(this) - _dragStart.Value;
-			if (Math.Abs(moved.X) < SystemParameters.MinimumHorizontalDragDistance && Math.Abs(moved.Y) < SystemParameters.MinimumVerticalDragDistance)
-			{
-				return;
-			}
-			_dragStart = null;
-			e.Handled = true;
-			var item = (C1TreeViewItem)sender;
-			DragDrop.DoDragDrop(item, new DataObject(typeof(C1TreeViewItem), item), DragDropEffects.Move | DragDropEffects.Copy);
-		}
-
-		/// <summary>
-		/// Drops a dragged item of this tree into the item under the mouse: moved, or copied with
-		/// Ctrl. Items that come from an ItemsSource stay where they are.
-		/// </summary>
-		protected override void OnDrop(DragEventArgs e)
-		{
-			base.OnDrop(e);
-			var source = e.Data.GetData(typeof(C1TreeViewItem)) as C1TreeViewItem;
-			var target = (e.OriginalSource as DependencyObject)?.GetParents(false).OfType<C1TreeViewItem>().FirstOrDefault();
-			var action = (e.KeyStates & DragDropKeyStates.ControlKey) != 0 ? DropAction.Copy : DropAction.Move;
-			if (source == null || target == null || source == target || source.IsAncestorOf(target) || target.ItemsSource != null
-				|| source.TreeView != this || (action == DropAction.Move && source.ParentPresenter.ItemsSource != null))
-			{
-				e.Effects = DragDropEffects.None;
-				return;
-			}
-
-			if (action == DropAction.Move)
-			{
-				source.ParentPresenter.Items.Remove(source);
-				target.Items.Add(source);
-			}
-			else
-			{
-				target.Items.Add(source.Clone(source));
-			}
-			target.Expand();
-			e.Effects = action == DropAction.Move ? DragDropEffects.Move : DragDropEffects.Copy;
-			e.Handled = true;
 		}
 		#endregion
 	}
