@@ -10,6 +10,8 @@ using System.Windows.Media;
 namespace System.Windows
 {
     public enum Visibility { Visible, Hidden, Collapsed }
+    // Here, as WPF's reference assemblies put it (callers look for it in PresentationCore).
+    public enum SizeToContent { Manual, Width, Height, WidthAndHeight }
 
     [Flags] public enum DragDropEffects { None = 0, Copy = 1, Move = 2, Link = 4, Scroll = int.MinValue, All = Copy | Move | Scroll }
 

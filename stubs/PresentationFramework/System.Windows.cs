@@ -22,7 +22,6 @@ namespace System.Windows
     public enum VerticalAlignment { Top, Center, Bottom, Stretch }
     public enum WindowStartupLocation { Manual, CenterScreen, CenterOwner }
     public enum ResizeMode { NoResize, CanMinimize, CanResize, CanResizeWithGrip }
-    public enum SizeToContent { Manual, Width, Height, WidthAndHeight }
     public enum WindowState { Normal, Minimized, Maximized }
     public enum MessageBoxButton { OK = 0, OKCancel = 1, YesNoCancel = 3, YesNo = 4 }
     public enum MessageBoxImage { None = 0, Hand = 16, Stop = 16, Error = 16, Question = 32, Exclamation = 48, Warning = 48, Asterisk = 64, Information = 64 }

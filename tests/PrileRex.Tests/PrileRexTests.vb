@@ -104,6 +104,17 @@ Public Class PrileRexTests
     End Function
 
     <Fact>
+    Public Async Function WindowsMap_WkidWithoutTemplate_OpensThePicker_NoChoiceCancels() As Task
+        Dim out = NewFolder()
+        SetRunField("_map", New Map("Carte", SpatialReferenceBuilder.CreateSpatialReference(4326)))
+        SetRunField("_layers", New List(Of Layer))
+
+        ' The picker of a WKID that has a template closes with no choice (no one clicks OK).
+        Await Assert.ThrowsAsync(Of OperationCanceledException)(Function() Run.CreationCarteVALVOBEXNavWindows(out, "Carte"))
+        Assert.Empty(Directory.GetFileSystemEntries(out))
+    End Function
+
+    <Fact>
     Public Async Function ExistingOutputs_AreRefusedBeforeAnyExport() As Task
         Dim out = NewFolder()
         OpenProjectBehindTheCheck(out)
