@@ -27,7 +27,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// stand-in of WPF lacks, so the process ends at once); what it does is in GdbExporter.Tests.
     /// To CSV: the map's export lightbox writes one row a part.
     /// To a shapefile: the same lightbox writes the part type's .shp, .dbf and their zip. On the same
-    /// demo map, a layer's filter and the undo/redo of a deleted part.
+    /// demo map, a layer's filter and the undo/redo of a deleted part; past the demo's expiry, no basemap download.
     /// </summary>
     [Collection("Desktop program")]
     public class DemoExportTests
@@ -210,6 +210,22 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.True(shp.Length == 1, log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".dbf")), log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".zip")), log);
+        }
+
+        [Fact]
+        public void Past_the_demo_s_expiry_the_project_map_cannot_download_a_basemap()
+        {
+            InTheDemoProjectMap(map =>
+            {
+                // Zoomed in to a field on the online imagery.
+                map.Map.Extent = new ESRI.ArcGIS.Client.Geometry.Envelope(-9017500, 5168500, -9016500, 5169500);
+                var licences = App.Kernel.Get<SELVEREN.Common.Licensing.LicenseProvider<AspectLicense>>("Volume");
+                var demo = licences.GetStoredLicense();
+                demo.Expiration = DateTime.Now.AddDays(-1);
+                licences.SaveLicense(demo);
+
+                Assert.False(map.BaseMap.DownloadBaseMapCommand.CanExecute(null));
+            });
         }
 
         [Fact]

@@ -47,13 +47,15 @@ namespace SELVEREN.Aspect.Tests
             var demo = new AspectLicense();
             demo.SetPartNumberToDemoVersion();
             Assert.Equal(AspectProductLevel.TimeLimitedFree, demo.ProductLevel);
-            // No part number gives the levels that unlock server-published updates or any-state imagery.
+            // No part number gives the levels that unlock server-published updates, or that gates pass in any licence state.
             foreach (var partNumber in new[] { "23276", "23754", "111111", "111112", string.Empty })
             {
                 var level = new AspectLicense { PartNumber = partNumber }.ProductLevel;
                 Assert.NotEqual(AspectProductLevel.Enterprise, level);
                 Assert.NotEqual(AspectProductLevel.ServerPublished, level);
                 Assert.NotEqual(AspectProductLevel.ArcGISDirect, level);
+                Assert.NotEqual(AspectProductLevel.Volume, level);
+                Assert.NotEqual(AspectProductLevel.DesktopMobile, level);
             }
         }
 
