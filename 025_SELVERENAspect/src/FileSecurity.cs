@@ -147,9 +147,11 @@ namespace SELVEREN.Aspect
 			{
 				throw new FileSecurityException(exception.Message, exception);
 			}
-			catch(PlatformNotSupportedException exception)
+			catch(PlatformNotSupportedException)
 			{
-				throw new FileSecurityException(exception.Message, exception);
+				// A platform that keeps no access control lists (Mono on Unix) has none to set: as in
+				// the access probe, the write probe decides.
+				return false;
 			}
 			catch(System.Security.SecurityException exception)
 			{

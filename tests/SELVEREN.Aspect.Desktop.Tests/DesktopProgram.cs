@@ -14,7 +14,6 @@ using Ninject;
 using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
-using SELVEREN.Common.Serialization;
 using Xunit;
 
 namespace System.Runtime.CompilerServices
@@ -30,10 +29,10 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// <summary>
     /// The desktop program started once for all the job tests, as its Main does: App built and
     /// started with no arguments on a thread of its own whose dispatcher runs, then its main window
-    /// shown, whose loading page leads on. The views get the view models their markup names. Its settings lie in
-    /// a folder of its own (the user's application data folder) and its projects in another (the
-    /// project data folder of its preferences); this machine has the handheld sync software (its
-    /// registry key).
+    /// shown, whose loading page leads on. The views get the view models their markup names. It starts on an
+    /// empty home, new for each run (the test project's run settings): its settings folder, its projects
+    /// folder (~/Aspect) and the rest are made by its start; this machine has the handheld sync software
+    /// (its registry key).
     /// </summary>
     public sealed class DesktopProgram
     {
@@ -52,13 +51,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
 
         private DesktopProgram()
         {
-            // The installed program's folders (Mono can't set a folder's access rules, as the
-            // program does for a folder it makes).
-            Projects = Path.Combine(Root, "Projects");
-            Directory.CreateDirectory(Projects);
-            Directory.CreateDirectory(Locations.Settings);
-            Directory.CreateDirectory(Locations.DesktopCatalogs);
-            Directory.CreateDirectory(Locations.DemoPath);
+            Projects = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Aspect");
             using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\Microsoft\Windows CE Services"))
             {
                 key.SetValue("MajorVersion", 6);
@@ -76,10 +69,6 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Cab = new SELVEREN.MobileBridge.SmartDeviceCab(null, "Device helper", "JSRapi.cab", true)
             }, Locations.JSRapiCab);
             File.WriteAllText(Path.Combine(Path.GetDirectoryName(Locations.JSRapiCab), "JSRapi.cab"), "helper package");
-
-            var preferences = Preferences.Default;
-            preferences.ProjectDataPath = Projects;
-            preferences.Serialize(new XmlSerializer<Preferences>(), Locations.PreferencesPath);
 
             var started = new ManualResetEvent(false);
             Exception failure = null;
@@ -180,7 +169,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
 
         public App App { get; private set; }
 
-        /// <summary>The project data folder of the program's preferences.</summary>
+        /// <summary>The project data folder of the program's preferences (its default, in the home).</summary>
         public string Projects { get; private set; }
 
         /// <summary>Runs on the program's UI thread, as its handlers do.</summary>
