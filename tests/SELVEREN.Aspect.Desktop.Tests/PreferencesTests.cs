@@ -13,7 +13,7 @@ using Xunit;
 namespace SELVEREN.Aspect.Desktop.Tests
 {
     /// <summary>
-    /// D3: the preferences page (project data folder, measure units); D4: the software update check.
+    /// D3: the preferences page (project data folder, measure units); D4: the software update check and download.
     /// </summary>
     [Collection("Desktop program")]
     public class PreferencesTests
@@ -95,6 +95,24 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Assert.False(update.ToggleDownloadCommand.CanExecute(null));
                 Assert.False(update.InstallCommand.CanExecute(null));
                 Assert.True(update.RefreshVersionCommand.CanExecute(null));
+            }
+        }
+
+        [Fact]
+        public void A_newer_version_the_update_server_offers_is_downloaded_and_can_be_installed()
+        {
+            // The server on the address the program builds from its setting.
+            using (new RefusingLicenseServer(SELVEREN.Common.Licensing.LicenseServer.SoftwareUpdateUrl.GetLeftPart(UriPartial.Authority) + "/", "2.3.1.0"))
+            {
+                var update = _program.Ui(() => new ViewModelLocator().Update);
+                _program.WaitFor(() => !update.VersionCheckInProgress && update.AvailableVersion != null, "the version check");
+                Assert.Equal("2.3.1.0", update.AvailableVersion);
+
+                _program.Ui(() => update.ToggleDownloadCommand.Execute(null));
+                _program.WaitFor(() => !update.DownloadInProgress, "the download");
+
+                Assert.True(update.InstallAvailable, update.ErrorText);
+                Assert.True(update.InstallCommand.CanExecute(null));
             }
         }
     }
