@@ -7,9 +7,11 @@
 //   v10/arcgis/rest/     an open 10.0 server (services describe themselves on their own resource);
 //   secure/arcgis/rest/  a token-secured 10.22 server; its token service is
 //                        secure/arcgis/tokens/generateToken (user "field", password "field.2010").
-// Each holds the services Basemap (MapServer, compact tile cache), Geocode (GeocodeServer) and the
-// folder Field with Parcels as MapServer, FeatureServer and MobileServer; Basemap serves its tiles
-// (tile/level/row/column, levels 0 to 3). The geocode service
+// Each holds the services Basemap (MapServer, compact tile cache), the online basemaps the desktop
+// and handheld programs name (World_Imagery, World_Street_Map, World_Topo_Map), Geocode
+// (GeocodeServer) and the folder Field with Parcels as MapServer, FeatureServer and MobileServer;
+// the cached map services serve their tiles (tile/level/row/column, levels 0 to 3) as PNG images
+// of one colour each, drawn from the tile's level, row and column. The geocode service
 // knows three addresses (see Addresses) and answers findAddressCandidates and reverseGeocode.
 // The feature service Field/Parcels/FeatureServer holds the layer Poles and answers the replica
 // requests of a handheld (see FeatureService.cs); Field/Parcels/MapServer/MobileServer answers the
@@ -20,6 +22,8 @@ using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
 using System.Configuration;
+using System.Drawing;
+using System.Drawing.Imaging;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -355,9 +359,9 @@ namespace ArcGISServer
             }
 
             string[] tile = services.Split('/');
-            if (tile.Length == 6 && tile[0] == "Basemap" && tile[1] == "MapServer" && tile[2] == "tile")
+            if (tile.Length == 6 && tile[2] == "tile" && Services.Any(s => s.Cached && s.Path.Equals(tile[0] + "/" + tile[1], StringComparison.OrdinalIgnoreCase)))
             {
-                return Tile(tile[3], tile[4], tile[5], ref status, out contentType);
+                return Tile(tile[3], tile[4], tile[5], ref status, out contentType, out data);
             }
 
             string resource = null;
@@ -435,6 +439,9 @@ namespace ArcGISServer
             new ServiceRecord { Folder = null, Name = "Basemap", Type = "MapServer", Path = "Basemap/MapServer", Title = "Basemap",
                 Summary = "Streets and parcels of the field area, cached in compact bundles.", Cached = true, Wkid = 3857,
                 SpatialReferenceName = "WGS_1984_Web_Mercator_Auxiliary_Sphere" },
+            Online("World_Imagery"),
+            Online("World_Street_Map"),
+            Online("World_Topo_Map"),
             new ServiceRecord { Folder = null, Name = "Geocode", Type = "GeocodeServer", Path = "Geocode/GeocodeServer", Title = "Geocode",
                 Summary = "Street addresses of the field area.", Wkid = 4326, SpatialReferenceName = "GCS_WGS_1984" },
             new ServiceRecord { Folder = "Field", Name = "Parcels", Type = "MapServer", Path = "Field/Parcels/MapServer", Title = "Parcels",
@@ -444,6 +451,14 @@ namespace ArcGISServer
             new ServiceRecord { Folder = "Field", Name = "Parcels", Type = "MobileServer", Path = "Field/Parcels/MapServer/MobileServer", Title = "Parcels",
                 Summary = "Parcels for the handheld.", Wkid = 4326, SpatialReferenceName = "GCS_WGS_1984" },
         };
+
+        /// <summary>An online basemap the desktop and handheld programs name, cached as Basemap is.</summary>
+        private static ServiceRecord Online(string name)
+        {
+            return new ServiceRecord { Name = name, Type = "MapServer", Path = name + "/MapServer", Title = name.Replace('_', ' '),
+                Summary = "Online basemap, tiles drawn for their level, row and column.", Cached = true, Wkid = 3857,
+                SpatialReferenceName = "WGS_1984_Web_Mercator_Auxiliary_Sphere" };
+        }
 
         private string ServerInfo(string root, double version, bool secured)
         {
@@ -539,12 +554,13 @@ namespace ArcGISServer
         }
 
         /// <summary>
-        /// The image of one tile of the Basemap cache: levels 0 to 3, each 2^level tiles square;
-        /// its bytes name the tile (see <see cref="TileImage"/>). Tiles outside are not found.
+        /// The image of one tile of a cached service: levels 0 to 3, each 2^level tiles square
+        /// (see <see cref="TileImage"/>). Tiles outside are not found.
         /// </summary>
-        private static string Tile(string levelText, string rowText, string columnText, ref int status, out string contentType)
+        private static string Tile(string levelText, string rowText, string columnText, ref int status, out string contentType, out byte[] data)
         {
             contentType = "image/png";
+            data = null;
             int level, row, column;
             if (!int.TryParse(levelText, NumberStyles.None, CultureInfo.InvariantCulture, out level) ||
                 !int.TryParse(rowText, NumberStyles.None, CultureInfo.InvariantCulture, out row) ||
@@ -555,13 +571,27 @@ namespace ArcGISServer
                 contentType = "text/plain; charset=utf-8";
                 return "Tile not found.";
             }
-            return TileImage(level, row, column);
+            data = TileImage(level, row, column);
+            return null;
         }
 
-        /// <summary>The bytes served for a tile of the Basemap cache.</summary>
-        public static string TileImage(int level, int row, int column)
+        /// <summary>The PNG served for a tile: 256 pixels square, all of the tile's colour.</summary>
+        public static byte[] TileImage(int level, int row, int column)
         {
-            return string.Format(CultureInfo.InvariantCulture, "PNG tile {0}/{1}/{2}", level, row, column);
+            using (Bitmap image = new Bitmap(256, 256))
+            using (Graphics graphics = Graphics.FromImage(image))
+            using (MemoryStream png = new MemoryStream())
+            {
+                graphics.Clear(TileColor(level, row, column));
+                image.Save(png, ImageFormat.Png);
+                return png.ToArray();
+            }
+        }
+
+        /// <summary>The colour of a tile, from its level, row and column.</summary>
+        public static Color TileColor(int level, int row, int column)
+        {
+            return Color.FromArgb(60 * level, 32 * row, 32 * column);
         }
 
         private static string Description(ServiceRecord record)

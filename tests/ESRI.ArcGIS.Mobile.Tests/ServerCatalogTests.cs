@@ -66,7 +66,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
             Assert.Equal(10.22, catalog.CurrentVersion);
             Assert.False(catalog.IsTokenBasedSecurity);
             Assert.Equal(_server.RestUrl + "/services", root.Url);
-            Assert.Equal(3, root.Services.Count);
+            Assert.Equal(6, root.Services.Count);
             Assert.Equal(_server.RestUrl + "/services/Basemap/MapServer", Find(root.Services, "Basemap", "MapServer").Url);
             Assert.Equal(ServiceInfoType.Service, Find(root.Services, "Geocode", "GeocodeServer").ServiceType);
 
@@ -87,7 +87,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
             ServerCatalog catalog = new ServerCatalog(_server.RestUrl);
             ServiceItemFolder root = catalog.GetServicesItemInfos("MapServer");
 
-            ServiceItemInfo basemap = (ServiceItemInfo)root.Services.Single(s => s.ServiceType == ServiceInfoType.Service);
+            ServiceItemInfo basemap = (ServiceItemInfo)root.Services.Single(s => s.Name == "Basemap");
             Assert.Equal("Basemap", basemap.Title);
             Assert.Equal("MapServer", basemap.ServerType);
             Assert.True(basemap.IsSingleFusedCacheMap);
@@ -128,7 +128,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
 
             _server.ClearRequests();
             ServiceFolder root = catalog.GetServicesInfo();
-            Assert.Equal(3, root.Services.Count);
+            Assert.Equal(6, root.Services.Count);
             Assert.All(_server.Requests.Where(r => r.Contains("/rest/services")), r => Assert.Contains("token=", r));
 
             ServerCatalog refused = ServerCatalog.Create(_server.SecureRestUrl, new TokenCredential(LocalArcGISServer.UserName, "wrong"), null);
@@ -163,7 +163,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 SpinWait.SpinUntil(() => Volatile.Read(ref arrived) > 0, 20000);
                 Assert.Equal(1, arrived);
                 MapTiles second = engine.GetMapTiles(view, view, 256, 256);
-                byte[] expected = Encoding.ASCII.GetBytes(LocalArcGISServer.TileImage(1, 0, 0));
+                byte[] expected = LocalArcGISServer.TileImage(1, 0, 0);
                 // The cached file is read back in whole blocks, so the image may be padded.
                 Assert.Equal(expected, Assert.Single(second.Tiles).Take(expected.Length).ToArray());
                 Assert.Empty(errors);
