@@ -1,6 +1,6 @@
 // Stand-in for the ArcGIS API for WPF (ESRI.ArcGIS.Client): the map control. Plain: it holds its
-// layers and extent, converts between screen and map units from the extent and its size, and raises
-// the extent events; it draws nothing.
+// layers (initializing each) and extent, converts between screen and map units from the extent and
+// its size, and raises the extent events; it draws nothing.
 using System;
 using System.Windows;
 using System.Windows.Controls;
@@ -29,6 +29,13 @@ namespace ESRI.ArcGIS.Client
             {
                 _layers = value ?? new LayerCollection();
                 _layers.InitializeLayers();
+                // A layer added to the map later is initialized too.
+                _layers.CollectionChanged += (sender, e) =>
+                {
+                    foreach (Layer layer in e.NewItems ?? new Layer[0])
+                        if (!layer.IsInitialized)
+                            layer.Initialize();
+                };
             }
         }
 

@@ -166,6 +166,12 @@ namespace System.Windows.Media.Imaging
             return new StreamFrame(copy.ToArray());
         }
 
+        /// <summary>A frame of a rendered image (kept as PNG bytes) or of another frame.</summary>
+        public static BitmapFrame Create(BitmapSource source)
+        {
+            return source as StreamFrame ?? new StreamFrame(((RenderTargetBitmap)source).ToPng());
+        }
+
         internal sealed class StreamFrame : BitmapFrame
         {
             internal StreamFrame(byte[] data) { Data = data; }

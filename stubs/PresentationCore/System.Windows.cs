@@ -73,6 +73,9 @@ namespace System.Windows
         public double Opacity { get; set; } = 1;
         public Transform RenderTransform { get; set; }
         public Point RenderTransformOrigin { get; set; }
+        public Media.Effects.Effect Effect { get; set; }
+        public Size RenderSize { get; set; }
+        public void InvalidateVisual() { }
         public bool Focus() => IsEnabled;
         public bool MoveFocus(TraversalRequest request) => false;
 

@@ -64,6 +64,8 @@ namespace System.Windows
         public object ToolTip { get; set; }
         public double Width { get; set; } = double.NaN;
         public double Height { get; set; } = double.NaN;
+        public double ActualWidth => RenderSize.Width;
+        public double ActualHeight => RenderSize.Height;
         public double MinWidth { get; set; }
         public double MinHeight { get; set; }
         public double MaxWidth { get; set; } = double.PositiveInfinity;

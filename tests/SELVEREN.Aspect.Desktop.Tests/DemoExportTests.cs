@@ -2,6 +2,8 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Windows.Threading;
+using System.Xml.Linq;
+using ArcGISServer;
 using GalaSoft.MvvmLight.Messaging;
 using LicenseServer;
 using Ninject;
@@ -13,6 +15,7 @@ using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Aspect.Symbology;
+using DevExpress.XtraReports.UI;
 using GdbExporter = SELVEREN.Aspect.GdbExporterApp.GdbExporter;
 using ListSerializer = SELVEREN.Aspect.GdbExporterApp.ListSerializer;
 using Xunit;
@@ -27,7 +30,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// stand-in of WPF lacks, so the process ends at once); what it does is in GdbExporter.Tests.
     /// To CSV: the map's export lightbox writes one row a part.
     /// To a shapefile: the same lightbox writes the part type's .shp, .dbf and their zip. On the same
-    /// demo map, a layer's filter and the undo/redo of a deleted part.
+    /// demo map, a layer's filter, the undo/redo of a deleted part, the report, a basemap downloaded
+    /// from the map server's stand-in and the commands of the basemap lightbox.
     /// </summary>
     [Collection("Desktop program")]
     public class DemoExportTests
@@ -37,7 +41,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
         /// <summary>
         /// Under the 15-day demo, a new project holding a part type ("Poles") and one pole (owned by "City"), opened
         /// from the project list: once its map window is shown (its own Loaded handler has laid out
-        /// the map's layers) the action runs on it, the window open meanwhile.
+        /// the map's layers) and its map zoomed, the action runs on it, the window open meanwhile.
         /// </summary>
         private void InTheDemoProjectMap(Action<ManageProjectViewModel> action)
         {
@@ -94,6 +98,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 {
                     try
                     {
+                        // The map is first zoomed to the project's parts (once its basemaps are initialized).
+                        RunUntil(() => ((ManageProjectViewModel)window.DataContext).Map.Extent != null);
                         action((ManageProjectViewModel)window.DataContext);
                     }
                     catch (Exception ex)
@@ -210,6 +216,77 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.True(shp.Length == 1, log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".dbf")), log);
             Assert.True(File.Exists(Path.ChangeExtension(shp[0], ".zip")), log);
+        }
+
+        [Fact]
+        public void Under_the_demo_a_report_from_the_project_map_shows_the_project_and_its_parts()
+        {
+            XtraReport report = null;
+            InTheDemoProjectMap(map =>
+            {
+                var window = System.Windows.Application.Current.Windows.OfType<ProjectViewWindow>().Last();
+                map.GenerateReportCommand.Execute(window.FindName("ScaleBar"));
+                var properties = (GenerateReportViewModel)map.CurrentLightbox.ViewModel;
+                properties.ReportTitle = "Pole survey";
+                properties.ReportAttributes.Attributes.Single(attribute => attribute.Name == "Owner").Selected = true;
+                properties.ViewReportCommand.Execute(null);
+                report = ((DevExpress.Xpf.Printing.DocumentPreview)window.FindName("ReportPrintPreviewWindow")).Model.Report;
+            });
+
+            // The map page (title block and legend), then the parts list: the pole, by its owner.
+            var content = report.Pages.SelectMany(page => page.Content).ToList();
+            var texts = content.OfType<XRControl>().Select(control => control.Text).ToList();
+            Assert.Contains("Pole survey", texts);
+            Assert.Contains("Location: North field", texts);
+            Assert.Contains("Poles", texts);
+            var parts = content.OfType<WinControlContainer>().Select(grid => (System.Data.DataTable)((DevExpress.XtraGrid.GridControl)grid.WinControl).DataSource).Single(table => table.Rows.Count > 0);
+            Assert.Equal(new object[] { "City" }, parts.Rows.Cast<System.Data.DataRow>().Single().ItemArray);
+        }
+
+        [Fact]
+        public void A_basemap_downloaded_on_the_project_map_is_a_tile_cache_with_the_tiles_of_each_level()
+        {
+            using (var server = new LocalArcGISServer())
+            {
+                BaseMapViewModel basemap = null;
+                InTheDemoProjectMap(map =>
+                {
+                    basemap = map.BaseMap;
+                    // A view 2 km wide, where a tile's row and column differ.
+                    map.Map.Extent = new ESRI.ArcGIS.Client.Geometry.Envelope(-13047000, 4035000, -13045000, 4037000);
+                    basemap.DownloadBaseMapCommand.Execute(null);
+                    RunUntil(() => basemap.ProgressState == ProgressState.CreationComplete || basemap.ProgressState == ProgressState.Error);
+                });
+
+                Assert.Equal(ProgressState.CreationComplete, basemap.ProgressState);
+                // The deepest level's corners are asked first (here all one tile), then each listed tile once.
+                var tiles = new[] { new[] { 0, 0, 0 }, new[] { 1, 0, 0 }, new[] { 2, 1, 0 }, new[] { 3, 3, 1 } };
+                var asked = server.Requests.Where(r => r.Contains("/World_Imagery/MapServer/tile/")).Select(r => r.Split('?')[0].Split(new[] { "/tile/" }, StringSplitOptions.None)[1]);
+                Assert.Equal(tiles.Select(t => string.Join("/", t)), asked.Skip(4));
+                var cache = Path.Combine(new SynchableItemLocatorService<ProjectInfo>().GetItemDirectoryPath(Locations.ActiveProjectDirectory, basemap.ProjectId), Locations.BasemapFolderName);
+                var layer = new ESRI.ArcGIS.Mobile.DataProducts.RasterData.TileCacheMapLayer(cache);
+                layer.Open();
+                Assert.Equal(-13047000, layer.FullExtent.XMin);
+                foreach (var tile in tiles)
+                {
+                    var file = Directory.GetFiles(Path.Combine(cache, "_alllayers", string.Format("L{0:d2}", tile[0]), string.Format("R{0:x8}", tile[1])), string.Format("C{0:x8}.*", tile[2])).Single();
+                    using (var image = new System.Drawing.Bitmap(file))
+                        Assert.Equal(LocalArcGISServer.TileColor(tile[0], tile[1], tile[2]).ToArgb(), image.GetPixel(128, 128).ToArgb());
+                }
+            }
+        }
+
+        [Fact]
+        public void The_basemap_lightbox_of_the_project_map_binds_only_commands_its_view_model_can_answer()
+        {
+            var commands = XDocument.Load(Path.Combine(DesktopProgram.SourceFolder, "Views", "Controls", "BasemapDownloadLightBox.xaml"))
+                .Descendants().Select(e => (string)e.Attribute("Command")).Where(c => c != null).Select(c => c.Split(' ', '}')[1]).ToList();
+            InTheDemoProjectMap(map =>
+            {
+                // WPF asks each bound command whether it can run, whenever commands are requeried.
+                foreach (var command in commands)
+                    ((System.Windows.Input.ICommand)typeof(BaseMapViewModel).GetProperty(command).GetValue(map.BaseMap)).CanExecute(null);
+            });
         }
 
         [Fact]

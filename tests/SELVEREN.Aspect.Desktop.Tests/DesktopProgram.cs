@@ -77,6 +77,10 @@ namespace SELVEREN.Aspect.Desktop.Tests
             }, Locations.JSRapiCab);
             File.WriteAllText(Path.Combine(Path.GetDirectoryName(Locations.JSRapiCab), "JSRapi.cab"), "helper package");
 
+            // The online basemaps are asked of the map server's stand-in on this machine.
+            var settings = (System.Configuration.SettingsBase)typeof(App).Assembly.GetType("SELVEREN.Aspect.Desktop.Properties.Settings").GetProperty("Default").GetValue(null);
+            settings["ArcGISOnlineServicesUrl"] = ArcGISServer.LocalArcGISServer.ConfiguredAddress + "arcgis/rest/services";
+
             var preferences = Preferences.Default;
             preferences.ProjectDataPath = Projects;
             preferences.Serialize(new XmlSerializer<Preferences>(), Locations.PreferencesPath);
@@ -89,6 +93,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 {
                     _dispatcher = Dispatcher.CurrentDispatcher;
                     SynchronizationContext.SetSynchronizationContext(new UiContext(_dispatcher));
+                    // As on .NET, a WinForms control made on this thread (a report's grid) keeps this context.
+                    System.Windows.Forms.WindowsFormsSynchronizationContext.AutoInstall = false;
                     typeof(Application).GetField("MarkupLoaded", BindingFlags.Static | BindingFlags.NonPublic).SetValue(null, new Action<object, Uri>(SetMarkupDataContext));
                     App = new App();
                     App.InitializeComponent();

@@ -54,9 +54,10 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Walk(name, document.Root, RootContext(name, document.Root), new Dictionary<string, Type>());
             }
 
-            // Commands a view's code runs itself (e.g. the map's start) count as joined.
-            foreach (var code in Directory.GetFiles(source, "*.xaml.cs", SearchOption.AllDirectories))
-                foreach (Match match in Regex.Matches(File.ReadAllText(code), @"\.(\w+(Command|Cmd))\b"))
+            // Commands a view's code runs itself (e.g. the map's start), or another view model runs
+            // (the project list copies a project's basemap to the handheld), count as joined.
+            foreach (var code in Directory.GetFiles(source, "*.cs", SearchOption.AllDirectories))
+                foreach (Match match in Regex.Matches(File.ReadAllText(code), code.EndsWith(".xaml.cs") ? @"\.(\w+(Command|Cmd))\b" : @"\.(\w+Command)\.Execute\("))
                     _boundNames.Add(match.Groups[1].Value);
 
             foreach (var viewModel in _viewModels.Where(t => t.Assembly == Desktop))

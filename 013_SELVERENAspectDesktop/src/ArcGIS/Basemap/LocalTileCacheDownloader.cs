@@ -468,7 +468,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
                         _fileSystem.Delete(outputPath);
                     }
                     
-                    tileImage.Save(outputPath);
+                    // GDI+ takes the path as given: the full path has this system's separators.
+                    tileImage.Save(Path.GetFullPath(outputPath));
 
                     IncrementProgress();
                 }
