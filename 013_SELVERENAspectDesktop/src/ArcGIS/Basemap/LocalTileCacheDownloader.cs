@@ -210,12 +210,12 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
 
         private static string GetTileRelativeOutputPath(TileIndex tile)
         {
-            // The R folder holds the column and the C file name holds the row, both as eight hex
-            // digits. Level 3, column 26, row 5 gives L03\R0000001A\C00000005.jpg.
+            // The R folder holds the row and the C file name holds the column, both as eight hex
+            // digits. Level 3, row 26, column 5 gives L03\R0000001A\C00000005.jpg.
             string relativePath = string.Format("L{0}\\R{1}\\C{2}.jpg",
                                                 tile.LevelOfDetail.ToString("D2"),
-                                                tile.Column.ToString("X8"),
-                                                tile.Row.ToString("X8"));
+                                                tile.Row.ToString("X8"),
+                                                tile.Column.ToString("X8"));
             return relativePath;
         }
 
@@ -227,7 +227,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
         {
             var path = string.Format("L{0}\\R{1}",
                                      tile.LevelOfDetail.ToString("D2"),
-                                     tile.Column.ToString("X8"));
+                                     tile.Row.ToString("X8"));
             return path;
         }
 
@@ -411,7 +411,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
             {
                 for (int r = rowStart; r <= rowEnd && !_stop; r++)
                 {
-                    var tileIndex = new TileIndex(levelOfDetail.Level, r, c);
+                    var tileIndex = new TileIndex(levelOfDetail.Level, c, r);
                     // List.Contains is linear, so each level's enumeration is quadratic in its
                     // tile count. Each new tile raises a CalculatingTiles event.
                     if (!tiles.Contains(tileIndex))
@@ -449,7 +449,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
         {
             try
             {
-                Bitmap tileImage = _tileCacheServiceProxy.GetTileImage(tile.LevelOfDetail, tile.Column, tile.Row);
+                Bitmap tileImage = _tileCacheServiceProxy.GetTileImage(tile.LevelOfDetail, tile.Row, tile.Column);
                 // A null image is neither saved, counted as downloaded, nor counted as failed, so
                 // progress never reaches 100% in that case.
                 if (tileImage != null)
@@ -468,7 +468,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
                         _fileSystem.Delete(outputPath);
                     }
                     
-                    tileImage.Save(outputPath);
+                    // GDI+ takes the path as given: the full path has this system's separators.
+                    tileImage.Save(Path.GetFullPath(outputPath));
 
                     IncrementProgress();
                 }
