@@ -4,11 +4,9 @@ using System.Linq;
 using System.Windows.Threading;
 using System.Xml.Linq;
 using ArcGISServer;
-using GalaSoft.MvvmLight.Messaging;
 using LicenseServer;
 using Ninject;
 using SELVEREN.Aspect.Desktop.ArcGIS;
-using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Aspect.Features;
@@ -60,18 +58,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
             _program.TakeNavigations();
 
             var list = _program.Ui(() => new ViewModelLocator().ProjectList);
-            _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
-            _program.WaitFor(() => list.SynchableItemListState == SynchableItemListState.ItemsLoaded || list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
-            var name = "Field G " + Guid.NewGuid().ToString("N").Substring(0, 6);
-            _program.Ui(() =>
-            {
-                list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
-                list.EditingItemInfoViewModel.ItemName = name;
-                list.EditingItemInfoViewModel.Location = "North field";
-                list.EditingItemInfoViewModel.CreatedBy = "J. Doe";
-                list.CommitItemInfoEditCommand.Execute(null);
-            });
-            var project = list.Items.Single(item => item.ItemName == name);
+            _program.ReloadProjects(list);
+            var project = _program.NewProject(list, "Field G ");
             // A part type and a part in the project (as a part of a catalog type added on the map brings them).
             var projects = App.Kernel.Get<ProjectManager>();
             _program.Ui(() =>

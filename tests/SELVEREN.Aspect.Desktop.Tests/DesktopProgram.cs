@@ -217,6 +217,30 @@ namespace SELVEREN.Aspect.Desktop.Tests
             }
         }
 
+        /// <summary>What the project list page does each time it is shown: its items reloaded, their states read.</summary>
+        public void ReloadProjects(ProjectListViewModel list)
+        {
+            Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
+            WaitFor(() => list.SynchableItemListState == SynchableItemListState.ItemsLoaded || list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
+            WaitFor(() => list.Items.All(item => item.LoadState != SynchableItemLoadState.Loading), "the projects' states");
+        }
+
+        /// <summary>A new project, named by the prefix and a few letters, created from the list as a user does.</summary>
+        public ProjectViewModel NewProject(ProjectListViewModel list, string prefix)
+        {
+            var name = prefix + Guid.NewGuid().ToString("N").Substring(0, 6);
+            Ui(() =>
+            {
+                list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
+                var info = list.EditingItemInfoViewModel;
+                info.ItemName = name;
+                info.Location = "North field";
+                info.CreatedBy = "J. Doe";
+                list.CommitItemInfoEditCommand.Execute(null);
+            });
+            return list.Items.Single(item => item.ItemName == name);
+        }
+
         private static readonly Dictionary<Type, Queue<string>> Answers = new Dictionary<Type, Queue<string>>();
 
         /// <summary>

@@ -4,10 +4,8 @@ using System.Devices;
 using System.IO;
 using System.Linq;
 using System.Windows;
-using GalaSoft.MvvmLight.Messaging;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
-using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Aspect.Features;
@@ -42,28 +40,12 @@ namespace SELVEREN.Aspect.Desktop.Tests
             _program.Ui(_list.Cleanup);
         }
 
-        private void Reload()
-        {
-            _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
-            _program.WaitFor(() => _list.SynchableItemListState == SynchableItemListState.ItemsLoaded || _list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
-            _program.WaitFor(() => _list.Items.All(item => item.LoadState != SynchableItemLoadState.Loading), "the projects' states");
-        }
-
         /// <summary>A new desktop project, its file filled, then synchronized onto the handheld from the list.</summary>
         private ProjectViewModel NewProjectOnBothSides(string prefix, Action<ProjectStorage> fill)
         {
-            Reload();
-            var name = prefix + Guid.NewGuid().ToString("N").Substring(0, 6);
-            _program.Ui(() =>
-            {
-                _list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
-                var info = _list.EditingItemInfoViewModel;
-                info.ItemName = name;
-                info.Location = "North field";
-                info.CreatedBy = "J. Doe";
-                _list.CommitItemInfoEditCommand.Execute(null);
-            });
-            Reload();
+            _program.ReloadProjects(_list);
+            var name = _program.NewProject(_list, prefix).ItemName;
+            _program.ReloadProjects(_list);
             var project = _list.Items.Single(item => item.ItemName == name);
             Assert.Equal(SynchableItemStorageLocation.Desktop, project.StorageLocation);
             Edit(Directory.GetFiles(_program.Projects, name + ".jam", SearchOption.AllDirectories).Single(), fill);
@@ -128,7 +110,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
             var info = serializer.Deserialize(OnHandheld(project, "info"));
             info.LastEditedDate = info.LastEditedDate.AddMinutes(1);
             info.Serialize(serializer, OnHandheld(project, "info"));
-            Reload();
+            _program.ReloadProjects(_list);
             project = _list.Items.Single(item => item.ItemName == project.ItemName);
 
             var prompts = new List<string>();

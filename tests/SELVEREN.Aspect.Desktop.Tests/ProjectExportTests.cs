@@ -3,9 +3,7 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Xml.Linq;
-using GalaSoft.MvvmLight.Messaging;
 using Ninject;
-using SELVEREN.Aspect.Desktop.Messages;
 using ESRI.ArcGIS.Mobile.Geometries;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Desktop.ViewModels;
@@ -36,18 +34,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
         {
             _program.FreeVersion();
             var list = _program.Ui(() => new ViewModelLocator().ProjectList);
-            _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
-            _program.WaitFor(() => list.SynchableItemListState == SynchableItemListState.ItemsLoaded || list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
-            var name = "Field K " + Guid.NewGuid().ToString("N").Substring(0, 6);
-            _program.Ui(() =>
-            {
-                list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null);
-                list.EditingItemInfoViewModel.ItemName = name;
-                list.EditingItemInfoViewModel.Location = "North field";
-                list.EditingItemInfoViewModel.CreatedBy = "J. Doe";
-                list.CommitItemInfoEditCommand.Execute(null);
-            });
-            var project = list.Items.Single(item => item.ItemName == name);
+            _program.ReloadProjects(list);
+            var project = _program.NewProject(list, "Field K ");
             _program.Ui(list.Cleanup);
 
             // Opened as the project list opens it, then the lightbox the map's KML export shows (both part types visible).
@@ -85,7 +73,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
 
             var kml = Directory.GetFiles(folder, "*.kml", SearchOption.AllDirectories);
             Assert.True(kml.Length == 1, export.ExportLog);
-            Assert.Equal(name + ".kml", Path.GetFileName(kml[0]));
+            Assert.Equal(project.ItemName + ".kml", Path.GetFileName(kml[0]));
             var placemarks = XDocument.Load(kml[0]).Descendants().Where(e => e.Name.LocalName == "Placemark").ToDictionary(
                 placemark => placemark.Elements().Single(e => e.Name.LocalName == "name").Value,
                 placemark => placemark.Descendants().Single(e => e.Name.LocalName == "coordinates").Value.Split(' ', ',').Select(v => Math.Round(double.Parse(v, CultureInfo.InvariantCulture), 5)));

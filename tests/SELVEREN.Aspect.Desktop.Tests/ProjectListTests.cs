@@ -1,8 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using GalaSoft.MvvmLight.Messaging;
-using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
 using Xunit;
@@ -21,20 +19,12 @@ namespace SELVEREN.Aspect.Desktop.Tests
         public ProjectListTests()
         {
             _list = _program.Ui(() => new ViewModelLocator().ProjectList);
-            Reload();
+            _program.ReloadProjects(_list);
         }
 
         public void Dispose()
         {
             _program.Ui(_list.Cleanup);
-        }
-
-        /// <summary>What the page does each time it is shown.</summary>
-        private void Reload()
-        {
-            _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
-            _program.WaitFor(() => _list.SynchableItemListState == SynchableItemListState.ItemsLoaded || _list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
-            _program.WaitFor(() => _list.Items.All(item => item.LoadState != SynchableItemLoadState.Loading), "the projects' states");
         }
 
         private ProjectViewModel Create(string name)
@@ -70,7 +60,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 _list.CommitItemInfoEditCommand.Execute(null);
             });
             _program.WaitFor(() => _list.CanNavigateAway(), "the details to be saved");
-            Reload();
+            _program.ReloadProjects(_list);
             project = _list.Items.Single(item => item.ItemId == project.ItemId);
             Assert.Equal("South field", project.Location);
             Assert.Equal("17", project.JobNumber);

@@ -1,6 +1,4 @@
 using System.Linq;
-using GalaSoft.MvvmLight.Messaging;
-using SELVEREN.Aspect.Desktop.Messages;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using Xunit;
 
@@ -21,8 +19,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
             var list = _program.Ui(() => new ViewModelLocator().ProjectList);
             try
             {
-                _program.Ui(() => Messenger.Default.Send<NotificationMessage, ProjectListViewModel>(new NotificationMessage(Notifications.Reload)));
-                _program.WaitFor(() => list.SynchableItemListState == SynchableItemListState.ItemsLoaded || list.SynchableItemListState == SynchableItemListState.NoItemsFound, "the project list");
+                _program.ReloadProjects(list);
                 _program.Ui(() => list.PageCommands.Single(command => command.CommandLabel == "Create New Project").Command.Execute(null));
 
                 Assert.NotNull(list.EditingItemInfoViewModel);
