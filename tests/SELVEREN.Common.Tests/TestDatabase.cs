@@ -6,6 +6,10 @@ using SELVEREN.Common.Data;
 using SELVEREN.Common.Data.Schema;
 using SELVEREN.Common.Data.SqlCe;
 using SELVEREN.Common.Data.SqlCe.Exceptions;
+using Xunit;
+
+// Mono 6.8 crashed now and then (SIGSEGV in g_str_hash, as a test method started) while test classes ran side by side.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 namespace SELVEREN.Common.Tests
 {
