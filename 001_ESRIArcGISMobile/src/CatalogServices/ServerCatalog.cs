@@ -164,11 +164,12 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 			}
 
 			string servicesUrl = _url + "/services";
-			_servicesInfo = new ServiceFolder(null, servicesUrl);
+			ServiceFolder servicesInfo = new ServiceFolder(null, servicesUrl);
 
 			// add services
-			AddServices(_servicesInfo, servicesUrl);
+			AddServices(servicesInfo, servicesUrl);
 
+			_servicesInfo = servicesInfo;
 			return _servicesInfo;
 		}
 
@@ -303,8 +304,12 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 			}
 
 			// if we have the info cached, return it
-			if(_serviceItemInfos.ContainsKey(serviceInfo.Url))
-				return _serviceItemInfos[serviceInfo.Url];
+			lock (_serviceItemInfos)
+			{
+				ServiceItemInfo cachedInfo;
+				if (_serviceItemInfos.TryGetValue(serviceInfo.Url, out cachedInfo))
+					return cachedInfo;
+			}
 
 			// get service specific info
 			Dictionary<string, object> jsonObject = null; 
@@ -431,7 +436,10 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 			itemInfo.Token = _token;
 						
 			// cache the item info
-			_serviceItemInfos.Add(itemInfo.Url, itemInfo);
+			lock (_serviceItemInfos)
+			{
+				_serviceItemInfos[itemInfo.Url] = itemInfo;
+			}
 
 			return itemInfo;
 		}
@@ -500,7 +508,10 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 		public void Refresh()
 		{
 			_servicesInfo = null;
-			_serviceItemInfos.Clear();
+			lock (_serviceItemInfos)
+			{
+				_serviceItemInfos.Clear();
+			}
 		}
 
 
@@ -615,7 +626,7 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
 			{
 				// Only a 403 is turned into a credential error; other web failures are swallowed
 				// and leave _token null, so requests then go out without a token.
-				if (((HttpWebResponse)ex.Response).StatusCode == HttpStatusCode.Forbidden)
+				if (ex.Response is HttpWebResponse && ((HttpWebResponse)ex.Response).StatusCode == HttpStatusCode.Forbidden)
 				{
 					throw new TokenCredentialException(ex.Message, (int)HttpStatusCode.Forbidden);
 				}
