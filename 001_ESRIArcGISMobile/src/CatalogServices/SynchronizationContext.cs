@@ -19,9 +19,10 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
         private readonly System.Windows.Forms.Control _uicontextControl = null;
         private SynchronizationContext()
         {
-            // Invoke and BeginInvoke need the control's window handle to exist, but this code
-            // never forces it to be created.
+            // Invoke and BeginInvoke need the control's window handle to exist, so reading
+            // Handle forces it to be created on this thread.
             this._uicontextControl = new System.Windows.Forms.Control();
+            System.IntPtr handle = this._uicontextControl.Handle;
         }
 
         /// <summary>
