@@ -179,6 +179,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
                 }
                 catch (Exception ex)
                 {
+                    mapTiles.Tiles.Add(null);
                     RaiseException(index, ex);
                 }
             }
@@ -246,6 +247,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
                 }
                 catch (Exception ex)
                 {
+                    mapTiles.Tiles.Add(null);
                     RaiseException(index, ex);
                 }
             }
