@@ -34,7 +34,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
         internal TileMapLayer(TileEngine tileEngine)
         {
             // -1 marks both render scales as unset, which InScaleRange treats as unbounded.
-            MaximumRenderScale = -1;
+            _maximumRenderScale = -1;
             MinimumRenderScale = -1;
 
             // The engine reports open, close and request errors only through these callbacks, so
@@ -115,6 +115,8 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
             }
 
             // Removed again in OnMapChanging when the layer leaves the map.
+            Map.LayersDrawingStarted -= OnLayersDrawingStarted;
+            Map.LayersDrawingCompleted -= OnLayersDrawingCompleted;
             Map.LayersDrawingStarted += OnLayersDrawingStarted;
             Map.LayersDrawingCompleted += OnLayersDrawingCompleted;
 
@@ -149,7 +151,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 
             //use a temp bitmap .. since we only need to draw portions of the off-screen
             //image (updated regions), and we don't want to do this using the client screen.
-            using (Bitmap bmp = new Bitmap(dest.Width, dest.Height))
+            using (Bitmap bmp = new Bitmap(mapSurface.ClientRectangle.Right, mapSurface.ClientRectangle.Bottom))
             {
                 using (Graphics g = Graphics.FromImage(bmp))
                 {
