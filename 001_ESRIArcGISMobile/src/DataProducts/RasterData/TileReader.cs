@@ -57,6 +57,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
 
             if (!GetOffset(ty, tx, ref offset))
             {
+                this.reader.Close();
                 return false;
             }
 
@@ -64,12 +65,14 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
             int tileLen = this.reader.GetRecordLength((int)offset);
             if (tileLen <= 0)  
             {
+                this.reader.Close();
                 return false;
             }
 
             int nzret = 0;
             if (!this.reader.ReadRecord((int)offset, out tileData, tileLen, ref nzret))  
             {
+                this.reader.Close();
                 return false;
             }
 
