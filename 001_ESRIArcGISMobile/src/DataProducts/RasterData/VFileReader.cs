@@ -313,9 +313,12 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.RasterData
       if (!m_index.IsValidRecordNumber(recNum)) 
         return 0; 
 
-      // An invalid position from the index is passed on unchecked; any failure in ReadRecordHeader
+      // A position of 0 (deleted) or below (unknown) returns 0; any failure in ReadRecordHeader
       // returns 0.
       long filePos = m_index.GetFilePosition(recNum);
+
+      if (filePos <= 0)
+        return 0;
 
       if (!ReadRecordHeader(filePos)) 
         return 0; 
