@@ -131,9 +131,9 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.StreetMapData
           }
 
           int pos = start;
-          // This yields at most end - start results. For example, start 2 and end 5 yield the
-          // results at indexes 2, 3 and 4. If end is at most start, nothing is yielded.
-          while (pos < end && !NativeMethods.SdcLocatorResultBrowser.IsEOF(sdcLocatorResultBrowserHandle))
+          // This yields at most end - start + 1 results. For example, start 2 and end 5 yield the
+          // results at indexes 2, 3, 4 and 5. If end is less than start, nothing is yielded.
+          while (pos <= end && !NativeMethods.SdcLocatorResultBrowser.IsEOF(sdcLocatorResultBrowserHandle))
           {
             yield return new LocatorResult(NativeMethods.SdcLocatorResultBrowser.GetNext(sdcLocatorResultBrowserHandle), this.LocationType);
             pos++;
