@@ -156,6 +156,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.StreetMapData
 
             // null these as the layer might be reopened
             _fullExtent = null;
+            _locationSearchHandle = IntPtr.Zero;
 
             // reset properties which are dependent on the native dataset being open
             this.SpatialReference = null;
@@ -359,7 +360,7 @@ namespace ESRI.ArcGIS.Mobile.DataProducts.StreetMapData
         {
             if (disposing)
             {
-                Close(!this.OwnByLayer);
+                Close(this.OwnByLayer);
             }
 
 
