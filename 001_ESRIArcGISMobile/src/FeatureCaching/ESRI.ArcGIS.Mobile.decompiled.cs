@@ -442,6 +442,10 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 		{
 			throw new InvalidOperationException(ESRI.ArcGIS.Mobile.Properties.Resources.InvalidOperationException_FeatureSourceNonEditable);
 		}
+		if (IsClosed)
+		{
+			throw new InvalidOperationException(ESRI.ArcGIS.Mobile.Properties.Resources.InvalidOperationException_ReaderClosed);
+		}
 		if (featureDataRecord.Reader != this)
 		{
 			throw new ArgumentException(ESRI.ArcGIS.Mobile.Properties.Resources.ArgumentException_RecordDoesntBelongToReader);

@@ -661,6 +661,11 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 throw new InvalidOperationException(Resources.InvalidOperationException_FeatureLayerNonEditable);
             }
 
+            if (IsClosed)
+            {
+                throw new InvalidOperationException(Resources.InvalidOperationException_ReaderClosed);
+            }
+
             // Only records created by this reader are accepted.
             if (featureDataRecord.Reader != this)
             {
