@@ -151,13 +151,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
       }
 
       /// <summary>
-      /// Gets the GlobalID value of the current record. If the source table does not support GlobalIDs, null will be returned.
+      /// Gets the GlobalID value of the current record. If the source table does not support GlobalIDs, GlobalId.Empty will be returned.
       /// </summary>
       /// <returns>The GlobalID value of the current record.</returns>
       public GlobalId GetGlobalId()
       {
-         // The cast yields null only when GetValue returns null. A missing GlobalID column gives
-         // index -1, which GetValue rejects.
+         // A missing GlobalID column gives index -1, which returns the empty GlobalId before
+         // GetValue is reached.
+         if (GlobalIdColumnIndex < 0)
+            return GlobalId.Empty;
          return (GlobalId)GetValue(GlobalIdColumnIndex);
       }
 
@@ -187,9 +189,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
       public byte[] GetBlob(int i)
       {
          object value = GetValue(i);
-         // GetValue returns DBNull rather than null for an empty value, so a DBNull cell fails the
-         // byte[] cast.
-         if (value == null)
+         // GetValue returns DBNull rather than null for an empty value, so a DBNull cell is also
+         // returned as null.
+         if (value == null || value == DBNull.Value)
             return null;
          return (byte[])value;
       }
@@ -898,9 +900,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                case NativeFieldType.Single:
                case NativeFieldType.Double:
                   builder.Append(" = ");
-                  // Numbers are written with ToString under the current culture, so a Single or
-                  // Double may render with a comma as its decimal separator.
-                  builder.Append(value.ToString());
+                  // Numbers are written under the invariant culture, so a Single or Double always
+                  // renders with a period as its decimal separator.
+                  builder.Append(Convert.ToString(value, CultureInfo.InvariantCulture));
                   break;
 
                case NativeFieldType.String:
@@ -924,9 +926,10 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             // Perform small query to look for existence value
             using (FeatureDataReader reader = new FeatureDataReader(FeatureSource, new QueryFilter(builder.ToString()), true, new string[] { Columns[index].ColumnName }))
             {               
-               // Any row found counts as a duplicate, including the record being edited. Writing
-               // an unchanged unique value back therefore fails.
-               if (reader.Read())
+               // Any row found counts as a duplicate, unless the value equals the one stored for
+               // the record being edited, whose own row then matches the query.
+               if (reader.Read() && (NativeHandle.IsInvalid
+                  || !value.Equals(NativeMethods.Feature_GetValue(NativeHandle, ColumnMapping[index]))))
                   throw new ArgumentException(Resources.ArgumentException_FeatureRecordValueNonUnique, "value");
             }
          }
