@@ -554,7 +554,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
         // The extent is stored as "xmin,ymin,xmax,ymax", for example "0,0,100,50". The same string
         // is sent as the geometry parameter and saved with the replica data.
-        _replicaInfo.Envelope = extent.XMin.ToString() + "," + extent.YMin.ToString() + "," + extent.XMax.ToString() + "," + extent.YMax.ToString();
+        _replicaInfo.Envelope = extent.XMin.ToString(CultureInfo.InvariantCulture) + "," + extent.YMin.ToString(CultureInfo.InvariantCulture) + "," + extent.XMax.ToString(CultureInfo.InvariantCulture) + "," + extent.YMax.ToString(CultureInfo.InvariantCulture);
         queryParams.Add("geometry", _replicaInfo.Envelope);
         queryParams.Add("geometryType", "esriGeometryEnvelope");
 
@@ -1346,6 +1346,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         if (_attachmentDownloadResetEvent != null)
         {
           _attachmentDownloadResetEvent.Set();
+          // A running worker is waited for so the events are not closed while it still uses them.
+          if (includeAttachments && _attachmentDownloadCompletedEvent != null)
+            _attachmentDownloadCompletedEvent.WaitOne();
           _attachmentDownloadResetEvent.Close();
           _attachmentDownloadResetEvent = null;
         }
@@ -2143,7 +2146,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                 continue;
             }
 
-            ExportAttachments(writer, fsource, addedAttachments, deletedAttachments, uploadedAttachmentItemIds);
+            if (attachmentEdits != null)
+              ExportAttachments(writer, fsource, addedAttachments, deletedAttachments, uploadedAttachmentItemIds);
           }
         }
 
@@ -2162,6 +2166,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
       if (addedAttachments.Count > 0)
       {
         writer.WriteStartArray("adds");
+          int written = 0;
           for (int i = 0; i < addedAttachments.Count; i++)
           {
               Attachment att = addedAttachments[i];
@@ -2188,8 +2193,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                       continue;
                   }
 
-                  if (i > 0)
+                  if (written > 0)
                       writer.WriteSeperator();
+                  written++;
                   writer.WriteStartElement();
                   writer.WriteElementString("attachmentId", Convert.ToString(att.Id));
                   writer.WriteSeperator();
@@ -2542,7 +2548,9 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
       // If a previous attempt resulted in token expiration, retry the operation once and then generate a new token.
       while (true)
       {
+        GenerateToken();
         HttpWebRequest httpWebRequest = WebRequest.Create(uploadUrl) as System.Net.HttpWebRequest;
+        httpWebRequest.Credentials = Credentials;
         httpWebRequest.ContentType = "multipart/form-data; boundary=" + boundary;
         httpWebRequest.Method = "POST";
         System.Net.ServicePointManager.Expect100Continue = false;
@@ -2755,6 +2763,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
           {
             SaveReplicaData();
             _mobileCache.Opened -= new EventHandler(OnMobileCacheOpened);
+            _checksum = -1;
           }
 
           _mobileCache = value;
@@ -2762,8 +2771,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
           if (_mobileCache != null)
           {
             _mobileCache.Opened += new EventHandler(OnMobileCacheOpened);
-            // A checksum of -1 means none has been computed yet. It is computed once per instance
-            // and reset to -1 only when the cache is set to null.
+            // A checksum of -1 means none has been computed yet. It is reset to -1 whenever the
+            // cache is replaced, so it is computed for each cache.
             if (_checksum < 0)
             {
               // The checksum input is lower-cased and the storage path loses any trailing
@@ -3155,7 +3164,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
         public void WriteValue(string value)
         {
-          this.WriteString(string.Format("\"{0}\"", value));
+          this.WriteString(string.Format("\"{0}\"", value == null ? value : value.Replace("\\", "\\\\").Replace("\"", "\\\"")));
         }
 
         public void Flush()
