@@ -1146,7 +1146,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             {
                 // Every row, edited or not, contributes its FID to the cancel. The value must be
                 // boxed as an int, otherwise the cast throws.
-                fids[index] = (int)row[fidIndex];
+                fids[index] = (int)row[fidIndex, row.RowState == DataRowState.Deleted ? DataRowVersion.Original : DataRowVersion.Current];
                 ++index;
             }
             CancelEditsTransaction cancelTransaction = new CancelEditsTransaction(this, fids);
@@ -1252,7 +1252,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                     // The geometry slot is read through ExtractGeometry. Every other slot goes
                     // through the record's column mapping, because the record's column order can
                     // differ from the schema's.
-                    if (i == Schema.GeometryColumnIndex)
+                    if (record.ColumnMapping[i] == Schema.GeometryColumnIndex)
                         values[i] = ExtractGeometry(handle);
                     else
                         values[i] = NativeMethods.Feature_GetValue(handle, record.ColumnMapping[i]);
@@ -1698,14 +1698,14 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
                     //Looking for Index Name (after INDEX and before ON)
                     var indexPosition = queryString.IndexOf("INDEX", StringComparison.CurrentCultureIgnoreCase);
-                    var onPosition = queryString.IndexOf("ON", StringComparison.CurrentCultureIgnoreCase);
+                    var onPosition = indexPosition == -1 ? -1 : queryString.IndexOf(" ON ", indexPosition + 5, StringComparison.CurrentCultureIgnoreCase);
                     if (indexPosition == -1 || onPosition == -1)
                         continue;
 
-                    // The name is taken between the end of the first "INDEX" and the first "ON" in
-                    // the statement, searched without regard to case. For "CREATE INDEX idx_a ON t
+                    // The name is taken between the end of the first "INDEX" and the first " ON "
+                    // after it, searched without regard to case. For "CREATE INDEX idx_a ON t
                     // (a,b)" it starts at offset 12 ("INDEX" at 7, plus its 5 letters) and yields
-                    // " idx_a ", which is then trimmed.
+                    // " idx_a", which is then trimmed.
                     var indexName = queryString.Substring(indexPosition + 5, onPosition - (indexPosition + 5));
                     if (String.IsNullOrEmpty(indexName))
                         continue;
