@@ -145,12 +145,16 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         protected override void OnMapChanging(IMap map)
         {
             // clears layer definition information
-            if (!this.NativeHandle.IsInvalid && this._layerInfos != null)
+            if (!this.NativeHandle.IsInvalid)
             {
-                foreach (MobileCacheMapLayerDefinition info in this._layerInfos)
+                if (this._layerInfos != null)
                 {
-                    info.Dispose();
+                    foreach (MobileCacheMapLayerDefinition info in this._layerInfos)
+                    {
+                        info.Dispose();
+                    }
                 }
+                this._layerInfos = null;
 
                 this.NativeHandle.Close();
             }
