@@ -515,6 +515,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             _fullExtent = null;
             _precisionSystem = null;
             _workspaces = null;
+            _featureSourceSchemas = null;
 
             if (_spatialReference != null)
             {
