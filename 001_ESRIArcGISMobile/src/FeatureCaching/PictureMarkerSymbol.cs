@@ -116,9 +116,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 				return;
 			}
 			System.Drawing.Point point = mapSurface.Map.ToClient(coordinate);
-			// The image's top-left corner is placed at the client point. OffsetX and OffsetY are
-			// not applied here.
-			mapSurface.Graphics.DrawImage(this.Bitmap, point.X, point.Y);
+			// The image's centre, shifted by OffsetX and OffsetY, is placed at the client point.
+			mapSurface.Graphics.DrawImage(this.Bitmap, point.X - (this.Bitmap.Width >> 1) - this.OffsetX, point.Y - (this.Bitmap.Height >> 1) - this.OffsetY);
 		}
 
 		public Bitmap Bitmap { get; private set; }
