@@ -79,7 +79,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             compositeSymbol.Symbols.Add(new LineSymbol(paintOpHandle));
             break;
           case PaintOpType.Text:
-            new SimpleTextSymbol(paintOpHandle);
+            compositeSymbol.Symbols.Add(new SimpleTextSymbol(paintOpHandle));
             compositeSymbol.Label = label;
             break;
         }
