@@ -103,7 +103,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 				return;
 
 			//If attachments to download property is not populated, download all attachments, else download attachments as per spec
-			if (AttachmentsToDownload == null || AttachmentsToDownload.Count == 0)
+			IList<Attachment> attachmentsToDownload = AttachmentsToDownload;
+			if (attachmentsToDownload == null || attachmentsToDownload.Count == 0)
 			{
 				IList<int> fids = new List<int>();
 				using (FeatureDataReader rowEnumerator = new FeatureDataReader(FeatureSource, null, true, FeatureSource.Schema.FidColumnName))
@@ -112,15 +113,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 						fids.Add(rowEnumerator.GetFid());
 				}
 
-				AttachmentsToDownload = AttachmentManager.GetAttachments(fids);	
+				attachmentsToDownload = AttachmentManager.GetAttachments(fids);	
 			}
 
-			if (AttachmentsToDownload.Count == 0)
+			if (attachmentsToDownload.Count == 0)
 				return;
 
 			//Delete those attachments from AttachmentsToDownload which already exist on client and those that do not satisfy the filter criteria.
-			IList<Attachment> attachments = new List<Attachment>(AttachmentsToDownload);
-			foreach (Attachment attachment in AttachmentsToDownload )
+			IList<Attachment> attachments = new List<Attachment>(attachmentsToDownload);
+			foreach (Attachment attachment in attachmentsToDownload )
 			{
 				if (attachment.FileExist)
 				{
@@ -420,7 +421,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 				UploadEditStream(binaryWriter.BaseStream, eidAidDictionary, results);
 
 				WriteUploadRequestHeader(binaryWriter);
-				binaryWriter.Write(attachments.Count - eidAidDictionary.Count);
+				binaryWriter.Write(0);
 			}
 		}
 
