@@ -55,6 +55,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 			if (!IsValid)
 				throw new InvalidOperationException();
 
+			bool stateSet = false;
+
 			results = new FeatureAttachmentSyncResults();
 			try
 			{
@@ -71,6 +73,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 					return results;
 
 				State = SyncState.Synchronizing;
+				stateSet = true;
 
                 //Upload attachments first to avoid duplicate adds in case of two way sync
                 UploadAttachments(results);
@@ -85,7 +88,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 			finally
 			{
 				results.StopSession(Canceled);
-				State = SyncState.Ready;
+				if (stateSet)
+					State = SyncState.Ready;
 			}
 			return results;
         }

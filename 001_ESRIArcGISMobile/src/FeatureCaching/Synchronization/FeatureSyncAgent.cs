@@ -207,6 +207,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
             if (!IsValid)
                 throw new InvalidOperationException();
 
+            bool stateSet = false;
+
             FeatureSyncResults result = new FeatureSyncResults();
             
             try
@@ -225,6 +227,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
                 // The state is set only after validation and the direction check. The finally
                 // block returns it to Ready.
                 State = SyncState.Synchronizing;
+                stateSet = true;
 
                 // Upload runs first, so local edits are committed before server data is applied to
                 // the cache.
@@ -239,7 +242,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
             finally
             {
                 result.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (stateSet)
+                    State = SyncState.Ready;
             }
             return result;
         }
@@ -663,6 +667,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
             if (!IsValid)
                 throw new InvalidOperationException();
 
+            bool stateSet = false;
+
             FeatureSyncResults result = new FeatureSyncResults();
             try
             {
@@ -675,6 +681,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
                     return result;
 
                 State = SyncState.Synchronizing;
+                stateSet = true;
 
                 // A null extent falls back to the feature source's full extent, not the cache's.
                 if (extent == null)
@@ -691,7 +698,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
             finally
             {
                 result.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (stateSet)
+                    State = SyncState.Ready;
             }
             return result;
 
