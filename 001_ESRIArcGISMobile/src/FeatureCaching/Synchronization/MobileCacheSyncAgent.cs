@@ -160,6 +160,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
     public override SyncResults Synchronize()
     {
       MobileCacheSyncResults results = new MobileCacheSyncResults();
+      bool rejected = false;
 
       try
       {
@@ -171,6 +172,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
         if (State == SyncState.Synchronizing)
         {
           // Caught below and returned in results.Exception instead of reaching the caller.
+          rejected = true;
           throw new InvalidOperationException("Already Synchronizing.");
         }
 
@@ -201,7 +203,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
       finally
       {
         results.StopSession(Canceled);
-        State = SyncState.Ready;
+        if (!rejected)
+          State = SyncState.Ready;
       }
 
       return results;
@@ -261,6 +264,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
     public MobileCacheSyncResults DownloadExtent(Envelope extent)
     {
       MobileCacheSyncResults results = new MobileCacheSyncResults();
+      bool rejected = false;
 
       try
       {
@@ -269,6 +273,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
 
         if (State == SyncState.Synchronizing)
         {
+          rejected = true;
           throw new InvalidOperationException("Already Downloading an Extent.");
         }
 
@@ -296,7 +301,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Synchronization
       finally
       {
         results.StopSession(Canceled);
-        State = SyncState.Ready;
+        if (!rejected)
+          State = SyncState.Ready;
       }
 
       return results;
