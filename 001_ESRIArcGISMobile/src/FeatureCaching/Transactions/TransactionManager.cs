@@ -45,19 +45,26 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
                 return;
             }
 
+            bool enqueued = false;
             _pendingTransactionsSync.WaitOne();
             try
             {
-                _pendingTransactions.Enqueue(transactionCallback);
-                // Wakes the worker if it is waiting for work. Because an AutoResetEvent stays
-                // signaled until it is consumed, a Set that arrives before the worker waits is not
-                // lost.
-                _startProcessingSync.Set();
+                if (_transactionsThread != null)
+                {
+                    _pendingTransactions.Enqueue(transactionCallback);
+                    // Wakes the worker if it is waiting for work. Because an AutoResetEvent stays
+                    // signaled until it is consumed, a Set that arrives before the worker waits is
+                    // not lost.
+                    _startProcessingSync.Set();
+                    enqueued = true;
+                }
             }
             finally
             {
                 _pendingTransactionsSync.Set();
             }
+            if (!enqueued)
+                transactionCallback(true);
         }
 
         /// <summary>
@@ -153,15 +160,15 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching.Transactions
 
             _transactionsThread = null;
 
-            // Callbacks still queued after the worker stops run here on the disposing thread, each
-            // with false, in queue order.
+            // Callbacks still queued after the worker stops are called here on the disposing thread,
+            // each with true so that it aborts, in queue order.
             _pendingTransactionsSync.WaitOne();
             try
             {
                 TransactionCallbackDelegate callback = NextTransactionToProcess();
                 while (callback != null)
                 {
-                    callback(false);
+                    callback(true);
                     callback = NextTransactionToProcess();
                 }
             }
