@@ -37,8 +37,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             {
                 // The capturing group makes Regex.Split keep the delimiters as separate array
                 // items. For "A,1" with delimiter "," the result is "A", ",", "1". The delimiter
-                // is used as a regex pattern, so regex metacharacters in it change the split.
-                Regex regex = new Regex("(" + this._renderer.ColumnDelimiter + ")");
+                // is escaped, so regex metacharacters in it are matched literally.
+                Regex regex = new Regex("(" + Regex.Escape(this._renderer.ColumnDelimiter) + ")");
                 strArray = regex.Split(valueString);
             }
             else
