@@ -135,10 +135,11 @@ namespace ESRI.ArcGIS.Mobile.Geometries.Algorithms
 		/// </remarks>
 		private static TopologyLocation RelateToLineString(Coordinate coordinate, CoordinateCollection coordinates)
 		{
-			// The ends of a path are its boundary, so they are checked before the general on-line
-			// test.
-			if (coordinate.EquivalentTo(coordinates[0]) ||
-				coordinate.EquivalentTo(coordinates[coordinates.LastIndex]))
+			// The ends of an open path are its boundary, so they are checked before the general
+			// on-line test. A closed path has no boundary.
+			if (!coordinates[0].EquivalentTo(coordinates[coordinates.LastIndex]) &&
+				(coordinate.EquivalentTo(coordinates[0]) ||
+				coordinate.EquivalentTo(coordinates[coordinates.LastIndex])))
 			{
 				return TopologyLocation.Boundary;
 			}
