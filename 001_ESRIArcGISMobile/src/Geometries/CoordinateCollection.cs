@@ -66,14 +66,16 @@ namespace ESRI.ArcGIS.Mobile.Geometries
       if (collection == null)
         throw new ArgumentNullException("collection");
 
-      // When the source knows its count, one exact-size array and a bulk copy are used; the copied
-      // coordinates get no property-changed handler attached on this path.
+      // When the source knows its count, one exact-size array and a bulk copy are used; each copied
+      // coordinate then gets its property-changed handler attached.
       ICollection<Coordinate> c = collection as ICollection<Coordinate>;
       if (c != null)
       {
         int count = c.Count;
         Items = new Coordinate[count];
         c.CopyTo(Items, 0);
+        foreach (Coordinate coordinate in Items)
+          AttachedCoordinatePropertyChanged(coordinate);
         Count = count;
       }
       else
@@ -652,12 +654,12 @@ namespace ESRI.ArcGIS.Mobile.Geometries
     public void ReplaceSegment(int startIndex, int endIndex,
       IEnumerable<Coordinate> segment)
     {
-      // Equal indexes duplicate the vertex at startIndex without an event, so the segment is
+      // Equal indexes duplicate the vertex at startIndex, so the segment is
       // inserted between the vertex and its copy.
       if (startIndex != endIndex)
         RemoveBetweenRange(startIndex, endIndex);
       else
-        InsertWithoutEvent(startIndex + 1, Items[startIndex]);
+        Insert(startIndex + 1, Items[startIndex]);
 
       // determine if we're to insert the whole thing
       // or around a polygon ring. (if 'endIndex' is 
@@ -666,7 +668,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
       if (startIndex <= endIndex)
         InsertRange(startIndex + 1, segment);
       else
-        InsertRange(Count - 1, segment);
+        InsertRange(Count, segment);
     }
 
     /// <summary>
@@ -878,7 +880,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
       // Caches the last index that changed so repeated edits of one coordinate skip the linear
       // search.
       int index = _lastChangeIndex;
-      var mustLookForCoord = false;
+      var mustLookForCoord = index < 0 || index >= Count;
 
       if (index >= 0 && index < Count)
       {
