@@ -873,6 +873,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
             // An empty element carries no shape bytes, so the geometry is left unchanged.
             if (reader.IsEmptyElement)
             {
+                reader.Read();
                 return;
             }
             reader.MoveToContent();
