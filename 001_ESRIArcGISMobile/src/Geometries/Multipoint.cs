@@ -228,10 +228,10 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 					coordinates.Add(new Coordinate(currPt.x,currPt.y));
 				}
 
-				// This appends a part rather than replacing part 0, and Coordinates always reads
-				// part 0, so the imported points are seen only when no part was present before the
-				// import.
-				Parts.Add(coordinates);
+				// The imported points replace the contents of part 0, which Coordinates always
+				// reads, so the Multipoint keeps exactly one part.
+				Coordinates.Clear();
+				Coordinates.AddRange(coordinates);
 			}
 			finally
 			{
