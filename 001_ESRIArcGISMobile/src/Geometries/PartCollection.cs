@@ -53,9 +53,9 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 					type = GeometryChangedType.PartDeleted;
 					break;
 				case ListChangedType.ItemChanged:					
-					// Item replacements are already reported through the coordinate-level handler,
-					// so the base notification is skipped.
-					return;
+					// Item replacements are reported as a part reset.
+					type = GeometryChangedType.PartReset;
+					break;
 				default:
 					if (this.Count == 0)
 						type = GeometryChangedType.Cleared;
@@ -125,6 +125,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 			{
 				CoordinateCollection circle = circles[i1] ;
 				env1.Initialize(circle) ;
+				select = -1 ;
 			
 				Coordinate start = circle[0] ;
 				for (int i2 = 0, count2 = _shells.Count ; i2 < count2 ; i2 ++)
@@ -132,8 +133,7 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 					CoordinateCollection shell = _shells[i2] ;
 					env2.Initialize(shell) ;
 					// Containment compares envelopes only. The last matching shell wins, and
-					// select is never reset, so a hole inside no shell goes to the previous hole's
-					// shell.
+					// a hole inside no shell is not assigned.
 					if (env2.Contains(env1))
 					{
 						select = i2 ;
@@ -155,7 +155,8 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 				throw new ArgumentNullException("args");
 			}
 			CoordinateCollection cur = args.NewObject as CoordinateCollection;
-			cur.ListChanged += OnCoordinateCollectionChanged;
+			if (cur != null)
+				cur.ListChanged += OnCoordinateCollectionChanged;
 			base.OnAddingNew(args);
 		}
 
