@@ -647,6 +647,10 @@ namespace ESRI.ArcGIS.Mobile.Geometries
       int partIndex)
     {
       Parts.RemoveAt(partIndex);
+      if (CurrentPartIndex >= Parts.Count)
+      {
+        CurrentPartIndex = Parts.Count - 1;
+      }
     }
 
     public override void AddCoordinate(

@@ -644,8 +644,9 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 		/// <seealso cref="Geometry.Clone"/>
 		public override void Clear()
 		{
-			// Only the parts collection is emptied here.
+			// The parts collection is emptied and no part is current any more.
 			Parts.Clear();
+			CurrentPartIndex = -1;
 		}
 
 		/// <summary>
@@ -749,6 +750,10 @@ namespace ESRI.ArcGIS.Mobile.Geometries
 		public void RemovePartAt(int partIndex)
 		{
 			Parts.RemoveAt(partIndex);
+			if (CurrentPartIndex >= Parts.Count)
+			{
+				CurrentPartIndex = Parts.Count - 1;
+			}
 		}
 
 		/// <summary>
