@@ -73,15 +73,15 @@ namespace ESRI.ArcGIS.Mobile.Gps
             }
 
             // Fixed-point rotation: sine and cosine are scaled by 2^16, and each product is
-            // shifted back by 16 bits. For example, at 90 degrees (0,-9) maps to (-9,0).
+            // shifted back by 16 bits. For example, at 90 degrees (0,-9) maps to (9,0).
             double angle = _angle*RadianRatio;
             int cosine = Convert.ToInt32(Math.Cos(angle)*FRACTION);
             int sine = Convert.ToInt32(Math.Sin(angle)*FRACTION);
 
             for (int i = 0; i < (_points.Length); i++)
             {
-                int r = (_scalePoints[i].Y*sine + _scalePoints[i].X*cosine) >> fractionBits;
-                int s = (_scalePoints[i].Y*cosine - _scalePoints[i].X*sine) >> fractionBits;
+                int r = (_scalePoints[i].X*cosine - _scalePoints[i].Y*sine) >> fractionBits;
+                int s = (_scalePoints[i].X*sine + _scalePoints[i].Y*cosine) >> fractionBits;
                 _drawingPoints[i].X = r + location.X;
                 _drawingPoints[i].Y = s + location.Y;
             }
