@@ -145,32 +145,32 @@ namespace ESRI.ArcGIS.Mobile.Gps
                 filterFixType == GpsFixStatus.RealTimeKinematic)
             {
                 // The filter acts as a minimum on the ladder Estimated, GpsFix, DGpsFix,
-                // FloatRealTimeKinematic, RealTimeKinematic; each case rejects only the lower
-                // rungs, so any other current value, including PpsFix, passes.
+                // FloatRealTimeKinematic, RealTimeKinematic; each case from GpsFix up rejects
+                // NoFix and the lower rungs, so any other current value, including PpsFix, passes.
                 switch (filterFixType)
                 {
                     case GpsFixStatus.Estimated:
                         return true;
                     case GpsFixStatus.GpsFix:
-                        if (fixType == GpsFixStatus.Estimated)
+                        if (fixType == GpsFixStatus.NoFix || fixType == GpsFixStatus.Estimated)
                         {
                             return false;
                         }
                         break;
                     case GpsFixStatus.DGpsFix:
-                        if (fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix)
+                        if (fixType == GpsFixStatus.NoFix || fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix)
                         {
                             return false;
                         }
                         break;
                     case GpsFixStatus.FloatRealTimeKinematic:
-                        if (fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix || fixType == GpsFixStatus.DGpsFix)
+                        if (fixType == GpsFixStatus.NoFix || fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix || fixType == GpsFixStatus.DGpsFix)
                         {
                             return false;
                         }
                         break;
                     case GpsFixStatus.RealTimeKinematic:
-                        if (fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix || fixType == GpsFixStatus.DGpsFix || fixType == GpsFixStatus.FloatRealTimeKinematic)
+                        if (fixType == GpsFixStatus.NoFix || fixType == GpsFixStatus.Estimated || fixType == GpsFixStatus.GpsFix || fixType == GpsFixStatus.DGpsFix || fixType == GpsFixStatus.FloatRealTimeKinematic)
                         {
                             return false;
                         }
