@@ -151,10 +151,10 @@ namespace ESRI.ArcGIS.Mobile.Gps
         /// </summary>
         public GpsStreamingSettings Clone()
         {
-            // The copy is shallow. The clone shares the same Unit instance and also copies the
-            // PropertyChanged delegate, so the original's subscribers are notified of the clone's
-            // changes.
+            // The copy is shallow. The clone shares the same Unit instance, but its
+            // PropertyChanged delegate is cleared, so the clone starts with no subscribers.
             GpsStreamingSettings clone = (GpsStreamingSettings)MemberwiseClone();
+            clone.PropertyChanged = null;
             return clone;
         }
 
