@@ -1014,7 +1014,7 @@ namespace ESRI.ArcGIS.Mobile
 
             // Finished and every larger value end the pass, so any of them clears the drawing flag
             // and raises LayersDrawingCompleted below.
-            _drawing = (layerIndex >= (int)RenderProgress.Finished); // everything after finshed is canceled drawing
+            _drawing = (layerIndex < (int)RenderProgress.Finished); // everything after finshed is canceled drawing
             if (NativeMethods.Map_GetRepaint(_nativeMap.Handle))
             {
                 Invalidate(new Rectangle(updateRect.MinX, updateRect.MinY, updateRect.Width, updateRect.Height));
@@ -1378,6 +1378,7 @@ namespace ESRI.ArcGIS.Mobile
         protected override void OnHandleCreated(EventArgs eventArgs)
         {
             m_handleCreated = true;
+            base.OnHandleCreated(eventArgs);
         }
 
         protected override void Dispose(bool disposing)
