@@ -844,6 +844,7 @@ namespace ESRI.ArcGIS.Mobile.MapActions
 				// cleanup always happen once a box existed.
 				base.Cancel();
 				CleanupImages();
+				_currentZoomType = RockerZoomType.None;
 			}
 		}
 
