@@ -133,6 +133,11 @@ namespace ESRI.ArcGIS.Mobile.MapActions
             try
             {
                 ActionInProgress = false;
+                if (m_image != null)
+                {
+                    m_image.Dispose();
+                    m_image = null;
+                }
                 if (this.Map == null)
                     return;
                 this.Map.SuspendOnPaint = false;
