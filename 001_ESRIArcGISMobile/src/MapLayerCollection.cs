@@ -312,16 +312,21 @@ namespace ESRI.ArcGIS.Mobile
 
             SetBulkOperation();
 
-            foreach (var layer in layers)
+            try
             {
-                // Each layer goes through InsertItem, and index is advanced so the range keeps its
-                // given order: inserting [A,B] at 2 puts A at 2 and B at 3.
-                base.Insert(index, layer);
-                index++;
+                foreach (var layer in layers)
+                {
+                    // Each layer goes through InsertItem, and index is advanced so the range keeps its
+                    // given order: inserting [A,B] at 2 puts A at 2 and B at 3.
+                    base.Insert(index, layer);
+                    index++;
+                }
             }
-
-            // Drawing is re-enabled before the single extent notification for the whole range.
-            ResetBulkOperation();
+            finally
+            {
+                // Drawing is re-enabled before the single extent notification for the whole range.
+                ResetBulkOperation();
+            }
             ((IIMap)Map).OnExtentChanged();
         }
 
@@ -433,11 +438,17 @@ namespace ESRI.ArcGIS.Mobile
                 throw new InvalidOperationException(Resources.InvalidOperationException_MapLayerAlreadyAttached);
 
             SetBulkOperation();
-            foreach (var layer in layers)
-			{
-				Add(layer);
-			}
-            ResetBulkOperation();
+            try
+            {
+                foreach (var layer in layers)
+                {
+                    Add(layer);
+                }
+            }
+            finally
+            {
+                ResetBulkOperation();
+            }
 			((IIMap)Map).OnExtentChanged();
 		}
 
