@@ -615,8 +615,8 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 			}
 			DataRow dataRow = dataTable.NewRow();
 			dataRow[SchemaTableColumn.ColumnName] = dataColumn.ColumnName;
-			// Ordinals here are 1-based, so the first column reports 1.
-			dataRow[SchemaTableColumn.ColumnOrdinal] = i + 1;
+			// Ordinals are reported 0-based, matching GetOrdinal and the indexers.
+			dataRow[SchemaTableColumn.ColumnOrdinal] = i;
 			dataRow[SchemaTableColumn.ColumnSize] = dataColumn.MaxLength;
 			dataRow[SchemaTableColumn.NumericPrecision] = 0;
 			dataRow[SchemaTableColumn.NumericScale] = 0;

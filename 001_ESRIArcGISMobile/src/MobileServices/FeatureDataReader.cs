@@ -1180,8 +1180,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 DataRow row = table.NewRow();
 
                 row[System.Data.Common.SchemaTableColumn.ColumnName] = column.ColumnName;
-                // Ordinals are reported 1-based, so reader column 0 appears as 1.
-                row[System.Data.Common.SchemaTableColumn.ColumnOrdinal] = i + 1;
+                // Ordinals are reported 0-based, matching GetOrdinal and the indexers.
+                row[System.Data.Common.SchemaTableColumn.ColumnOrdinal] = i;
                 row[System.Data.Common.SchemaTableColumn.ColumnSize] = column.MaxLength;
                 // No precision, scale or provider type is known, so 0, 0 and -1 are reported.
                 row[System.Data.Common.SchemaTableColumn.NumericPrecision] = 0;
