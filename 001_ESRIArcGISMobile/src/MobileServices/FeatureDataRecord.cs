@@ -938,7 +938,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                     case NativeFieldType.Single:
                     case NativeFieldType.Double:
                         query.Append(" = ");
-                        query.Append(value.ToString());
+                        query.Append(Convert.ToString(value, CultureInfo.InvariantCulture));
                         break;
                     case NativeFieldType.String:
                     case NativeFieldType.Guid:
@@ -963,10 +963,11 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
 
                 // Only the tested column is fetched, and finding a single row is enough to reject
-                // the value.
+                // the value, unless it equals the value stored for the record being edited.
                 using (FeatureDataReader reader = FeatureLayer.GetDataReader(new QueryFilter(query.ToString(), true), new string[] { Columns[index].ColumnName }))
                 {
-                    if (reader.Read())
+                    if (reader.Read() && (NativeHandle.IsInvalid
+                        || !value.Equals(NativeMethods.Feature_GetValue(NativeHandle, ColumnMapping[index]))))
                         throw new ArgumentException(Properties.Resources.ArgumentException_FeatureRecordValueNonUnique, "value");
                 }
             }
