@@ -197,14 +197,15 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 			dataReader.ReadOnly = true;
 			try
 			{
-				// Any exception from the base load is swallowed, so a partial load leaves the rows
-				// read so far and no error is reported.
+				// Any exception from the base load is passed on to the caller after the rows read
+				// so far are kept.
 				try
 				{
 					base.Load(reader, loadOption, errorHandler);
 				}
 				catch (System.Exception)
 				{
+					throw;
 				}
 			}
 			finally
@@ -598,9 +599,11 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 			}
 			else
 			{
-				// This scan does not skip deleted rows, unlike the indexed path.
+				// This scan skips deleted rows, like the indexed path.
 				foreach (DataRow row in Rows)
 				{
+					if (row.RowState == DataRowState.Deleted)
+						continue;
 					Geometry geometry = row[GeometryColumnIndex] as Geometry;
 					if (extent.Intersects(geometry))
 						rows.Add(row);
