@@ -1294,7 +1294,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices {
 				}
 
 				for ( int i = 0, count = values.Length; i < count; i++ ) {
-					if ( i == GeometryColumnIndex ) {
+					if ( record.ColumnMapping[i] == GeometryColumnIndex ) {
 						// The geometry slot is filled from the feature geometry. Every other slot
 						// is mapped through ColumnMapping to the native field.
 						values[i] = ExtractGeometry(featureHandle);
