@@ -111,6 +111,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         {
             if (!IsValid) throw new InvalidOperationException();
             FeatureLayerSyncResults results = new FeatureLayerSyncResults();
+            bool alreadySynchronizing = false;
 
             try
             {
@@ -118,7 +119,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                     throw new InvalidOperationException("RemoteConnection not defined or invalid.");
 
                 if (State == SyncState.Synchronizing)
+                {
+                    alreadySynchronizing = true;
                     throw new InvalidOperationException("Already Synchronizing.");
+                }
 
                 if (SynchronizationDirection == SyncDirection.None)
                     return results;
@@ -137,10 +141,12 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             finally
             {
                 // Runs on every exit, including errors and the early return for
-                // SyncDirection.None. Setting Ready raises OnStateChanged, which tells the layer
+                // SyncDirection.None, but leaves a running synchronization's state alone.
+                // Setting Ready raises OnStateChanged, which tells the layer
                 // that synchronization has finished.
                 results.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (!alreadySynchronizing)
+                    State = SyncState.Ready;
             }
 
             return results;
@@ -475,6 +481,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             if (!IsValid) throw new InvalidOperationException();
 
             FeatureLayerSyncResults results = new FeatureLayerSyncResults();
+            bool alreadySynchronizing = false;
 
             try
             {
@@ -484,7 +491,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 // Unlike Synchronize, a call made while synchronizing returns empty results
                 // instead of failing.
                 if (State == SyncState.Synchronizing)
+                {
+                    alreadySynchronizing = true;
                     return results;
+                }
 
                 State = SyncState.Synchronizing;
 
@@ -503,7 +513,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             finally
             {
                 results.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (!alreadySynchronizing)
+                    State = SyncState.Ready;
             }
 
             return results;
