@@ -229,6 +229,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
                 // A null reply is turned into an exception so callers never get a null schema
                 // buffer.
+                requestStream.Seek(0, SeekOrigin.Begin);
                 byte[] content = this.ExecuteRequest(requestStream);
                 if (content == null)
                 {
