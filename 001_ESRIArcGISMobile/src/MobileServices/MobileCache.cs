@@ -510,6 +510,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             _outsideLayers = null;
             _outsideFeatureLayers = null;
             _spatialReference = null;
+            _workspaces = null;
             NativeMethods.MobileCache_Delete(temp);
 
             SqliteStorage = false;
@@ -681,8 +682,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 if (_workspaces == null)
                 {
                     var workspaceCount = NativeMethods.MobileCache_GetWorkspaceCount(NativeHandle);
-                    // Built once per open and indexed by native position. Unlike the layer
-                    // collections, Close does not clear it.
+                    // Built once per open and indexed by native position. Like the layer
+                    // collections, Close clears it.
                     _workspaces = new List<Workspace>(workspaceCount);
                     for (int index = 0; index < workspaceCount; index++)
                     {
