@@ -143,6 +143,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         public override SyncResults Synchronize()
         {
             MobileCacheSyncResults results = new MobileCacheSyncResults();
+            bool rejected = false;
             try
             {
                 // With no agents, empty results are returned. The finally block still stops the
@@ -155,6 +156,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 {
                     // This is caught below and returned in results.Exception, not thrown to the
                     // caller.
+                    rejected = true;
                     throw new InvalidOperationException("Already Synchronizing.");
                 }
 
@@ -186,7 +188,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             {
                 // Runs on success, error, cancellation and early return alike.
                 results.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (!rejected)
+                    State = SyncState.Ready;
             }
 
             return results;
@@ -345,6 +348,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         public MobileCacheSyncResults DownloadExtent(Geometries.Envelope extent, double minScale, double maxScale)
         {
             MobileCacheSyncResults results = new MobileCacheSyncResults();
+            bool rejected = false;
             try
             {
                 if (_syncAgents == null || _syncAgents.Count == 0)
@@ -353,6 +357,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 //This function is not allowed to be called during synchronizing.
                 if (State == SyncState.Synchronizing)
                 {
+                    rejected = true;
                     throw new InvalidOperationException("Already Downloading an Extent.");
                 }
 
@@ -384,7 +389,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             finally
             {
                 results.StopSession(Canceled);
-                State = SyncState.Ready;
+                if (!rejected)
+                    State = SyncState.Ready;
             }
 
             return results;
