@@ -33,14 +33,20 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         {
             Statistics.StartTimer();
             if (Canceled)
+            {
+                OnRequestCompleted();
                 return;
+            }
             
             OnRequestProgressChanged(RequestProgressStep.StartProcessing, null);
 
             try
             {
                 if (Canceled)
+                {
+                    OnRequestCompleted();
                     return;
+                }
 
                 // do the work
                 ServerConnection.CloseVersion(m_workspace, m_closeAction, m_versionName);

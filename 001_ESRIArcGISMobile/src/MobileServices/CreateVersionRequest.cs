@@ -30,6 +30,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
       // in between never reaches the server.
       if (Canceled)
       {
+        OnRequestCompleted();
         return;
       }
 
@@ -39,6 +40,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
       {
         if (Canceled)
         {
+          OnRequestCompleted();
           return;
         }
 

@@ -60,6 +60,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
             if (Canceled)
             {
+                OnRequestCompleted();
                 return;
             }
 
@@ -69,6 +70,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             {
                 if (Canceled)
                 {
+                    OnRequestCompleted();
                     return;
                 }
 

@@ -590,7 +590,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 			Statistics.StartTimer();
 
 			if (Canceled)
+			{
+				OnRequestCompleted();
 				return;
+			}
 
 			OnRequestProgressChanged(RequestProgressStep.StartProcessing, null);
 
