@@ -176,7 +176,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                 {
                     // Only a 403 is turned into a credential error; other web failures are
                     // swallowed here and the token stays as it was.
-                    if (((HttpWebResponse)exception.Response).StatusCode == HttpStatusCode.Forbidden)
+                    if (exception.Response is HttpWebResponse && ((HttpWebResponse)exception.Response).StatusCode == HttpStatusCode.Forbidden)
                     {
                         throw new TokenCredentialException(exception.Message, 403);
                     }
