@@ -44,7 +44,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 			foreach (FeatureLayer layer in featureLayers)
 			{
 				FeatureLayerSyncAgent agent = new FeatureLayerSyncAgent(layer, (MapDocumentConnection)MobileService.ServiceConnection);
-				agent.SynchronizationDirection = SyncDirection.DownloadOnly;
+				agent.SynchronizationDirection = SyncDirection.UploadOnly;
 				_syncAgents.Add(agent);
 			}
 
@@ -149,7 +149,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 			{
 				FeatureLayerSyncResults syncResults = syncAgent.Synchronize() as FeatureLayerSyncResults;
 				if (syncResults.Exception != null)
+				{
 					OnRequestCompleted(syncResults.Exception);
+					return;
+				}
 				// Cancellation is checked only after a layer's Synchronize returns. A layer that
 				// finishes while the request is being canceled gets no entries in the result
 				// dictionaries.
