@@ -77,10 +77,9 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
     bool ILayerSyncAgent.ForceRefresh
     {
-      // This explicit interface flag is stored apart from the internal ForceRefresh that Download
-      // reads.
-      get { return layerForceRefresh;  }
-      set  { layerForceRefresh = value; }
+      // This explicit interface flag maps to the internal ForceRefresh that Download reads.
+      get { return ForceRefresh;  }
+      set  { ForceRefresh = value; }
     }
 
     #endregion
@@ -183,6 +182,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
     /// <returns>A RasterLayerSyncResults.</returns>
     public override SyncResults Synchronize()
     {
+      bool started = false;
       if (!IsValid)
       {
         throw new InvalidOperationException();
@@ -206,6 +206,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
         State = SyncState.Synchronizing;
   
+        started = true;
         Download(Extent, LowerScale, UpperScale, results);
       }
       catch (Exception ex)
@@ -214,10 +215,12 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
       }
       finally
       {
-        // The finally block always sets the state back to Ready, even when validation throws
-        // before any download.
+        // The finally block sets the state back to Ready only when this call started the sync.
         results.StopSession(Canceled);
-        State = SyncState.Ready;
+        if (started)
+        {
+          State = SyncState.Ready;
+        }
       }
 
       return results;
@@ -229,6 +232,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
     SyncResults ILayerSyncAgent.DownloadExtent(Envelope extent, double minScale, double maxScale)
     {
+      bool started = false;
       if (!IsValid)
       {
         throw new InvalidOperationException();
@@ -252,6 +256,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
         State = SyncState.Synchronizing;
 
+        started = true;
         Download(extent, minScale, maxScale, results);
       }
       catch (Exception ex)
@@ -261,7 +266,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
       finally
       {
         results.StopSession(Canceled);
-        State = SyncState.Ready;
+        if (started)
+        {
+          State = SyncState.Ready;
+        }
       }
 
       return results;
