@@ -190,7 +190,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                     m_extent = new Envelope();
                     Size sz = Size.Empty;
                     if (!QueryExtent(0, 0, m_extent, ref sz))
-                        return null; // invalid, not a projected dataset
+                        return m_extent = null; // invalid, not a projected dataset
                     // Tile (0,0)'s envelope is stretched across all tiles. With XMin 0, width 256
                     // and XCount 4, XMax becomes 1024. With YMax 0, height 256 and YCount 3, YMin
                     // becomes -768.
