@@ -255,7 +255,8 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
 
             if (nextRequest != null)
             {
-                m_processingRequests.Add(nextRequest);
+                lock (this.m_pendingRequestSync)
+                    m_processingRequests.Add(nextRequest);
             }
 
             return nextRequest;
