@@ -70,10 +70,10 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 			try
 			{
 				TransactionCallbackDelegate del;
-				// Every callback still queued is invoked once, with false, on the thread that
+				// Every callback still queued is invoked once, with true, on the thread that
 				// calls Close.
 				while ((del = NextTransactionToProcess()) != null)
-					del(false);
+					del(true);
 			}
 			finally
 			{
@@ -101,16 +101,23 @@ namespace ESRI.ArcGIS.Mobile.MobileServices.Transactions
 				return;
 			}
 
+			bool enqueued = false;
 			m_pendingTransactionsSync.WaitOne();
 			try 
 			{
-				m_pendingTransactions.Enqueue(transactionCallback);
-				m_startProcessingTransactions.Set();
+				if (m_transactionsThread != null)
+				{
+					m_pendingTransactions.Enqueue(transactionCallback);
+					m_startProcessingTransactions.Set();
+					enqueued = true;
+				}
 			}
 			finally
 			{
 				m_pendingTransactionsSync.Set();
 			}
+			if (!enqueued)
+				transactionCallback(true);
 		}
 
 		/// <summary>
