@@ -770,7 +770,7 @@ namespace ESRI.ArcGIS.Mobile {
 
 		[DllImport(c_mobileCoreDllName)]
 		[return: MarshalAs(UnmanagedType.U1)]
-		internal static extern bool SQLFeatureLayer_DeleteAttachment(IntPtr sqlFeatureLayerHandle, bool id);
+		internal static extern bool SQLFeatureLayer_DeleteAttachment(IntPtr sqlFeatureLayerHandle, int id);
 
 		[DllImport(c_mobileCoreDllName)]
 		internal static extern int Blob_GetSize(IntPtr blobHandle);
