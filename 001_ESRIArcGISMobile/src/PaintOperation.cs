@@ -381,10 +381,10 @@ namespace ESRI.ArcGIS.Mobile
             {
                 throw new ArgumentNullException("writer");
             }
-            // Writes the full ARGB of LineColor, including its own alpha byte. Any change to this
-            // order must be matched in ReadXml.
+            // Writes the ARGB the pen draws with, LineColor combined with the line alpha. Any
+            // change to this order must be matched in ReadXml.
             writer.WriteStartElement("LineColor");
-            writer.WriteValue(LineColor.ToArgb());
+            writer.WriteValue(FromArgb(m_penAlpha, LineColor).ToArgb());
             writer.WriteEndElement();
             writer.WriteStartElement("LineWidth");
             writer.WriteValue(LineWidth);
@@ -1032,6 +1032,8 @@ namespace ESRI.ArcGIS.Mobile
             }
             PointSize = other.PointSize;
             PointStyle = other.PointStyle;
+            DeltaX = other.DeltaX;
+            DeltaY = other.DeltaY;
         }
         #endregion
 
