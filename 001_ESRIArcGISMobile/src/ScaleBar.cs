@@ -410,6 +410,7 @@ namespace ESRI.ArcGIS.Mobile
             set
             {
                 m_fixedWidth = value;
+                m_mapScale = 0;
                 this.InvalidateMap();
             }
         }
@@ -929,6 +930,7 @@ namespace ESRI.ArcGIS.Mobile
                 }
 
                 m_barWidth = newValue;
+                m_mapScale = 0;
                 this.InvalidateMap();
             }
         }
@@ -1503,6 +1505,11 @@ namespace ESRI.ArcGIS.Mobile
 
         private void DrawScaleBarRectangle()
         {
+            if (m_map == null)
+            {
+                return;
+            }
+
             using (Graphics graph = m_map.CreateGraphics())
             {
                 this.DrawScaleBarRectangle(graph);
@@ -1635,6 +1642,7 @@ namespace ESRI.ArcGIS.Mobile
                     // needs a window handle.
                     if (m_map ==null || !m_map.IsValid || !m_map.IsHandleCreated)
                     {
+                        m_progressThread = null;
                         return;
                     }
 
