@@ -446,7 +446,7 @@ namespace ESRI.ArcGIS.Mobile
             if (m_showNumericSeparator)
                 m_scaleText.Append(m_roundScale.ToString("N", m_culturalInfo));
             else
-                m_scaleText.Append(m_roundScale.ToString("N" + numDigitsAfterDecimalSeparator));
+                m_scaleText.Append(m_roundScale.ToString("F" + numDigitsAfterDecimalSeparator));
             m_scaleText.Append(" " + m_scaleUnitString);
             m_currentScaleBarScale = m_roundScale;
         }
