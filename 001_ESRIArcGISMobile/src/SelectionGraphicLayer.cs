@@ -108,7 +108,11 @@ namespace ESRI.ArcGIS.Mobile
     private void GeometryListChanged(object sender, ListChangedEventArgs e)
     {
       // The whole current map extent is reported, not the bounds of the geometry that changed.
-      // This throws if the layer has no map yet.
+      // Nothing is reported if the layer has no map yet.
+      if (Map == null)
+      {
+        return;
+      }
       OnDataChanged(new DataChangedEventArgs(Map.GetExtent()));
     }
     #endregion
