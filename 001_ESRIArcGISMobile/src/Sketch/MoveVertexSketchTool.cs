@@ -282,6 +282,8 @@ namespace ESRI.ArcGIS.Mobile.Sketch
                     // nothing to rubberband with fewer than three coordinates...
                     if (Geometry.CurrentPart.Count < 3)
                         return null;
+                    if (Geometry.CurrentCoordinateIndex == Geometry.CurrentPart.Count - 1)
+                        return Geometry.CurrentPart[1];
                     return Geometry.CurrentPart[Geometry.CurrentCoordinateIndex + 1];
                 default:
                     return null;
