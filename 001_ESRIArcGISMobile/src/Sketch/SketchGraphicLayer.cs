@@ -441,6 +441,11 @@ namespace ESRI.ArcGIS.Mobile.Sketch
                     }
                     m_selectedVertexSymbol = null;
 
+                    if (m_geometry != null)
+                    {
+                        m_geometry.GeometryChanged -= OnGeometryChanged;
+                        m_geometry.CurrentCoordinateIndexChanged -= OnGeometryCurrentVertexChanged;
+                    }
                     m_geometry = null;
                 }
             }
