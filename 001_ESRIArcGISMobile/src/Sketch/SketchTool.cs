@@ -398,6 +398,8 @@ namespace ESRI.ArcGIS.Mobile.Sketch
                 return;
 
             Geometry = SketchGraphicLayer.Geometry;
+            if (Geometry != null)
+                Geometry.CurrentCoordinateIndexChanged += OnSketchGeometryCurrentCoordinateChanged;
             SketchGraphicLayer.GeometrySet += OnSketchGeometrySet;
             InvalidateMap();
         }
@@ -408,6 +410,8 @@ namespace ESRI.ArcGIS.Mobile.Sketch
                 return;
 
             SketchGraphicLayer.GeometrySet -= OnSketchGeometrySet;
+            if (Geometry != null)
+                Geometry.CurrentCoordinateIndexChanged -= OnSketchGeometryCurrentCoordinateChanged;
             Geometry = null;
             SketchGraphicLayer = null;
         }
@@ -1003,7 +1007,7 @@ namespace ESRI.ArcGIS.Mobile.Sketch
         {
             // Returns the last coordinate of the current part, or null when there is no current
             // part or it is empty.
-            if (Geometry.CurrentPart == null)
+            if (Geometry == null || Geometry.CurrentPart == null)
                 return null;
 
             int pointCount = Geometry.CurrentPart.Count;

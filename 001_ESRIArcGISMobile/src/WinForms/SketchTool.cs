@@ -347,6 +347,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
             SketchGraphicLayer = (SketchGraphicLayer)map.MapGraphicLayers.GetFirstLayerOfType(typeof(SketchGraphicLayer));
             if (SketchGraphicLayer == null) return;
             Geometry = SketchGraphicLayer.Geometry;
+            if (Geometry != null) Geometry.CurrentCoordinateIndexChanged += OnSketchGeometryCurrentCoordinateChanged;
             SketchGraphicLayer.GeometrySet += OnSketchGeometrySet;
             InvalidateMap();
         }
@@ -355,6 +356,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         {
             if (SketchGraphicLayer == null) return;
             SketchGraphicLayer.GeometrySet -= OnSketchGeometrySet;
+            if (Geometry != null) Geometry.CurrentCoordinateIndexChanged -= OnSketchGeometryCurrentCoordinateChanged;
             Geometry = null;
             SketchGraphicLayer = null;
         }
@@ -836,7 +838,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
 
         private Coordinate GetLastCoordinate()
         {
-            if (Geometry.CurrentPart == null) return null;
+            if (Geometry == null || Geometry.CurrentPart == null) return null;
             int count = Geometry.CurrentPart.Count;
             if (count == 0) return null;
 
