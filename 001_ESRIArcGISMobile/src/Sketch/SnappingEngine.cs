@@ -157,7 +157,7 @@ namespace ESRI.ArcGIS.Mobile.Sketch
             {
                 if (null != agent)
                 {
-                    SnappingResult r = agent.Snap(coordinateToSnap, true, Tolerance, ToleranceUnits);
+                    SnappingResult r = agent.Snap(coordinateToSnap, singleHit, Tolerance, ToleranceUnits);
                     if (null != r)
                     {
                         return r;
