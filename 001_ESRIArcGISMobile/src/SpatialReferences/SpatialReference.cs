@@ -1304,7 +1304,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                 // Convert coordinate
                 coordinate.X = br.ReadDouble();
                 coordinate.Y = br.ReadDouble();
-                ToWgs84(coordinate);
+                coordinate = ToWgs84(coordinate);
                 bw.Write(coordinate.X);
                 bw.Write(coordinate.Y);
                 bufferEsriShape = ms.ToArray();
@@ -1316,14 +1316,14 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                 // Convert coordinate
                 coordinate.X = br.ReadDouble();
                 coordinate.Y = br.ReadDouble();
-                ToWgs84(coordinate);
+                coordinate = ToWgs84(coordinate);
                 bw.Write(coordinate.X);
                 bw.Write(coordinate.Y);
 
                 // Convert coordinate
                 coordinate.X = br.ReadDouble();
                 coordinate.Y = br.ReadDouble();
-                ToWgs84(coordinate);
+                coordinate = ToWgs84(coordinate);
                 bw.Write(coordinate.X);
                 bw.Write(coordinate.Y);
               }
@@ -1356,7 +1356,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                   // Convert coordinate
                   coordinate.X = br.ReadDouble();
                   coordinate.Y = br.ReadDouble();
-                  ToWgs84(coordinate);
+                  coordinate = ToWgs84(coordinate);
                   bw.Write(coordinate.X);
                   bw.Write(coordinate.Y);
                 }
@@ -1374,7 +1374,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                   // Convert coordinate
                   coordinate.X = br.ReadDouble();
                   coordinate.Y = br.ReadDouble();
-                  ToWgs84(coordinate);
+                  coordinate = ToWgs84(coordinate);
                   bw.Write(coordinate.X);
                   bw.Write(coordinate.Y);
                 }
