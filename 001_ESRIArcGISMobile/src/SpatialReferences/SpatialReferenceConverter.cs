@@ -68,6 +68,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
             this.SpatialReference1 = SpatialReference.CreateWgs84SpatialReference();
             this.SpatialReference2 = spatialReference2;
             this.GeoTransformation = geoTransfromation;
+            _geoTransformationIsForward = this.GeoTransformation.IsForward(this.SpatialReference1);
         }
 
         // for optimized WGS84 converter
