@@ -121,10 +121,9 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                     return unitFind;
 
                 var newUnit = new Unit(factoryCode);
-                // The entry is stored under the code the new unit reports, not the code that was
-                // asked for. Any code up to 9000 becomes a unit with code 0, so looking up such a
-                // code again never hits the cache and builds a fresh instance each time.
-                s_unitCollection[newUnit.FactoryCode] = newUnit;
+                // The entry is stored under the code that was asked for, not the code the new unit
+                // reports, so a unit that reports code 0 does not replace the cached Unknown entry.
+                s_unitCollection[factoryCode] = newUnit;
 
                 return newUnit;
             }
@@ -518,7 +517,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
                 return FromUnitToUnit(sourceUnit.MeterUnitFactor * value, Unit.Meter, targetUnit);
 
             //Assuming Geographic unit is degree, 1 degree nearly = 111194.87222222223 meters
-            var valueInMeter = value * sourceUnit.Factor / targetUnit.MeterUnitFactor;
+            var valueInMeter = value * sourceUnit.Factor / Unit.Degree.MeterUnitFactor;
             return FromUnitToUnit(valueInMeter, Unit.Degree, targetUnit);
         }
 
