@@ -222,7 +222,9 @@ namespace ESRI.ArcGIS.Mobile
             }
             // Reads consecutive PaintOperation elements and stops at the first start element with
             // any other name.
-            while (reader.Read())
+            bool isEmpty = reader.IsEmptyElement;
+            reader.Read();
+            while (!isEmpty && !reader.EOF && reader.MoveToContent() != System.Xml.XmlNodeType.EndElement)
             {
                 if (reader.IsStartElement())
                 {
@@ -259,6 +261,14 @@ namespace ESRI.ArcGIS.Mobile
                     Add(po);
                     reader.ReadEndElement();// Read end of 'PaintOperation'
                 }
+                else
+                {
+                    reader.Read();
+                }
+            }
+            if (!isEmpty && reader.NodeType == System.Xml.XmlNodeType.EndElement)
+            {
+                reader.ReadEndElement();
             }
         }
 
