@@ -698,6 +698,11 @@ namespace ESRI.ArcGIS.Mobile.WPF {
             // with null first.
             this.DrawingGeometries[index] = drawingGeometry;
             this.Vertices[index] = vertices;
+            if (((geometry != null) 
+                        && Object.ReferenceEquals(geometry, this._currentGeometry))) {
+                this.SelectedDrawingGeometry = drawingGeometry;
+                this.SelectedVertexes = vertices;
+            }
         }
         
         private void OnGeometryChanged(object sender, GeometryChangedEventArgs e) {
@@ -768,7 +773,7 @@ namespace ESRI.ArcGIS.Mobile.WPF {
                         return;
                     }
                     if (((this._currentGeometry != null) 
-                                && (Object.ReferenceEquals(this._currentGeometry, value) == false))) {
+                                && Object.ReferenceEquals(this._currentGeometry, geometry))) {
                         this._currentGeometry.CurrentCoordinateIndexChanged -= new System.EventHandler(this.OnGeometryCurrentVertexChanged);
                         this._currentGeometry.GeometryChanged -= new System.EventHandler<GeometryChangedEventArgs>(this.OnGeometryChanged);
                     }
