@@ -110,6 +110,8 @@ namespace ESRI.ArcGIS.Mobile.WPF
         {
             // Pans and zooms move the fix in client space even with no new GPS data, so the marker
             // is re-projected here.
+            if (_coordinate == null || _coordinate.IsEmpty)
+                return;
             var clientPoint = _map.ToClient(_coordinate);
             SetLocation(clientPoint);
         }
