@@ -522,6 +522,10 @@ namespace ESRI.ArcGIS.Mobile.WPF
         private Envelope GetZoomInExtent(int x, int y, int width, int height)
         {
             Envelope newExtent = this.ToMap(new System.Drawing.Rectangle(x, y, width, height));
+            if (newExtent == null)
+            {
+                return null;
+            }
 
             Envelope normalizedExtent = this.NormalizeExtent(newExtent);
 
@@ -1749,6 +1753,10 @@ namespace ESRI.ArcGIS.Mobile.WPF
             // A release during a running fade is ignored when animations are on.
             if (EnableNavigationAnimations && _isAnimationRunning)
             {
+                if (this.mapcanvas.IsMouseCaptured)
+                {
+                    this.mapcanvas.ReleaseMouseCapture();
+                }
                 return;
             }
             try
