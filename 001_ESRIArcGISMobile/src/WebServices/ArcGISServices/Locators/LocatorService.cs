@@ -37,13 +37,14 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.Locators
 
       var se = new JavaScriptSerializer();
 
-      // The address fields go into the query string as given, with no URL encoding, so a field
-      // holding '&', '#' or a space changes the request.
+      // The address fields are URL encoded before going into the query string, so a field
+      // holding '&', '#' or a space stays a single value.
       HttpWebRequest req =
         (HttpWebRequest)
         WebRequest.Create(GeoCodeServiceUrl +
                           string.Format("?Address={0}&City={1}&State={2}&Zip={3}&Zip4={4}&Country={5}&outFields=&f=json",
-                                        address.Address, address.City, address.State, address.Zip, address.Zip4, address.Country));
+                                        EncodeQueryValue(address.Address), EncodeQueryValue(address.City), EncodeQueryValue(address.State),
+                                        EncodeQueryValue(address.Zip), EncodeQueryValue(address.Zip4), EncodeQueryValue(address.Country)));
       // Timeout is in milliseconds, so 60000 is one minute; a timeout makes GetResponse throw.
       req.Timeout = 60000;
       // GetResponse sits outside the try, so if it throws there is no response to close.
@@ -68,6 +69,11 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.Locators
         return result.Candidates;
 
       return null;
+    }
+
+    private static string EncodeQueryValue(object value)
+    {
+      return value == null ? string.Empty : System.Uri.EscapeDataString(value.ToString());
     }
 
     public AddressResult FindAddress(Coordinate coordinate, int searchDistance)
