@@ -150,6 +150,8 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices
       {
         _readSyncEvent.Close();
         _writeSyncEvent.Close();
+        _readSyncEvent = new ManualResetEvent(true);
+        _writeSyncEvent = new ManualResetEvent(true);
       }
       
       // Done
@@ -328,12 +330,13 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices
       }
       catch (WebException webException)
       {
-        // The cast assumes the WebException carries an HTTP response. Exceptions other than 403
-        // are swallowed and leave the previous token in place.
-        if (((HttpWebResponse)webException.Response).StatusCode == HttpStatusCode.Forbidden)
+        // A 403 response is reported as a token credential error; any other failure is rethrown.
+        HttpWebResponse httpResponse = webException.Response as HttpWebResponse;
+        if (httpResponse != null && httpResponse.StatusCode == HttpStatusCode.Forbidden)
         {
           throw new TokenCredentialException(webException.Message, (int)HttpStatusCode.Forbidden);
         }
+        throw;
       }
     }
     
@@ -395,7 +398,14 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices
       // request can be retried.
       if (webException.StatusCode == 498 || webException.StatusCode == 499)
       {
-        GenerateToken();
+        try
+        {
+          GenerateToken();
+        }
+        catch (WebException)
+        {
+          return false;
+        }
         return true;
       }
       return false;
