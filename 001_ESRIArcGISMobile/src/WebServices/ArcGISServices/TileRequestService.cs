@@ -29,6 +29,9 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
         private RequestErrorDelegate _requesterrorCallBack;
         private TileRetrievedDelegate _retrievedCallBack;
         private RequestExceptionHandlerDelegate _exceptionHandlerCallBack;
+        private readonly RequestErrorDelegate _initialRequestErrorCallBack;
+        private readonly TileRetrievedDelegate _initialRetrievedCallBack;
+        private readonly RequestExceptionHandlerDelegate _initialExceptionHandlerCallBack;
         /// <summary>
         /// Counts consecutive failed tile requests. When it goes past 3 the service pauses itself,
         /// and Continue resets it to 0.
@@ -50,6 +53,9 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
             _requesterrorCallBack = requesterrorCallBack;
             _retrievedCallBack = retrievedCallBack;
             _exceptionHandlerCallBack = exceptionHandlercallBack;
+            _initialRequestErrorCallBack = requesterrorCallBack;
+            _initialRetrievedCallBack = retrievedCallBack;
+            _initialExceptionHandlerCallBack = exceptionHandlercallBack;
         }
 
         /// <summary>
@@ -62,6 +68,9 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
             if (!_isStarted)
             {
                 _stopThread = false;
+                _requesterrorCallBack = _initialRequestErrorCallBack;
+                _retrievedCallBack = _initialRetrievedCallBack;
+                _exceptionHandlerCallBack = _initialExceptionHandlerCallBack;
                 _numberOfTileRequestErrors = 0;
                 _isStarted = true;
                 _requests = new Queue<TileRequest>();
@@ -232,6 +241,7 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
                                     break;
                                 }
                                 int statusCode = (int)exWebResponse.StatusCode;
+                                exWebResponse.Close();
                                 var handleEx = new TokenCredentialException(ex.Message, statusCode, ex.InnerException);
                                 // When the handler returns true (for example after refreshing a
                                 // token), the same URL is retried. numTries limits this to 3
