@@ -108,7 +108,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
             // (squared distance over 25). For example, a 3,4 move gives 25 and still draws
             // feedback, while 4,4 gives 32 and pans. Once started, the pan continues until
             // release.
-            if (_panInProgress || (this.AllowPanning && SquareDistance(_mouseDownPt.X, _mouseDownPt.Y, e.X, e.Y) > 25))
+            if (_panInProgress || (this.AllowPanning && _isMouseDown && e.Button == MouseButtons.Left && SquareDistance(_mouseDownPt.X, _mouseDownPt.Y, e.X, e.Y) > 25))
             {
                 if (!(this.Map as IIMap).IsInitialized )
                     return;
