@@ -209,6 +209,7 @@ namespace ESRI.ArcGIS.Mobile.MapActions
             Map.SuspendOnPaint = false;
 
             ActionInProgress = false;
+            Map.Invalidate();
             // Completed fires before CapturedEnvelope or CapturedPoint, and all results are
             // already stored when any of these is raised.
             OnStatusChanged(DragRectangleMapAction.Completed);

@@ -87,6 +87,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         return;
 
       ActionInProgress = false;
+      Map.Invalidate();
 
       // A press and release at the same pixel counts as a point. Only the captured result is set,
       // and the other one is cleared.
