@@ -1501,8 +1501,9 @@ namespace ESRI.ArcGIS.Mobile.WinForms
         /// <param name="eventArgs">An <see cref="EventArgs"/> that contains the event data.</param>
         protected override void OnHandleCreated(EventArgs eventArgs)
         {
-            // The base is not called, so the HandleCreated event is never raised for this control.
+            // The flag is set before the base raises the HandleCreated event.
             _handleCreated = true;
+            base.OnHandleCreated(eventArgs);
         }
 
         /// <summary>
