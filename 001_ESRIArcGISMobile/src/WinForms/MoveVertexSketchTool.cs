@@ -321,8 +321,12 @@ namespace ESRI.ArcGIS.Mobile.WinForms
           {
             return null;
           }
-           // No bounds check here: it relies on the current index being below the last coordinate
-           // of the part.
+           // At the last coordinate of a polygon part, the next vertex is index 1, skipping the
+           // first coordinate, mirroring the previous-vertex rule of the first anchor.
+           if (Geometry.CurrentCoordinateIndex >= Geometry.CurrentPart.Count - 1)
+           {
+             return Geometry.CurrentPart[1];
+           }
            return Geometry.CurrentPart[Geometry.CurrentCoordinateIndex + 1];
         default:
           return null;
