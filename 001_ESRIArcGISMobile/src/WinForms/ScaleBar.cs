@@ -755,7 +755,8 @@ namespace ESRI.ArcGIS.Mobile.WinForms
 
             // Ticks while no sync is running, or before the map has a handle, leave the indicator
             // unchanged.
-            if (!Map.IsValid || !Map.IsHandleCreated || !_progressReporting)
+            Map map = Map;
+            if (map == null || !map.IsValid || !map.IsHandleCreated || !_progressReporting)
             {
                 return;
             }
@@ -781,7 +782,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
                 _progressRectangle.X += 3;
             }
 
-            ((Control)Map).Invalidate(_barRectangle);
+            ((Control)map).Invalidate(_barRectangle);
         }
 
         private void StartProgressRendering()
@@ -820,6 +821,7 @@ namespace ESRI.ArcGIS.Mobile.WinForms
 
             // Detaching first keeps map events from reaching handlers after the brushes and font
             // below are disposed.
+            StopProgressRendering();
             DetachFromMap();
 
             if (BarBrush != null) BarBrush.Dispose();
