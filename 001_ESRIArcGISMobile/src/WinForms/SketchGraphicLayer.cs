@@ -288,6 +288,12 @@ namespace ESRI.ArcGIS.Mobile.WinForms
 
                 SelectedVertexSymbol = null;
 
+                if (_geometry != null)
+                {
+                    _geometry.GeometryChanged -= OnGeometryChanged;
+                    _geometry.CurrentCoordinateIndexChanged -= OnGeometryCurrentVertexChanged;
+                }
+
                 _geometry = null;
             }
             finally
