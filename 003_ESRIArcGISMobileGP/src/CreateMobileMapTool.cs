@@ -37,8 +37,8 @@ namespace ESRI.ArcGIS.Mobile.GP
 
         private IGPUtilities m_gpUtilities;
         /// <summary>
-        /// Set only in UpdateParameters. Execute writes its derived output through this array, so
-        /// it is null if Execute runs before UpdateParameters has been called on this instance.
+        /// Set only in UpdateParameters, so it is null until UpdateParameters has been called on
+        /// this instance.
         /// </summary>
         private IArray m_params;
 
@@ -394,8 +394,8 @@ namespace ESRI.ArcGIS.Mobile.GP
 
         /// <summary>
         /// Reads the parameters by index, prepares the output folder, copies the template, then
-        /// runs the extraction. Any exception is only logged and execution returns quietly, so the
-        /// tool does not report a failure through the messages.
+        /// runs the extraction. Any exception is logged and reported as an abort through the
+        /// messages.
         /// </summary>
         public void Execute(IArray paramvalues, ITrackCancel trackcancel, IGPEnvironmentManager envMgr, IGPMessages message)
         {
@@ -542,7 +542,7 @@ namespace ESRI.ArcGIS.Mobile.GP
                 Utility.Extract(path, mobileCachePath, mapSchemaOnly, extent, layers, version, message, envMgr, trackcancel);
 
                 // save the output folder to the output param
-                IGPParameterEdit3 gpout1 = (IGPParameterEdit3)m_params.get_Element(6);
+                IGPParameterEdit3 gpout1 = (IGPParameterEdit3)paramvalues.get_Element(6);
                 IGPValue gpval2 = m_gpUtilities.UnpackGPValue(gpout1);
                 gpval2.SetAsText(output);
             }
@@ -551,6 +551,7 @@ namespace ESRI.ArcGIS.Mobile.GP
                 Utility.Log("execute catch");
                 Utility.Log(ex.Message);
                 Utility.Log(ex.StackTrace);
+                message.AddAbort(ex.Message);
                 return;
             }
             Utility.Log("execute end");
