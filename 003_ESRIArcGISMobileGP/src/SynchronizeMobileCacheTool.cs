@@ -372,7 +372,7 @@ namespace ESRI.ArcGIS.Mobile.GP
 
       /// <summary>
       /// Reads the parameters by index, returns early when neither upload nor download is chosen or
-      /// when no layer is selected, then synchronizes. Any exception is only logged, and the
+      /// when no layer is selected, then synchronizes. Any exception is logged and reported as an error, and the
       /// progressor is always hidden.
       /// </summary>
       public void Execute(ESRI.ArcGIS.esriSystem.IArray paramvalues, ESRI.ArcGIS.esriSystem.ITrackCancel trackcancel, ESRI.ArcGIS.Geoprocessing.IGPEnvironmentManager envMgr, ESRI.ArcGIS.Geodatabase.IGPMessages message)
@@ -462,8 +462,9 @@ namespace ESRI.ArcGIS.Mobile.GP
           }
           catch (Exception e)
           {
-              // Errors are logged but not passed to the geoprocessing messages, so the caller sees
-              // no failure.
+              // Errors are logged and passed to the geoprocessing messages, so the caller sees
+              // the failure.
+              message.AddError(0, e.Message);
               Utility.Log("execute catch");
               Utility.Log(e.Message);
               Utility.Log(e.StackTrace);
