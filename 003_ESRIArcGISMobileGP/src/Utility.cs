@@ -84,6 +84,7 @@ namespace ESRI.ArcGIS.Mobile.GP
       MobileDesktopConnection mdc = new MobileDesktopConnection();
       try
       {
+        System.IO.Directory.CreateDirectory(tempPackageFolder);
         try
         {
           mdc.Initialize(mapDoc, tempPackageFolder);
@@ -419,8 +420,8 @@ namespace ESRI.ArcGIS.Mobile.GP
 
 
 
-        // Failures thrown while applying the server package are only logged, so the layer still
-        // counts as downloaded and attachment download still runs.
+        // Failures thrown while applying the server package are logged and the layer counts as
+        // not downloaded.
         try
         {
           Utility.Log("Start Sync Data package to mc");
@@ -458,6 +459,7 @@ namespace ESRI.ArcGIS.Mobile.GP
         catch (Exception e)
         {
           Utility.Log(e.ToString());
+          return false;
         }
 
         //download attachment
