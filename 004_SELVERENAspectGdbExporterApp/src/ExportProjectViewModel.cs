@@ -120,7 +120,11 @@ namespace SELVEREN.Aspect.GdbExporterApp
             }
             set
             {
+                var partTypes = Exporter.ExportPartTypeList;
+                var coverages = Exporter.ExportCoverageList;
                 SetExportFileType(value);
+                Exporter.ExportPartTypeList = partTypes;
+                Exporter.ExportCoverageList = coverages;
                 RaisePropertyChanged("CurrentExportMode");
             }
         }
@@ -563,6 +567,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             }
 
             _waitingForCancel = false;
+            ExportComplete = false;
             _exportLog = string.Empty;
             Overwrite = false;
             ProgressValue = 0;
