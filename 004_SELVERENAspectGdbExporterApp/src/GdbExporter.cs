@@ -294,10 +294,12 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                 field.Type = esriFieldType.esriFieldTypeString;
                                 break;
                             case AttributeDataType.Integer:
+                                field.IsNullable = true;
                                 field.Length = 9;
                                 field.Type = esriFieldType.esriFieldTypeInteger;
                                 break;
                             case AttributeDataType.Double:
+                                field.IsNullable = true;
                                 field.Length = 9;
                                 field.Type = esriFieldType.esriFieldTypeDouble;
                                 break;
@@ -899,9 +901,9 @@ namespace SELVEREN.Aspect.GdbExporterApp
         private MultiPointShapeBuffer ConvertMultiPointToMultiPointShapeBuffer(Multipoint geometry)
         {
             var shapeBuffer = new MultiPointShapeBuffer();
-            // The buffer is set up as MultipointZ, while the feature class declares HasZ false;
-            // only x and y are written.
-            shapeBuffer.Setup(ShapeType.MultipointZ, geometry.Coordinates.Count);
+            // The buffer is set up as Multipoint, matching the feature class, which declares HasZ
+            // false; only x and y are written.
+            shapeBuffer.Setup(ShapeType.Multipoint, geometry.Coordinates.Count);
             var points = shapeBuffer.Points;
             // points is a copy of the buffer's array, so it is assigned back afterwards.
             for (int i = 0; i < geometry.Coordinates.Count; i++)
@@ -972,11 +974,12 @@ namespace SELVEREN.Aspect.GdbExporterApp
             var points = shapeBuffer.Points;
             var currentPointIndex = 0;
             var partIndex = 0;
+            var partOffsets = shapeBuffer.Parts;
             foreach (var part in polyline.Parts)
             {
-                // Unlike the polygon path, offsets are written through the Parts property
-                // directly; this relies on it returning the live array rather than a copy.
-                shapeBuffer.Parts[partIndex] = currentPointIndex;
+                // Offsets are written into a copy of the Parts array, which is assigned back
+                // afterwards, as with the points.
+                partOffsets[partIndex] = currentPointIndex;
                 foreach (var point in part)
                 {
                     points[currentPointIndex].x = point.X;
@@ -989,6 +992,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
             // Setup
             shapeBuffer.Points = points;
+            shapeBuffer.Parts = partOffsets;
             shapeBuffer.CalculateExtent();
 
             return shapeBuffer;
