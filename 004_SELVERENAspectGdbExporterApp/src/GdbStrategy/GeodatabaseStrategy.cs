@@ -47,6 +47,7 @@ namespace SELVEREN.Aspect.GdbExporterApp.GdbStrategy
             switch (_access)
             {
                 case GeodatabaseAccess.Create:
+                    bool wasCreated = _hasBeenCreated;
                     try
                     {
                         if (_hasBeenCreated)
@@ -62,7 +63,7 @@ namespace SELVEREN.Aspect.GdbExporterApp.GdbStrategy
                         // The flag can be stale if the geodatabase was removed; in that case it is
                         // cleared and creation tried again. Any other failure falls back to
                         // opening the path.
-                        if (_hasBeenCreated && ex.Message.ToLower().Contains("cannot find"))
+                        if (wasCreated && ex.Message.ToLower().Contains("cannot find"))
                         {
                             _hasBeenCreated = false;
                             return AccessGeodatabase();
