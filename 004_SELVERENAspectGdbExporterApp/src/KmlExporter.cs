@@ -661,10 +661,12 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                 {
                                     // serialize the bitmap to the stream
                                     var bin = SerializeImage(image);
-                                    // Dictionary.Add throws if the same relative path is added
-                                    // twice. _kmzFiles is also written from several parallel
-                                    // workers without a lock.
-                                    _kmzFiles.Add(imageFileRelativePath, bin);
+                                    // _kmzFiles is shared by the parallel workers, so writes take
+                                    // its lock; a repeated relative path replaces the earlier entry.
+                                    lock (_kmzFiles)
+                                    {
+                                        _kmzFiles[imageFileRelativePath] = bin;
+                                    }
                                 }
                                 else
                                 {
@@ -673,10 +675,21 @@ namespace SELVEREN.Aspect.GdbExporterApp
                             }
                             catch (Exception exc)
                             {
-                                // The retry always writes to disk, even when exporting as KMZ.
+                                // The retry writes to the same target as the first attempt.
                                 Thread.Sleep(200);
                                 SELVEREN.Common.Logging.ErrorLogger.Warn("Failed to save icon during kml export", exc);
-                                image.Save(filename, ImageFormat.Bmp);
+                                if (ExportAsKmz)
+                                {
+                                    var retryBin = SerializeImage(image);
+                                    lock (_kmzFiles)
+                                    {
+                                        _kmzFiles[imageFileRelativePath] = retryBin;
+                                    }
+                                }
+                                else
+                                {
+                                    image.Save(filename, ImageFormat.Bmp);
+                                }
                             }
                 
                         
@@ -794,7 +807,10 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 {
                     // serialize the bitmap to the stream
                     var bin = SerializeImage(image);
-                    _kmzFiles.Add(imageFileRelativePath, bin);
+                    lock (_kmzFiles)
+                    {
+                        _kmzFiles[imageFileRelativePath] = bin;
+                    }
                 }
                 else
                 {
@@ -812,7 +828,10 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     if (ExportAsKmz)
                     {
                         var bin = SerializeImage(image);
-                        _kmzFiles.Add(imageFileRelativePath, bin);
+                        lock (_kmzFiles)
+                        {
+                            _kmzFiles[imageFileRelativePath] = bin;
+                        }
                     }
                     else
                     {
@@ -831,7 +850,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             // We need a relative path here so kmz files know how to find their own images. 
             // KML handles a relative path as a relative path inside a kmz file. 
             // but requires a single "./" on a kml file when you open it in the same folder
-            var relativeFileName = Path.GetFileName(filename);
+            var relativeFileName = ExportAsKmz ? imageFileRelativePath : Path.Combine("Images", Path.GetFileName(filename));
             return relativeFileName;
         }
 
@@ -1068,11 +1087,11 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
                 // make symbol from feature type settings
                 var symbolSettings = SymbolSettings.New();
-                // SymbolSettings.New() decides whether the type's own settings replace the fresh
-                // defaults.
-                if (symbolSettings.Key != Key.Empty)
+                // The type's own settings replace the fresh defaults when the type has a settings
+                // key.
+                if (partType.SymbolSettingsKey != Key.Empty)
                 {
-                    symbolSettings = _projectStorage.GetSymbolSettings(partType.SymbolSettingsKey);
+                    symbolSettings = _projectStorage.GetSymbolSettings(partType.SymbolSettingsKey) ?? symbolSettings;
                 }
                 var style = GetStyleFromSymbolSettings(symbolSettings, coverageFolder.Name,
                                                        coverageGeometryType);
