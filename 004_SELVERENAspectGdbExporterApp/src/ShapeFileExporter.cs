@@ -482,8 +482,9 @@ namespace SELVEREN.Aspect.GdbExporterApp
             if (filenameNoExtension != null && directoryPath != null)
             {
                 // The pattern gathers every sidecar of the shapefile (.shp, .shx, .dbf, .prj)
-                // sharing the base name; a zip left by an earlier run with that name would also
-                // match.
+                // sharing the base name; a zip left by an earlier run with that name is removed
+                // first so it is not gathered.
+                File.Delete(Path.Combine(directoryPath, filenameNoExtension + ".zip"));
                 string[] files = Directory.GetFiles(directoryPath, filenameNoExtension + ".*");
 
                 using (ZipFile zip = new ZipFile())
