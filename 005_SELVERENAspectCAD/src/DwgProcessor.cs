@@ -93,8 +93,9 @@ namespace SELVEREN.Aspect.CAD
         /// </summary>
         public void Dispose()
         {
-            // Throws if no drawing was ever created or opened, because _curDwg is still null then.
-            _curDwg.Dispose();
+            // Nothing is released if no drawing was ever created or opened, because _curDwg is still null then.
+            if (_curDwg != null)
+                _curDwg.Dispose();
         }
 
         /// <summary>
@@ -658,7 +659,12 @@ namespace SELVEREN.Aspect.CAD
                 catch (System.Exception ex)
                 {
                     // _curDwg is already assigned before ReadDwgFile runs, so after a failed read
-                    // alreadyInUse reports a drawing as open.
+                    // it is released and cleared here, and alreadyInUse does not report it as open.
+                    if (_curDwg != null)
+                    {
+                        _curDwg.Dispose();
+                        _curDwg = null;
+                    }
                     MessageBox.Show("Error Reading Database file." + ex);
                 }
 
