@@ -77,11 +77,19 @@ namespace SELVEREN.Aspect.CAD
             //Get the current DWG part to start with.
             SpatialFeatureType dwgPartType = projStorage.GetFeatureLayer(new LayerKey(userNamedlayer, Guid.Empty));
 
+            //A mixed list is rejected before anything in storage is changed.
+            foreach (EntityGeometry entityData in entities)
+            {
+                if (entityData.AspectType != entities[0].AspectType)
+                {
+                    return false;
+                }
+            }
+
             //If there is already a part here, remove it.
             if (dwgPartType != null)
             {
-                // An existing layer with this name is replaced, not added to. Its old features go
-                // away even if the import then stops early.
+                // An existing layer with this name is replaced, not added to.
                 projStorage.Remove(dwgPartType);
             }
 
@@ -98,8 +106,7 @@ namespace SELVEREN.Aspect.CAD
                 //Check to see if any of the features are different somehow. If they are then return false.
                 if (CurrentEntityType != entityData.AspectType)
                 {
-                    // A mixed list ends the import partway, leaving the entities added so far in
-                    // storage under the new layer.
+                    // A mixed list is already rejected above, before storage is changed.
                     return false;
                 }
                 switch (entityData.AspectType)
@@ -147,9 +154,8 @@ namespace SELVEREN.Aspect.CAD
                 };
                 ProgressChanged(this, args);
             }
-            // False is returned on every path, including a full import, so callers cannot use the
-            // return value to tell success.
-            return false;
+            // True is returned once every entity has been processed.
+            return true;
         }
 
         #endregion
