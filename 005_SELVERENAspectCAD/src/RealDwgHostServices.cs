@@ -248,8 +248,8 @@ namespace SELVEREN.Aspect.CAD
         // Determines whether the given filePath is a valid URL.
         public override bool IsUrl(string filePath)
         {
-            // Relative strings also pass, so most plain paths count as URLs here.
-            return Uri.IsWellFormedUriString(filePath, UriKind.RelativeOrAbsolute);
+            // Only absolute strings pass, so plain relative paths do not count as URLs here.
+            return Uri.IsWellFormedUriString(filePath, UriKind.Absolute);
         }
 
         // Returns the source URL that was used to get the given local file during a call to GetRemoteFile. 
@@ -265,9 +265,8 @@ namespace SELVEREN.Aspect.CAD
                 }
             }
 
-            // new Uri on an empty string throws UriFormatException, so a local file with no entry
-            // ends in an exception, not an empty result.
-            return new Uri("");
+            // A local file with no entry gives no result.
+            return null;
         }
         #endregion
 
