@@ -493,6 +493,10 @@ namespace C1.WPF.Accordion
         {
             (element as C1Expander)!.IsExpandedChanged -= new EventHandler<C1.WPF.Core.PropertyChangedEventArgs<bool>>(OnIsItemExpandedChanged);
             var dependencyObjectElement = (element as DependencyObject)!;
+            if (this._expanded == element)
+            {
+                this._expanded = null;
+            }
 
             base.ClearContainerForItemOverride(element, item);
 
