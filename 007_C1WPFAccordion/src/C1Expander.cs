@@ -317,6 +317,7 @@ namespace C1.WPF.Accordion
             // IsExpanded.
             if (!IsExpandable)
             {
+                _elementExpandButton.IsChecked = IsExpanded;
                 return;
             }
 
