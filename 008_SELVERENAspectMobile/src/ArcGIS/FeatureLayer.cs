@@ -39,7 +39,8 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 				// The redraw area starts with the old selection, so that part is repainted without
 				// its highlight.
 				Envelope changedExtent = null;
-				if(this._selectedPart != null && this._partsGeometryMap.ContainsKey(this._selectedPart))
+				if(this._selectedPart != null && this._partsGeometryMap.ContainsKey(this._selectedPart) &&
+				   this._partsGeometryMap[this._selectedPart] != null)
 				{
 					changedExtent = this._partsGeometryMap[this._selectedPart].Extent;
 				}
@@ -549,13 +550,13 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 				FeatureLabel partLabel = this._storage.GetFeatureLabel(part.Key);
 				if(partLabel != null)
 				{
-					this._partsLabelMap.Add(part.Key, partLabel.Text);
+					this._partsLabelMap[part.Key] = partLabel.Text;
 
-					this._partsLabelPositions.Add(part.Key,
+					this._partsLabelPositions[part.Key] =
 					                              partLabel.Location != null
 					                              	? new Coordinate(partLabel.Location.Coordinate.X,
 					                              	                 partLabel.Location.Coordinate.Y)
-					                              	: null);
+					                              	: null;
 				}
 			}
 
