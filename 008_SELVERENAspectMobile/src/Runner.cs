@@ -72,9 +72,10 @@ namespace SELVEREN.Aspect.Mobile
                     if (key == null)
                         return;
 
-                    if (enabled && key.GetValue("ScanCode") != null)
+                    if (enabled)
                     {
-                        key.DeleteValue("ScanCode");
+                        if (key.GetValue("ScanCode") != null)
+                            key.DeleteValue("ScanCode");
                         return;
                     }
 
