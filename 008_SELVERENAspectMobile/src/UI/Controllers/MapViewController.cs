@@ -533,10 +533,14 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             Point gpsPoint = new Point(gpsCoordinate);
 
             Point searchPoint = null;
-            // Assumes a context feature is set; OnGpsChanged is only subscribed by
-            // StartCollectingPoints, and StopCollectingPoints unsubscribes before the context
-            // feature is cleared. Geometry types other than point, polyline and polygon leave
-            // searchPoint null.
+            // The context feature can be cleared by a tap, edit or delete while collecting, so
+            // an update with no context feature is ignored. Geometry types other than point,
+            // polyline and polygon leave searchPoint null.
+            if (this._contextFeature == null)
+            {
+                return;
+            }
+
             switch (this._contextFeature.Geometry.GeometryType)
             {
                 case GeometryType.Point:
