@@ -185,9 +185,11 @@ namespace SELVEREN.Aspect.Mobile.UI.Views
                 default:
                     throw new InvalidOperationException("The specified geometry type is not supported.");
             }
-                // Empties the current part so vertices from a previous sketch are not reloaded
-                // into the new geometry.
+                // Empties the current part and the part list so vertices from a previous sketch
+                // are not reloaded into the new geometry.
                 _geometryCoordinateCollection.Clear();
+                ListOfCoordinateCollections.Clear();
+                ListOfCoordinateCollections.Add(_geometryCoordinateCollection);
         }
 
         public void RemoveSketchLayer()
