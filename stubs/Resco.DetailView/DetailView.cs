@@ -266,7 +266,7 @@ namespace Resco.Controls.DetailView
     /// <summary>
     /// A line of the detail view: a label and a value. A plain item shows its text (or its value)
     /// as static text. Its controls are the view's: a disposed item stays shown while it is in
-    /// the list, as the layer screen keeps the rows it disposes before adding the basemap rows.
+    /// the list.
     /// </summary>
     public class Item : System.ComponentModel.Component
     {

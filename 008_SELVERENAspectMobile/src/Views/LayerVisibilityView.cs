@@ -73,19 +73,33 @@ namespace SELVEREN.Aspect.Mobile.Views
 			return itemCheckBox;
 		}
 
+		private void RemoveItems(params string[] tags)
+		{
+			for (int i = detailViewMapLayers.Items.Count - 1; i >= 0; i--)
+			{
+				Item item = detailViewMapLayers.Items[i];
+				foreach (string tag in tags)
+				{
+					if (item.Name == tag || (item.Name != null && item.Name.EndsWith("_" + tag)))
+					{
+						detailViewMapLayers.Items.RemoveAt(i);
+						item.Dispose();
+						break;
+					}
+				}
+			}
+		}
+
 		private void LoadBasemapLayers(System.Collections.Generic.IEnumerable<MapLayerViewModel> layers)
 		{
 			detailViewMapLayers.SuspendLayout();
 			detailViewMapLayers.SuspendRedraw();
 
-			foreach (Item item in detailViewMapLayers.Items)
-			{
-				// Existing items are disposed but stay in the list, so the basemap header and rows
-				// are added after them.
-				item.Dispose();
-			}
+			// Existing basemap header and rows are removed and disposed; the object-layer rows
+			// stay, so the basemap header and rows are added after them.
+			RemoveItems(BasemapTag);
 
-			detailViewMapLayers.Items.Add(new Item { Text = "Basemaps", TextFont = new Font("Tahoma", 10F, FontStyle.Bold) });
+			detailViewMapLayers.Items.Add(new Item { Name = BasemapTag, Text = "Basemaps", TextFont = new Font("Tahoma", 10F, FontStyle.Bold) });
 			foreach (var layer in layers)
 			{
 				var visibilityCheckBox = GetCheckBox();
@@ -107,6 +121,8 @@ namespace SELVEREN.Aspect.Mobile.Views
 			detailViewMapLayers.SuspendLayout();
 			detailViewMapLayers.SuspendRedraw();
 
+			RemoveItems(VisibilityTag, LabelsTag);
+			int index = 0;
 			foreach (var layer in layers)
 			{
 				var visibilityCheckBox = GetCheckBox();
@@ -123,8 +139,8 @@ namespace SELVEREN.Aspect.Mobile.Views
 				labelCheckBox.NewLine = false;
 				labelCheckBox.Checked = layer.ShowLabels;
 				
-				detailViewMapLayers.Items.Add(visibilityCheckBox);
-				detailViewMapLayers.Items.Add(labelCheckBox);
+				detailViewMapLayers.Items.Insert(index++, visibilityCheckBox);
+				detailViewMapLayers.Items.Insert(index++, labelCheckBox);
 			   
 				var invokeEnableLabelCheckBox = new Action(() => detailViewMapLayers.Invoke(new Action(() => labelCheckBox.Enabled = true)));
 				var invokeDisableLabelCheckBox = new Action(() => detailViewMapLayers.Invoke(new Action(() => labelCheckBox.Enabled = false)));
