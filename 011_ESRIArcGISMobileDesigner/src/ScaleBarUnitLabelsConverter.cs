@@ -97,10 +97,19 @@ namespace ESRI.ArcGIS.Mobile.Designer
         }
 
         /// <summary>
-        /// Every value becomes its ToString text, whatever destination type is asked for.
+        /// A request for an InstanceDescriptor gets one built on the parameterless constructor;
+        /// every other non-null value becomes its ToString text.
         /// </summary>
         public override object ConvertTo(ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value, Type destinationType)
         {
+            if (destinationType == typeof(InstanceDescriptor) && value != null)
+            {
+              return new InstanceDescriptor(value.GetType().GetConstructor(Type.EmptyTypes), null, false);
+            }
+            if (value == null)
+            {
+              return base.ConvertTo(context, culture, value, destinationType);
+            }
             return value.ToString();
         }
     }
