@@ -14,7 +14,7 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
 		{
 			public int Compare( PeSynonymEntry p1, PeSynonymEntry p2 )
 			{
-				return PeDBbuiltinSynonym.compareS( p1, p2 );
+				return -PeDBbuiltinSynonym.compareS( p2, p1 );
 			}
 		}
 

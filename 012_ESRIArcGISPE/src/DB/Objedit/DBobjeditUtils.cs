@@ -281,7 +281,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
     {
         public int Compare(PeFactoryObjSynonym p1, PeFactoryObjSynonym p2)
         {
-            return PeDBobjeditUtils.compareSynS(p1, p2);
+            return -PeDBobjeditUtils.compareSynS(p2, p1);
         }
     }
 
