@@ -382,6 +382,8 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             s = s + PeDBobjeditUtils.toMacro(p.mHdr.getType(), p.mHdr.getCode(), opts);
             s = s + comma;
+            s = s + PeUtils.typeToName(p.mType);
+            s = s + comma;
             // Quotes inside the name or category are written as they are, without escaping.
             s = s + "\"" + p.mHdr.getName() + "\"";
             s = s + comma;
