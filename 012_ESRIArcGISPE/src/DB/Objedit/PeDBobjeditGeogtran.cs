@@ -39,9 +39,11 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 peFactoryObjParameterArray[index] = (PeFactoryObjParameter)null;
             int index1 = num1 + 5;
             // Parameters come as name/value pairs after the five fixed fields. An odd trailing
-            // name makes index1 + 1 run past the array.
+            // name without a value rejects the whole line.
             while (index1 < strArray.Length)
             {
+                if (index1 + 1 >= strArray.Length)
+                    return (PeFactoryObj)null;
                 int num6 = PeFactoryDefstring.macroToCode(peInteger, strArray[index1]);
                 if ((peInteger.val & 32768) != 0)
                 {
