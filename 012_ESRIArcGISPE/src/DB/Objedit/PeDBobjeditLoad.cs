@@ -155,7 +155,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 			string syn_len = tok[t+1];
 			// Only a third field beginning with t or T sets initial, so "true" and "T" set it but
 			// "yes" does not.
-			bool initial = (char.ToLower(tok[t+2][0]) == 't'); // Case insensitive compare
+			bool initial = (tok[t+2].Length > 0 && char.ToLower(tok[t+2][0]) == 't'); // Case insensitive compare
 			string long_name = (tok.Length > 3+t)? tok[t+3] : null;
 			return (new PeFactoryObjSynonym(objtype,syn_str,syn_len,long_name,initial));
 		}
