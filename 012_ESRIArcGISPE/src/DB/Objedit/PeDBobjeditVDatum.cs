@@ -168,9 +168,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
             output += PeDBobjeditUtils.toMacro(2048, p.mHdr.getCode(), opts) + s;
             output += "\"" + p.mHdr.getName() + "\"" + s;
-            // This writes the flattening, not the inverse flattening that load_ reads. A saved
-            // record therefore does not load back to the same value unless it is 0.
-            output += PeConvert.dtoa(p.mAxis) + s + PeConvert.dtoa(p.mFlattening) + q;
+            // The flattening is written back as the inverse flattening that load_ reads; 0 stays 0
+            // for a sphere.
+            output += PeConvert.dtoa(p.mAxis) + s + PeConvert.dtoa(p.mFlattening == 0.0 ? 0.0 : 1.0 / p.mFlattening) + q;
             return output;
         }
     }
@@ -245,8 +245,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                     if ((PeParmList.getType(tmp_macro) & 2) == 0)
                         return null;
                     int j = PeParmList.getIndex(tmp_macro);
-                    // The value field is read without checking that it exists, so a parameter
-                    // macro in the last field reaches past the end of parts.
+                    // A parameter macro in the last field has no value, so the record is rejected.
+                    if (loop_i + 1 >= parts.Length)
+                        return null;
                     double val = PeConvert.atod(parts[loop_i + 1]);
                     params_[j] = new PeFactoryObjParameter(tmp_macro, val);
                     loop_i += 2;
