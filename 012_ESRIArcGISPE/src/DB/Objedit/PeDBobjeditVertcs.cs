@@ -67,8 +67,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                     // The slot comes from the parameter's own index, so a repeated parameter
                     // replaces the earlier value instead of adding a second entry.
                     int pi = PeParmList.getIndex(macroParm);
-                    // If a parameter macro is the last field, j+1 is out of range and this read
-                    // throws.
+                    // A parameter macro in the last field has no value, so the line is rejected.
+                    if (j + 1 >= a.Length)
+                        return null;
                     x = PeConvert.atod(a[j+1]);
                     parms[pi] = new PeFactoryObjParameter(macroParm, x);
                     j += 2;

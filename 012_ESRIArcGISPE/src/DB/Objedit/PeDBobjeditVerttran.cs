@@ -52,6 +52,8 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 					else
 {
 					    int k = PeParmList.getIndex(parm);
+					    if (j + 1 >= fields.Length)
+						    return null;
                         // Slot 15 carries the dataset text instead of a number. save writes it
                         // back under code 100047.
                         if (k == 15)
