@@ -402,6 +402,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         // needed by BinarySearch still holds without a re-sort.
                         data.vec_data[i] = obj;
                         data.dirty_data = true;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
                     break;
                 case PeDatabase.DB_REC_CHG:
@@ -421,6 +422,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                         data.vec_chgs[i] = (PeFactoryObjCodechange)obj;
                         data.dirty_chgs = true;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
                     break;
                 case PeDatabase.DB_REC_DEP:
@@ -440,6 +442,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                         data.vec_deps[i] = (PeFactoryObjDeprecated)obj;
                         data.dirty_deps = true;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
                     break;
                 case PeDatabase.DB_REC_SYN:
@@ -459,13 +462,14 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                         }
                         data.vec_syns[i] = (PeFactoryObjSynonym)obj;
                         data.dirty_syns = true;
+                        return PeExceptionDefs.PE_ERR_NO_ERROR;
                     }
                     break;
             }
 
             // Reached only for an unknown record type, since the found and not-found paths both
-            // return or change the list. A successful in-place replace also breaks out to here and
-            // returns -1.
+            // return or change the list. A successful in-place replace returns success before
+            // reaching here.
             return -1;
         }
 
