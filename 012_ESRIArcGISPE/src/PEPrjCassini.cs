@@ -62,8 +62,8 @@ namespace ESRI.ArcGIS.PE
                         sinLon = 0.0;
                     }
                     double sinB = System.Math.Cos(lat) * sinLon;
-                    x = semiMajor * scale * System.Math.Asin(sinB);
-                    y = semiMajor * scale * (System.Math.Atan2(System.Math.Tan(lat), System.Math.Cos(dLon)) - originLat);
+                    x = semiMajor * System.Math.Asin(sinB);
+                    y = semiMajor * (System.Math.Atan2(System.Math.Tan(lat), System.Math.Cos(dLon)) - originLat);
                 }
                 else
                 {
@@ -129,9 +129,9 @@ namespace ESRI.ArcGIS.PE
                 if (PeMacros.PE_SPHERE(e2))
                 {
                     // The origin latitude is added back after the northing is divided by a·scale.
-                    // The easting, however, is divided by a alone.
+                    // The easting is divided by a·scale as well.
                     double d = y / (semiMajor * scale) + originLat;
-                    double xr = x / semiMajor;
+                    double xr = x / (semiMajor * scale);
                     double cosD = System.Math.Cos(d);
                     double sinD = System.Math.Sin(d);
                     double cosX = System.Math.Cos(xr);
@@ -157,15 +157,15 @@ namespace ESRI.ArcGIS.PE
                 else
                 {
                     // The footpoint latitude comes from the rectifying latitude of the northing.
-                    // The inverse series is then expanded in D = x/ν1.
-                    double mu = mu0 + y / rectRadius;
+                    // The inverse series is then expanded in D = x/(scale·ν1).
+                    double mu = mu0 + y / (rectRadius * scale);
                     double lat1 = PeMath3.mu_to_phi_wconst(e2, mu, muConst);
                     double cosLat1 = System.Math.Cos(lat1);
                     double tanLat1 = System.Math.Tan(lat1);
                     double tanSq = tanLat1 * tanLat1;
                     double nu1 = PeMath.n(semiMajor, e2, lat1);
                     double rho1 = PeMath.m(semiMajor, e2, lat1);
-                    double d1 = x / nu1;
+                    double d1 = x / (nu1 * scale);
                     double d2 = d1 * d1;
                     double d3 = d1 * d2;
                     double d4 = d1 * d3;
