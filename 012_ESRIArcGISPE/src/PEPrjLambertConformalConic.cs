@@ -40,14 +40,14 @@ namespace ESRI.ArcGIS.PE
                 int result = PePrjStereographic.forward(sph, subParm, n_in, coord, iconst, dconst);
                 // The stereographic origin sits at the pole. Projecting the requested origin
                 // latitude and subtracting its northing moves false northing zero to that
-                // latitude. The call uses the full parm, so any false easting and northing are
-                // already in the origin value.
+                // latitude. The call uses subParm, which carries the same false easting and
+                // northing, so they are already in the origin value.
                 if (!PeMacros.PE_EQ(stdParallel1, originLat))
                 {
                     double[,] origin = new double[1, 2];
                     origin[0, 0] = centralMeridian;
                     origin[0, 1] = originLat;
-                    PePrjStereographic.forward(sph, parm, 1, origin, iconst, dconst);
+                    PePrjStereographic.forward(sph, subParm, 1, origin, iconst, dconst);
                     for (int i = 0; i < n_in; i++)
                     {
                         coord[i, 1] -= origin[0, 1];
@@ -185,7 +185,7 @@ namespace ESRI.ArcGIS.PE
                     double[,] origin = new double[1, 2];
                     origin[0, 0] = centralMeridian;
                     origin[0, 1] = originLat;
-                    PePrjStereographic.forward(sph, parm, 1, origin, iconst, dconst);
+                    PePrjStereographic.forward(sph, subParm, 1, origin, iconst, dconst);
                     for (int i = 0; i < n_in; i++)
                     {
                         coord[i, 1] += origin[0, 1];
