@@ -159,6 +159,6 @@ namespace ESRI.ArcGIS.PE
 
 		public const double PE_AU_SQUARE_YARD_US_FACTOR = 0.8361307045194736;
 
-		public const double PE_AU_VARA_US_FACTOR = 1.39499721;
+		public const double PE_AU_VARA_US_FACTOR = 1.0 / 1.39499721;
 	}
 }
