@@ -72,7 +72,7 @@ new PeUnitTblEntry( 109438, "Square_Yard_Indian_1975", 0.836124616802250),
 new PeUnitTblEntry( 109418, "Square_Yard_Sears", 0.8361244606523066),
 new PeUnitTblEntry( 109446, "Square_Yard_Sears_1922_Truncated", 0.8361237024040001),
 new PeUnitTblEntry( 109443, "Square_Yard_US", 0.8361307045194736),
-new PeUnitTblEntry( 109462, "Square_Vara_US", 1.394997210000000)
+new PeUnitTblEntry( 109462, "Square_Vara_US", 1.0/1.394997210000000)
 };
 
 } /* End of class */
