@@ -106,7 +106,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     ns_dig = nsigdigits;
                     nd_dig = ns_dig + 8;
-                    fmt = "{0:" + ns_dig + "g}";
+                    fmt = "{0:g" + ns_dig + "}";
                     buff = string.Format(ni, fmt, dnum);
                 }
                 else
@@ -162,7 +162,7 @@ namespace ESRI.ArcGIS.PE
                 {
                     ns_dig = nsigdigits;
                     nd_dig = ns_dig + 8;
-                    fmt = "{0:" + ns_dig + "g}";
+                    fmt = "{0:g" + ns_dig + "}";
                     buff = string.Format(ni, fmt, dnum);
                 }
 
