@@ -481,9 +481,9 @@ namespace ESRI.ArcGIS.PE
 						peDBexternData.vec_data.Clear();
 						PeDBextern.loadData(peDatabaseInfo, peDBexternData.vec_data, peDBexternData.num_data, objtype);
 					}
-					// The bound check uses the cached count, but the list can be shorter when
-					// Index returned null entries, so indexing can still go past its end.
-					if (index >= 0 && index < peDBexternData.num_data)
+					// The bound check also uses the list size, since the list can be shorter when
+					// Index returned null entries.
+					if (index >= 0 && index < peDBexternData.num_data && index < peDBexternData.vec_data.Count)
 					{
 						peFactoryObj = peDBexternData.vec_data[index];
 					}
@@ -494,7 +494,7 @@ namespace ESRI.ArcGIS.PE
 						peDBexternData.vec_chgs.Clear();
 						PeDBextern.loadChgs(peDatabaseInfo, peDBexternData.vec_chgs, peDBexternData.num_chgs, objtype);
 					}
-					if (index >= 0 && index < peDBexternData.num_chgs)
+					if (index >= 0 && index < peDBexternData.num_chgs && index < peDBexternData.vec_chgs.Count)
 					{
 						peFactoryObj = peDBexternData.vec_chgs[index];
 					}
@@ -505,7 +505,7 @@ namespace ESRI.ArcGIS.PE
 						peDBexternData.vec_deps.Clear();
 						PeDBextern.loadDeps(peDatabaseInfo, peDBexternData.vec_deps, peDBexternData.num_deps, objtype);
 					}
-					if (index >= 0 && index < peDBexternData.num_deps)
+					if (index >= 0 && index < peDBexternData.num_deps && index < peDBexternData.vec_deps.Count)
 					{
 						peFactoryObj = peDBexternData.vec_deps[index];
 					}
@@ -516,7 +516,7 @@ namespace ESRI.ArcGIS.PE
 						peDBexternData.vec_syns.Clear();
 						PeDBextern.loadSyns(peDatabaseInfo, peDBexternData.vec_syns, peDBexternData.num_syns, objtype);
 					}
-					if (index >= 0 && index < peDBexternData.num_syns)
+					if (index >= 0 && index < peDBexternData.num_syns && index < peDBexternData.vec_syns.Count)
 					{
 						peFactoryObj = peDBexternData.vec_syns[index];
 					}
