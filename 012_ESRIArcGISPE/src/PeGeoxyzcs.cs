@@ -218,11 +218,10 @@ public class PeGeoxyzcs : PeObject
 		// 3.
 		if ((mod & 2) != 0) {auth = getAuth();} 
 		else if ((mod & 1) != 0) {auth = getAuth(); mod &= ~3;}
-		// Output order is name, geogcs, unit, then optional metadata and authority. The geogcs and
-		// unit are always written in the default mode, so only metadata and authority see the
-		// mode.
+		// Output order is name, geogcs, unit, then optional metadata and authority. All child
+		// objects are written in the adjusted mode.
 		string  str =	"geoxyzcs".ToUpper() + "[" + "\"" + getName() + "\"" + "," +
-						mGeogcs.toString() + "," + mLinunit.toString(); 
+						mGeogcs.toString(mod) + "," + mLinunit.toString(mod); 
 
 		if (mMetadata != null)
 			{str = str + "," + mMetadata.toString(mod);} 
