@@ -365,7 +365,7 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 			     * two possible replication orientations.
 			     */
 
-			    if (PeMath.delta (central) < epsln6) {
+			    if (PeMacros.PE_ABS (PeMath.delta (central)) < epsln6) {
 					hznptr[0].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 			    } else if (PeMath.delta (central) > 0.0) {
 					hznptr[0].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
@@ -376,7 +376,7 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 		     	if (in_north)
 				{
 				datum_shift_adjustment = hznptr[5].coord[0, 0];
-				if ( datum_shift_adjustment < epsln6)
+				if (PeMacros.PE_ABS (datum_shift_adjustment) < epsln6)
 			    	hznptr[5].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_BOTH;
 				else if (datum_shift_adjustment > 0.0)
 			    	hznptr[5].replicate = (int)PeDefs.PE_HORIZON_REPLICATE_RIGHT;
