@@ -33,7 +33,7 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 	clong = PeMath.delta (clong);
 
 	// The two branches choose replication codes the opposite way. On the sphere a positive central
-	// meridian inside 90 degrees gives 1. On the ellipsoid a meridian beyond 45 degrees east gives
+	// meridian inside 90 degrees gives 1. On the ellipsoid a meridian beyond 135 degrees east gives
 	// 2.
 	if (PeMacros.PE_SPHERE (es)) {
 		if (PeMacros.PE_ABS(clong) < 0.5 * Pi) {
@@ -96,7 +96,7 @@ internal static PeHorizon[] horizonGCS(double[] sph, double[] parm)
 
 		// crossm is 3 when the 90 degree wide box stays inside -180..180. Otherwise it records
 		// which side spills over.
-		if (PeMacros.PE_ABS(clong) <= quart_pi)
+		if (PeMacros.PE_ABS(clong) <= Pi - quart_pi)
 		   crossm = 3;
 		else if (clong > quart_pi)
 		   crossm = 2;
