@@ -49,7 +49,7 @@ internal class PeHznEquidistantCylindricalAuxiliarySphere
 			case PeDefs.PE_AUXS_USE_SEMI_MINOR_RADIUS_N:
 				// Rectifying
 				k0 = a * Math.Sqrt(1.0 - e);
-				k1 = k0 * Math.Sqrt(1.0 - e) * Math.Cos(k30);
+				k1 = k0 * Math.Cos(k30);
 				break;
 			case PeDefs.PE_AUXS_USE_AUTHALIC_RADIUS_ONLY_N:
 				// Authalic
