@@ -116,7 +116,7 @@ namespace ESRI.ArcGIS.PE
             pcsinfo.south_pole_location = 0;
             pcsinfo.south_pole_geometry = 0;
             pcsinfo.is_central_meridian_vertical = true;
-            pcsinfo.central_meridian = parm[2] / ang;
+            pcsinfo.central_meridian = parm[10] / ang;
 
             return (0);
         }
