@@ -743,7 +743,8 @@ namespace ESRI.ArcGIS.PE
 			parms[7] = PeParmList.getParameter(100004);
 
 			parms[12] = PeParmList.getParameter(100037);
-			parms[13] = PeParmList.getParameter(100039);
+			parms[13] = PeParmList.getParameter(100038);
+			parms[14] = PeParmList.getParameter(100039);
 
 			return 10;
 		}
