@@ -715,7 +715,7 @@ namespace ESRI.ArcGIS.PE
             }
 
             // From a pole every geodesic is a meridian, so the crossing longitude comes from the
-            // azimuth. The distance used is a·PI/2.
+            // azimuth. The distance is the quarter meridian.
             if (PeMacros.PE_EQ(Math.Abs(phi1), Math.PI/2.0))
             {
                 if (lamx != null)
@@ -723,7 +723,7 @@ namespace ESRI.ArcGIS.PE
                                    c :
                                    PeMath.delta(Math.PI - c);
                 if (dist1x != null)
-                    dist1x.val = a * Math.PI / 2.0;
+                    dist1x.val = PeMath.q90(a, e2);
                 if (az1x != null)
                     az1x.val = c;
                 if (azx1 != null)
@@ -736,7 +736,7 @@ namespace ESRI.ArcGIS.PE
                 if (lamx != null)
                     lamx.val = lam1;
                 if (dist1x != null)
-                    dist1x.val = a * Math.Abs(phi1);
+                    dist1x.val = Math.Abs(PeMath.q(a, e2, phi1));
                 if (az1x != null)
                     az1x.val = (phi1 < 0.0) ? 0.0 : Math.PI;
                 if (azx1 != null)
