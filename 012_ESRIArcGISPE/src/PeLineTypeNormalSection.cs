@@ -91,9 +91,9 @@ namespace ESRI.ArcGIS.PE
       double K2 = 0.0;
       int j;
 
-      // All three outputs must be present, or nothing is computed. The later null checks are
-      // therefore always true.
-      if ((distance == null) || (az12 == null) || (az21 == null))
+      // If no output is requested, nothing is computed. The later null checks skip outputs that
+      // are absent.
+      if ((distance == null) && (az12 == null) && (az21 == null))
         return;
 
       const int X = 0; // P1 and P2 arrays
@@ -479,7 +479,7 @@ namespace ESRI.ArcGIS.PE
       const int Y = 1;
       const int Z = 2;
 
-      if ((lam2 == null) || (phi2 == null))
+      if ((lam2 == null) && (phi2 == null))
         return;
 
       // Check if we have a sphere.
