@@ -184,6 +184,7 @@ public static PeLinunit fromString(
 		new_lu.mPlural = mPlural;
 		new_lu.mAbbr = mAbbr;
 		new_lu.mFactor = mFactor;
+		new_lu.mRefcode = mRefcode;
 		new_lu.mHdr = mHdr.clone();
 		// The authority is cloned as well, so the copy and the original never share one.
 		new_lu.mAuthority = mAuthority == null ? mAuthority :
