@@ -68,7 +68,7 @@ namespace ESRI.ArcGIS.PE
         public const double PE_U_ROD_FACTOR = 5.0292000000000003;
         public const double PE_U_ROD_US_FACTOR = 5.0292100584201182;
         public const double PE_U_SMOOT_FACTOR = 1.7018000000000000;
-        public const double PE_U_VARA_US_FACTOR = 1.1811000000000000;
+        public const double PE_U_VARA_US_FACTOR = 1.0 / 1.1811000000000000;
         /// <summary>
         /// Chains, links and yards within one family share one base: a chain is 22 yards and 100
         /// links, so each link factor is its chain factor divided by 100.
