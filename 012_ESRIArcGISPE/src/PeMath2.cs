@@ -903,8 +903,8 @@ namespace ESRI.ArcGIS.PE
 			double[] log2Im = new double[1];
 			PeMath2.zlog(1.0 - y, -x, log1Re, log1Im);
 			PeMath2.zlog(1.0 + y, x, log2Re, log2Im);
-			re[0] = (log1Re[0] - log2Re[0]) / 2.0;
-			im[0] = (log1Im[0] - log2Im[0]) / 2.0;
+			re[0] = (log2Im[0] - log1Im[0]) / 2.0;
+			im[0] = (log2Re[0] - log1Re[0]) / 2.0;
 		}
 		internal static void ztanh(double x, double y, double[] re, double[] im)
 		{
@@ -1106,8 +1106,8 @@ namespace ESRI.ArcGIS.PE
 			PeDComplex z2 = new PeDComplex();
 			PeDComplex z3 = new PeDComplex();
 			result = PeMath2.dcomp_exp(z);
-			z2.real = -result.real;
-			z2.imag = -result.imag;
+			z2.real = -z.real;
+			z2.imag = -z.imag;
 			z2 = PeMath2.dcomp_exp(z2);
 			z3 = PeMath2.dcomp_add(result, z2);
 			z3.real /= 2.0;
@@ -1120,8 +1120,8 @@ namespace ESRI.ArcGIS.PE
 			PeDComplex z2 = new PeDComplex();
 			PeDComplex z3 = new PeDComplex();
 			result = PeMath2.dcomp_exp(z);
-			z2.real = -result.real;
-			z2.imag = -result.imag;
+			z2.real = -z.real;
+			z2.imag = -z.imag;
 			z2 = PeMath2.dcomp_exp(z2);
 			z3 = PeMath2.dcomp_sub(result, z2);
 			z3.real /= 2.0;
