@@ -812,9 +812,9 @@ namespace ESRI.ArcGIS.PE
 			rec1 = first_parent;
 			while(rec1 != null)
 			{
-				// Strict lower and inclusive upper bounds give each interior point to exactly one
-				// grid where grids meet.
-				if (lat <= rec1.lat_max && lat > rec1.lat_min &&
+				// Half-open bounds give each interior point to exactly one grid where grids meet;
+				// points on the top or left edge are left to the border tests below.
+				if (lat < rec1.lat_max && lat >= rec1.lat_min &&
 					lon <= rec1.lon_max && lon > rec1.lon_min)
 				{
 					found_rec = rec1;
@@ -908,10 +908,10 @@ namespace ESRI.ArcGIS.PE
 						sts = 1;
 						break;
 					}
-					// The border tests check rec1's bounds rather than cnt's, and rec1 may already
-					// have been replaced by a child in this same pass.
-					if (lon <= rec1.lon_max && lon > rec1.lon_min &&
-						lat == rec1.lat_max &&
+					// The border tests check the child's own bounds, so only a child whose edge
+					// holds the point is taken.
+					if (lon <= cnt.lon_max && lon > cnt.lon_min &&
+						lat == cnt.lat_max &&
 						lsts > 2)
 					{
 						same = true;
@@ -920,8 +920,8 @@ namespace ESRI.ArcGIS.PE
 						lsts = 2;
 						sts = 2;
 					}
-					else if (lon == rec1.lon_min && 
-						lat >= rec1.lat_min && lat < rec1.lat_max &&
+					else if (lon == cnt.lon_min && 
+						lat >= cnt.lat_min && lat < cnt.lat_max &&
 						lsts > 3)
 					{
 						same = true;
@@ -930,8 +930,8 @@ namespace ESRI.ArcGIS.PE
 						lsts = 3;
 						sts = 3;
 					}
-					else if (lon == rec1.lon_min && 
-						lat == rec1.lat_max && lsts > 4)
+					else if (lon == cnt.lon_min && 
+						lat == cnt.lat_max && lsts > 4)
 					{
 						same = true;
 						rec1 = cnt;
