@@ -59,7 +59,7 @@ double tmp1, tmp2;
 					j = i;
 					break;
 				}
-			if (idx1 == -1)
+			if (idx1 == -1 || j+3 >= ll)
 				continue;
 			idx2 = minute_zones.IndexOf(s[j+1]);
 			if (idx2 == -1)
