@@ -76,10 +76,9 @@ namespace ESRI.ArcGIS.PE
                 sBeta = ax * Math.Sin(beta);
                 cBeta = ay * Math.Cos(beta);
 
-                // A zero ay makes cBeta zero, so the division by ay below never sees zero. That
-                // case, and any other near-zero cBeta, maps to the central meridian on the
-                // equator.
-                if (!PE.PeMacros.PE_ZERO(cBeta))
+                // A zero ay would make the division by ay below see zero. That case maps to the
+                // central meridian on the equator.
+                if (!PE.PeMacros.PE_ZERO(ay))
                 {
                     dlam = 2.0 * Math.Atan2(sBeta, cBeta);
                     S1_3 = y * Math.Sin(beta) / ay;
