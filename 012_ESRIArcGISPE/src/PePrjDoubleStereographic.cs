@@ -204,7 +204,7 @@ namespace ESRI.ArcGIS.PE {
                             // An estimate at a pole ends the iteration at plus or minus pi/2
                             // without taking a step.
                             if (PeMacros.PE_EQ(PeMacros.PE_ABS(chi_old), Math.PI / 2)) {
-                                chic = PeMacros.PE_SGN(Math.PI / 2, chic);
+                                chic = PeMacros.PE_SGN(Math.PI / 2, chi_old);
                                 delta = 0.0;
                             }
                             else {
