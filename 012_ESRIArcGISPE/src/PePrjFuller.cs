@@ -144,7 +144,9 @@ namespace ESRI.ArcGIS.PE
             (iclosestFaceletIndex != iResampleMode % 100))
         {
           // A point within reach of the resample face is put on it
-          if (dmindistance < fphi || PeMacros.PE_EQ(dmindistance, fphi))
+          PeLineType.geodesic_distance(a, 0, gcentroid[iResampleMode % 100, 0],
+            gcentroid[iResampleMode % 100, 1], lon, lat, pddistance, paz12, paz21);
+          if (pddistance.val < fphi || PeMacros.PE_EQ(pddistance.val, fphi))
           {
             iclosestFaceletIndex = iResampleMode % 100;
           }
@@ -550,6 +552,13 @@ namespace ESRI.ArcGIS.PE
               continue;
             }
           }
+        }
+
+        if (iFacet > 23)
+        {
+          coord[ix, 0] = double.NaN;
+          coord[ix, 1] = double.NaN;
+          continue;
         }
 
         /* undo the placement of the facet on the map */
