@@ -36,6 +36,7 @@ namespace ESRI.ArcGIS.PE
 				sinphr = dconst[3];
 				cosphr = dconst[4];
 				fj = dconst[8];
+				sphr = 2.0 * fj;
 				tau = dconst[9];
 				chic_cons = new double[dconst.Length - 11];
 				System.Array.Copy(dconst, 11, chic_cons, 0, dconst.Length - 11);
