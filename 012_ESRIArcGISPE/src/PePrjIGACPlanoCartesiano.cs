@@ -133,7 +133,7 @@ namespace ESRI.ArcGIS.PE
 
 			if(sphere != 0)
 			{
-				n = dconst[0]; e_n = dconst[1]; st=dconst[3];r=dconst[4];
+				n = dconst[0]; e_n = dconst[2]; st=dconst[3];r=dconst[4];
 			}
 			else
 			{
