@@ -267,7 +267,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				f1 = 1.0;
 				f2 = unit*alfa;
-				chi1 = 0.0;
+				chi1 = 1.0;
 				sinc = Math.Cos(lat1);
 				sinp1 = Math.Sin(lat1);
 			} 
