@@ -405,7 +405,7 @@ namespace ESRI.ArcGIS.PE
                 /* Ellipsoidal to Authalic Conversion constants */
                 d1 = new double[constants.dvals.Length - 8];
                 PeMath3.beta_authalic_constants(es, d1, 0);
-                System.Array.Copy(d1, 0, constants.dvals, 8, (d1.Length - 8));
+                System.Array.Copy(d1, 0, constants.dvals, 8, d1.Length);
 
                 //Constants require for special case at poles.
                 radius_p = PeMath.auth_r(a, es);
