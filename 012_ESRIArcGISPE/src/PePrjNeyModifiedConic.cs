@@ -51,7 +51,7 @@ namespace ESRI.ArcGIS.PE
 		            double[,] foo = new double[1,2];
 		            foo[0,0] = lam0;
 		            foo[0,1] = phi1;
-		            PePrjStereographic.forward(sph, parm, 1, foo, iconst, dconst);
+		            PePrjStereographic.forward(sph, mydval, 1, foo, iconst, dconst);
 		
 		            for( int c0=0;c0 < n_in;c0++)
 		                coord[c0,1] -= foo[0,1];
@@ -161,7 +161,7 @@ namespace ESRI.ArcGIS.PE
 		            double[,] foo = new double[1,2];
 		            foo[0,0] = lam0;
 		            foo[0,1] = phi1;
-		            PePrjStereographic.forward(sph, parm, 1, foo, iconst, dconst);
+		            PePrjStereographic.forward(sph, mydval, 1, foo, iconst, dconst);
 		            
 		            for( int c0=0;c0 < n_in;c0++)
 		                coord[c0,1] += foo[0,1];
