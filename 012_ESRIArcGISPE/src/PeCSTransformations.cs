@@ -63,11 +63,10 @@ namespace ESRI.ArcGIS.PE
             parm[11] *= unitFactor;
             parm[7] *= unitFactor;
             parm[14] *= unitFactor;
-            parm[15] *= linearFactor;
             parm[0] *= linearFactor;
             parm[1] *= linearFactor;
-            // A slot 15 parameter with this code is scaled by the linear factor a second time.
-            if ((parameters[15] != null) && (parameters[15].getCode() == 0x1869d))
+            // Slot 15 is scaled to metres only when its parameter code is 100005.
+            if ((parameters[15] != null) && (parameters[15].getCode() == 100005))
             {
                 parm[15] *= linearFactor;
             }
@@ -182,10 +181,9 @@ namespace ESRI.ArcGIS.PE
             parm[10] *= unitFactor;
             parm[7] *= unitFactor;
             parm[14] *= unitFactor;
-            parm[15] *= linearFactor;
             parm[0] *= linearFactor;
             parm[1] *= linearFactor;
-            if ((parameters[15] != null) && (parameters[15].getCode() == 0x1869d))
+            if ((parameters[15] != null) && (parameters[15].getCode() == 100005))
             {
                 parm[15] *= linearFactor;
             }

@@ -64,7 +64,7 @@ namespace ESRI.ArcGIS.PE
 			double[] pv = new double[PeDefs.PE_PARM_MAX];
 			for (int i = 0; i < PeDefs.PE_PARM_MAX; i++)
 				pv[i] = (pm[i] != null) ? pm[i].getValue() : 0.0;
-			int[] angular = { 2, 3, 4, 6, 7, 8, 9, 10, 11 };
+			int[] angular = { 2, 3, 4, 6, 7, 8, 9, 10, 11, 14 };
 			foreach (int i in angular)
 				pv[i] *= d2r;
 			pv[0] *= u2m;

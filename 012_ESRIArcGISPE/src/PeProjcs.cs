@@ -326,13 +326,13 @@ namespace ESRI.ArcGIS.PE
 
                 // test for change in units
                 u0 = mLinunit.getUnitFactor();
-                u1 = linunit.getUnitFactor();
+                u1 = (linunit == null) ? u0 : linunit.getUnitFactor();
                 // The factor ratio converts from old unit to new: metre (1.0) to foot (0.3048)
                 // gives i2l 3.28084, so 500000 becomes 1640419.9.
                 if (!PeMacros.PE_EQ(u0, u1)) { chg_linunit = true; i2l = u0 / u1; }
 
                 u0 = mGeogcs.getUnit().getUnitFactor();
-                u1 = angunit.getUnitFactor();
+                u1 = (angunit == null) ? u0 : angunit.getUnitFactor();
                 if (!PeMacros.PE_EQ(u0, u1)) { chg_angunit = true; i2d = u0 / u1; }
 
                 if (chg_linunit || chg_angunit)
@@ -441,7 +441,7 @@ namespace ESRI.ArcGIS.PE
             pv[11] *= d2r;
             pv[7] *= d2r;
 
-            pv[15] *= u2m;
+            pv[14] *= d2r;
             pv[0] *= u2m;
             pv[1] *= u2m;
 
