@@ -341,7 +341,7 @@ namespace ESRI.ArcGIS.PE
 				{
 					// Records are reclen bytes long, and each float is 4 bytes after l_pad; the
 					// row index is mirrored when lat_dir is not 1.
-					loc = hdrlen + reclen * (lat_dir == 1?irow + j:nrows - (irow - j)) + (icol + l_pad) * 4;
+					loc = hdrlen + reclen * (lat_dir == 1?irow + j:nrows - (irow + j) - 1) + (icol + l_pad) * 4;
 					fs.Seek((long) loc, System.IO.SeekOrigin.Begin);
 
 					for (k = 0; k < ngp; k++)
