@@ -10,7 +10,7 @@ namespace ESRI.ArcGIS.PE
 		internal static PeVTMethListEntry vector = new PeVTMethListEntry(129657, "ESRI", "10.1.0", "Vertical_Offset_and_Slope", new PeVTMethodFunction(PeVtmVerticalOffsetandSlope.forward), new PeVTMethodFunction(PeVtmVerticalOffsetandSlope.inverse), null, new PeVTDefaultsFunction(PeVtmVerticalOffsetandSlope.defaults));
 		/// <summary>
 		/// Coordinates are scaled by unit_factor into radians. The terms are offset parm[0], north
-		/// slope parm[13] scaled by the meridian term at origin latitude parm[2], and east slope
+		/// slope parm[13] scaled by the meridian term at origin latitude parm[6], and east slope
 		/// parm[14] scaled by the term at parm[6] times the cosine of the second coordinate. Only
 		/// direction 0 or 1 changes heights, and the return value counts the points that changed.
 		/// </summary>
@@ -23,7 +23,7 @@ namespace ESRI.ArcGIS.PE
 			double num3 = parm[14];
 			double num4 = parm[6];
 			double num5 = parm[2];
-			double num6 = PeMath.m(a, b, num5);
+			double num6 = PeMath.m(a, b, num4);
 			double num7 = PeMath.m(a, b, num4);
 			int num8 = 0;
 			for (int i = 0; i < n; i++)
@@ -40,9 +40,9 @@ namespace ESRI.ArcGIS.PE
 					num8++;
 					break;
 				case 1:
-					// Removes the offset and axis sign first, then the slope terms, which makes
-					// this the inverse of direction 0 when both axis directions are ±1.
-					h[i] = (h[i] * axis2_direction - num) * axis1_direction - num2 * num6 * x2 - num3 * num7 * x * System.Math.Cos(num10);
+					// Removes the offset and second axis sign first, then the slope terms and first axis
+					// sign, which makes this the inverse of direction 0 when both axis directions are ±1.
+					h[i] = ((h[i] - num) * axis2_direction - num2 * num6 * x2 - num3 * num7 * x * System.Math.Cos(num10)) * axis1_direction;
 					num8++;
 					break;
 				}
