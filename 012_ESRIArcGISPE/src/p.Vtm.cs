@@ -283,8 +283,8 @@ namespace ESRI.ArcGIS.PE
 					}
 					else if (point_x == hdr.ncols - 2)
 					{
-						/* if on the 2 from last right edge, move left one */
-						point_x = hdr.ncols - 3;
+						/* if on the 2 from last right edge, move left two */
+						point_x = hdr.ncols - 4;
 					}
 					else if (point_x == hdr.ncols - 3)
 					{
@@ -298,8 +298,8 @@ namespace ESRI.ArcGIS.PE
 					}
 					else if (point_y == hdr.nrows - 2)
 					{
-						/* if on the 2 from last bottom edge, move up one */
-						point_y = hdr.nrows - 3;
+						/* if on the 2 from last bottom edge, move up two */
+						point_y = hdr.nrows - 4;
 					}
 					else if (point_y == hdr.nrows - 3)
 					{
