@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Data.Common;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -95,6 +96,55 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 MobileServices.FeatureDataTable table = poles.GetDataTable(new Mobile.QueryFilter("NAME = 'North'", false));
                 Assert.Equal(10.5, (double)table.Rows[0]["HEIGHT"]);
                 Assert.Equal(2, poles.GetFeatureCount(MobileServices.EditState.Added));
+            }
+        }
+
+        [Fact]
+        public void SchemaTableOrdinalsMatchTheReaderColumns()
+        {
+            WriteCache(_folder, 14);
+            using (MobileCache cache = new MobileCache(_folder))
+            {
+                cache.Open();
+                using (FeatureDataReader reader = cache.FeatureSources["Poles"].GetDataReader(new FeatureCaching.QueryFilter()))
+                {
+                    foreach (DataRow row in reader.GetSchemaTable().Rows)
+                    {
+                        Assert.Equal(reader.GetOrdinal((string)row[SchemaTableColumn.ColumnName]), (int)row[SchemaTableColumn.ColumnOrdinal]);
+                    }
+                }
+            }
+
+            using (MobileServices.MobileCache cache = new MobileServices.MobileCache(_folder))
+            {
+                cache.Open();
+                using (MobileServices.FeatureDataReader reader = cache.FeatureLayers["Poles"].GetDataReader(new Mobile.QueryFilter()))
+                {
+                    foreach (DataRow row in reader.GetSchemaTable().Rows)
+                    {
+                        Assert.Equal(reader.GetOrdinal((string)row[SchemaTableColumn.ColumnName]), (int)row[SchemaTableColumn.ColumnOrdinal]);
+                    }
+                }
+            }
+        }
+
+        [Fact]
+        public void CancelEditsOfATableWithADeletedRow()
+        {
+            WriteCache(_folder, 14);
+            using (MobileCache cache = new MobileCache(_folder))
+            {
+                cache.Open();
+                FeatureSource poles = cache.FeatureSources["Poles"];
+                FeatureDataTable table = poles.GetDataTable();
+                Add(table, 100, 100, "North", 9);
+                Add(table, 800, 800, "South", 12);
+                Assert.Equal(2, poles.SaveEdits(table));
+
+                FeatureDataTable all = poles.GetDataTable(new FeatureCaching.QueryFilter());
+                all.Rows.Cast<FeatureDataRow>().Single(r => (string)r["NAME"] == "North").Delete();
+                poles.CancelEdits(all);
+                Assert.False(poles.HasEdits);
             }
         }
 

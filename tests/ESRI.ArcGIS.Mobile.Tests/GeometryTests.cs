@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using ESRI.ArcGIS.Mobile.Geometries;
 using Xunit;
 
@@ -144,6 +145,37 @@ namespace ESRI.ArcGIS.Mobile.Tests
             Assert.IsType<Polygon>(copy);
             Assert.True(copy.EquivalentTo(square));
             Assert.Equal(9, ((Polygon)copy).Area, 9);
+
+            Multipoint points = new Multipoint(Ring(1, 2, 3, 4, 5, 6));
+            Multipoint pointsCopy = Assert.IsType<Multipoint>(Geometry.CreateFromEsriShape(points.ExportToEsriShape()));
+            Assert.Equal(1, pointsCopy.Parts.Count);
+            Assert.Equal(3, pointsCopy.Coordinates.Count);
+            Assert.True(pointsCopy.EquivalentTo(points));
+        }
+
+        [Fact]
+        public void RemovingAPartBeforeTheCurrentOneKeepsTheCurrentPart()
+        {
+            Polyline line = new Polyline(Ring(0, 0, 5, 5));
+            line.AddPart(Ring(10, 10, 20, 20));
+            line.RemovePartAt(0);
+            line.AddCoordinate(new Coordinate(30, 10));
+            Assert.Equal(3, line.Parts[0].Count);
+
+            Polygon polygon = Square(0, 0, 10);
+            polygon.AddPart(Ring(20, 20, 20, 30, 30, 30, 30, 20));
+            polygon.RemovePartAt(0);
+            polygon.AddCoordinate(new Coordinate(25, 25));
+            Assert.Equal(1, polygon.PartCount);
+        }
+
+        [Fact]
+        public void ReplaceSegmentAroundARingKeepsTheSegmentBetweenItsEnds()
+        {
+            // A closed ring A B C D A; the segment from D (3) round to B (1) is replaced by X.
+            CoordinateCollection ring = Ring(0, 0, 0, 10, 10, 10, 10, 0, 0, 0);
+            ring.ReplaceSegment(3, 1, new[] { new Coordinate(5, -5) });
+            Assert.Equal(new[] { 0.0, 10, 10, 10, 10, 0, 5, -5 }, ring.SelectMany(c => new[] { c.X, c.Y }).ToArray());
         }
     }
 }
