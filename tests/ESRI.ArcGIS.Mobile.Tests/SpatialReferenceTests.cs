@@ -83,6 +83,22 @@ namespace ESRI.ArcGIS.Mobile.Tests
         }
 
         [Fact]
+        public void ExportShapesToWgs84()
+        {
+            using (SpatialReference utm = SpatialReference.Create(32632))
+            {
+                Coordinate c9 = utm.FromWgs84(9.0, 50.0), c10 = utm.FromWgs84(10.0, 50.0);
+                Point point = (Point)Geometry.CreateFromEsriShape(new Point(c9).ExportToWgs84EsriShape(utm));
+                Assert.Equal(9.0, point.Coordinate.X, 7);
+                Assert.Equal(50.0, point.Coordinate.Y, 7);
+
+                Polyline line = (Polyline)Geometry.CreateFromEsriShape(new Polyline(new CoordinateCollection { c9, c10 }).ExportToWgs84EsriShape(utm));
+                Assert.Equal(10.0, line.Parts[0][1].X, 7);
+                Assert.Equal(50.0, line.Parts[0][1].Y, 7);
+            }
+        }
+
+        [Fact]
         public void ProjectToWebMercator()
         {
             using (SpatialReference mercator = SpatialReference.Create(3857))
