@@ -134,5 +134,27 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 }
             }
         }
+
+        [Fact]
+        public void MobileServicePostsLocalEdits()
+        {
+            using (MobileServices.MobileService service = new MobileServices.MobileService(_folder, _server.MobileServiceUrl, MobileServices.CacheOpenMode.Create, MobileServices.WebClientProtocolType.BinaryWebService))
+            {
+                service.Open();
+                MobileServices.FeatureLayer poles = service.FeatureLayers["Poles"];
+                MobileServices.FeatureDataTable table = poles.GetDataTable();
+                MobileServices.FeatureDataRow added = table.NewRow();
+                added[table.GeometryColumnIndex] = new Point(-117.19, 34.055);
+                added["NAME"] = "P-posted";
+                table.Rows.Add(added);
+                Assert.Equal(1, poles.SaveEdits(table));
+
+                MobileServices.PostFeaturesRequest request = service.PostFeaturesAsync(null);
+                Assert.True(request.AsyncWaitHandle.WaitOne(30000));
+                Assert.Null(request.Exception);
+                Assert.Single(request.AddedFeatures["Poles"]);
+                Assert.Contains(_server.Poles, p => p.Name == "P-posted");
+            }
+        }
     }
 }
