@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
 using ArcGISServer;
 using ESRI.ArcGIS.Mobile.FeatureCaching;
 using ESRI.ArcGIS.Mobile.Geometries;
@@ -136,7 +138,7 @@ namespace ESRI.ArcGIS.Mobile.Tests
         }
 
         [Fact]
-        public void MobileServicePostsLocalEdits()
+        public void MobileServicePostsLocalEditsAndCancelsQueuedRequests()
         {
             using (MobileServices.MobileService service = new MobileServices.MobileService(_folder, _server.MobileServiceUrl, MobileServices.CacheOpenMode.Create, MobileServices.WebClientProtocolType.BinaryWebService))
             {
@@ -154,6 +156,18 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 Assert.Null(request.Exception);
                 Assert.Single(request.AddedFeatures["Poles"]);
                 Assert.Contains(_server.Poles, p => p.Name == "P-posted");
+
+                // A request cancelled while it waits in the queue ends once the queue runs.
+                service.RequestManager.StopDispatching();
+                MobileServices.GetFeatureCountRequest count = service.GetFeatureCountAsync(poles, new Mobile.QueryFilter(), null);
+                Task cancel = Task.Run(() => count.Cancel());
+                while (!count.Canceled)
+                {
+                    Thread.Sleep(10);
+                }
+                service.RequestManager.StartDispatching();
+                Assert.True(cancel.Wait(10000));
+                Assert.True(count.IsCompleted);
             }
         }
     }
