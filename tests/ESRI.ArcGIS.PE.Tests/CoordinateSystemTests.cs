@@ -47,6 +47,31 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.True(cs.isEqual(PeCoordsys.fromString(cs.toString())));
         }
 
+        [Fact]
+        public void BuiltInTablesGiveTheRightDatumAndUnits()
+        {
+            Assert.Equal("D_Peru96", PeFactory.geogcs(5373).getDatum().getName());
+            // One US vara is 33 1/3 inches, 1/1.1811 m; a square vara is its square.
+            Assert.Equal(1.0 / 1.1811, PeFactory.linunit(109015).getUnitFactor(), 12);
+            Assert.Equal(1.0 / 1.39499721, PeFactory.areaunit(109462).getUnitFactor(), 12);
+            Assert.Equal(1.0 / 1.39499721, PeAreaunit.getAreaunitConversionFactorFromCodes(109462, 109404), 12);
+            Assert.Equal(1.0 / 1.39499721, PeAreaunitFactor.PE_AU_VARA_US_FACTOR, 12);
+        }
+
+        [Fact]
+        public void SynonymWithWildcardAuthorityIsFound()
+        {
+            PeFactorySynonym syn = PeFactorySynonym.lookupBySynonym(PeDefs.PE_TYPE_PROJCS, "Alaska_Albers_Equal_Area_Conic", "*");
+            Assert.Equal("NAD_1983_Alaska_Albers", syn.getActName());
+        }
+
+        [Fact]
+        public void LargeNumbersPrintAsNumbers()
+        {
+            Assert.Equal(1e25, PeConvert.atod(PeConvert.dtoa(1e25)));
+            Assert.Equal(1.5e-70, PeConvert.atod(PeConvert.dtoa(1.5e-70)));
+        }
+
         [Theory]
         [InlineData(PeDefs.PE_TYPE_SPHEROID, 7030)]
         [InlineData(PeDefs.PE_TYPE_DATUM, 6267)]

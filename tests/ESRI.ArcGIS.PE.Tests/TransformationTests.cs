@@ -49,6 +49,55 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(lat, c[0, 1], 8);
         }
 
+        const string Sphere = "GEOGCS[\"GCS_Sphere\",DATUM[\"D_Sphere\",SPHEROID[\"Sphere\",6371000.0,0.0]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]]";
+
+        static PeProjcs Projcs(string gcs, string projection, string parameters)
+        {
+            string text = "PROJCS[\"p\"," + gcs + ",PROJECTION[\"" + projection + "\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0]";
+            foreach (string p in parameters.Split(';'))
+                text += ",PARAMETER[\"" + p.Split(',')[0] + "\"," + p.Split(',')[1] + "]";
+            return (PeProjcs)PeCoordsys.fromString(text + ",UNIT[\"Meter\",1.0]]");
+        }
+
+        [Theory]
+        [InlineData(Sphere)]
+        [InlineData(Wgs84)]
+        public void CassiniScaleFactorAppliesOnceBothWays(string gcs)
+        {
+            double[,] full = { { 12.0, 47.0 } }, half = { { 12.0, 47.0 } };
+            PeProjcs one = Projcs(gcs, "Cassini", "Central_Meridian,10;Scale_Factor,1;Latitude_Of_Origin,45");
+            PeProjcs k = Projcs(gcs, "Cassini", "Central_Meridian,10;Scale_Factor,0.5;Latitude_Of_Origin,45");
+            PeCSTransformations.geogToProj(one, 1, full);
+            Assert.Equal(1, PeCSTransformations.geogToProj(k, 1, half));
+            Assert.Equal(full[0, 0] / 2, half[0, 0], 4);
+            Assert.Equal(full[0, 1] / 2, half[0, 1], 4);
+            Assert.Equal(1, PeCSTransformations.projToGeog(k, 1, half));
+            Assert.Equal(12.0, half[0, 0], 7);
+            Assert.Equal(47.0, half[0, 1], 7);
+        }
+
+        [Fact]
+        public void PolarLambertConformalConicHorizonSitsOnTheProjectedPole()
+        {
+            // Both parallels at the pole: a polar stereographic whose northing is zero at the origin
+            // latitude. The horizon, projected without precomputed constants, is centred on the pole.
+            PeProjcs pcs = Projcs(Sphere, "Lambert_Conformal_Conic", "Central_Meridian,10;Standard_Parallel_1,90;Standard_Parallel_2,90;Scale_Factor,1;Latitude_Of_Origin,60");
+            double[,] c = { { 10.0, 60.0 }, { 10.0, 90.0 } };
+            Assert.Equal(2, PeCSTransformations.geogToProj(pcs, 2, c));
+            Assert.Equal(0.0, c[0, 1], 3);
+            // 2R·tan(15°) from the pole down to 60°.
+            Assert.Equal(2 * 6371000.0 * Math.Tan(Math.PI / 12), c[1, 1], 3);
+            PeHorizon[] h = pcs.horizonPcsGenerate();
+            double[,] ring = h[0].getCoord();
+            double ymin = double.MaxValue, ymax = double.MinValue;
+            for (int i = 0; i < h[0].getSize(); i++)
+            {
+                ymin = Math.Min(ymin, ring[i, 1]);
+                ymax = Math.Max(ymax, ring[i, 1]);
+            }
+            Assert.Equal(c[1, 1], (ymin + ymax) / 2, 3);
+        }
+
         [Fact]
         public void GeocentricTranslationShiftsDatum()
         {
