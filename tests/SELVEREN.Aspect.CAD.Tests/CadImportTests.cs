@@ -114,6 +114,33 @@ namespace SELVEREN.Aspect.CAD.Tests
         }
 
         [Fact]
+        public void Processor_ThatOpenedNoDrawing_Closes()
+        {
+            using (var processor = new DwgProcessor())
+                Assert.False(processor.OpenDrawing(new FileInfo(Path.Combine(_folder, "Missing.dwg"))));
+        }
+
+        [Fact]
+        public void EntityImport_ReportsSuccess_AndAMixedListLeavesTheEarlierLayerAsItWas()
+        {
+            using (SqlCeProject project = NewProject())
+            {
+                EntityGeometry Pole(double x) => new EntityGeometry(AspectEntityType.Point) { GeometryCoordinates = new List<Coordinate> { new Coordinate(x, 5160979) } };
+                IList<EntityGeometry> poles = new List<EntityGeometry> { Pole(-9016878), Pole(-9016868) };
+                Assert.True(new EntityImporter().ImportEntitiesToDatabase(project, "CAD Poles", ref poles));
+
+                IList<EntityGeometry> mixed = new List<EntityGeometry>
+                {
+                    Pole(-9016858),
+                    new EntityGeometry(AspectEntityType.Polyline) { GeometryCoordinates = new List<Coordinate> { new Coordinate(-9016878, 5160979), new Coordinate(-9016858, 5160979) } }
+                };
+                Assert.False(new EntityImporter().ImportEntitiesToDatabase(project, "CAD Poles", ref mixed));
+                var layer = project.Storage.GetFeatureLayerList().Single();
+                Assert.Equal(new[] { -9016878.0, -9016868.0 }, project.Storage.GetFeatureListByType(layer.LayerKey).Select(p => ((Point)p.Geometry).Coordinate.X).OrderBy(x => x));
+            }
+        }
+
+        [Fact]
         public void Import_DrawingWithoutTheProjectionRecord_IsRefused()
         {
             string drawing = MakeDrawing(withProjection: false);
