@@ -72,6 +72,19 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         }
 
         [Fact]
+        public void ShapefileExport_OverAnEarlierOne_ZipsOnlyTheNewShapefile()
+        {
+            using (var test = new TestProject(withContent: true))
+            {
+                Run(new ShapeFileExporter(test.Storage), test.Folder, "Site");
+                var errors = Run(new ShapeFileExporter(test.Storage) { Overwrite = true }, test.Folder, "Site");
+                Assert.True(errors.Count == 0, Messages(errors));
+                using (ZipArchive zip = ZipFile.OpenRead(Path.Combine(test.Folder, "Site", "Poles.zip")))
+                    Assert.Equal(new[] { ".cpg", ".dbf", ".prj", ".shp", ".shx" }, zip.Entries.Select(e => Path.GetExtension(e.Name)).OrderBy(x => x));
+            }
+        }
+
+        [Fact]
         public void ShapefileExport_ZipsOneShapefilePerPartTypeWithItsAttributes()
         {
             using (var test = new TestProject(withContent: true))
