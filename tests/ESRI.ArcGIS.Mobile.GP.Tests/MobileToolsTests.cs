@@ -112,6 +112,25 @@ namespace ESRI.ArcGIS.Mobile.GP.Tests
         }
 
         [Fact]
+        public void CreateMobileMapRunFromAScriptWithoutValidationSetsItsOutputFolder()
+        {
+            using (GeoprocessingHost host = new GeoprocessingHost())
+            {
+                string output = Directory.CreateDirectory(Path.Combine(host.Folder, "Field")).FullName;
+                IGPFunction2 create = host.Tool("CreateMobileMap");
+                IArray parameters = create.ParameterInfo;
+                GeoprocessingHost.Set(parameters, 0, host.MapDocument);
+                GeoprocessingHost.Set(parameters, 1, output);
+
+                GPMessagesClass messages = new GPMessagesClass();
+                create.Execute(parameters, new TrackCancelClass { Progressor = host.Progressor }, host.Environment, messages);
+
+                Assert.Empty(Errors(messages));
+                Assert.Equal(output, GeoprocessingHost.Value(parameters, 6).GetAsText());
+            }
+        }
+
+        [Fact]
         public void ToolsRefuseAMissingOrForeignDocumentAndAFolderWithoutCache()
         {
             using (GeoprocessingHost host = new GeoprocessingHost())
