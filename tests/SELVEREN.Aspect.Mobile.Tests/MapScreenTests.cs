@@ -192,6 +192,26 @@ namespace SELVEREN.Aspect.Mobile.Tests
         }
 
         [Fact]
+        public void LayerScreenBuildsThePartLayerRowsAgainInPlaceOfTheOldOnes()
+        {
+            using (var screen = new MapScreen())
+            {
+                screen.AddPart("Points", "Valve 1", X, Y);
+                Assert.True(screen.AddCachedBasemap());
+                var viewModel = new LayerVisibilityViewModel(screen.Layers, screen.Storage);
+                using (var view = new LayerVisibilityView { ViewModel = viewModel })
+                {
+                    view.Show();
+                    viewModel.ObjectLayers.ResetBindings();
+                    // Still the part layer's two boxes, then the basemap's.
+                    var detailView = Ui.Field<DetailView>(view, "detailViewMapLayers");
+                    Assert.Equal(new[] { "Points_Visibility", "Points_Labels" }, detailView.Items.OfType<ItemCheckBox>().Take(2).Select(item => item.Name));
+                    Assert.Equal(3, detailView.Controls.Cast<Control>().SelectMany(row => row.Controls.OfType<CheckBox>()).Count());
+                }
+            }
+        }
+
+        [Fact]
         public void NavigateToAPartShowsTheDistanceFromTheGpsPosition()
         {
             var nmea = Path.Combine(Path.GetTempPath(), "gps-" + Guid.NewGuid().ToString("N") + ".nmea");
