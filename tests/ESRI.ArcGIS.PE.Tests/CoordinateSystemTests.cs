@@ -21,6 +21,17 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Fact]
+        public void UnitsConvertAndChangeOnACopy()
+        {
+            // A US vara is 33 1/3 US survey inches.
+            Assert.Equal(33.333333, PeLinunit.getLinunitConversionFactorFromCodes(109015, 109009), 6);
+            // Only the linear unit changes: the false easting is rescaled, the angular unit kept.
+            PeProjcs feet = PeFactory.projcs(32633).cloneAlterUnits(PeFactory.linunit(9002), null);
+            Assert.Equal(500000.0 / 0.3048, feet.getParameters()[0].getValue(), 6);
+            Assert.Equal("Degree", feet.getGeogcs().getUnit().getName());
+        }
+
+        [Fact]
         public void ReplacedCodeGivesTheCurrentSystem()
         {
             PeProjcs webMercator = PeFactory.projcs(102100);

@@ -117,5 +117,21 @@ namespace ESRI.ArcGIS.PE.Tests
             PeLineType.geodesic_distance(A, E2, 0.0, 60 * D2R, Math.PI, 60 * D2R, d, null, null);
             Assert.Equal(6695785.82, d.val, 2);
         }
+
+        [Fact]
+        public void MeridianDistancesOnTheEllipsoid()
+        {
+            // WGS 84 quarter meridian and meridian arc from 45 degrees to the equator.
+            PeDouble lamx = new PeDouble(), dist = new PeDouble(), azx = new PeDouble(), azx1 = new PeDouble();
+            PeLineType.geodesic_equator_intersect(A, E2, 0.0, 90 * D2R, 0.3, lamx, dist, azx, azx1);
+            Assert.Equal(10001965.729, dist.val, 3);
+            PeLineType.geodesic_equator_intersect(A, E2, 0.0, 45 * D2R, Math.PI, lamx, dist, azx, azx1);
+            Assert.Equal(4984944.378, dist.val, 3);
+
+            // A normal section distance asked for alone, without the azimuths.
+            PeDouble d = new PeDouble();
+            PeLineType.normal_section_distance(A, E2, 10 * D2R, 50 * D2R, 12 * D2R, 51 * D2R, d, null, null);
+            Assert.Equal(180292.395, d.val, 3);
+        }
     }
 }

@@ -98,6 +98,34 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(c[1, 1], (ymin + ymax) / 2, 3);
         }
 
+        /// <summary>Forward then inverse gives the point back: at the south pole and on a sphere.</summary>
+        [Theory]
+        [InlineData(Wgs84, "Double_Stereographic", "Central_Meridian,0;Scale_Factor,1;Latitude_Of_Origin,-60", 0.0, -90.0)]
+        [InlineData(Sphere, "Laborde_Oblique_Mercator", "Scale_Factor,0.9995;Azimuth,18.9;Longitude_Of_Center,46.43;Latitude_Of_Center,-18.9", 47.0, -19.5)]
+        [InlineData(Sphere, "IGAC_Plano_Cartesiano", "Scale_Factor,1;Longitude_Of_Center,-74.08;Latitude_Of_Center,4.6;Height,2550", -73.5, 5.0)]
+        public void InverseGivesBackThePoint(string gcs, string projection, string parameters, double lon, double lat)
+        {
+            PeProjcs pcs = Projcs(gcs, projection, parameters);
+            double[,] c = { { lon, lat } };
+            Assert.Equal(1, PeCSTransformations.geogToProj(pcs, 1, c));
+            Assert.Equal(1, PeCSTransformations.projToGeog(pcs, 1, c));
+            Assert.Equal(lon, c[0, 0], 8);
+            Assert.Equal(lat, c[0, 1], 8);
+        }
+
+        [Fact]
+        public void OptionIsNotScaledByTheLinearUnit()
+        {
+            // Goode Homolosine's Option 1 layout in feet lands where it does in metres.
+            string text = "PROJCS[\"p\"," + Wgs84 + ",PROJECTION[\"Goode_Homolosine\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],"
+                + "PARAMETER[\"Central_Meridian\",0.0],PARAMETER[\"Option\",1.0],UNIT[";
+            double[,] m = { { -150.0, -60.0 } }, ft = { { -150.0, -60.0 } };
+            Assert.Equal(1, PeCSTransformations.geogToProj((PeProjcs)PeCoordsys.fromString(text + "\"Meter\",1.0]]"), 1, m));
+            Assert.Equal(1, PeCSTransformations.geogToProj((PeProjcs)PeCoordsys.fromString(text + "\"Foot\",0.3048]]"), 1, ft));
+            Assert.Equal(m[0, 0], ft[0, 0] * 0.3048, 3);
+            Assert.Equal(m[0, 1], ft[0, 1] * 0.3048, 3);
+        }
+
         [Fact]
         public void GeocentricTranslationShiftsDatum()
         {
@@ -175,6 +203,10 @@ namespace ESRI.ArcGIS.PE.Tests
                 Assert.Equal(1, PeGTTransformations.geogToGeog(gt, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
                 Assert.Equal(10.5 - 2 / 3600.0, p[0, 0], 9);
                 Assert.Equal(50.5 + 1 / 3600.0, p[0, 1], 9);
+                // A point on the grid's top edge.
+                p = new double[,] { { 10.5, 51.0 } };
+                Assert.Equal(1, PeGTTransformations.geogToGeog(gt, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
+                Assert.Equal(51.0 + 1 / 3600.0, p[0, 1], 9);
             }
             finally
             {
