@@ -659,14 +659,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                             {
                                 if (ExportAsKmz)
                                 {
-                                    // serialize the bitmap to the stream
-                                    var bin = SerializeImage(image);
-                                    // _kmzFiles is shared by the parallel workers, so writes take
-                                    // its lock; a repeated relative path replaces the earlier entry.
-                                    lock (_kmzFiles)
-                                    {
-                                        _kmzFiles[imageFileRelativePath] = bin;
-                                    }
+                                    AddKmzFile(imageFileRelativePath, image);
                                 }
                                 else
                                 {
@@ -680,11 +673,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                 SELVEREN.Common.Logging.ErrorLogger.Warn("Failed to save icon during kml export", exc);
                                 if (ExportAsKmz)
                                 {
-                                    var retryBin = SerializeImage(image);
-                                    lock (_kmzFiles)
-                                    {
-                                        _kmzFiles[imageFileRelativePath] = retryBin;
-                                    }
+                                    AddKmzFile(imageFileRelativePath, image);
                                 }
                                 else
                                 {
@@ -805,12 +794,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             {
                 if (ExportAsKmz)
                 {
-                    // serialize the bitmap to the stream
-                    var bin = SerializeImage(image);
-                    lock (_kmzFiles)
-                    {
-                        _kmzFiles[imageFileRelativePath] = bin;
-                    }
+                    AddKmzFile(imageFileRelativePath, image);
                 }
                 else
                 {
@@ -827,11 +811,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 {
                     if (ExportAsKmz)
                     {
-                        var bin = SerializeImage(image);
-                        lock (_kmzFiles)
-                        {
-                            _kmzFiles[imageFileRelativePath] = bin;
-                        }
+                        AddKmzFile(imageFileRelativePath, image);
                     }
                     else
                     {
@@ -1165,6 +1145,17 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 }
 
             return ncName.ToString();
+        }
+
+        // Serializes the bitmap into the kmz's files. _kmzFiles is shared by the parallel workers,
+        // so writes take its lock; a repeated relative path replaces the earlier entry.
+        private void AddKmzFile(string relativePath, Image image)
+        {
+            var bin = SerializeImage(image);
+            lock (_kmzFiles)
+            {
+                _kmzFiles[relativePath] = bin;
+            }
         }
 
         private static byte[] SerializeImage(Image image)

@@ -73,7 +73,6 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
       set { RasterLayer = value as RasterLayer; }
     }
 
-    private bool layerForceRefresh;
 
     bool ILayerSyncAgent.ForceRefresh
     {
