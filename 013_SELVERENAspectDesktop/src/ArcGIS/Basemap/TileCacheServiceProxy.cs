@@ -52,6 +52,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
                     {
                         memStream.Write(buffer, 0, count);
                     }
+                    memStream.Position = 0;
                     Bitmap returnBitmap = new Bitmap(memStream);
                     return returnBitmap;
                 }
