@@ -98,7 +98,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
 
 
 		/// <summary>
-		/// Undo only overwrites an existing "Label Position" attribute and never adds one, so a
+		/// Undo only overwrites an existing reserved label position attribute and never adds one, so a
 		/// first-time attribute added on commit is left in place.
 		/// </summary>
 		protected override void CommitUndone()
@@ -120,7 +120,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
 
 			if (_layer.ParentLayer is AttachedGeometryLayer)
 			{
-				var labelPosition = _storage.GetAttributeByName<GeometryAttribute>(graphic.FeatureLabel.FeatureKey, "Label Position");
+				var labelPosition = _storage.GetAttributeByName<GeometryAttribute>(graphic.FeatureLabel.FeatureKey, ReservedAttributes.GetAttachedLabelPositionName(((AttachedGeometryLayer)_layer.ParentLayer).GeometryName));
 				if (labelPosition != null)
 				{
 					labelPosition.Value = _undoLabelPosition.ToMobileSdk();
