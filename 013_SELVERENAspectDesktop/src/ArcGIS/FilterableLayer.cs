@@ -215,6 +215,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 		{
 			// Load rebuilds the cache from storage.
 			AllGraphics.Clear();
+			VisibleGraphics.Clear();
 
 			IList<Key> filteredKeys = null;
 			if (Filter != null)
