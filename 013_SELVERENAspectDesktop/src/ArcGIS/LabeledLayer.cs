@@ -152,10 +152,15 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
         /// <param name="featureKey">The key of the feature to show.</param>
         public virtual void AddFeature(Key featureKey)
         {
-            // GetNewGraphic may return null here, and AddFeature then throws on the null graphic;
-            // the SpatialFeature overload skips such features instead.
+            // GetNewGraphic may return null here; such features are skipped, as in the
+            // SpatialFeature overload.
             SpatialFeature feature = this.Storage.GetFeature(featureKey);
             FeatureOwnedGraphic featureGraphic = this.GetNewGraphic(feature);
+            if (featureGraphic == null)
+            {
+                return;
+            }
+
             AddFeature(featureGraphic);
         }
 
