@@ -173,6 +173,10 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
             }
         	IProjectStorage projectStorage = App.Kernel.Get<ProjectManager>().CurrentProject.Storage;
         	SymbolSettings symbolSettings = projectStorage.GetSymbolSettings(symbolSettingsKey);
+        	if (symbolSettings == null)
+        	{
+        		return GetRandomSymbol(geometryType);
+        	}
         	return GetSymbolFromSymbolSettings(symbolSettings, geometryType);
         }
 
