@@ -607,13 +607,13 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
             {
                 if (sender == FeaturesLayer || sender == LabelsLayer)
                 {
-                    // The merged selection is rebuilt only when a label layer exists; for layers
-                    // without labels SelectedGraphics is never updated here.
-                    if (FeaturesLayer != null && LabelsLayer != null)
+                    // The merged selection is rebuilt from the features layer and, when one exists,
+                    // the label layer.
+                    if (FeaturesLayer != null)
                     {
                         GraphicsLayer l1 = FeaturesLayer;
                         IEnumerable<Graphic> fl = l1.SelectedGraphics;
-                        IEnumerable<Graphic> ll = LabelsLayer.SelectedGraphics;
+                        IEnumerable<Graphic> ll = LabelsLayer != null ? LabelsLayer.SelectedGraphics : null;
                         // Always an empty list rather than null when nothing is selected.
                         if (fl == null && ll == null) SelectedGraphics = new List<Graphic>();
                         else
