@@ -295,8 +295,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 
 		public int? TotalGraphics
 		{
-			// Cached sum. It is reset to null when layers are added or when a layer reports
-			// AllGraphics changes.
+			// Cached sum. It is reset to null when layers are added or removed or when a layer
+			// reports AllGraphics changes.
 			get { return _totalGraphics ?? (_totalGraphics = ObjectLayers.Sum(layer => layer.TotalGraphics)); }
 		}
 
@@ -580,6 +580,10 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 				_objectLayers.Remove(multiLayer);
 				multiLayer.PropertyChanged -= OnPropertyChanged;
 				multiLayer.ZoomToFilterRequest -= OnZoomToFilterRequest;
+				_totalVisible = null;
+				_totalGraphics = null;
+				RaisePropertyChanged(HelperMethods.GetPropertyName(() => TotalGraphics));
+				RaisePropertyChanged(HelperMethods.GetPropertyName(() => TotalVisibleGraphics));
 			}
 
 			// Feature and label IDs are added and removed as a pair. Only the feature ID is
