@@ -25,7 +25,10 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 // The selection is assigned before handlers run, so they see the new value.
                 SelectedGeometry = newValue;
 
-                NotifyGeometryChanged(previousValue, newValue);
+                if (NotifyGeometryChanged(previousValue, newValue))
+                {
+                    SelectedGeometry = previousValue;
+                }
             }
         }
 
