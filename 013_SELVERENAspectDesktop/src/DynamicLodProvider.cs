@@ -256,12 +256,19 @@ namespace SELVEREN.Aspect.Desktop
             }
 
             // Check to see if the tile is valid
-            using (HttpWebResponse response = (HttpWebResponse)webReq.GetResponse())
+            try
             {
-                // GetResponse throws on HTTP errors or network failure, and nothing here catches
-                // it, so such a failure ends the worker thread.
-                var isTileValid = tileValidPredicate(response);
-                return isTileValid;
+                using (HttpWebResponse response = (HttpWebResponse)webReq.GetResponse())
+                {
+                    // GetResponse throws on HTTP errors or network failure; such a failure is
+                    // treated as a hit below so the max lod is not adjusted.
+                    var isTileValid = tileValidPredicate(response);
+                    return isTileValid;
+                }
+            }
+            catch (WebException)
+            {
+                return true;
             }
         }
 
@@ -314,10 +321,9 @@ namespace SELVEREN.Aspect.Desktop
                 else
                 {
                     // Lower the max lod until we get a hit
-                    var i = currentLod - 1;
-                    // The loop stops at 1 and never tests level 0, so when nothing hits the cap
-                    // ends at level 0 untested; with currentLod 0 it drops to -1, leaving an empty
-                    // lod array.
+                    var i = Math.Max(currentLod - 1, 0);
+                    // The loop stops at 1; level 0 is the floor and is kept whether or not it has
+                    // a tile, since an empty lod array cannot render.
                     for (; i > 0; i--)
                     {
                         if (TestLod(envelope, i))
