@@ -31,9 +31,8 @@ namespace SELVEREN.Aspect.Desktop.Google_Geocode
 
             using (var client = new WebClient())
             {
-                // Spaces become plus signs, and no other characters are escaped, so characters
-                // such as & or # in the address change the query.
-                searchString = searchString.Replace(' ', '+');
+                // The address is escaped as URI data, so characters such as & or # stay part of it.
+                searchString = Uri.EscapeDataString(searchString);
                 // This is a blocking call that throws WebException on network or HTTP errors. The
                 // caller must not run it on the UI thread.
                 var data = client.DownloadData("http://maps.googleapis.com/maps/api/geocode/xml?address=" + searchString + "&sensor=false");
