@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Runtime.InteropServices;
 
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -15,8 +16,8 @@ namespace SELVEREN.Aspect.Desktop
         #region BitmapSource => Bitmap
 
         /// <summary>
-        /// Round-trips through BMP bytes in memory; the stream is disposed on return while the
-        /// Bitmap built from it is still returned.
+        /// Round-trips through BMP bytes in memory; the returned Bitmap is a copy that does not
+        /// depend on the stream disposed on return.
         /// </summary>
         public static Bitmap ToBitmap(this System.Windows.Media.Imaging.BitmapSource bitmapsource)
         {
@@ -25,9 +26,10 @@ namespace SELVEREN.Aspect.Desktop
                 BitmapEncoder enc = new BmpBitmapEncoder();
                 enc.Frames.Add(BitmapFrame.Create(bitmapsource));
                 enc.Save(outStream);
-                System.Drawing.Bitmap bitmap = new System.Drawing.Bitmap(outStream);
-
-                return bitmap;
+                using (System.Drawing.Bitmap bitmap = new System.Drawing.Bitmap(outStream))
+                {
+                    return new System.Drawing.Bitmap(bitmap);
+                }
             }
         }
 
@@ -35,14 +37,25 @@ namespace SELVEREN.Aspect.Desktop
 
         #region Bitmap => BitmapSource
 
+        [DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
         public static BitmapSource ToBitmapSource(this System.Drawing.Bitmap bitmap)
         {
-            // GetHbitmap makes a GDI handle that is not released here.
+            // GetHbitmap makes a GDI handle that is released once the source is created.
             IntPtr hBitmap = bitmap.GetHbitmap();
 
             BitmapSizeOptions sizeOptions = BitmapSizeOptions.FromEmptyOptions();
 
-            BitmapSource result = Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, sizeOptions);
+            BitmapSource result;
+            try
+            {
+                result = Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, sizeOptions);
+            }
+            finally
+            {
+                DeleteObject(hBitmap);
+            }
             // Freezing lets the source be used on threads other than the creating one.
             result.Freeze();
             return result;
