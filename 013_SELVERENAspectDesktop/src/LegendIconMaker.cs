@@ -191,14 +191,14 @@ namespace SELVEREN.Aspect.Desktop
             int width = ExtensionMethod.ParseIconSize(iconSize);
             int height = ExtensionMethod.ParseIconSize(iconSize);
 
-            // For a 200×100 image at 16 pixels this gives 16×32, so the height, not the width,
-            // grows by the ratio.
+            // For a 200×100 image at 16 pixels this gives 16×8, so the shorter side shrinks by the
+            // ratio and the image keeps its shape within the icon size.
             if (image.Width > image.Height)
             {
-                height = (int)(height * ratio);
+                height = (int)(height / ratio);
             }
             else if (image.Width < image.Height)
-                width = (int)(width / ratio);
+                width = (int)(width * ratio);
 
             image = image.GetThumbnailImage(width, height, ThumbnailCallback, IntPtr.Zero);
             return (Bitmap)image;
@@ -273,6 +273,7 @@ namespace SELVEREN.Aspect.Desktop
                 using (var ms = new MemoryStream())
                 {
                     jpgEncoder.Save(ms);
+                    ms.Position = 0;
                     Graphics tmpGraphics = Graphics.FromImage(tmpBitmap);
                     tmpGraphics.FillRectangle(System.Drawing.Brushes.White, 0, 0, renderWidth, renderHeight);
                     // The decoded JPEG is copied onto a bitmap of its own, so the result does not
@@ -335,7 +336,7 @@ namespace SELVEREN.Aspect.Desktop
             RenderTargetBitmap rtb;
             using (var graphics = Graphics.FromHwnd(source.Handle))
             {
-                rtb = new RenderTargetBitmap((int)map.ActualWidth, (int)map.ActualHeight, graphics.DpiX, graphics.DpiY, PixelFormats.Pbgra32);    
+                rtb = new RenderTargetBitmap((int)(map.ActualWidth * graphics.DpiX / 96.0), (int)(map.ActualHeight * graphics.DpiY / 96.0), graphics.DpiX, graphics.DpiY, PixelFormats.Pbgra32);    
             }
                 
             rtb.Render(map);
@@ -346,11 +347,15 @@ namespace SELVEREN.Aspect.Desktop
             using (var stream = new MemoryStream())
             {
                 encoder.Save(stream);
+                stream.Position = 0;
 
                 // Bitmap built from a stream needs the stream to stay open for the bitmap's
-                // lifetime, yet this one is disposed on return.
-                var bitmap = new Bitmap(stream);
-                return bitmap;
+                // lifetime, so its pixels are copied to a bitmap of their own before return.
+                using (var streamBitmap = new Bitmap(stream))
+                {
+                    var bitmap = new Bitmap(streamBitmap);
+                    return bitmap;
+                }
             }
         }
 
