@@ -33,9 +33,9 @@ namespace SELVEREN.Aspect.Desktop
         //is to ensure shut down
         public static void RequestShutdown()
         {
-            // Shutdown happens here only when ShutdownCanProceed returns false, meaning some
+            // Shutdown happens here only when ShutdownCanProceed returns true, meaning no
             // listener asked to abort.
-            if (!ShutdownCanProceed())
+            if (ShutdownCanProceed())
             {
                 Messenger.Default.Send(new NotificationMessage(Notifications.NotifyShutdown));
 
