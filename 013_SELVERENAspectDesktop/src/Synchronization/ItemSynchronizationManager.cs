@@ -579,9 +579,9 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
 				projectViewModel.ErrorStatus = "An error occurred while attempting to synchronize.";
 			} finally
 			{
-				// This always sets LoadState to Loaded, even after the catch block set it to
-				// Error. Only ErrorStatus shows that the run failed.
-				projectViewModel.LoadState = SynchableItemLoadState.Loaded;
+				// This sets LoadState to Loaded unless the catch block set it to Error.
+				if (projectViewModel.LoadState != SynchableItemLoadState.Error)
+					projectViewModel.LoadState = SynchableItemLoadState.Loaded;
 			}
 		}
 		/// <summary>
@@ -722,11 +722,12 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
 		/// </summary>
 		private void CheckProjectSynchronization(IEnumerable<T> itemViewModels)
 		{
-			foreach (var viewModel in itemViewModels)
+			var snapshot = new List<T>(itemViewModels);
+			foreach (var viewModel in snapshot)
 			{
 				viewModel.BusyStatus = "Determining synchronization status...";
 			}
-			foreach (T viewModel in itemViewModels)
+			foreach (T viewModel in snapshot)
 			{
 				CheckProjectSynchronization(viewModel);
 			}
