@@ -401,6 +401,12 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 ProgressState = ProgressState.Error;
                 return false;
             }
+            catch (IOException ex)
+            {
+                ErrorLogger.Error(ex.Message, ex);
+                ProgressState = ProgressState.Error;
+                return false;
+            }
         }
 
         private void DoCreateNew(object context)
@@ -409,6 +415,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             if (DownloadExtent != null)
             {
                 string tempDirectory = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName());
+                bool backedUp = false;
 
                 if (!Directory.Exists(tempDirectory))
                 {
@@ -439,9 +446,26 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                         // The current cache is copied aside before it is overwritten by the new
                         // tiles.
                         BackupCache();
+                        backedUp = true;
                     }
                     CopyLocalDirectoryToLocalDirectory(tempDirectory, _desktopCacheDirectory);
                     ProgressState = ProgressState.CreationComplete;
+                }
+                catch (IOException ex)
+                {
+                    ErrorLogger.Error(ex.Message, ex);
+                    ProgressState = ProgressState.Error;
+                    if (backedUp)
+                    {
+                        try
+                        {
+                            CopyLocalDirectoryToLocalDirectory(_backupDirectory, _desktopCacheDirectory);
+                        }
+                        catch (IOException restoreEx)
+                        {
+                            ErrorLogger.Error(restoreEx.Message, restoreEx);
+                        }
+                    }
                 }
                 finally
                 {
