@@ -374,8 +374,9 @@ using System;
     }
 
     /// <summary>
-    /// Runs on a thread-pool thread. Any failure other than a type-initialization error is
-    /// swallowed, so a drawing that cannot be read just leaves LayersList unchanged.
+    /// Runs on a thread-pool thread. A type-initialization error is logged and shown in the
+    /// progress text; any other failure is swallowed, so a drawing that cannot be read just leaves
+    /// LayersList unchanged.
     /// </summary>
     private void DoGetLayers(object context)
     {
@@ -399,9 +400,11 @@ using System;
 
         CadProgressText = string.Empty;
       }
-      catch (TypeInitializationException)
+      catch (TypeInitializationException ex)
       {
-        throw new System.Configuration.ConfigurationException("useLegacyV2RuntimeActivationPolicy in app.config not set. Must equal true.");
+        var configEx = new System.Configuration.ConfigurationException("useLegacyV2RuntimeActivationPolicy in app.config not set. Must equal true.", ex);
+        ErrorLogger.Error(configEx.Message, configEx);
+        CadProgressText = configEx.Message;
       }
       catch (Exception)
       {
