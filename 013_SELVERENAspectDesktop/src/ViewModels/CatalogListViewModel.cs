@@ -138,10 +138,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 var newCatalog = SyncManager.CreateNewItem(newCatalogInfo);
                 // if there is no device present, we can set the catalog synced because we don't worry about
                 // keeping it in sync with a device.
-                if (!MobileDevice.DeviceAvailable)
+                if (newCatalog != null && !MobileDevice.DeviceAvailable)
                 {
-                    // This dereferences the result before the null check below, so CreateNewItem
-                    // must not return null when no device is attached.
+                    // Only set when an item was created; a null result is skipped here and
+                    // handled by the null check below.
                     newCatalog.SyncState = SynchableItemSyncState.Synchronized;
                 }
 
