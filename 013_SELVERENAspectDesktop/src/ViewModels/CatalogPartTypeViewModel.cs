@@ -923,8 +923,9 @@ namespace SELVEREN.Aspect.Desktop.ViewModels {
         private void EditSelectableAttribute(InFieldAttribute value) {
             // The match is by exact, case-sensitive FieldName. When nothing matches, the lightbox
             // still opens, showing whichever attribute and values were current before.
-            _currentSelectableAttribute = SelectableAttributes.FirstOrDefault(x => x.FieldName == value.FieldName);
-            if (_currentSelectableAttribute != null) {
+            var match = SelectableAttributes.FirstOrDefault(x => x.FieldName == value.FieldName);
+            if (match != null) {
+                _currentSelectableAttribute = match;
                 NewSelectableAttributeName = _currentSelectableAttribute.FieldName;
                 SelectableAttributeValues = new ObservableCollection<string>(_currentSelectableAttribute.SelectableValues.ToList());
             }
@@ -1090,9 +1091,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels {
         /// <param name="obj">The Text Edit button user is hovering over<see cref="TextEditBase"/>.</param> 
         private void OnMouseOverAttributeValue(TextEdit obj) {
             // The hovered box's text is matched exactly against field names. When nothing matches,
-            // the current attribute becomes null while the shown values stay as they were.
-            _currentSelectableAttribute = SelectableAttributes.FirstOrDefault(x => x.FieldName == obj.Text);
-            if (_currentSelectableAttribute != null) {
+            // the current attribute and the shown values stay as they were.
+            var match = SelectableAttributes.FirstOrDefault(x => x.FieldName == obj.Text);
+            if (match != null) {
+                _currentSelectableAttribute = match;
                 this.NewSelectableAttributeName = _currentSelectableAttribute.FieldName;
                 SelectableAttributeValues = new ObservableCollection<string>(_currentSelectableAttribute.SelectableValues.ToList());
             }
