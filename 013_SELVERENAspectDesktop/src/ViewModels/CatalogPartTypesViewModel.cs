@@ -250,9 +250,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     public void RefreshCatalogStorage()
     {
       _catalogStorage = App.Kernel.Get<CatalogManager>().CurrentCatalog.Storage;
-      // SelectedPartTypeSymbolSettings is null when no part type is selected, so this call assumes
-      // a selection exists.
-      this.SelectedPartTypeSymbolSettings.RefreshMasterCatalogStorage();
+      // SelectedPartTypeSymbolSettings is null when no part type is selected, so this call is
+      // skipped then.
+      if (this.SelectedPartTypeSymbolSettings != null)
+        this.SelectedPartTypeSymbolSettings.RefreshMasterCatalogStorage();
     }
 
     public bool NewPartTypeLightboxVisible
@@ -754,11 +755,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
     private bool CanAddNewPartType()
     {
       // A new part type needs a unique, non-empty name and at least one attribute. The placeholder
-      // name counts as a real name here, so it is only blocked once a part type with that exact
-      // name already exists.
+      // name counts as empty here.
       return this["NewPartTypeName"] == null
              && CatalogAttributes.Count > 0
-             && !string.IsNullOrEmpty(NewPartTypeName.TrimToSafeLength());
+             && !string.IsNullOrEmpty(NewPartTypeName.TrimToSafeLength())
+             && (NewPartTypeName != EmptyPartTypeName);
     }
 
     private void AddNewPartType()
