@@ -189,10 +189,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 SetExportFileType((ExportFileType)value2);
             }
             // Adds " - 2", " - 3" and so on until no such directory exists, giving up after " -
-            // 11". Combine takes the extension as a third path part, so it checks a subfolder
-            // named like ".gdb".
+            // 11". The extension is appended to the file name, so it checks a folder such as
+            // "Name.gdb".
             var loop = 1;
-            while (Directory.Exists(Path.Combine(FolderPath, FileName, GetExtension(CurrentExportMode))))
+            while (Directory.Exists(Path.Combine(FolderPath, FileName + GetExtension(CurrentExportMode))))
             {
                 loop++;
                 FileName = _projectStorage.GetProjectInfo().Name + " - " + loop;
