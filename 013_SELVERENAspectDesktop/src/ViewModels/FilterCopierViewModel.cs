@@ -269,8 +269,13 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             // to be thread safe, and look ok.
             _backgroundWorker = null;
 
+            if (e.Error != null)
+            {
+                ErrorLogger.Warn("Failed to copy filters: " + e.Error.Message);
+            }
+
             // The set the results of the query.
-            var completedAttributeFilters = e.Result as List<Tuple<SpatialFeatureLayer,IAttributeFilter>>;
+            var completedAttributeFilters = e.Error == null ? e.Result as List<Tuple<SpatialFeatureLayer,IAttributeFilter>> : null;
             if (completedAttributeFilters != null)
             {
                 foreach (var filterPair in completedAttributeFilters)
