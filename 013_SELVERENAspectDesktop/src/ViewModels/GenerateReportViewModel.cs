@@ -749,7 +749,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                         // A part is kept when either its label or its own geometry falls inside
                         // the view. For example, a line running off screen whose label is still
                         // visible is included.
-                        if (!labelGr.Geometry.Extent.Intersects(_map.Extent) && !partGr.Geometry.Extent.Intersects(_map.Extent))
+                        if ((labelGr == null || !labelGr.Geometry.Extent.Intersects(_map.Extent)) && !partGr.Geometry.Extent.Intersects(_map.Extent))
                         {
                             continue;
                         }
@@ -760,8 +760,8 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                             {
                                 // The cases return a value through continue, so every selected
                                 // attribute adds exactly one cell, and the row keeps the same
-                                // column order as the table. This does not hold for image data
-                                // types, which log an error and add no cell.
+                                // column order as the table. Image data types log an error and
+                                // add an empty cell.
                                 case "Part Geometry":
                                     string geometryInfo = GetGeometryInfo(feature.Geometry);
                                     values.Add(geometryInfo);
@@ -813,6 +813,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                                             case AttributeDataType.PNGImageFile:
                                             case AttributeDataType.Image:
                                                 ErrorLogger.Error("DataTag Datatype not supported in report at this point: " + attributeName + " type: " + attributeValue.DataType);
+                                                values.Add(string.Empty);
                                                 break;
                                             default:
                                                 // An attribute data type not handled above stops
