@@ -332,7 +332,8 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 
         /// <summary>
         /// Converts a stored filter into an editable tree. Null gives the default filter. A single
-        /// AttributeFilter is wrapped in a new group. Any other type throws NotSupportedException.
+        /// AttributeFilter is wrapped in a new group, or gives null when it cannot be converted. Any
+        /// other type throws NotSupportedException.
         /// </summary>
         public static EditableAttributeMultiFilter CreateEditableFilterFromAttributeFilter(
             IAttributeFilter fromFilter,
@@ -354,10 +355,14 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             if (filter != null)
             {
                 var mFilter = new EditableAttributeMultiFilter(null, layerKey, storage, catalogManager);
-                // This can return null when the attribute is unknown or the type does not match,
-                // and null is then added to the group as it stands.
+                // This can return null when the attribute is unknown or the type does not match;
+                // the group would then be empty, so null is returned as for an empty group tree.
                 var attributeFilter = CreateEditableAttributeFilter(filter, layerKey, storage, mFilter, catalogManager, createUiElements);
 
+                if (attributeFilter == null)
+                {
+                    return null;
+                }
                 mFilter.Filters.Add(attributeFilter);
                 return mFilter;
             }
