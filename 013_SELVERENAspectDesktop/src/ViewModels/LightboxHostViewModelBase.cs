@@ -119,6 +119,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
         /// </summary>
         protected void ShowLightbox(Lightboxes lightbox, Dictionary<string, object> bundle)
         {
+            if (CurrentLightbox != null) CurrentLightbox.ViewModel.HideRequested -= OnLightboxHideRequested;
             CurrentLightbox = LightboxFactory.GetLightbox(lightbox, bundle);
             CurrentLightbox.ViewModel.HideRequested += OnLightboxHideRequested;
             LightboxContent = CurrentLightbox.View;
