@@ -261,6 +261,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     if (frame != null && frame.Width > 128)
                     {
                         MobileDeviceIconWidth = frame.Width;
+                        frame.Freeze();
                         // The icon is set through the dispatcher because this method can be
                         // reached from the device availability event, which may not run on the UI
                         // thread.
