@@ -155,9 +155,9 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 ProjectViewModel projectViewModel = SyncManager.CreateNewItem(info);
 
                 // With no device attached there is nothing to compare against, so the new project
-                // is marked Synchronized. This dereferences the result before the null check that
+                // is marked Synchronized. A null result is skipped here and by the check that
                 // follows.
-                if (!MobileDevice.DeviceAvailable)
+                if (projectViewModel != null && !MobileDevice.DeviceAvailable)
                 {
                     projectViewModel.SyncState = SynchableItemSyncState.Synchronized;
                 }
