@@ -46,6 +46,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             Attributes.Sort();
             // Reverses the initially selected names once; names added later go at the end.
             _selectedAttributes.Reverse();
+            UpdateState();
         }
 
         #endregion Constructors
@@ -62,11 +63,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 if (keyValuePair.Value)
                 {
                     viewModel.Selected = true;
-                    _selectedAttributes.Add(keyValuePair.Key);
+                    if (!_selectedAttributes.Contains(keyValuePair.Key)) _selectedAttributes.Add(keyValuePair.Key);
                 }
                 viewModel.PropertyChanged += OnPropertyChanged;
-                // Names already listed are skipped, but a selected duplicate still goes into the
-                // selected list.
+                // Names already listed are skipped, and a selected name is kept in the
+                // selected list only once.
                 if (!AlreadyExists(viewModel)) Attributes.Add(viewModel);
             }
             Attributes.Sort();
