@@ -69,8 +69,12 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             }
             else
             {
-                // For any other object type, this calls CompareTo again with the same argument.
-                return this.CompareTo(obj);
+                // A null argument sorts before this entry; any other object type cannot be compared.
+                if (obj == null)
+                {
+                    return 1;
+                }
+                throw new ArgumentException("Object is not a SelectableScheduleAttributeViewModel.", "obj");
             }
         }
     }
