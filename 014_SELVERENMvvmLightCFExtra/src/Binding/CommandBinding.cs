@@ -61,12 +61,19 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding {
 
         protected virtual void CheckCanExecute(bool canExecuteNow) {
             // The requery thread calls this path, so control updates are marshalled to the form's
-            // UI thread. Triggers, however, run on the caller's thread.
+            // UI thread. Triggers are marshalled along with them.
             if (BindingForm != null && BindingForm.InvokeRequired) {
-                BindingForm.BeginInvoke(new Action(() => HandleCanExecuteChanged(canExecuteNow)));
+                BindingForm.BeginInvoke(new Action(() => {
+                    HandleCanExecuteChanged(canExecuteNow);
+                    RunTriggers(canExecuteNow);
+                }));
             } else {
                 HandleCanExecuteChanged(canExecuteNow);
+                RunTriggers(canExecuteNow);
             }
+        }
+
+        private void RunTriggers(bool canExecuteNow) {
             foreach (PropertyTrigger<bool?> pt in _triggers) {
                 pt.RunTriggerOnValue(canExecuteNow);
             }
