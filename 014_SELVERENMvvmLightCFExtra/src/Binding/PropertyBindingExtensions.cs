@@ -88,9 +88,9 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
             // variant.
             foreach (var action in actions)
             {
-                // Null equal action with the action on the not-equal side, so each action fires
+                // Each action is on the equal side of a false trigger, so each action fires
                 // when CanExecute becomes false.
-                commandBinding.AddTrigger(new PropertyTrigger<bool?>(false, null, action));
+                commandBinding.AddTrigger(new PropertyTrigger<bool?>(false, action));
             }
 
             return commandBinding;
@@ -114,7 +114,7 @@ namespace SELVEREN.MvvmLight.CF.Extra.Binding
 
             foreach (var action in actions)
             {
-                commandBinding.AddTrigger(new PropertyTrigger<bool?>(false, null, action));
+                commandBinding.AddTrigger(new PropertyTrigger<bool?>(false, action));
             }
             return commandBinding;
         }
