@@ -31,6 +31,7 @@ namespace SELVEREN.MobileBridge.MobileDevice
         private static DedicatedTaskScheduler _taskScheduler = new DedicatedTaskScheduler();
         private static IMobileDeviceTransport _transport;
         private static FileSystem _fileSystem;
+        private bool _disposed;
 
         public WindowsMobileDevice()
             : base(AttachDevice())
@@ -196,10 +197,17 @@ namespace SELVEREN.MobileBridge.MobileDevice
         /// <summary>Performs application-defined tasks associated with freeing, releasing, or resetting unmanaged resources.</summary>
         public void Dispose()
         {
-            // Every call decrements the count, so calling Dispose or Detach twice on one instance
-            // brings the count down early.
+            // Only the first call on an instance decrements the count; later calls to Dispose or
+            // Detach on the same instance do nothing.
             lock (Locker)
             {
+                if (_disposed)
+                {
+                    return;
+                }
+
+                _disposed = true;
+
                 if (_remoteDeviceManager != null)
                 {
                     _remoteDeviceManager.DeviceConnected -= OnRemoteDeviceConnected;
