@@ -135,8 +135,8 @@ namespace SELVEREN.MobileBridge
         }
 
         /// <summary>
-        /// Only the first value name shaped like a four-part version is compared. Another installed
-        /// version listed later is never looked at. A missing key, no matching names, or any
+        /// Every value name shaped like a four-part version is compared, and any one meeting the
+        /// requirement is enough. A missing key, no matching names, or any
         /// registry error returns false.
         /// </summary>
         private static bool IsNetCFInstalled(IMobileDeviceRegistry mobileDeviceRegistry)
@@ -157,7 +157,8 @@ namespace SELVEREN.MobileBridge
                             if (regex.Match(subKey).Success)
                             {
                                 var versionInRegistry = new Version(subKey);
-                                return versionInRegistry >= NETCF_REQUIRED_VERSION;
+                                if (versionInRegistry >= NETCF_REQUIRED_VERSION)
+                                    return true;
                             }
                         }
                     }
