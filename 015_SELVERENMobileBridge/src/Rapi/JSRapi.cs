@@ -263,8 +263,13 @@ namespace SELVEREN.MobileBridge.Rapi
                     // Polls every 200 ms for at most 30 s, stopping early if the installer window
                     // closes or the DLL becomes available.
                     int timeout = 0, sleepTime = 200;
-                    while (timeout < 30000 && WindowsMobileDevice.IsWindowShowing("MSWCELOAD", WindowQueryType.Class) && !IsAvailable())
+                    bool windowSeen = false;
+                    while (timeout < 30000 && !IsAvailable())
                     {
+                        var windowShowing = WindowsMobileDevice.IsWindowShowing("MSWCELOAD", WindowQueryType.Class);
+                        if (windowSeen && !windowShowing)
+                            break;
+                        windowSeen |= windowShowing;
                         timeout += sleepTime;
                         System.Threading.Thread.Sleep(sleepTime);
                     }
@@ -438,11 +443,11 @@ namespace SELVEREN.MobileBridge.Rapi
             Func<InstallCabData, byte[]> toByteArray = value => ConvertToByteArray(value);
             Func<byte[], InstallResult> fromByteArray = value =>
                                                         {
-                                                            // Any reply that is not exactly 8 bytes yields
-                                                            // ReturnValue 0, which is recorded below as success.
+                                                            // Any reply that is not exactly 8 bytes yields a
+                                                            // nonzero ReturnValue, which is recorded below as an error.
                                                             if (value == null || value.Length != 8)
                                                             {
-                                                                return default(InstallResult);
+                                                                return new InstallResult() { ReturnValue = -1 };
                                                             }
                                                             var retVal = (int)BitConverter.ToUInt32(value, 0);
                                                             var windowsErrorCode = BitConverter.ToInt32(value, 4);
