@@ -224,6 +224,7 @@ internal partial class Module {
 
                 nj(shpRecPnt.coord_ref, s, 0, envelopePos, shpRecPnt.pt, shpRecPnt.zpt, shpRecPnt.mval, 0, pt, zpnt, mval);
 
+                duplicatedPts = null;
                 if (1 == duplicateShift) {
                     status = ba(srcShape.coord_ref, geogTran, tranMode, pcsInfo, entity, s, pt, inPts, ref duplicateDir);
                     if (status != 0) {
@@ -235,8 +236,8 @@ internal partial class Module {
                     // the part was flagged as wrapping. Its x values are shifted a full turn in
                     // the flagged direction and y is kept.
                     if (0 == fromGeog && duplicateDir != 0) {
-                        // The array is sized for the whole shape and is reused for every later
-                        // part, so once any part wraps, every later part is also emitted twice.
+                        // The array is sized for the whole shape and is cleared before each
+                        // part, so only a part that wraps is emitted twice.
                         duplicatedPts = new double[shpRecPnt.numofpts, 2];
                         if (duplicateDir == SgDuplicateShift.SgDuplicateAndShiftPositive360) {
                             duplicatedShiftValue = fullDomainValue;
