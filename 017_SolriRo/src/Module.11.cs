@@ -1510,6 +1510,20 @@ internal partial class Module
         {
           // The checked part is appended to the join buffer at bufSize, which holds the running
           // total of points already appended.
+          if( i != 0 )
+          {                     // append an end-of-part marker
+            gchpbuff[bufSize].x = -1;
+            gchpbuff[bufSize].y = 0;
+            if( zCoord != 0 )
+            {
+              zchpbuff[bufSize] = 0;
+            }
+            if( mCoord != 0 )
+            {
+              mchpbuff[bufSize] = -1;
+            }
+            bufSize++;
+          }
           System.Array.Copy( tgtShape.pt, 0, gchpbuff, bufSize, tgtShape.numofpts);
           if (zCoord != 0)
             {
