@@ -1108,6 +1108,7 @@ internal partial class Module
                 }
             }
         }
+        numRings = (0);
         for (i = partStart; ; )
         {
             if (i >= partEnd)
