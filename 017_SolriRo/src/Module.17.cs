@@ -161,6 +161,8 @@ internal partial class Module
                 if ((shape.status_mask & 0x0080) != 0)
                 {
                     end_is_after++;
+                    if (end_is_after >= range_size)
+                        return 0;
                 }
                 else
                 {
@@ -443,13 +445,13 @@ internal partial class Module
             {
                 if(1 == isNurPunkt)
                 {
-                    points.pt[ nshapes++] = points.pt[L];
+                    points.pt[ nshapes++] = line.pt[L];
                     // The degenerate run's slots from max(L,1) up to the separator are overwritten
                     // with separators. The point itself was already copied to slot nshapes.
                     for (j = (int)Math.Max(L, 1); j < i; j++)
                     {
-                        points.pt[j].x = -1L;
-                        points.pt[j].y = 0L;
+                        line.pt[j].x = -1L;
+                        line.pt[j].y = 0L;
                     }
                 }
                 isNurPunkt = 1;
@@ -458,7 +460,7 @@ internal partial class Module
             }
             else if(1 == isNurPunkt)
             {
-                if((points.pt[i].x != points.pt[L].x) || (points.pt[i].y != points.pt[L].y))
+                if((line.pt[i].x != line.pt[L].x) || (line.pt[i].y != line.pt[L].y))
                 {
                     isNurPunkt = 0;
                 }
@@ -467,11 +469,11 @@ internal partial class Module
 
         if(1 == isNurPunkt)
         {
-            points.pt[ nshapes++] = points.pt[L];
+            points.pt[ nshapes++] = line.pt[L];
             for (j = (int)Math.Max(L, 1); j < i; j++)
             {
-                points.pt[j].x = -1L;
-                points.pt[j].y = 0L;
+                line.pt[j].x = -1L;
+                line.pt[j].y = 0L;
             }
         }
 
@@ -492,7 +494,7 @@ internal partial class Module
         {
             // die Punkte werden sortiert und doppelte Punkte entfernt
             IComparer<SgSimpleIntPoint> comp2 = new SgSimpleIntPoint_Sorter();
-            Array.Sort<SgSimpleIntPoint>(points.pt, comp2);
+            Array.Sort<SgSimpleIntPoint>(points.pt, 0, nshapes, comp2);
 
             i = 0;
             for (j = 1; j < points.numofpts; j++)
@@ -510,9 +512,8 @@ internal partial class Module
         }
 
 
-        // rHybridLine receives newShLine, which was only initialised, not the line copy or
-        // sh_line.
-        rHybridLine = newShLine;
+        // rHybridLine receives sh_line, the copy of the line part.
+        rHybridLine = sh_line;
         rHybridPoints = points;
 
         return 0;
@@ -1032,10 +1033,12 @@ internal partial class Module
         if (result_pos >= 0)
         {
             // With 0x0080 set, the entry after the match is returned, as the comment above says.
-            // If the match is the last entry, this indexes past the array.
+            // If the match is the last entry, the lookup fails.
             if ((shape.status_mask & 0x0080) != 0)
             {
                 result_pos++;
+                if (result_pos >= sort_array.Length)
+                    return -2000;
             }
             else
             {
