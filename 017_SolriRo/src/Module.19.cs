@@ -43,7 +43,7 @@ internal partial class Module
                 {
                     /* arcs: consecutive paths of the same kind form one group */
 
-                    for (prt1++; prt1 < prt2 && inner_path.quad == vc.pathbase[prt1 - 1].quad; prt1++)
+                    for (prt1++; prt1 < prt2 && inner_path.quad == vc.pathbase[prt1].quad; prt1++)
                     {
                         ;
                     }
@@ -323,8 +323,8 @@ internal partial class Module
         else
         {
             int s3 = 2, s4 = s3, s1, n, ip1, ip2, jp1, jp2, constant_start, ps_chk, pt_chk;
-            SgCoordinateArrayAdapter p1Points = new SgCoordinateArrayAdapter(vc.feat.pt);
-            SgCoordinateArrayAdapter p2Points = new SgCoordinateArrayAdapter(vc.feat.pt);
+            SgCoordinateArrayAdapter p1Points = new SgCoordinateArrayAdapter(vc.pbase);
+            SgCoordinateArrayAdapter p2Points = new SgCoordinateArrayAdapter(vc.pbase);
             SgSimpleIntLine pss1 = new SgSimpleIntLine(), pss2 = new SgSimpleIntLine();
 
             // Points are read as a flat array of alternating x,y values, so point k starts at
@@ -772,9 +772,9 @@ internal partial class Module
                 ref SHELL inner_shell = ref vc.shellbase[j1];
 
                 /* do not allow new children for virtual parents */
-                if (outer_shell.type == 0)
+                if (inner_shell.type == 0)
                 {
-                    break;
+                    continue;
                 }
 
                 /* save time, don't look up the hierarchy */
