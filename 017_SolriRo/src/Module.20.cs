@@ -436,7 +436,7 @@ internal static int ok(SgShapeRecord feat)
     // so from the smaller area, we search the ploygon which has larger area
     ShellAreaSorter ShellAreaSorterInst = new ShellAreaSorter();
     Array.Sort<POLY_SHELL>(
-        ps, ShellAreaSorterInst);
+        ps, 0, ringnumber + 1, ShellAreaSorterInst);
 
     // Check for a polyshell inside a poly.shell
     for(i = ringnumber - 1; i >= 0; i--)
