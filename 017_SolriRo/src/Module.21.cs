@@ -23,7 +23,9 @@ internal partial class Module
 		if (lastNode - firstNode == 1)
 		{
 			start = target.numofpts;
-			AppendPoints(feat, wk.nodebase[firstNode].inode, wk.nodebase[lastNode].inode, target);
+			rc = AppendPoints(feat, wk.nodebase[firstNode].inode, wk.nodebase[lastNode].inode, target);
+			if (rc != 0)
+				return rc;
 			end = target.numofpts - 1;
 			return OrientRing(target, start, end, 1);
 		}
