@@ -157,7 +157,7 @@ internal partial class Module
                     continue;
                 for (j = 0; j < k; j++)
                 {
-                    if (j == i)
+                    if (j == i || horizonLists[j].horizon == null)
                         continue;
                     if (horizonLists[i].envelope.minx <= horizonLists[j].envelope.minx
                         && horizonLists[i].envelope.miny <= horizonLists[j].envelope.miny
@@ -632,7 +632,7 @@ internal partial class Module
                     continue;
                 for (j = 0; j < k; j++)
                 {
-                    if (j == i)
+                    if (j == i || horizonLists[j].horizon == null)
                         continue;
                     if (horizonLists[i].envelope.minx <= horizonLists[j].envelope.minx
                         && horizonLists[i].envelope.miny <= horizonLists[j].envelope.miny
@@ -932,6 +932,8 @@ internal partial class Module
                     isAnomalyX = 1;
                     xDiff = 0;
                     i++;
+                    if (i >= pointCount)
+                        break;
                     andDenX = projectedPoints[i, 0];
                     prevX = andDenX;
                     prevY = projectedPoints[i, 1];
