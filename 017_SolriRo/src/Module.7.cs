@@ -140,11 +140,13 @@ internal partial class Module
                         ip[num_pts++] = pol2.p2;
                     break;
                 case 2:	/* first end of pol2 */
-                    if (dn(ref pol2, ref pol1.p1) != 0)
+                    if (dn(ref pol2, ref pol1.p1) != 0 &&
+                        (num_pts == 0 || ip[0].x != pol1.p1.x || ip[0].y != pol1.p1.y))
                         ip[num_pts++] = pol1.p1;
                     break;
                 case 3:	/* second end of pol2 */
-                    if (dn(ref pol2, ref pol1.p2) != 0)
+                    if (dn(ref pol2, ref pol1.p2) != 0 &&
+                        (num_pts == 0 || ip[0].x != pol1.p2.x || ip[0].y != pol1.p2.y))
                         ip[num_pts++] = pol1.p2;
                     break;
             }/*end switch*/
@@ -294,7 +296,7 @@ internal partial class Module
                                 while (pt[i].x != pt[j].x || pt[i].y != pt[j].y)
                                     j--;
                             }
-                            while (pt[i].x != pt[j].x || pt[i].y != pt[j].y)
+                            while (j <= ipt && (pt[i].x != pt[j].x || pt[i].y != pt[j].y))
                                 j--;
                         }
                         // A ring that never closes (j == i) or runs past the part is rejected.
@@ -519,7 +521,7 @@ internal partial class Module
                 {
                     if( (pt[i+1].x == pt[i].x) &&
                         (pt[i+1].y == pt[i].y) &&
-                        zed[i+1] >= zed[i])
+                        (zed == null || zed[i+1] >= zed[i]))
                     {
                         i++;
                     }
