@@ -814,7 +814,7 @@ partial class Module
 				{
 					pointOffset++;
 
-					while (pt[pointOffset].x == -1 && pt[pointOffset].y == -1)
+					while (pointOffset < size && pt[pointOffset].x == -1 && pt[pointOffset].y == -1)
 						pointOffset++;
 
 					if (pointOffset < size)
