@@ -377,6 +377,12 @@ internal partial class Module
     internal static int linetest(ref SgSimpleIntPoint pt, int ipt,
                                    ref SgSimpleIntLine line, int iline, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bPF, int ptype, OVDATA mem)
     {
+        if (mem.iintersect_point >= mem.ipbase.Length)
+        {
+            INTERSECTPOINT[] grown = new INTERSECTPOINT[mem.ipbase.Length * 2 + 1];
+            Array.Copy(mem.ipbase, grown, mem.iintersect_point);
+            mem.ipbase = grown;
+        }
         mem.ipbase[mem.iintersect_point].bPF = bPF;
         mem.ipbase[mem.iintersect_point].frompt = line.p1;
         mem.ipbase[mem.iintersect_point].ifrompt = iline;

@@ -220,8 +220,10 @@ namespace SolriRo.overlay
 
                 if (ret == 1)
                 {
-                    // This writes two slots of ipbase; the array must have room at
+                    // This writes two slots of ipbase; the array is grown when it has no room at
                     // iintersect_point and at the slot after it.
+                    if (a.iintersect_point + 1 >= a.ipbase.Length)
+                        Array.Resize(ref a.ipbase, a.ipbase.Length * 2 + 2);
                     a.ipbase[a.iintersect_point].bPF = true;
                     a.ipbase[a.iintersect_point].frompt = pf.p1;
                     a.ipbase[a.iintersect_point].ifrompt = A_1.iline1;
