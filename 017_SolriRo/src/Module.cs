@@ -623,9 +623,8 @@ class Module
     if (shellCount > 1)
     {
       SolriRo.bufArabscomp comparer = new SolriRo.bufArabscomp();
-      // Sorting starts at index 0 over shellCount entries, which matches the shell range only when
-      // ifirstshell is 0.
-      global::System.Array.Sort<SolriRo.SE_SHELL>(fs._shells, 0, shellCount, comparer);
+      // Sorting starts at ifirstshell over shellCount entries, covering exactly the shell range.
+      global::System.Array.Sort<SolriRo.SE_SHELL>(fs._shells, fs.ifirstshell, shellCount, comparer);
     }
     for (int i = fs.ifirstshell; i < fs.ilastshell; i++)
     {
