@@ -26,7 +26,7 @@ namespace SolriRo
             cinfo.tokens = 0;
 
             int pt = 0; //token index
-            for (pe = 0; pe < expLength; pe++)
+            for (pe = 0; pe < expLength; )
             {
                 while (pe < expLength && char.IsWhiteSpace(expression[pe]))
                     pe++;
@@ -168,8 +168,8 @@ namespace SolriRo
                     {
                         case '=':
                             // The single-character "=" case reads one character ahead, so an
-                            // expression ending in "=" reads past the end.
-                            switch (expression[pe + 1])
+                            // expression ending in "=" is taken as a plain equal.
+                            switch (pe + 1 < expLength ? expression[pe + 1] : '\0')
                             {
                                 case '*':
                                     tb[pt] = 32; //touch
@@ -215,7 +215,7 @@ namespace SolriRo
                             }
                             break;
                         case '!':
-                            if (expression[pe + 1] != '=')
+                            if (pe + 1 >= expLength || expression[pe + 1] != '=')
                             {
                                 return -2000;
                             }
@@ -276,7 +276,7 @@ namespace SolriRo
                             // A quoted pattern is exactly nine characters between matching quote
                             // marks, and the closing quote must be at offset 10; each character
                             // becomes one token from 53 to 58.
-                            if ((expression[pe + 10] != '"') && (expression[pe + 10] != '\''))
+                            if (pe + 10 >= expLength || ((expression[pe + 10] != '"') && (expression[pe + 10] != '\'')))
                             {
                                 return -2000;
                             }
@@ -313,8 +313,7 @@ namespace SolriRo
                                         return -2000;
                                 }
                             }
-                            // pe lands after the closing quote; the outer loop's pe++ then skips
-                            // one more character.
+                            // pe lands after the closing quote.
                             pe = e + 1; //skip the closing quote
                             break;
                         default:
@@ -984,8 +983,8 @@ namespace SolriRo
             }
             int value;
             // Dimension patterns pack two three-bit cells per byte, giving five bytes for nine
-            // cells; the last byte holds only cell 8 and gets bit 64 set to mark it as a lone
-            // value.
+            // cells; the last byte holds only cell 8. The first byte gets bit 64, which marks the
+            // five-byte format for the reader (shape_relate_).
             if (boundval != 0)
             {
                 //two values of 3 bits per byte
@@ -1002,8 +1001,8 @@ namespace SolriRo
                         // zero.
                         if (value == 0)
                             value = 128;
-                        // lbound equals i only when i is 8 here (lbound is 0, i is 8 fails; i is 8
-                        // gives lbound 0), so this sets 64 only on a lone trailing cell.
+                        // Here lbound equals i only when i is 1, so this sets 64 only on the first
+                        // packed byte.
                         if (lbound == i)
                             value = value | 64;
                         cb[cinfo.iccp] = (byte)value;
