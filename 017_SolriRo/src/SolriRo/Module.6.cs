@@ -1074,7 +1074,7 @@ namespace SolriRo
                             for (; (baseno < referencePt) &&
                                 ((shellPoints[baseno + 1].x == shellPoints[baseno].x) &&
                                 (shellPoints[baseno + 1].y == shellPoints[baseno].y)) &&
-                                (shellZPoints[deltaZIndex + 1] >= shellZPoints[deltaZIndex]);
+                                (shellZPoints == null || shellZPoints[deltaZIndex + 1] >= shellZPoints[deltaZIndex]);
                                 baseno++, deltaZIndex++) ;
                             break;
                     }
