@@ -893,7 +893,7 @@ namespace SolriRo
 						}
 					}
 
-					if (bEBA1 == false && (AInAA == 0 || (BInAA == 0 && BInAA == 0)))
+					if (bEBA1 == false && (AInAA == 0 || (BInAA == 0 && nIntAA == 0)))
 					{
 						truth = 0;
 					}
