@@ -404,6 +404,7 @@ namespace SolriRo {
 				  {
 						m_psd.dims[EXTERIOR, BOUNDARY] = -1;
 						m_psd.dims[INTERIOR, BOUNDARY] = -1;
+						m_psd.dims[BOUNDARY, BOUNDARY] = -1;
 				  }
 
 				  result = 0;
