@@ -366,8 +366,6 @@ namespace aldeVio
 			// range.
 			int srcIndex = startIndex - (srcBlock << blockPower) + count;
 
-			DynamicArray<T> dstBlockArray = m_blocks.Get(dstBlock);
-			DynamicArray<T> srcBlockArray = m_blocks.Get(srcBlock);		
 			int size = m_size;
 			// Erasing through the end only drops the logical size; the block contents are left as
 			// they are.
@@ -376,6 +374,8 @@ namespace aldeVio
 				m_size = size - count;
 				return;
 			}
+			DynamicArray<T> dstBlockArray = m_blocks.Get(dstBlock);
+			DynamicArray<T> srcBlockArray = m_blocks.Get(srcBlock);		
 
 			int srcLeft = dstBlockArray.Size() - dstIndex;
 			int dstLeft = srcBlockArray.Size() - srcIndex;
@@ -535,7 +535,7 @@ namespace aldeVio
 
 			// Elements from start to the last one in use are moved up, copying from the back so no
 			// element is overwritten before it has been read.
-			if (start <= -1 - excessSpace + origSize)
+			if (start <= (srcBlock << blockPower) + srcIndex)
 			{
 				int blockPower_ = m_blockPower;
 				int srcBlock_ = newSize - 1 >> blockPower_;
