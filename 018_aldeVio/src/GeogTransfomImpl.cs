@@ -280,6 +280,8 @@ namespace aldeVio
                         }
                         throw new GeometryException(GeometryException.Reason.invalid_argument);
                     }
+                    m_inputSR = inputSR;
+                    m_outputSR = outputSR;
                     m_bIdentity = inputSR.GetUnit().Equals(outputSR.GetUnit());
                 }
                 return;
