@@ -24,9 +24,9 @@ namespace aldeVio
 				Debug.Assert(true);
 				int parent = (hole - 1) >> 1;
 				T elementParent = v.Get(parent);
-				// Only a comparison result of exactly -1 moves an element, here and in Heapify.
-				// Any other value, including other negatives, counts as already in order.
-				if (c(elementParent, element) == -1)
+				// Any negative comparison result moves an element, here and in Heapify.
+				// Zero or a positive value counts as already in order.
+				if (c(elementParent, element) < 0)
 				{
 					do
 					{
@@ -38,7 +38,7 @@ namespace aldeVio
 						parent = (parent - 1) >> 1;
 
 						elementParent = v.Get(parent);
-					} while (c(elementParent, element) == -1);
+					} while (c(elementParent, element) < 0);
 				}
 			}
 
@@ -64,7 +64,8 @@ namespace aldeVio
 			v.Set(0, lastElement);
 			v.RemoveLast();
 
-			Heapify(v, 0, c);
+			if (v.Size() > 0)
+				Heapify(v, 0, c);
 
 			return element;
 		}
@@ -88,7 +89,7 @@ namespace aldeVio
 				if (left <= len - 1)
 				{
 					elementleft = v.Get(left);
-					if (c(elementparent, elementleft) == -1)
+					if (c(elementparent, elementleft) < 0)
 						swapElement = left;
 				}
 
@@ -99,10 +100,10 @@ namespace aldeVio
 					// left child wins.
 					if (swapElement == left)
 					{
-						if (c(elementleft, elementright) == -1)
+						if (c(elementleft, elementright) < 0)
 							swapElement = right;
 					}
-					else if (c(elementparent, elementright) == -1)
+					else if (c(elementparent, elementright) < 0)
 						swapElement = right;
 				}
 
