@@ -108,11 +108,11 @@ namespace aldeVio
                     shapePreservingAreaPannableResult = _CalculatePannableSubArea(simplePolygon, Window, sr, gcs,
                         transformPcs2Gcs, progressTracker) + shapePreservingAreaPannableResult;
 
-                    Window.ymin = piBy2N; Window.ymax = piBy3;
+                    Window.ymin = piBy2M5N; Window.ymax = piBy3;
                     shapePreservingAreaPannableResult = _CalculatePannableSubArea(simplePolygon, Window, sr, gcs,
                         transformPcs2Gcs, progressTracker) + shapePreservingAreaPannableResult;
 
-                    Window.ymin = piBy2M5N; Window.ymax = piBy2N;
+                    Window.ymin = piBy2N; Window.ymax = piBy2M5N;
                     shapePreservingAreaPannableResult = _CalculatePannableSubAreaDensify(simplePolygon, Window, sr, gcs,
                         transformPcs2Gcs, progressTracker) + shapePreservingAreaPannableResult;
 
