@@ -457,14 +457,14 @@ namespace aldeVio
         }
 
         /// <summary>
-        /// Returns this for geographic references. For projected and local ones it builds, caches
+        /// Returns this for geographic references. For projected ones it builds, caches
         /// and returns the underlying GCS, keeping the vertical system and precision. Throws
-        /// invalid_call when the type is invalid.
+        /// invalid_call when the type is invalid or local.
         /// </summary>
         public override SpatialReference GetGCS()
         {
             CSType type = GetCoordinateSystemType();
-            if (type == CSType.Invalid)
+            if (type == CSType.Invalid || type == CSType.Local)
             {
                 if (GeometryException.m_assertOnException)
                 {
@@ -1789,7 +1789,7 @@ namespace aldeVio
 
         public override bool IsPannable()
         {
-            if (GetCoordinateSystemType() == CSType.Invalid)
+            if (GetCoordinateSystemType() == CSType.Invalid || m_peCoordSysVal == null)
             {
                 return false;
             }
