@@ -57,9 +57,9 @@ internal class Module {
         // A zero-width srInterval makes dX zero, and the division above yields NaN or infinity.
         dX = srInterval.vmax - srInterval.vmin;
         // Rounds x down to the period that starts at x1. Example: x=370, x1=0, dX=360 gives
-        // floor(370/360)*360+370=730. The loop below then walks upward one period at a time toward
+        // 370-floor(370/360)*360=10. The loop below then walks upward one period at a time toward
         // the midpoint.
-        vMin = System.Math.Floor((x - x1) / dX) * dX + x;
+        vMin = x - System.Math.Floor((x - x1) / dX) * dX;
         vMax = (v.vmax + v.vmin) * 0.5;
         vShift = vMin + dX;
         // Only steps upward. It stops once the next copy is no closer to the midpoint of [x1, x2],
