@@ -21,7 +21,7 @@ namespace SELVEREN.Common
         public static object CreateInstance(Type t, params object[] args)
         {
             // Constructor lookup uses the runtime type of each argument, so a null argument leaves
-            // a null entry in the type array.
+            // a null entry in the type array; FindConstructor matches it to a parameter that takes null.
             Type[] types = new Type[args.Length];
 
             for (int i = 0; i < args.Length; ++i)
@@ -30,7 +30,7 @@ namespace SELVEREN.Common
             }
 
             // GetConstructor searches only public instance constructors.
-            ConstructorInfo cc = t.GetConstructor(types);
+            ConstructorInfo cc = Array.IndexOf(types, null) < 0 ? t.GetConstructor(types) : FindConstructor(t, types);
             if (cc == null)
             {
                 throw new MissingMethodException();
@@ -38,6 +38,34 @@ namespace SELVEREN.Common
 
             // An exception thrown by the constructor itself reaches the caller wrapped by Invoke.
             return cc.Invoke(args);
+        }
+
+        private static ConstructorInfo FindConstructor(Type t, Type[] types)
+        {
+            foreach (ConstructorInfo ci in t.GetConstructors())
+            {
+                ParameterInfo[] ps = ci.GetParameters();
+                if (ps.Length != types.Length)
+                {
+                    continue;
+                }
+
+                bool match = true;
+                for (int i = 0; i < ps.Length && match; ++i)
+                {
+                    Type pt = ps[i].ParameterType;
+                    match = types[i] == null
+                        ? (!pt.IsValueType || Nullable.GetUnderlyingType(pt) != null)
+                        : pt.IsAssignableFrom(types[i]);
+                }
+
+                if (match)
+                {
+                    return ci;
+                }
+            }
+
+            return null;
         }
 
         /// <summary>
