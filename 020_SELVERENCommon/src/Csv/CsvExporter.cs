@@ -130,7 +130,7 @@ namespace SELVEREN.Common.Csv
             // Also, check leading and trailing white space and put quotes for that, since some processors (like Access) will clip off white space
             if (!needsQuotes)
             {
-                needsQuotes = (cleanField.Contains(seperator) || cleanField.Contains(Environment.NewLine));
+                needsQuotes = (cleanField.Contains(seperator) || cleanField.Contains("\n") || cleanField.Contains("\r"));
                 needsQuotes = needsQuotes ||
                               (cleanField[0] == ' ') ||
                               //field starts with whitespace
