@@ -48,11 +48,11 @@ namespace SELVEREN.Common.Csv
 
             _inputStreamReader = inputStreamReader;
             ListSeperator = listSeperator;
-            // The separator is inserted into the pattern unescaped, so regex metacharacters such
-            // as "|" or "." change the split. The lookahead splits only where an even number of
-            // quotes follows, which means outside quoted fields. For example, a,"b,c",d splits
-            // into a, "b,c" and d.
-            _splitterRegex = new Regex(string.Format(CSV_REGEX_FORMAT, ListSeperator), RegexOptions.Compiled);
+            // The separator is escaped before it is inserted into the pattern, so regex
+            // metacharacters such as "|" or "." split literally. The lookahead splits only where
+            // an even number of quotes follows, which means outside quoted fields. For example,
+            // a,"b,c",d splits into a, "b,c" and d.
+            _splitterRegex = new Regex(string.Format(CSV_REGEX_FORMAT, Regex.Escape(ListSeperator)), RegexOptions.Compiled);
         } 
         #endregion
 
@@ -210,6 +210,9 @@ namespace SELVEREN.Common.Csv
                 currentLine++;
             }
             streamReader.BaseStream.Seek(0, SeekOrigin.Begin);
+            streamReader.DiscardBufferedData();
+            if (streamReader.Peek() == '\uFEFF')
+                streamReader.Read();
             return currentLine;
         }
 
