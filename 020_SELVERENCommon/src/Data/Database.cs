@@ -175,8 +175,12 @@ namespace SELVEREN.Common.Data
 
             if (maxVersionToUpdateTo == null)
             {
-                // Requires a non-empty update path (see CanUpdate). An empty path throws here,
-                // outside the try, so the database is not disposed.
+                // An empty update path (see CanUpdate) means the schema is already current.
+                if (updatePath.Count == 0)
+                {
+                    return;
+                }
+
                 maxVersionToUpdateTo = updatePath[updatePath.Count - 1].PostUpdateVersion;
             }
             try
