@@ -35,9 +35,8 @@ namespace SELVEREN.Common.Data.Schema {
             }
             PreUpdateVersion = preUpdateVersion;
             PostUpdateVersion = postUpdateVersion;
-            // Splits on every "GO", case-sensitive, including one inside a word or string literal,
-            // not only on separator lines.
-            _schema = Regex.Split(schema, "GO", RegexOptions.Compiled);
+            // Splits on each line that holds only "GO" (case-sensitive), the batch separator lines.
+            _schema = Regex.Split(schema, @"^\s*GO\s*$", RegexOptions.Compiled | RegexOptions.Multiline);
             _finalizer = finalizer;
         }
 
@@ -145,7 +144,7 @@ namespace SELVEREN.Common.Data.Schema {
                     string schema = reader.ReadToEnd();
                     // Split the same way as the string constructor, so both sources yield matching
                     // batches.
-                    string[] batches = Regex.Split(schema, "GO", RegexOptions.Compiled);
+                    string[] batches = Regex.Split(schema, @"^\s*GO\s*$", RegexOptions.Compiled | RegexOptions.Multiline);
                     return batches.ToList();
                 }
             }
