@@ -48,6 +48,7 @@ namespace SELVEREN.Common.Power
             // event only if it differs.
             CurrentPowerState = PowerManagement.GetCurrentPowerState();
 
+            _done = false;
             AttachToPowerNotification();
 
             // From here on, the worker thread owns both native handles and releases them itself.
