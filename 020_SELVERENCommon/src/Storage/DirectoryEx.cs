@@ -79,9 +79,9 @@ namespace SELVEREN.Common.Storage {
             // Directories are created before files so every file's target folder already exists
             // when it is copied.
             foreach (string directory in directories) {
-                // String.Replace swaps every occurrence of the source path, not only the leading
-                // one, so a source path that appears again deeper in a path is also rewritten.
-                string newPath = directory.Replace(path, destination);
+                // Only the leading source path is swapped for the destination; the relative
+                // remainder is kept as it is.
+                string newPath = Path.Combine(destination, directory.Substring(path.Length).TrimStart(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar));
 
                 if (!Directory.Exists(newPath)) {
                     CreateDirectory(newPath);
@@ -90,7 +90,7 @@ namespace SELVEREN.Common.Storage {
 
             var fileExtension = new FileEx();
             foreach (string file in files) {
-                string newPath = file.Replace(path, destination);
+                string newPath = Path.Combine(destination, file.Substring(path.Length).TrimStart(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar));
                 // Without overwrite, existing target files are skipped rather than raising an
                 // error, so a repeated copy only fills in what is missing.
                 if (overwrite || !fileExtension.Exists(newPath)) {
@@ -177,8 +177,11 @@ namespace SELVEREN.Common.Storage {
         /// </summary>
         private List<string> RecurseDirectories(string path, string searchPattern) {
             var directories = new List<string>();
-            foreach (string dir in GetDirectories(path, searchPattern)) {
-                directories.Add(dir);
+            var matches = new HashSet<string>(GetDirectories(path, searchPattern));
+            foreach (string dir in GetDirectories(path)) {
+                if (matches.Contains(dir)) {
+                    directories.Add(dir);
+                }
                 directories.AddRange(RecurseDirectories(dir, searchPattern));
             }
             return directories;
