@@ -33,6 +33,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Dialogs
 
         protected override void Dispose(bool disposing)
         {
+            base.Dispose(disposing);
         }
     }
 }

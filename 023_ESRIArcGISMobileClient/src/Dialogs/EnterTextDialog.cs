@@ -39,6 +39,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Dialogs
 
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 
 		protected override void OnLoad(EventArgs e)

@@ -11,6 +11,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Dialogs
 	{
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 
 		protected override void OnLoad(EventArgs e)
