@@ -41,6 +41,7 @@ namespace ESRI.ArcGIS.Mobile.Client.GeometryCollectionMethods
 
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 	}
 }

@@ -38,6 +38,6 @@ namespace ESRI.ArcGIS.Mobile.Client.Map
         /// 
         /// </summary>
         /// <param name="disposing"></param>
-        protected override void Dispose(bool disposing) { }
+        protected override void Dispose(bool disposing) { base.Dispose(disposing); }
     }
 }

@@ -50,6 +50,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Pages
 
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
     }
 }

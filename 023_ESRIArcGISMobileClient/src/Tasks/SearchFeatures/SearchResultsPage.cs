@@ -15,6 +15,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Tasks.SearchFeatures
 
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 
 		/// <summary>

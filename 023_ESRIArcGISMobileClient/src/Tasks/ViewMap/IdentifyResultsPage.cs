@@ -16,6 +16,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Tasks.ViewMap
 
 		protected override void Dispose(bool disposing)
 		{
+			base.Dispose(disposing);
 		}
 	}
 }
