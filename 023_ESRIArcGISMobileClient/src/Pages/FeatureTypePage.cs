@@ -30,13 +30,14 @@ namespace ESRI.ArcGIS.Mobile.Client.Pages
             }
         }
 
+        private MenuItem _rightMenuItem = new MenuItem();
+
         public MenuItem RightMenuItem
         {
             get
             {
-                // Returns a new MenuItem on every get, so handlers attached to one instance are
-                // not seen on the next.
-                return new MenuItem();
+                // Returns the same MenuItem on every get, so attached handlers and settings are kept.
+                return _rightMenuItem;
             }
         }
 
@@ -51,6 +52,7 @@ namespace ESRI.ArcGIS.Mobile.Client.Pages
 
         protected override void Dispose(bool disposing)
         {
+            base.Dispose(disposing);
         }
     }
 
