@@ -46,6 +46,7 @@ namespace C1.WPF.TreeView
 	{
 		private bool _parentCheckedChange, _keyPressed, _isRightTapped, _ensureVisible;
 		private C1TapHelper _tapHelper;
+		private RoutedEventHandler _loadedHandler, _unloadedHandler;
         private C1TreeViewPanel _panel;
 
         [C1DependencyProperty]
@@ -223,6 +224,15 @@ namespace C1.WPF.TreeView
 					headerContainer.TouchLeave += HeaderContainer_TouchLeave;
 				};
 
+				// Handlers wired for a previously applied template are released and detached
+				// before the new ones are wired.
+				if (_unloadedHandler != null)
+				{
+					_unloadedHandler(this, null);
+					Loaded -= _loadedHandler;
+					Unloaded -= _unloadedHandler;
+				}
+
 				// If the template is applied after the item is already loaded, the Loaded event
 				// has passed, so the handlers are wired immediately.
 				if (IsLoaded)
@@ -230,7 +240,7 @@ namespace C1.WPF.TreeView
 					initEvents();
 				}
 
-				Loaded += (s, e) =>
+				_loadedHandler = (s, e) =>
 				{
 					initEvents();
 					UpdateSelection();
@@ -239,10 +249,11 @@ namespace C1.WPF.TreeView
 						HandleIsSelectedPropertyChanged();
 					}
 				};
+				Loaded += _loadedHandler;
 
 				// Header handlers are removed on Unloaded and added again on the next Loaded, so
 				// an item moved out of the tree keeps no mouse or touch hooks.
-				Unloaded += (s, e) =>
+				_unloadedHandler = (s, e) =>
 				{
 					headerContainer.MouseEnter -= HeaderContainer_MouseEnter;
 					headerContainer.MouseLeave -= HeaderContainer_MouseLeave;
@@ -253,6 +264,7 @@ namespace C1.WPF.TreeView
 					}
 					_tapHelper = null;
 				};
+				Unloaded += _unloadedHandler;
 
 				// Check box visibility is taken from the tree each time a template is applied.
 				ShowCheckBox = TreeView != null && TreeView.ShowCheckboxes;
@@ -1569,7 +1581,7 @@ namespace C1.WPF.TreeView
 			// The predecessor is the deepest last descendant of the previous sibling. It is found
 			// by walking forward from that sibling's first child until this item is reached.
 			node = (C1TreeViewItem)ParentPresenter.GetContainer(ParentCollection[idx - 1]);
-			if ((!visible || (node != null && node.IsExpanded)) && !node.Items.IsEmpty)
+			if (node != null && (!visible || node.IsExpanded) && !node.Items.IsEmpty)
 			{
 				for (C1TreeViewItem child = (C1TreeViewItem)node.GetContainer(node.Items[0]); child != this; child = child.GetNextNode(visible))
 				{
@@ -1867,7 +1879,7 @@ namespace C1.WPF.TreeView
 			double itemSize = defaultItemHeight;
 			if (IsExpanded)
 			{
-				for (int i = this.Items.Count - 1; i > 0; i--)
+				for (int i = this.Items.Count - 1; i >= 0; i--)
 				{
 					if (this.Panel == null)
 					{
