@@ -601,6 +601,8 @@ namespace C1.WPF.TreeView
           {
             break;
           }
+
+          _bringIntoViewLastIndex++;
         }
       }
     }
