@@ -91,7 +91,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     if (!attributeStringHasValue && !filterStringHasValue) { return true; }
 
                     // otherwise, the attribute must be not null, and must include the filter string value.
-                    return attributeStringHasValue && attribute.Value.IndexOf(ComparisonValue, StringComparison.OrdinalIgnoreCase) >= 0;
+                    return attributeStringHasValue && attribute.Value.IndexOf(ComparisonValue ?? String.Empty, StringComparison.OrdinalIgnoreCase) >= 0;
                 }
 
                 case StringFilterComparison.DoesNotContain:
