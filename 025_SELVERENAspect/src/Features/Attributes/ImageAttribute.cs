@@ -145,7 +145,7 @@ namespace SELVEREN.Aspect.Features.Attributes
                     return _image ?? (_image = new Bitmap(FilePath));
                 }
 
-                // If the file is gone, any image set directly through SetValue is still returned.
+                // If the file is gone, any image still cached is returned.
                 return _image;
             }
         }
@@ -199,7 +199,15 @@ namespace SELVEREN.Aspect.Features.Attributes
             var image = value as Image;
             if (image != null)
             {
-                _image = image;
+                using (var stream = new MemoryStream())
+                {
+                    image.Save(stream, _imageFormat);
+                    // The cached bitmap holds the file open, so it is released before the write.
+                    DisposeImage();
+                    File.WriteAllBytes(FilePath, stream.ToArray());
+                }
+
+                _fromStorage = false;
             }
         }
 
