@@ -54,11 +54,15 @@ namespace SELVEREN.Aspect.Features.Attributes
 	        {
                 try
                 {
-                    // int.Parse throws OverflowException for out-of-range numbers, and only
-                    // FormatException is caught here.
+                    // int.Parse throws OverflowException for out-of-range numbers, and both
+                    // it and FormatException are caught here.
                     Value = int.Parse(value as string);
                 }
                 catch (System.FormatException)
+                {
+                    Value = null;
+                }
+                catch (System.OverflowException)
                 {
                     Value = null;
                 }
