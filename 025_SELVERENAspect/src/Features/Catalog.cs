@@ -211,10 +211,10 @@ namespace SELVEREN.Aspect.Features
         {
             unchecked
             {
-                // Only the WKID and icon index feed the hash, and Equals compares both, so equal
-                // instances still hash alike. For example, WKID 4326 and icon 2 give 4326 * 397 =
-                // 1,717,422, and XOR 2 gives 1,717,420.
-                return (SpatialReferenceWkid * 397) ^ IconIndex;
+                // The WKID, icon index and name feed the hash, and Equals compares all three, so
+                // equal instances still hash alike.
+                int hashCode = (SpatialReferenceWkid * 397) ^ IconIndex;
+                return (hashCode * 397) ^ (Name != null ? Name.GetHashCode() : 0);
             }
         }
 
@@ -227,9 +227,10 @@ namespace SELVEREN.Aspect.Features
         {
             if (System.Object.ReferenceEquals(null, other)) return false;
             if (System.Object.ReferenceEquals(this, other)) return true;
-            // Equality considers only the spatial reference WKID, icon index and catalog id. Name,
-            // geometry type, basemap flag and layer key are not compared.
-            return other.SpatialReferenceWkid == SpatialReferenceWkid && other.IconIndex == IconIndex && other.CatalogId == CatalogId;
+            // Equality considers only the spatial reference WKID, icon index, catalog id and name.
+            // Geometry type, basemap flag and layer key are not compared.
+            return other.SpatialReferenceWkid == SpatialReferenceWkid && other.IconIndex == IconIndex && other.CatalogId == CatalogId &&
+                   System.Object.Equals(other.Name, Name);
         }
 
         /// <summary>
