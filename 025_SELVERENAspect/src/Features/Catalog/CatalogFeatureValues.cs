@@ -89,9 +89,10 @@ namespace SELVEREN.Aspect.Features.Catalog
             }
             else
             {
-                // Clear removes the rows but keeps the columns. When a refill runs on an existing
-                // table, adding the same category columns again throws a DuplicateNameException.
+                // Clear removes the rows and the columns are cleared as well, so a refill on an
+                // existing table can add the same category columns again.
                 _dataTable.Clear();
+                _dataTable.Columns.Clear();
             }
 
             var categoryAttributes = _storage.GetCategories(_catalogPartTypeName);
