@@ -78,12 +78,12 @@ namespace SELVEREN.Aspect.Features.Catalog
                     if (cAttribute == null) continue;
 
                     var tag = DataTagFactory.CreateDataTag(cAttribute.AttributeDataType, atrVal.CatalogAttributeKey.CategoryName, AttributeType.Category);
+                    if (tag == null) continue;
                     // AttributeType is set again after creation, and the tag is stamped with an
                     // empty part key.
                     tag.AttributeType = AttributeType.Category;
                     tag.PartKey = Key.Empty;
-                    // If CreateDataTag returns null for a data type, this call throws a
-                    // NullReferenceException.
+                    // Data types for which CreateDataTag returns null are skipped above.
                     tag.SetValue(atrVal.Value, false);
 
                     fAttributes.Add(tag);
