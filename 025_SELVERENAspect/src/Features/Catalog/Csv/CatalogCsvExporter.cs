@@ -330,9 +330,11 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                 }
                 CatalogFeature part = _catalogStorage.GetPart(partKey);
                 IList<CatalogAttributeValue> categoryValues = _catalogStorage.GetCategoryValues(partKey);
-                // ToDictionary throws if one part has two values with the same category name.
+                // ToDictionary throws if one part has two values with the same category name,
+                // ignoring case.
                 var categoryValueDictionary = categoryValues.ToDictionary(x => x.CatalogAttributeKey.CategoryName,
-                                                                          x => x.Value);
+                                                                          x => x.Value,
+                                                                          StringComparer.OrdinalIgnoreCase);
 
                 #region INFIELD ATTRIBUTES
 
