@@ -166,10 +166,10 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             ReportProgress(0);
 
             var filePath = Path.Combine(DirectoryName, Filename);
-            // Overwrite deletes every existing part type before anything is read. If cancellation
-            // arrives partway through, the method returns with only some types deleted and nothing
-            // imported.
-            if (Overwrite)
+            // Overwrite deletes every existing part type before anything is read, but only when
+            // the files to import exist. If cancellation arrives partway through, the method
+            // returns with only some types deleted and nothing imported.
+            if (Overwrite && (!ImportObjectTypesFile || File.Exists(Path.Combine(DirectoryName, ObjectTypesFileName))) && (!ImportObjectsFile || File.Exists(filePath)))
             {
                 ReportStatus("Removing existing data");
                 foreach (CatalogFeatureType partType in _catalog.GetListOfPartTypes())
@@ -998,10 +998,15 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
 
                 var partCategoryValues = new Dictionary<string, string>();
                 // Reserved data tags are not part of a part's identity, so they are left out of
-                // the comparison.
+                // the comparison, as are blank cells and field, pick-list and icon columns, which
+                // are never stored as category values.
                 for (int i = 0; i < partToAddCategoryNames.Count; i++)
                 {
-                    if (!ReservedAttributes.IsReservedDataTag(partToAddCategoryNames[i]))
+                    if (!ReservedAttributes.IsReservedDataTag(partToAddCategoryNames[i]) &&
+                        partToAddCategoryValues[i].Length > 0 &&
+                        partToAddCategoryNames[i] != ICON_DELIMITER &&
+                        !partToAddCategoryNames[i].StartsWith(FIELD_DELIMITER, StringComparison.Ordinal) &&
+                        !partToAddCategoryNames[i].StartsWith(SELECTABLE_FIELD_DELIMTER, StringComparison.Ordinal))
                     {
                         partCategoryValues.Add(partToAddCategoryNames[i], partToAddCategoryValues[i]);
                     }
@@ -1009,7 +1014,12 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                 var part = new ImportPart(partCategoryValues);
 
                 List<ImportPart> values;
-                if (_partsByPartType.TryGetValue(partTypeName, out values))
+                bool found;
+                lock (_partsByPartType)
+                {
+                    found = _partsByPartType.TryGetValue(partTypeName, out values);
+                }
+                if (found)
                 {
                     if (values.Contains(part))
                     {
@@ -1032,7 +1042,10 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     return true;
                 }
                 values.Add(part);
-                _partsByPartType.Add(partTypeName, values);
+                lock (_partsByPartType)
+                {
+                    _partsByPartType[partTypeName] = values;
+                }
 
                 return false;
             }
@@ -1461,14 +1474,15 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             }
 
             /// <summary>
-            /// Two parts are equal when every category in the other part exists in this part with
-            /// the same value, compared case-sensitively. Reserved tags are left out of the
-            /// comparison when the part is built in DoesPartExist.
+            /// Two parts are equal when they have as many categories and every category in the
+            /// other part exists in this part with the same value, compared case-sensitively.
+            /// Reserved tags are left out of the comparison when the part is built in DoesPartExist.
             /// </summary>
             public bool Equals(ImportPart other)
             {
                 if (ReferenceEquals(null, other)) return false;
                 if (ReferenceEquals(this, other)) return true;
+                if (_partData.Count != other._partData.Count) return false;
 
                 foreach (var keyValue in other._partData)
                 {
