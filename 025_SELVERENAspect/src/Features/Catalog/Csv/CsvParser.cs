@@ -187,7 +187,8 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             var rowCount = 1;
             // The separator comes from the machine's culture, not from the file, so a
             // comma-separated file only splits correctly where the list separator is a comma.
-            var csvRegex = string.Format(CSV_PARSE_REGEX, System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator);
+            var listSeparator = System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator;
+            var csvRegex = string.Format(CSV_PARSE_REGEX, listSeparator);
             if (readLine != null)
             {
                 line = readLine;
@@ -204,10 +205,10 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                 // header of one character is rejected as well.
                 if (headerCollection[i].ToString().Length > 1)
                 {
-                    // Each match except the first keeps its leading separator, and only a comma is
-                    // stripped here. Quoted headers keep their quotes.
-                    var newHeader = headerCollection[i].ToString()[0] == ',' ?
-                        headerCollection[i].ToString().Substring(1) :
+                    // Each match except the first keeps its leading separator, which is stripped
+                    // here. Quoted headers keep their quotes.
+                    var newHeader = headerCollection[i].ToString().StartsWith(listSeparator, StringComparison.Ordinal) ?
+                        headerCollection[i].ToString().Substring(listSeparator.Length) :
                         headerCollection[i].ToString();
 
                     if (!headerColumns.CaseInsensativeContains(newHeader))
@@ -243,8 +244,8 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                     // add a column, and later values shift left under the wrong headers.
                     if (headerCollection[i].ToString().Length > 0)
                     {
-                        row.Add(headerCollection[i].ToString()[0] == ',' ?
-                            headerCollection[i].ToString().Substring(1) :
+                        row.Add(headerCollection[i].ToString().StartsWith(listSeparator, StringComparison.Ordinal) ?
+                            headerCollection[i].ToString().Substring(listSeparator.Length) :
                            headerCollection[i].ToString());
 
                         // Surrounding quotes are removed, and any "" inside is turned back into a
@@ -472,9 +473,9 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
         }
 
         /// <summary>
-        /// Counts as a match if an existing part of this type has the same number of non-reserved
-        /// categories and, for each name they share, an equal value. Names missing from the
-        /// existing part are not counted as differences.
+        /// Counts as a match if an existing part of this type has the same number of stored
+        /// categories and, for each name in the row, an equal value. Names missing from the
+        /// existing part are counted as differences.
         /// </summary>
         public bool DoesPartExist(List<string> partToAddCategoryValues, List<string> partToAddCategoryNames, string partTypeName)
         {
@@ -488,7 +489,11 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
             Dictionary<string, string> partToAddCategoriesDictionary = new Dictionary<string, string>();
             for (int i = 0; i < partToAddCategoryNames.Count; i++)
             {
-                if (!ReservedAttributes.IsReservedDataTag(partToAddCategoryNames[i]))
+                if (!ReservedAttributes.IsReservedDataTag(partToAddCategoryNames[i]) &&
+                    partToAddCategoryValues[i].Length > 0 &&
+                    partToAddCategoryNames[i] != ICON_DELIMITER &&
+                    !partToAddCategoryNames[i].StartsWith(FIELD_DELIMITER, StringComparison.Ordinal) &&
+                    !partToAddCategoryNames[i].StartsWith(SELECTABLE_FIELD_DELIMTER, StringComparison.Ordinal))
                 {
                     // Adding a repeated category name here throws ArgumentException.
                     partToAddCategoriesDictionary.Add(partToAddCategoryNames[i], partToAddCategoryValues[i]);
@@ -518,6 +523,10 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                         {
                             allEqual = false;
                         }
+                    }
+                    else
+                    {
+                        allEqual = false;
                     }
                 }
 
