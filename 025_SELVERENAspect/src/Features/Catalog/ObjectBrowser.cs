@@ -203,6 +203,7 @@ namespace SELVEREN.Aspect.Features.Catalog
                 RunPreviousSearch(currentSearch);
             }
             else if (State != ObjectBrowserState.DatabaseSelectionMode &&
+                     State != ObjectBrowserState.ObjectTypeMode &&
                      AvailableCatalogs.Count > 1)
             {
                 LoadPartTypes();
@@ -490,7 +491,10 @@ namespace SELVEREN.Aspect.Features.Catalog
             }
             else if (_catalogManager.UsableCatalogs.Count == 1)
             {
-                LoadCatalog(AvailableCatalogs[0]);
+                if (!LoadCatalog(AvailableCatalogs[0]))
+                {
+                    return;
+                }
 
                 var types = new List<CatalogFeatureType>(_repository.GetListOfPartTypes());
                 types.Sort((a, b) => a.Name.CompareTo(b.Name));
