@@ -59,10 +59,9 @@ namespace SELVEREN.Aspect.Symbology
                 // Entry names in the zip use '/', while Path.Combine produces the platform
                 // separator, so it is converted before matching.
                 var directory = ConvertIconInfoToDirectory(iconType, iconSize).Replace(Path.DirectorySeparatorChar, '/');
-                // Matches by substring anywhere in the entry path, not limited to the directory
-                // for this type and size. When several entries match, the index from the last one
-                // parsed wins.
-                var filterPaths = _zipFile.Where(e => e.FileName.Contains(partName) && Path.HasExtension(e.FileName)).Select(e => e.FileName).ToList();
+                // Matches only entries in the directory for this type and size whose file name is
+                // the part name, alone or after its "index-" prefix.
+                var filterPaths = _zipFile.Where(e => e.FileName.StartsWith(directory + "/") && Path.HasExtension(e.FileName) && (Path.GetFileName(e.FileName) == partName || Path.GetFileName(e.FileName).Substring(Path.GetFileName(e.FileName).IndexOf('-') + 1) == partName)).Select(e => e.FileName).ToList();
                 foreach (var iconFilePath in filterPaths)
                 {
                     var iconName = string.Empty;
