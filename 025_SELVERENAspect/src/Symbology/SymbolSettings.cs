@@ -148,15 +148,15 @@ namespace SELVEREN.Aspect.Symbology {
             }
             SymbolSettings ss = (SymbolSettings)obj;
             // Only Fill, BorderThickness and BorderColor take part in equality; type, size, image,
-            // icon index, transparency and key are ignored. Fill and BorderColor on this side must
-            // not be null or a NullReferenceException is thrown.
-            if (!ss.Fill.Equals(Fill)) {
+            // icon index, transparency and key are ignored. A null Fill or BorderColor equals only
+            // a null value.
+            if (!string.Equals(ss.Fill, Fill)) {
                 return false;
             }
             if (ss.BorderThickness != BorderThickness) {
                 return false;
             }
-            if (!ss.BorderColor.Equals(BorderColor)) {
+            if (!string.Equals(ss.BorderColor, BorderColor)) {
                 return false;
             }
             return true;
