@@ -117,12 +117,13 @@ namespace SELVEREN.Aspect.Synchronization
             // get internal strategy
             IDbConflictResolutionStrategy<T> internalStrategy = _conflictResolverFactory.GetDbConflictResolutionStrategy<T>(conflict);
 
-            // The local change is paired with the desktop project and the remote change with the
-            // mobile project.
+            // The desktop row is paired with the desktop project and the mobile row with the
+            // mobile project, whichever provider raised the conflict.
+            bool raisedByMobile = ReferenceEquals(sender, _orchestrator.LocalProvider);
             Microsoft.Synchronization.Data.ApplyAction? action = internalStrategy.GetConflictResolutionAction(
-                conflict.LocalChange,
+                raisedByMobile ? conflict.RemoteChange : conflict.LocalChange,
                 DesktopProject,
-                conflict.RemoteChange,
+                raisedByMobile ? conflict.LocalChange : conflict.RemoteChange,
                 MobileProject,
                 conflict.Type);
 
