@@ -72,9 +72,9 @@ namespace SELVEREN.Aspect.ArcGIS
 			// Converts between the two spatial references created above before measuring, unlike
 			// area and perimeter which go through WGS 84.
 			var csConverter = new SpatialReferenceConverter( SpatialRef, SpatialRef2 );
-			// Only the first part is converted and measured, so any further parts of a multipart
-			// polyline add nothing to the length.
-			var newPartCollection = csConverter.FromSpatialReference1ToSpatialReference2( polyline.Parts[ 0 ] );
+			// Every part is converted and measured, so each part of a multipart polyline adds to
+			// the length.
+			var newPartCollection = polyline.Parts.Select( part => csConverter.FromSpatialReference1ToSpatialReference2( part ) ).ToList( );
 			var clonedPolyline = new Polyline( newPartCollection);
 			// Length is taken in the unit of the second spatial reference, converted to feet or
 			// meters, then multiplied by the length factor.
