@@ -99,7 +99,10 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     lock (this._infoLock)
                     {
                         CatalogInfo info = this.GetCatalogInfo();
-                        info.Serialize(this._infoSerializer, this._infoFilePath);
+                        if (info != null)
+                        {
+                            info.Serialize(this._infoSerializer, this._infoFilePath);
+                        }
                     }
                 }
             }
@@ -864,6 +867,11 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                             {
                                 continue;
                             }
+                            CatalogAttributeValue categoryValue = this._categoryValueConverter.GetCategoryValue(tableDirectReader);
+                            if (categoryValue.CatalogAttributeKey != catalogAttributeKey || categoryValue.PartKey != partKey)
+                            {
+                                continue;
+                            }
                             string str = tableDirectReader.GetString(tableDirectReader.GetOrdinal("Value"));
                             if (string.Compare(str, value, StringComparison.OrdinalIgnoreCase) != 0)
                             {
@@ -1301,7 +1309,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
         private void SetTimeStamp()
         {
             // The cache is loaded before the row is written. On an empty table it therefore holds
-            // null, and the assignment at the end needs a non-null instance.
+            // null, and the assignment at the end is skipped.
             CatalogInfo currentCatalogInfo = this.GetCurrentCatalogInfo();
             DateTime now = DateTime.Now;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
@@ -1324,7 +1332,10 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
             }
             // Only the cached object is changed here. A CatalogInfo returned earlier by
             // GetCatalogInfo keeps its old LastEditedDate.
-            currentCatalogInfo.LastEditedDate = now;
+            if (currentCatalogInfo != null)
+            {
+                currentCatalogInfo.LastEditedDate = now;
+            }
         }
     }
 }
