@@ -86,7 +86,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                         return true;
                     }
 
-                    return valueIsEmpty ? false : attribute.Value.IndexOf(ComparisonValue, StringComparison.OrdinalIgnoreCase) >= 0;
+                    return valueIsEmpty ? false : attribute.Value.IndexOf(ComparisonValue ?? string.Empty, StringComparison.OrdinalIgnoreCase) >= 0;
                 
                 case (StringFilterComparison.DoesNotContain):
                     // Nulls become empty strings first, so an empty search always finds index 0
