@@ -118,7 +118,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     geometryType,
                     partId,
                     clientId);
-                ErrorLogger.Error(geometry.ToString());
+                ErrorLogger.Error(geometry != null ? geometry.ToString() : "Geometry: null");
                 ErrorLogger.Error(ex.Message, ex);
             }
 
