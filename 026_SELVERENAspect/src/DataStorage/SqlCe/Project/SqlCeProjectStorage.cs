@@ -858,10 +858,9 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
 
 			using (var command = GetTextCommand())
 			{
-				// This join matches on part type name only, not catalog id, so a feature whose
-				// type name occurs in several catalogs can give more than one row; only the first
-				// is read.
-				command.CommandText = "SELECT DISTINCT Id, ClientId, Geometry, PartTypeName, PartTypeCatalogId, GeometryType FROM Parts, PartTypes WHERE PartTypes.Name = Parts.PartTypeName AND Parts.Id = @id AND Parts.ClientId = @clientId";
+				// This join matches on part type name and catalog id, so the row carries the
+				// geometry type of the feature's own catalog.
+				command.CommandText = "SELECT DISTINCT Id, ClientId, Geometry, PartTypeName, PartTypeCatalogId, GeometryType FROM Parts, PartTypes WHERE PartTypes.Name = Parts.PartTypeName AND PartTypes.CatalogId = Parts.PartTypeCatalogId AND Parts.Id = @id AND Parts.ClientId = @clientId";
 				command.Parameters.Add("@id", featureKey.Id);
 				command.Parameters.Add("@clientId", featureKey.ClientId);
 
@@ -1573,9 +1572,9 @@ WHERE Parts.PartTypeName = @partTypeName AND Parts.PartTypeCatalogId = @catalogI
 			{
 				using (var command = GetTableDirectCommand())
 				{
-					// The lookup uses only the layer name, so the first layer with that name is
-					// removed whatever its catalog.
-					using (var resultSet = GetMatchingResultSet(command, PartTypesTableName, PartTypesTableKey, partLayer.Name))
+					// The lookup uses the layer name and catalog id, so only the layer of that
+					// catalog is removed.
+					using (var resultSet = GetMatchingResultSet(command, PartTypesTableName, PartTypesTableKey, partLayer.Name, partLayer.CatalogId))
 					{
 						if (resultSet.Read())
 						{
@@ -1703,10 +1702,12 @@ WHERE Parts.PartTypeName = @partTypeName AND Parts.PartTypeCatalogId = @catalogI
 			lock (_infoLock)
 			{
 				// GetProjectInfo returns null when the ProjectInfo table has no row, in which case
-				// the Serialize call has no instance to run on; a project needs its info row
-				// before any other change is stored.
+				// no side file is written.
 				projectInfo = GetProjectInfo();
-				projectInfo.Serialize(_infoSerializer, _infoFilePath);
+				if (projectInfo != null)
+				{
+					projectInfo.Serialize(_infoSerializer, _infoFilePath);
+				}
 			}
 		}
 
@@ -1795,7 +1796,7 @@ WHERE Parts.PartTypeName = @partTypeName AND Parts.PartTypeCatalogId = @catalogI
 		private void DeleteFeature(Key featureKey)
 		{
 			// Label and attributes are removed before the part row, so no child row outlives its
-			// feature. The mark in DeletedFeatures is not removed here.
+			// feature. The mark in DeletedFeatures goes with the part row, as its foreign key cascades.
 			Action databaseAction = () =>
 			{
 				var label = GetFeatureLabel(featureKey);
