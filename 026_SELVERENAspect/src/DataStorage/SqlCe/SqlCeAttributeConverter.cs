@@ -77,12 +77,10 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe
                         // Each chunk is written at the running byte offset.
                         record.SetBytes(InheritedValueOrdinal, totalBytesRead, chunk, 0, bytesRead);
 
+                        // The offset advances by the bytes actually read, so short chunks in
+                        // the middle still land at the right offset.
+                        totalBytesRead += bytesRead;
                         bytesRead = chunker.FillNextChunk(chunk);
-                        // The offset advances by the full ChunkSize, not by bytesRead. So it is
-                        // only right while every chunk except the last is full. For example, a
-                        // 1000-byte chunk size with reads of 1000 then 500 gives offsets 0 and
-                        // 1000.
-                        totalBytesRead += binaryAttribute.ChunkSize;
                     }
                 }
             }
