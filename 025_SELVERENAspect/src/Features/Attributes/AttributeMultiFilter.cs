@@ -148,10 +148,17 @@ namespace SELVEREN.Aspect.Features.Attributes
             IEnumerable<Key> keys = null;
             foreach ( IAttributeFilter filter in _filters )
             {
-                // If the first filter returns null, keys stays null and the next filter seeds the
-                // set instead.
+                // A filter returning null sets no restriction: And skips it, and Or returns null.
+                IList<Key> filterKeys = filter.GetMatchingObjectKeys(layerKey);
+                if ( filterKeys == null )
+                {
+                    if ( CombinationType == FilterCombinationType.Or )
+                        return null;
+                    continue;
+                }
+
                 if ( keys == null )
-                    keys = filter.GetMatchingObjectKeys(layerKey);
+                    keys = filterKeys;
                 else
                 {
                     // A combination type other than Intersect or Union leaves keys as they were
@@ -159,10 +166,10 @@ namespace SELVEREN.Aspect.Features.Attributes
                     switch ( CombinationType )
                     {
                         case FilterCombinationType.And:
-                            keys = keys.Intersect( filter.GetMatchingObjectKeys(layerKey) ).Distinct();
+                            keys = keys.Intersect( filterKeys ).Distinct();
                             break;
                         case FilterCombinationType.Or:
-                            keys = keys.Union( filter.GetMatchingObjectKeys(layerKey) ).Distinct();
+                            keys = keys.Union( filterKeys ).Distinct();
                             break;
                     }
                 }

@@ -94,24 +94,34 @@ namespace SELVEREN.Aspect.Features.Attributes
         }
 
         /// <summary>
-        /// The first filter seeds the set; each later filter is intersected (And) or unioned (Or)
-        /// with it. For example, {1,2,3} And {2,3,4} gives {2,3}, while Or gives {1,2,3,4}. This is
-        /// lazy LINQ, so child filters are queried again each time the result is enumerated.
+        /// The first filter giving a key list seeds the set; each later one is intersected (And) or
+        /// unioned (Or) with it. For example, {1,2,3} And {2,3,4} gives {2,3}, while Or gives
+        /// {1,2,3,4}. A filter giving null sets no restriction: And skips it, Or returns null.
         /// </summary>
         private IEnumerable<Key> GetMatchingKeysFromFilters(LayerKey layerKey)
         {
             IEnumerable<Key> keys = null;
             foreach (var filter in _filters)
             {
+                IList<Key> filterKeys = filter.GetMatchingObjectKeys(layerKey);
+                if (filterKeys == null)
+                {
+                    if (CombinationType == FilterCombinationType.And)
+                    {
+                        continue;
+                    }
+                    return null;
+                }
+
                 if (keys == null)
                 {
-                    keys = filter.GetMatchingObjectKeys(layerKey);
+                    keys = filterKeys;
                 }
                 else
                 {
                     keys = CombinationType == FilterCombinationType.And
-                               ? keys.Intersect(filter.GetMatchingObjectKeys(layerKey)).Distinct()
-                               : keys.Union(filter.GetMatchingObjectKeys(layerKey)).Distinct();
+                               ? keys.Intersect(filterKeys).Distinct()
+                               : keys.Union(filterKeys).Distinct();
                 }
             }
             return keys;
