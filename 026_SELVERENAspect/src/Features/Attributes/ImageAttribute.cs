@@ -156,9 +156,8 @@ namespace SELVEREN.Aspect.Features.Attributes
             // Drops the cached bitmap so Value re-reads the file after it is rewritten.
             DisposeImage();
 
-            // OpenOrCreate does not truncate, so if the new image is shorter than the old file,
-            // the old file's trailing bytes remain.
-            using (var fileStream = new FileStream(FilePath, FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read))
+            // Create truncates any existing file, so no bytes of the old image remain.
+            using (var fileStream = new FileStream(FilePath, FileMode.Create, FileAccess.Write, FileShare.Read))
             {
                 var bytes = new byte[ChunkSize];
                 int count = chunker.FillNextChunk(bytes);
@@ -204,11 +203,19 @@ namespace SELVEREN.Aspect.Features.Attributes
         /// <param name="value">The value.</param>
         protected override void SetValue(object value)
         {
-            // Anything that is not an Image is ignored. The image is only held in memory; nothing
-            // is written to FilePath and the dirty flag is untouched.
+            // Anything that is not an Image is ignored. The image is written to FilePath and the
+            // attribute is marked as changed.
             var image = value as Image;
             if (image != null)
+            {
+                if (!ReferenceEquals(image, _image))
+                    DisposeImage();
                 _image = image;
+                image.Save(FilePath, _imageFormat);
+                Width = image.Width;
+                Height = image.Height;
+                _fromStorage = false;
+            }
         }
 
         /// <summary>
