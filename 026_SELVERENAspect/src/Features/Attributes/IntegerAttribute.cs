@@ -67,10 +67,14 @@ namespace SELVEREN.Aspect.Features.Attributes
                     try
                     {
                         // An out-of-range string such as "99999999999" throws OverflowException,
-                        // which is not caught here.
+                        // which also clears the value.
                         Value = int.Parse(value as string);
                     }
                     catch (FormatException)
+                    {
+                        Value = null;
+                    }
+                    catch (OverflowException)
                     {
                         Value = null;
                     }
