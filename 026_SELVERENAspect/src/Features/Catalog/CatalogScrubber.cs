@@ -79,6 +79,9 @@ namespace SELVEREN.Aspect.Features.Catalog {
                         // The attribute type is passed to the factory and set again afterwards, so
                         // the result is always Category.
                         FeatureAttribute localAttribute = DataTagFactory.CreateDataTag(catalogAttribute.AttributeDataType, categoryValue.CatalogAttributeKey.CategoryName, AttributeType.Category);
+                        if (localAttribute == null) {
+                            continue;
+                        }
                         localAttribute.AttributeType = AttributeType.Category;
                         localAttribute.PartKey = Key.Empty;
                         // The second argument is false, passed the same way for every catalog
