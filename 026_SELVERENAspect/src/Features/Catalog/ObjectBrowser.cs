@@ -466,9 +466,9 @@ namespace SELVEREN.Aspect.Features.Catalog
             }
             else if (_catalogManager.UsableCatalogs.Count == 1)
             {
-                // The result of LoadCatalog is ignored; if it fails, _repository is still null and
-                // the next line throws.
-                LoadCatalog(AvailableCatalogs[0]);
+                // If LoadCatalog fails, its message has been shown and State is left as it was.
+                if (!LoadCatalog(AvailableCatalogs[0]))
+                    return;
 
                 var featureTypes = new List<CatalogFeatureType>(_repository.GetListOfPartTypes());
                 featureTypes.Sort((a, b) => a.Name.CompareTo(b.Name));
