@@ -73,10 +73,12 @@ namespace SELVEREN.Aspect.Features
                     _currentGeometry.GeometryChanged -= OnGeometryChanged;
                 }
                 _currentGeometry = value;
-                // The value is dereferenced without a check, so assigning null throws here once
-                // the old handler has been detached. This includes RevertGeometry when no snapshot
-                // exists, as when the feature was built with a null geometry and never saved.
-                _currentGeometry.GeometryChanged += OnGeometryChanged;
+                // Assigning null leaves no handler attached. This includes RevertGeometry when no
+                // snapshot exists, as when the feature was built with a null geometry and never saved.
+                if (_currentGeometry != null)
+                {
+                    _currentGeometry.GeometryChanged += OnGeometryChanged;
+                }
                 _geometryChanged = true;
             }
         }
@@ -340,10 +342,9 @@ namespace SELVEREN.Aspect.Features
         public void RevertGeometry()
         {
             // Assigning through the property detaches the handler from the edited geometry and
-            // attaches it to the snapshot object itself, so the snapshot becomes the live
-            // geometry; edits made after a revert change it in place until the next Save replaces
-            // it. The flag is cleared afterwards because the setter has just set it.
-            Geometry = _savedGeometry;
+            // attaches it to a copy of the snapshot, so edits made after a revert leave the
+            // snapshot untouched. The flag is cleared afterwards because the setter has just set it.
+            Geometry = _savedGeometry != null ? Geometry.CreateFromEsriShape(_savedGeometry.ExportToEsriShape()) : null;
             _geometryChanged = false;
         }
 
@@ -533,7 +534,7 @@ namespace SELVEREN.Aspect.Features
             // stays attached to the emptied object. After this, Save skips the vertex check,
             // stores a null snapshot, and Equals treats this feature as equal to another one whose
             // geometry is also null.
-            if (_currentGeometry.IsEmpty)
+            if (_currentGeometry != null && _currentGeometry.IsEmpty)
                     _currentGeometry = null;
         }
 
