@@ -83,10 +83,9 @@ namespace SELVEREN.Aspect.Features
                 return true;
             }
 
-            // Name and geometry type are not compared, so two types with different names in one
-            // catalog are equal when wkid and icon index match.
+            // The name is compared along with wkid, icon index and catalog.
             return other.SpatialReferenceWkid == SpatialReferenceWkid && other.IconIndex == IconIndex &&
-                   other.CatalogId == CatalogId;
+                   other.CatalogId == CatalogId && Equals(other.Name, Name);
         }
 
         public void Save(SELVEREN.Aspect.Projects.IProjectStorage storage)
