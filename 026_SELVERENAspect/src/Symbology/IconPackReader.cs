@@ -70,9 +70,13 @@ namespace SELVEREN.Aspect.Symbology
                 }
 
                 string filepath = ConvertIconInfoToDirectory(iconType, iconSize).Replace(Path.DirectorySeparatorChar, '/');
-                // Matches on name alone, not on the type and size folder, so an entry of the same
-                // name under any folder can match.
-                List<string> entryList = (from e in _zipFile where e.FileName.Contains(partName) && Path.HasExtension(e.FileName) select e.FileName).ToList();
+                // Matches only entries under the type and size folder whose file name is the part
+                // name, with or without a "<number>-" prefix.
+                List<string> entryList = (from e in _zipFile
+                                          let name = Path.GetFileName(e.FileName)
+                                          where e.FileName.StartsWith(filepath + "/") && Path.HasExtension(e.FileName)
+                                          && (name == partName || name.Substring(name.IndexOf('-') + 1) == partName)
+                                          select e.FileName).ToList();
 
                 // Each matching entry overwrites the index, so the last match wins; with no match
                 // the result stays 0.
