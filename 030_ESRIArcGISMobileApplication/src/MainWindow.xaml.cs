@@ -38,7 +38,7 @@ namespace ESRI.ArcGIS.Mobile.Application
         /// OpenProjectFile, CloseCommandExecute and the open failure paths reset it to false; it is
         /// true only after a create or a passing ValidateProject.
         /// </summary>
-        public static readonly DependencyProperty IsProjectValidProperty = DependencyProperty.Register("IsProjectValid", typeof(bool), typeof(MainWindow), new UIPropertyMetadata(null));
+        public static readonly DependencyProperty IsProjectValidProperty = DependencyProperty.Register("IsProjectValid", typeof(bool), typeof(MainWindow), new UIPropertyMetadata(false));
 
         private ESRI.ArcGIS.Mobile.ClientManager.Controls.StartupPage m_startupPage;
 
@@ -698,10 +698,9 @@ namespace ESRI.ArcGIS.Mobile.Application
             openFileDialog.InitialDirectory = Custom.Default.UserDirectory;
             if (openFileDialog.ShowDialog(this) == WinForms.DialogResult.OK)
             {
-                // The controller is built here and OpenProjectFile builds it again from the
-                // history entry. The history entry's location matches, since lookup is by path.
-                this.m_projectPackage = new LocalProjectPackage(new FileDataSource { ResourceLocation = openFileDialog.FileName, Name = Path.GetFileNameWithoutExtension(openFileDialog.FileName) });
-                OpenProjectFile(m_projectPackage.DataSource);
+                // OpenProjectFile builds the controller from the history entry after its save
+                // prompt, so the current project is saved to its own file.
+                OpenProjectFile(new FileDataSource { ResourceLocation = openFileDialog.FileName, Name = Path.GetFileNameWithoutExtension(openFileDialog.FileName) });
             }
         }
 
@@ -1002,6 +1001,7 @@ namespace ESRI.ArcGIS.Mobile.Application
                                 }
                                 // Overwriting an existing folder also removes its device-side
                                 // settings and work list without a second prompt.
+                                SetProjectController(Path.Combine(Custom.Default.UserDirectory, document.ItemInfo.Title + Path.GetExtension("*.amp")));
                                 CanDeleteProjectSettings(false);
                             }
 
@@ -2018,12 +2018,13 @@ namespace ESRI.ArcGIS.Mobile.Application
                         Utility.Compress(projectFile, uploadFileName, CompressionOption.Maximum);
                         var response = packageController.UploadItem(uploadFileName, item.ParentFolder, packageItemInfo);
 
-                        // An empty response counts as failure. The method returns before the
+                        // An empty response counts as failure. The loop ends and the
                         // temporary file is deleted.
                         if (string.IsNullOrEmpty(response))
                         {
+                            Throbber.Instance.SetNotBusy();
                             MessageBox.Show(this, string.Format(AppResources.SaveError, projectName), AppResources.SaveErrorCaption, MessageBoxButton.OK, MessageBoxImage.Error);
-                            return;
+                            break;
                         }
                         if (window2 is ArcGISOnlineProjectsWindow)
                         {
@@ -2163,7 +2164,7 @@ namespace ESRI.ArcGIS.Mobile.Application
         /// </summary>
         private bool DeletePackageDataCanExecute()
         {
-            return m_documentEditor.SelectedProject.IsDataPreCached;
+            return m_documentEditor != null && m_documentEditor.SelectedProject != null && m_documentEditor.SelectedProject.IsDataPreCached;
         }
 
         /// <summary>
