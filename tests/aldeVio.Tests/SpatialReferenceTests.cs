@@ -43,5 +43,18 @@ namespace aldeVio.Tests
             Assert.Equal(10, back.GetX(), 6);
             Assert.Equal(50, back.GetY(), 6);
         }
+
+        [Fact]
+        public void LocalReferenceTakesProjectedPointsByUnitScaleAndIsNotPannable()
+        {
+            SpatialReference localFeet = SpatialReference.CreateLocal(Unit.Create(9002));
+            ProjectionTransformation transform = ProjectionTransformation.Create(SpatialReference.Create(3857), localFeet);
+
+            Point p = (Point)Project.Execute(new Point(3048, 6096), transform, null);
+            Assert.Equal(10000, p.GetX(), 6);
+            Assert.Equal(20000, p.GetY(), 6);
+
+            Assert.False(localFeet.IsPannable());
+        }
     }
 }
