@@ -78,6 +78,48 @@ namespace SELVEREN.Common.Tests
         }
 
         [Fact]
+        public void UpdateSplitsOnlyAtGoLinesAndLeavesACurrentDatabaseAsItIs()
+        {
+            using (var database = TestDatabase.Create())
+            {
+                database.Updates = new SchemaUpdateList
+                {
+                    SchemaUpdates = new List<SchemaUpdate>
+                    {
+                        new SchemaUpdate(new SchemaVersion(1, 0), new SchemaVersion(1, 1), "CREATE TABLE [CATEGORY] ([Text] nvarchar(20) NULL)\r\nGO\r\nALTER TABLE [CATEGORY] ADD [Stamp] datetime NULL\r\nGO\r\n"),
+                    }
+                };
+
+                database.Update();
+                Assert.True(database.HasTable("CATEGORY"));
+                Assert.Equal(new SchemaVersion(1, 1), database.GetSchemaVersion());
+
+                database.Update();
+                Assert.False(database.IsDisposed);
+                Assert.Equal(new SchemaVersion(1, 1), database.GetSchemaVersion());
+            }
+        }
+
+        [Fact]
+        public void StoredDoubleSettingReadsBackUnderADecimalCommaCulture()
+        {
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                using (var database = TestDatabase.Create())
+                {
+                    database.SaveSetting("Opacity", 0.25, SettingStubs.DoubleIn);
+                    Assert.Equal(0.25, database.GetSetting("Opacity", SettingStubs.DoubleOut));
+                }
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
         public void FailedUpdateKeepsTheLastCompletedVersionAndClosesTheDatabase()
         {
             var database = TestDatabase.Create();

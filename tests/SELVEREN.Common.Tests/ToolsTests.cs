@@ -96,6 +96,39 @@ namespace SELVEREN.Common.Tests
         }
 
         [Fact]
+        public void CsvWithAPipeSeparatorOrABareLineBreakKeepsItsFields()
+        {
+            var bytes = Encoding.UTF8.GetBytes("Name|Notes\r\nValve|open\r\n");
+            var extraction = new CsvImporter(new StreamReader(new MemoryStream(bytes)), "|").ExtractCsvPayload();
+            Assert.Equal(new[] { "Name", "Notes" }, extraction.CsvPayload.Header);
+            Assert.Equal(new[] { "Valve", "open" }, extraction.CsvPayload.Data[0]);
+
+            Assert.Equal("\"up\ndown\"", CsvExporter.GetCleanCsvField("up\ndown", ","));
+            Assert.Equal("\"up\rdown\"", CsvExporter.GetCleanCsvField("up\rdown", ","));
+        }
+
+        [Fact]
+        public void FolderCopyFromARelativeNameAndPatternSearchReachDeeperFolders()
+        {
+            var root = Path.GetDirectoryName(TestDatabase.NewFile());
+            DirectoryEx.Default.CreateDirectory(Path.Combine(root, "data", "metadata"), true);
+            FileEx.Default.AppendAllText(Path.Combine(root, "data", "metadata", "data.txt"), "kept");
+            Assert.Equal(new[] { Path.Combine(root, "data", "metadata") }, DirectoryEx.Default.GetDirectories(root, "meta*", true));
+
+            var current = Environment.CurrentDirectory;
+            try
+            {
+                Environment.CurrentDirectory = root;
+                DirectoryEx.Default.CopyDirectory("data", "copy");
+            }
+            finally
+            {
+                Environment.CurrentDirectory = current;
+            }
+            Assert.Equal("kept", File.ReadAllText(Path.Combine(root, "copy", "metadata", "data.txt")));
+        }
+
+        [Fact]
         public void FolderCopyAndFileHelpersKeepContentsAndHashes()
         {
             var root = Path.GetDirectoryName(TestDatabase.NewFile());
