@@ -154,6 +154,22 @@ namespace SELVEREN.Aspect.Desktop.Tests
         }
 
         [Fact]
+        public void A_new_part_type_is_not_added_under_the_name_boxs_placeholder()
+        {
+            var types = Open(Create("Mains " + Guid.NewGuid().ToString("N").Substring(0, 6))).PartTypesViewModel;
+
+            _program.Ui(() =>
+            {
+                // The form opened, an attribute added, no name typed.
+                types.ShowNewPartTypeLightboxCommand.Execute(null);
+                types.NewCatalogAttributeName = "Size";
+                types.AddCatalogAttributeCommand.Execute(null);
+                Assert.Equal(CatalogPartTypesViewModel.EmptyPartTypeName, types.NewPartTypeName);
+                Assert.False(types.AddPartTypeCommand.CanExecute(null));
+            });
+        }
+
+        [Fact]
         public void An_import_needs_a_folder_with_the_catalog_files_and_a_delete_asks_first()
         {
             var catalog = Create("Wells " + Guid.NewGuid().ToString("N").Substring(0, 6));

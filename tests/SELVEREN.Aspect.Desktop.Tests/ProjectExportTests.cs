@@ -82,5 +82,35 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.Equal(new[] { 2.0, 2.0 }, placemarks["P2"]);
             Assert.Equal(new[] { -1.0, -1.0, 1.0, 1.0 }, placemarks["F1"]);
         }
+
+        [Fact]
+        public void A_gdb_export_is_offered_a_numbered_name_where_the_projects_geodatabase_already_lies()
+        {
+            _program.FreeVersion();
+            var list = _program.Ui(() => new ViewModelLocator().ProjectList);
+            _program.ReloadProjects(list);
+            var project = _program.NewProject(list, "Field N ");
+            _program.Ui(list.Cleanup);
+
+            // The last export folder (the lightbox opens on it) already holds the project's geodatabase.
+            var folder = Path.Combine(DesktopProgram.Root, "gdb-" + Guid.NewGuid().ToString("N").Substring(0, 6));
+            Directory.CreateDirectory(Path.Combine(folder, project.ItemName + ".gdb"));
+            var settings = (System.Configuration.SettingsBase)typeof(App).Assembly.GetType("SELVEREN.Aspect.Desktop.Properties.Settings").GetProperty("Default").GetValue(null);
+            var lastFolder = settings["LastExportDirectory"];
+            settings["LastExportDirectory"] = folder;
+            try
+            {
+                _program.Ui(() => _projects.LoadProject(ProjectFactory.GetProject(project.ItemInfo, StorageEngine.SqlCE)));
+                var export = _program.Ui(() => _program.Locator.ExportProjectViewModel);
+                _program.Ui(() => export.OnLightboxLoad(ExportProjectViewModel.GetLightboxBundle(ExportFileType.Gdb, null, null)));
+
+                Assert.Equal(folder, export.FolderPath);
+                Assert.Equal(project.ItemName + " - 2", export.FileName);
+            }
+            finally
+            {
+                settings["LastExportDirectory"] = lastFolder;
+            }
+        }
     }
 }
