@@ -7,7 +7,7 @@ namespace SELVEREN.Aspect.Desktop.Tests
 {
     /// <summary>
     /// The catalog editor's symbology pickers: a size or symbol type shown in a picker comes back
-    /// as the same value when the user picks it.
+    /// as the same value when the user picks it; a custom point image is fitted to the picked size.
     /// </summary>
     public class ConverterTests
     {
@@ -43,6 +43,19 @@ namespace SELVEREN.Aspect.Desktop.Tests
             }
 
             Assert.Equal("simple", converter.ConvertBack("simple", typeof(SymbolType), null, CultureInfo.InvariantCulture));
+        }
+
+        [Fact]
+        public void A_custom_point_image_keeps_its_shape_within_the_picked_size()
+        {
+            using (var wide = new System.Drawing.Bitmap(200, 100))
+            using (var tall = new System.Drawing.Bitmap(100, 200))
+            using (var wideIcon = LegendIconMaker.GetResizedCustomImage(wide, IconSize.Small))
+            using (var tallIcon = LegendIconMaker.GetResizedCustomImage(tall, IconSize.Small))
+            {
+                Assert.Equal(new System.Drawing.Size(16, 8), wideIcon.Size);
+                Assert.Equal(new System.Drawing.Size(8, 16), tallIcon.Size);
+            }
         }
     }
 }

@@ -28,8 +28,8 @@ namespace SELVEREN.Aspect.Desktop.Tests
     /// stand-in of WPF lacks, so the process ends at once); what it does is in GdbExporter.Tests.
     /// To CSV: the map's export lightbox writes one row a part.
     /// To a shapefile: the same lightbox writes the part type's .shp, .dbf and their zip. On the same
-    /// demo map, a layer's filter, the undo/redo of a deleted part, the report, a basemap downloaded
-    /// from the map server's stand-in (behind the
+    /// demo map, a layer's filter, the part totals once a layer is taken off, the undo/redo of a
+    /// deleted part, the report, a basemap downloaded from the map server's stand-in (behind the
     /// licence gate, which lets no DEMO download) and the commands of the basemap lightbox;
     /// past the demo's expiry, no basemap download.
     /// </summary>
@@ -317,6 +317,22 @@ namespace SELVEREN.Aspect.Desktop.Tests
 
                 Assert.Equal("Poles filter (1/1)", poles.FilterHeader);
                 Assert.Single(graphics.Graphics);
+            });
+        }
+
+        [Fact]
+        public void A_layer_taken_off_the_project_map_no_longer_counts_in_its_part_totals()
+        {
+            InTheDemoProjectMap(map =>
+            {
+                var poles = map.LayerManager.ObjectLayers.Single(layer => layer.LayerName == "Poles");
+                Assert.Equal(1, map.LayerManager.TotalGraphics);
+                Assert.Equal(1, map.LayerManager.TotalVisibleGraphics);
+
+                map.LayerManager.RemoveMultiLayer(poles);
+
+                Assert.Equal(0, map.LayerManager.TotalGraphics);
+                Assert.Equal(0, map.LayerManager.TotalVisibleGraphics);
             });
         }
 
