@@ -75,6 +75,75 @@ namespace SELVEREN.Aspect.Tests
         }
 
         [Fact]
+        public void CatalogCsvReimportSkipsDuplicatesAndKeepsTheCatalogWhenTheFileIsMissing()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                File.WriteAllText(Path.Combine(folder, "Valves.csv"),
+                    "Part Type,Geometry,Maker,Color,F:Pressure\r\n" +
+                    "Valve,Point,Acme,Red,number\r\n" +
+                    "Valve,Point,Brand,,number\r\n");
+                using (var catalog = new TestCatalog("Reimported twice"))
+                {
+                    for (var run = 0; run < 2; run++)
+                    {
+                        var importer = new CatalogCsvImporter(catalog.Storage, false) { CheckForDuplicates = true };
+                        importer.ErrorOccured += (s, e) => { };
+                        importer.ImportDirectory(folder);
+                        Assert.Empty(importer.Errors);
+                    }
+                    Assert.Equal(2, catalog.Storage.GetListOfParts("Valve").Count);
+
+                    var missing = new CatalogCsvImporter(catalog.Storage, "Missing.csv", folder, true);
+                    missing.ErrorOccured += (s, e) => { };
+                    RunToCompletion(missing);
+                    Assert.NotEmpty(missing.Errors);
+                    Assert.Equal(2, catalog.Storage.GetListOfParts("Valve").Count);
+                }
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        [Fact]
+        public void CatalogCsvExportKeepsValuesOfACategorySpelledWithOtherCase()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+            try
+            {
+                using (var catalog = new TestCatalog("Two spellings"))
+                {
+                    foreach (var file in new[] { "Part Type,Geometry,Color\r\nHydrant,Point,Red\r\n", "Part Type,Geometry,color\r\nMain,Line,Blue\r\n" })
+                    {
+                        var input = Path.Combine(folder, Guid.NewGuid().ToString("N"));
+                        Directory.CreateDirectory(input);
+                        File.WriteAllText(Path.Combine(input, "Parts.csv"), file);
+                        var importer = new CatalogCsvImporter(catalog.Storage, false);
+                        importer.ErrorOccured += (s, e) => { };
+                        importer.ImportDirectory(input);
+                        Assert.Empty(importer.Errors);
+                    }
+
+                    var exporter = new CatalogCsvExporter(catalog.Storage, "Exported.csv", folder);
+                    exporter.ErrorOccured += (s, e) => { };
+                    RunToCompletion(exporter);
+                    Assert.Empty(exporter.Errors);
+                    var objects = File.ReadAllLines(Path.Combine(folder, "Exported", "Exported.csv"));
+                    Assert.Contains(objects, line => line.Contains("Hydrant") && line.Contains("Red"));
+                    Assert.Contains(objects, line => line.Contains("Main") && line.Contains("Blue"));
+                }
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        [Fact]
         public void ProjectCsvExportHasOneRowPerFeatureWithPositionAndAttributes()
         {
             using (var test = new TestProject("Csv export"))

@@ -115,5 +115,35 @@ namespace SELVEREN.Aspect.Tests
                 Assert.StartsWith("1 Main St", Assert.Single(candidates).Address);
             }
         }
+
+        [Fact]
+        public void AttributesKeepTheValuesTheyAreGiven()
+        {
+            using (var photo = new Features.Attributes.JpegImageAttribute("Photo"))
+            using (var bitmap = new System.Drawing.Bitmap(8, 6))
+            {
+                photo.SetValue(bitmap, false);
+                // The image is written to the attribute's file, which storage and transfer read.
+                Assert.True(photo.Exists);
+                Assert.True(photo.IsDirty);
+                Assert.Equal(8, photo.Value.Width);
+            }
+
+            var count = new Features.Attributes.IntegerAttribute("Count");
+            count.SetValue("12345678901", false);
+            Assert.Null(count.Value);
+        }
+
+        [Fact]
+        public void FeatureTypesAndSymbolSettingsCompareByTheirValues()
+        {
+            var catalogId = Guid.NewGuid();
+            var valve = new Features.SpatialFeatureType("Valve", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, catalogId);
+            var hydrant = new Features.SpatialFeatureType("Hydrant", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, catalogId);
+            Assert.False(valve == hydrant);
+            Assert.Equal(2, new[] { valve, hydrant }.Distinct().Count());
+
+            Assert.False(SymbolSettings.New().Equals(new SymbolSettings()));
+        }
     }
 }
