@@ -233,6 +233,48 @@ namespace SELVEREN.MobileBridge.Tests
         }
 
         [Fact]
+        public void Install_WaitsForTheHelperInstallerStartedOnTheDevice()
+        {
+            var device = ConnectedDevice();
+            var jsRapi = NewJSRapi(device);
+            HelperInstalledOnDevice(device, "0.9.0.0");
+            var install = System.Threading.Tasks.Task.Run(() => jsRapi.Install());
+
+            // Once wceload has been started, the installer finishes and records the new version.
+            var deadline = DateTime.Now.AddSeconds(20);
+            while (!File.Exists(Path.Combine(_deviceFolder, "processes.log")) && DateTime.Now < deadline)
+                System.Threading.Thread.Sleep(50);
+            using (var key = device.Registry.LocalMachine.CreateSubKey(@"Software\SytaDor\RemoteAPI"))
+                key.SetValue("Version", "1.0.0.0");
+
+            Assert.True(install.Result);
+        }
+
+        [Fact]
+        public void Device_DetachedAndDisposedInstanceLeavesTheOthersConnected()
+        {
+            var first = ConnectedDevice();
+            var second = ConnectedDevice();
+            first.Detach();
+            first.Dispose();
+            Assert.True(second.DeviceAvailable);
+            Assert.Equal("Handheld1", second.Name);
+        }
+
+        [Fact]
+        public void Prerequisites_FrameworkFoundAfterAnOlderVersion()
+        {
+            var device = ConnectedDevice();
+            using (var key = device.Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\.NETCompactFramework"))
+            {
+                key.SetValue("2.0.7045.0", 1);
+                key.SetValue("3.5.7283.0", 1);
+            }
+            var app = new DeployableApplication { Name = "Aspect", RequiresNetCf = true };
+            Assert.Empty(new PrerequisiteManager(device, Desktop("Prerequisites")).GetPrerequisitesList(app));
+        }
+
+        [Fact]
         public void Applications_DeployableVersionComparedWithInstalledOne()
         {
             var device = ConnectedDevice();
