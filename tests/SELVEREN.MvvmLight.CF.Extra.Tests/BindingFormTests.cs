@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Diagnostics;
 using System.Threading;
@@ -201,6 +202,35 @@ namespace SELVEREN.MvvmLight.CF.Extra.Tests
                 vm.Busy = false;
                 Assert.Equal("", form.BusyLabel.Text);
                 Assert.False(form.AnnIsBusy);
+            }
+        }
+
+        [Fact]
+        public void CommandTriggers_CannotExecuteFiresOnFalseAndWorkerRequeryRunsOnUiThread()
+        {
+            var vm = new PersonViewModel();
+            using (var form = new PersonForm { ViewModel = vm })
+            {
+                form.Show();
+                form.ActivateForTest();
+                var binding = form.SaveButton.BindCommand(form, "SaveCommand");
+                int cannotExecuteRuns = 0;
+                binding.WithCannotExecuteTrigger(() => cannotExecuteRuns++);
+                Assert.Equal(1, cannotExecuteRuns);
+
+                var triggerThreads = new List<int>();
+                binding.WithCanExecuteTrigger(() => triggerThreads.Add(Thread.CurrentThread.ManagedThreadId));
+                vm.Name = "Ann";
+                PumpUntil(() => form.SaveButton.Enabled);
+                triggerThreads.Clear();
+
+                // A requery raised on a worker thread reaches the triggers on the form's thread.
+                var worker = new Thread(() => ((RelayCommand)vm.SaveCommand).RaiseCanExecuteChanged());
+                worker.Start();
+                worker.Join();
+                PumpUntil(() => triggerThreads.Count > 0);
+                Assert.NotEmpty(triggerThreads);
+                Assert.All(triggerThreads, id => Assert.Equal(Thread.CurrentThread.ManagedThreadId, id));
             }
         }
 
