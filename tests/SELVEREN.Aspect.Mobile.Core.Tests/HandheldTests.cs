@@ -64,6 +64,84 @@ namespace SELVEREN.Aspect.Mobile.Core.Tests
         }
 
         [Fact]
+        public void CatalogSearchAmongGivenPartsSkipsAPartWithoutTheValue()
+        {
+            var catalogInfo = new CatalogInfo(ReservedGuids.HandheldPartsCatalog) { Name = "Custom Catalog", CreatedBy = "Aspect" };
+            var catalogDirectory = Path.Combine(Locations.ActiveCatalogsDirectory, catalogInfo.Id.ToString());
+            try
+            {
+                CatalogFactory.CreateCatalog(catalogInfo, StorageEngine.SqlCe);
+                using (var catalogs = new CatalogManager { CatalogFilter = c => c.Id.Equals(ReservedGuids.HandheldPartsCatalog) })
+                {
+                    catalogs.RefreshCatalogs();
+                    catalogs.LoadPartCatalog(ReservedGuids.HandheldPartsCatalog);
+                    var storage = catalogs.CurrentCatalog.Storage;
+                    new CustomCatalogDefaultLoader(storage).LoadData();
+                    var points = storage.GetPartType("Points");
+                    var withoutValue = new CatalogFeature(points, Key.Empty);
+                    var withValue = new CatalogFeature(points, Key.Empty);
+                    storage.Add(withoutValue);
+                    storage.Add(withValue);
+                    var description = new CatalogAttributeKey("Description", "Points");
+                    storage.Add(new CatalogAttributeValue(description, withValue.Key, "Valve"));
+
+                    var matches = storage.GetMatchingParts(description, "Valve", new[] { withoutValue.Key, withValue.Key });
+                    Assert.Equal(new[] { withValue.Key }, matches);
+                }
+            }
+            finally
+            {
+                if (Directory.Exists(catalogDirectory))
+                {
+                    Directory.Delete(catalogDirectory, true);
+                }
+            }
+        }
+
+        [Fact]
+        public void ALayerNameInTwoCatalogsKeepsEachCatalogsLayerAndFilters()
+        {
+            var projectInfo = new ProjectInfo(Guid.NewGuid()) { Name = "TwoCatalogs", CreatedBy = "tester" };
+            var projectDirectory = Path.Combine(Locations.ActiveProjectDirectory, projectInfo.Id.ToString());
+            try
+            {
+                ProjectFactory.CreateProject(projectInfo, StorageEngine.SqlCe);
+                using (var project = ProjectFactory.GetProject(projectInfo, StorageEngine.SqlCe))
+                {
+                    project.Open();
+                    var symbol = Symbology.SymbolSettings.New();
+                    project.Storage.Add(symbol);
+                    var first = new SpatialFeatureType("Pipes", GeometryType.Point, new Guid("00000000-0000-0000-0000-000000000001")) { SymbolSettingsKey = symbol.Key };
+                    var second = new SpatialFeatureType("Pipes", GeometryType.Polyline, new Guid("00000000-0000-0000-0000-000000000002")) { SymbolSettingsKey = symbol.Key };
+                    project.Storage.Add(first);
+                    project.Storage.Add(second);
+                    var feature = new SpatialFeature(second, Key.Empty, new Polyline(new CoordinateCollection { new Coordinate(0, 0), new Coordinate(30, 40) }));
+                    var key = project.Storage.Add(feature);
+                    project.Storage.Add(feature, new StringAttribute("Material", "Clay"));
+
+                    Assert.Equal(GeometryType.Polyline, project.Storage.GetFeature(key).FeatureType.GeometryType);
+
+                    // A group with no filters sets no restriction on the other filters.
+                    var filter = new AttributeMultiFilter(FilterCombinationType.And);
+                    filter.AddFilter(project.Storage.GetStringFilter("Material", "Clay", StringFilterComparison.IsExactly));
+                    filter.AddFilter(new AttributeMultiFilter(FilterCombinationType.Or));
+                    Assert.Equal(new[] { key }, filter.GetMatchingObjectKeys(second.LayerKey));
+
+                    project.Storage.Remove(second);
+                    Assert.Null(project.Storage.GetFeatureLayer(second.LayerKey));
+                    Assert.NotNull(project.Storage.GetFeatureLayer(first.LayerKey));
+                }
+            }
+            finally
+            {
+                if (Directory.Exists(projectDirectory))
+                {
+                    Directory.Delete(projectDirectory, true);
+                }
+            }
+        }
+
+        [Fact]
         public void ASecondOpenOfAnOpenProjectIsRefused()
         {
             var projectInfo = new ProjectInfo(Guid.NewGuid()) { Name = "Locked", CreatedBy = "tester" };
