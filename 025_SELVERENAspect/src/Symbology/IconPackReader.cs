@@ -61,7 +61,11 @@ namespace SELVEREN.Aspect.Symbology
                 var directory = ConvertIconInfoToDirectory(iconType, iconSize).Replace(Path.DirectorySeparatorChar, '/');
                 // Matches only entries in the directory for this type and size whose file name is
                 // the part name, alone or after its "index-" prefix.
-                var filterPaths = _zipFile.Where(e => e.FileName.StartsWith(directory + "/") && Path.HasExtension(e.FileName) && (Path.GetFileName(e.FileName) == partName || Path.GetFileName(e.FileName).Substring(Path.GetFileName(e.FileName).IndexOf('-') + 1) == partName)).Select(e => e.FileName).ToList();
+                var filterPaths = (from e in _zipFile
+                                   let name = Path.GetFileName(e.FileName)
+                                   where e.FileName.StartsWith(directory + "/") && Path.HasExtension(e.FileName)
+                                   && (name == partName || name.Substring(name.IndexOf('-') + 1) == partName)
+                                   select e.FileName).ToList();
                 foreach (var iconFilePath in filterPaths)
                 {
                     var iconName = string.Empty;
