@@ -58,7 +58,9 @@ namespace SELVEREN.Aspect.Desktop.Tests
         {
             Assert.True(_program.Ui(() => _list.SyncItemCommand.CanExecute(project)), project.SyncState + " " + project.LoadState);
             _program.Ui(() => _list.SyncItemCommand.Execute(project));
-            _program.WaitFor(() => project.SyncState == SynchableItemSyncState.Synchronized && project.LoadState == SynchableItemLoadState.Loaded, "the sync");
+            // The states are set before the sync's last check of both sides' files, which ends with the manager's flag.
+            _program.WaitFor(() => project.SyncState == SynchableItemSyncState.Synchronized && project.LoadState == SynchableItemLoadState.Loaded
+                && !_list.SyncManager.IsCurrentlySynching, "the sync");
         }
 
         private static void Edit(string projectFile, Action<ProjectStorage> edit)
