@@ -1,6 +1,10 @@
 Imports System.Data.SQLite
 Imports System.Diagnostics
 
+' The test classes run one after another: run side by side, their first calls on several threads at once
+' now and then crashed Debian's Mono (6.8) with a SIGSEGV.
+<Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' What a run of a program printed and returned.
 ''' </summary>
