@@ -319,31 +319,31 @@ namespace aldeVio
                 m_env = env;
                 m_hashCode = m_outputSR.GetHashCode() + m_inputSR.GetHashCode();
                 int hashCode = m_outputSR.GetHashCode();
-                int num = hashCode * 53;
-                m_hashCode = m_inputSR.GetHashCode() + num;
+                int scaledOutputHash = hashCode * 53;
+                m_hashCode = m_inputSR.GetHashCode() + scaledOutputHash;
                 // An envelope with NaN xmin adds nothing to the hash, but Equals still compares
                 // the envelopes.
                 if (!NumberUtils.IsNaN(m_env.xmin))
                 {
-                    double num2 = m_env.xmin;
-                    long num3 = NumberUtils.DoubleToInt64Bits(num2);
+                    double coordinate = m_env.xmin;
+                    long xminBits = NumberUtils.DoubleToInt64Bits(coordinate);
                     // Folds the 64-bit pattern to 32 bits, mixes in 5381, and clears the sign bit
                     // so each term is non-negative. For example, 0.0 has all-zero bits and gives
                     // 5381, so the hash becomes h*53 + 5381. Overflow in the multiply wraps.
-                    int num4 = (int)(num3 >> 32) ^ (int)num3 ^ 5381;
-                    m_hashCode = m_hashCode * 53 + ((num4 & 0x7FFFFFFF));
-                    num2 = m_env.xmax;
-                    long num5 = NumberUtils.DoubleToInt64Bits(num2);
-                    int num6 = (int)(num5 >> 32) ^ (int)num5 ^ 5381;
-                    m_hashCode = m_hashCode * 53 + ((num6 & 0x7FFFFFFF));
-                    num2 = m_env.ymin;
-                    long num7 = NumberUtils.DoubleToInt64Bits(num2);
-                    int num8 = (int)(num7 >> 32) ^ (int)num7 ^ 5381;
-                    m_hashCode = m_hashCode * 53 + ((num8 & 0x7FFFFFFF));
-                    num2 = m_env.ymax;
-                    long num9 = NumberUtils.DoubleToInt64Bits(num2);
-                    int num10 = (int)(num9 >> 32) ^ (int)num9 ^ 5381;
-                    m_hashCode = m_hashCode * 53 + ((num10 & 0x7FFFFFFF));
+                    int xminHash = (int)(xminBits >> 32) ^ (int)xminBits ^ 5381;
+                    m_hashCode = m_hashCode * 53 + ((xminHash & 0x7FFFFFFF));
+                    coordinate = m_env.xmax;
+                    long xmaxBits = NumberUtils.DoubleToInt64Bits(coordinate);
+                    int xmaxHash = (int)(xmaxBits >> 32) ^ (int)xmaxBits ^ 5381;
+                    m_hashCode = m_hashCode * 53 + ((xmaxHash & 0x7FFFFFFF));
+                    coordinate = m_env.ymin;
+                    long yminBits = NumberUtils.DoubleToInt64Bits(coordinate);
+                    int yminHash = (int)(yminBits >> 32) ^ (int)yminBits ^ 5381;
+                    m_hashCode = m_hashCode * 53 + ((yminHash & 0x7FFFFFFF));
+                    coordinate = m_env.ymax;
+                    long ymaxBits = NumberUtils.DoubleToInt64Bits(coordinate);
+                    int ymaxHash = (int)(ymaxBits >> 32) ^ (int)ymaxBits ^ 5381;
+                    m_hashCode = m_hashCode * 53 + ((ymaxHash & 0x7FFFFFFF));
                 }
             }
 
@@ -725,26 +725,26 @@ namespace aldeVio
 
         /// <summary>
         /// Applies the steps in list order to the first count rows of coords in place, column 0 as
-        /// x and column 1 as y. The variable num holds the unit factor the coordinates are
+        /// x and column 1 as y. The variable unitFactor holds the unit factor the coordinates are
         /// currently in: it starts as inUnitFactor and changes to each step's target unit. Steps
         /// without a PE object are skipped and leave the unit unchanged. With no steps, only the
         /// final inUnitFactor/outUnitFactor rescale happens. The returned value is always count.
         /// </summary>
         public int Transform(double[,] coords, int count, double inUnitFactor, double outUnitFactor)
         {
-            double num = inUnitFactor;
-            int num2 = 0;
+            double unitFactor = inUnitFactor;
+            int stepIndex = 0;
             if (0 < m_transforms.Size())
             {
                 do
                 {
-                    var geographicTransformationImpl = (GeographicTransformationImpl)m_transforms.Get(num2);
+                    var geographicTransformationImpl = (GeographicTransformationImpl)m_transforms.Get(stepIndex);
                     if (geographicTransformationImpl.GetPeGeogtran() != null)
                     {
-                        bool flag = geographicTransformationImpl.IsInverted();
+                        bool inverted = geographicTransformationImpl.IsInverted();
                         int inverse;
                         PeGeogcs geogcs;
-                        if (flag)
+                        if (inverted)
                         {
                             inverse = 1;
                             geogcs = geographicTransformationImpl.GetPeGeogtran().getGeogcs2();
@@ -758,48 +758,48 @@ namespace aldeVio
                         // is geogcs2 when the step runs inverted. For example, a current factor of
                         // 1.0 and a source unit factor of 0.25 give a ratio of 4, so every x and y
                         // is multiplied by 4.
-                        var num3 = num / geogcs.getUnit().getUnitFactor();
+                        var scale = unitFactor / geogcs.getUnit().getUnitFactor();
                         // The tolerance is 2^-48, or 16 double epsilons. Ratios this close to 1
                         // skip the multiply, so matching units never pick up rounding.
-                        if (Math.Abs(num3 - 1.0) > 3.552713678800501E-15)
+                        if (Math.Abs(scale - 1.0) > 3.552713678800501E-15)
                         {
-                            int num4 = 0;
+                            int pointIndex = 0;
                             if (0 < count)
                             {
                                 do
                                 {
-                                    coords[num4, 0] *= num3;
-                                    coords[num4, 1] *= num3;
-                                    num4++;
+                                    coords[pointIndex, 0] *= scale;
+                                    coords[pointIndex, 1] *= scale;
+                                    pointIndex++;
                                 }
-                                while (num4 < count);
+                                while (pointIndex < count);
                             }
                         }
                         PeGTTransformations.geogToGeog(geographicTransformationImpl.GetPeGeogtran(), count, coords, null, inverse);
                         // After the step, the coordinates are in the step's target datum unit:
                         // geogcs2 when forward and geogcs1 when inverted. The next step and the
                         // final rescale both start from this factor.
-                        num = (!flag) ? geographicTransformationImpl.GetPeGeogtran().getGeogcs2().getUnit().getUnitFactor() : geographicTransformationImpl.GetPeGeogtran().getGeogcs1().getUnit().getUnitFactor();
+                        unitFactor = (!inverted) ? geographicTransformationImpl.GetPeGeogtran().getGeogcs2().getUnit().getUnitFactor() : geographicTransformationImpl.GetPeGeogtran().getGeogcs1().getUnit().getUnitFactor();
                     }
-                    num2++;
+                    stepIndex++;
                 }
-                while (num2 < m_transforms.Size());
+                while (stepIndex < m_transforms.Size());
             }
             // The last rescale takes the coordinates from the final step's unit to the caller's
             // output unit. For example, 0.5 / 0.25 doubles each value.
-            var num5 = num / outUnitFactor;
-            if (Math.Abs(num5 - 1.0) > 3.552713678800501E-15)
+            var outputScale = unitFactor / outUnitFactor;
+            if (Math.Abs(outputScale - 1.0) > 3.552713678800501E-15)
             {
-                int num6 = 0;
+                int pointIndex = 0;
                 if (0 < count)
                 {
                     do
                     {
-                        coords[num6, 0] *= num5;
-                        coords[num6, 1] *= num5;
-                        num6++;
+                        coords[pointIndex, 0] *= outputScale;
+                        coords[pointIndex, 1] *= outputScale;
+                        pointIndex++;
                     }
-                    while (num6 < count);
+                    while (pointIndex < count);
                 }
             }
             return count;
@@ -813,28 +813,28 @@ namespace aldeVio
         {
             byte b = (byte)((gtTransformEx != null) ? 1 : 0);
             System.Diagnostics.Debug.Assert(0 != b);
-            var array = gtTransformEx[0].getSteps();
-            if (0 == array)
+            var stepCount = gtTransformEx[0].getSteps();
+            if (0 == stepCount)
             {
                 return null;
             }
             var compositeGeographicTransformationImpl = new CompositeGeographicTransformationImpl();
-            var array2 = gtTransformEx[0].getEntries();
-            int num = 0;
-            if (0 < array)
+            var entries = gtTransformEx[0].getEntries();
+            int i = 0;
+            if (0 < stepCount)
             {
                 do
                 {
-                    var geographicTransformationImpl = new GeographicTransformationImpl((PeGeogtran)array2[num].getGeogtran().clone());
+                    var geographicTransformationImpl = new GeographicTransformationImpl((PeGeogtran)entries[i].getGeogtran().clone());
                     // A non-zero direction means the step runs from geogcs2 to geogcs1.
-                    if (array2[num].getDirection() != 0)
+                    if (entries[i].getDirection() != 0)
                     {
                         geographicTransformationImpl.Invert();
                     }
                     compositeGeographicTransformationImpl.Add(geographicTransformationImpl);
-                    num++;
+                    i++;
                 }
-                while (num < array);
+                while (i < stepCount);
             }
             return compositeGeographicTransformationImpl;
         }
@@ -846,18 +846,18 @@ namespace aldeVio
         [SuppressMessage("Microsoft.Design", "CA1065:DoNotRaiseExceptionsInUnexpectedLocations")]
         public override int GetHashCode()
         {
-            int num = 0;
-            int num2 = 0;
+            int hash = 0;
+            int i = 0;
             if (0 < m_transforms.Size())
             {
                 do
                 {
-                    num = m_transforms.Get(num2).GetHashCode() + num * 37;
-                    num2++;
+                    hash = m_transforms.Get(i).GetHashCode() + hash * 37;
+                    i++;
                 }
-                while (num2 < m_transforms.Size());
+                while (i < m_transforms.Size());
             }
-            return num;
+            return hash;
         }
 
         /// <summary>

@@ -60,34 +60,34 @@ namespace aldeVio
 
 		public double GetOneMeterPCSUnit ()
 		{
-			double num;
+			double oneMeter;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				num = this.m_oneMeterPCS;
+				oneMeter = this.m_oneMeterPCS;
 			}
 			// A cached 0 means not computed. For a system without the projected bit, 0 is returned
 			// and never cached, so the check repeats on each call.
-			if (num == 0.0) {
+			if (oneMeter == 0.0) {
 				int type = ((PeObject)this.m_peCoordSys).getType ();
 				if ((type & 2) == 0) {
 					return 0.0;
 				}
 				double unitFactor = ((PeProjcs)this.m_peCoordSys).getUnit ().getUnitFactor ();
 				// Projected units per meter. A foot unit (factor 0.3048) gives about 3.2808.
-				num = 1.0 / unitFactor;
+				oneMeter = 1.0 / unitFactor;
 				using (new ScopedAutoLock (this.m_criSec)) {
-					this.m_oneMeterPCS = num;
+					this.m_oneMeterPCS = oneMeter;
 				}
 			}
-			return num;
+			return oneMeter;
 		}
 
 		public double GetOneDegreeGCSUnit ()
 		{
-			double num;
+			double oneDegree;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				num = this.m_oneDegreeGCS;
+				oneDegree = this.m_oneDegreeGCS;
 			}
-			if (num == 0.0) {
+			if (oneDegree == 0.0) {
 				int type = ((PeObject)this.m_peCoordSys).getType ();
 				bool condition = (type & 3) != 0;
 				System.Diagnostics.Debug.Assert (condition);
@@ -95,36 +95,36 @@ namespace aldeVio
 				// Converts one degree to this system's angular unit. A radian unit (factor 1)
 				// gives about 0.0174533. A degree unit (factor pi/180) gives 1, which is snapped
 				// to exactly 1 when within 1e-10 to absorb rounding.
-				num = 3.1415926535897931 / (unitFactor * 180.0);
-				if (System.Math.Abs (num - 1.0) < 9.9999999999999995E-11) {
-					num = 1.0;
+				oneDegree = 3.1415926535897931 / (unitFactor * 180.0);
+				if (System.Math.Abs (oneDegree - 1.0) < 9.9999999999999995E-11) {
+					oneDegree = 1.0;
 				}
 				using (new ScopedAutoLock (this.m_criSec)) {
-					this.m_oneDegreeGCS = num;
+					this.m_oneDegreeGCS = oneDegree;
 				}
 			}
-			return num;
+			return oneDegree;
 		}
 
 		public double GetUnitsPerMillimiter ()
 		{
-			double num;
+			double oneMillimeter;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				num = this.m_oneMillimeter;
+				oneMillimeter = this.m_oneMillimeter;
 			}
-			if (num == 0.0) {
+			if (oneMillimeter == 0.0) {
 				int type = ((PeObject)this.m_peCoordSys).getType ();
 				bool condition = (type & 3) != 0;
 				System.Diagnostics.Debug.Assert (condition);
 				if (type == 2) {
 					// Projected units per millimeter. A meter unit gives 0.001.
-					num = 0.001 / ((PeProjcs)this.m_peCoordSys).getUnit ().getUnitFactor ();
+					oneMillimeter = 0.001 / ((PeProjcs)this.m_peCoordSys).getUnit ().getUnitFactor ();
 				} else {
 					// Every non-projected type is cast as geographic. The assert above allows only
 					// types 1 and 2.
 					PeGeogcs geogcs = (PeGeogcs)this.m_peCoordSys;
 					double unitFactor = geogcs.getUnit ().getUnitFactor ();
-					double num2 = 1.0 / unitFactor;
+					double unitsPerRadian = 1.0 / unitFactor;
 					PeSpheroid spheroid = geogcs.getDatum ().getSpheroid ();
 					spheroid.getFlattening ();
 					double flattening = spheroid.getFlattening ();
@@ -136,19 +136,19 @@ namespace aldeVio
 					// * f is the eccentricity squared from the flattening. The resulting offset is
 					// converted to this system's units, and its length is the result.
 					PeLineType.geodesic_coordinate (axis, (2.0 - flattening) * flattening, 0.0, 0.0, 0.001, 1.5707963267948966, peDouble, peDouble2);
-					double val = peDouble.val * num2;
-					double val2 = peDouble2.val * num2;
+					double val = peDouble.val * unitsPerRadian;
+					double val2 = peDouble2.val * unitsPerRadian;
 					point2D.x = val;
 					point2D.y = val2;
-					num = point2D.Length ();
+					oneMillimeter = point2D.Length ();
 				}
-				bool condition2 = num != 0.0;
+				bool condition2 = oneMillimeter != 0.0;
 				System.Diagnostics.Debug.Assert (condition2);
 				using (new ScopedAutoLock (this.m_criSec)) {
-					this.m_oneMillimeter = num;
+					this.m_oneMillimeter = oneMillimeter;
 				}
 			}
-			return num;
+			return oneMillimeter;
 		}
 
 		public Geometry GetGCSHorizon ()
@@ -165,49 +165,49 @@ namespace aldeVio
 			}
 			PeProjcs peProjcs = (PeProjcs)this.m_peCoordSys;
 			PeGeogcs geogcs = peProjcs.getGeogcs ();
-			PeHorizon[] array = peProjcs.horizonGcsGenerate ();
-			if (array == null) {
+			PeHorizon[] horizons = peProjcs.horizonGcsGenerate ();
+			if (horizons == null) {
 				return null;
 			}
-			int nump = array [0].getNump ();
-			int kind = array [0].getKind ();
-			bool flag = array [0].getInclusive () > 0;
+			int nump = horizons [0].getNump ();
+			int kind = horizons [0].getKind ();
+			bool inclusive = horizons [0].getInclusive () > 0;
 			double oneDegreeGCSUnit = this.GetOneDegreeGCSUnit ();
-			double num = oneDegreeGCSUnit * 90.0;
+			double degrees90 = oneDegreeGCSUnit * 90.0;
 			this.GetOneDegreeGCSUnit ();
-			double num2 = oneDegreeGCSUnit * 180.0;
-			double num3 = oneDegreeGCSUnit * 360.0;
-			double num4 = oneDegreeGCSUnit * 370.0;
-			double num5 = num2 * 2E-07 / System.Math.PI;
+			double degrees180 = oneDegreeGCSUnit * 180.0;
+			double degrees360 = oneDegreeGCSUnit * 360.0;
+			double degrees370 = oneDegreeGCSUnit * 370.0;
+			double poleToleranceBase = degrees180 * 2E-07 / System.Math.PI;
 			Geometry geometry;
 			if (kind == 0) {
 				bool condition = nump == 1;
 				System.Diagnostics.Debug.Assert (condition);
-				System.Diagnostics.Debug.Assert (flag);
-				PeHorizon peHorizon = array [0];
+				System.Diagnostics.Debug.Assert (inclusive);
+				PeHorizon peHorizon = horizons [0];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
-				Envelope2D empty = default(Envelope2D);
-				empty.SetFromPoints (peCoordinateArray.m_coords, 2);
+				Envelope2D extent = default(Envelope2D);
+				extent.SetFromPoints (peCoordinateArray.m_coords, 2);
 				// Tolerance for snapping the horizon to the poles. In degrees this is 180 * 2e-7 /
 				// pi * 1e-7, about 1.15e-12.
-				double num6 = num5 * 1E-07;
-				if (System.Math.Abs (empty.ymax - num) < num6) {
-					empty.ymax = num;
+				double poleTolerance = poleToleranceBase * 1E-07;
+				if (System.Math.Abs (extent.ymax - degrees90) < poleTolerance) {
+					extent.ymax = degrees90;
 				}
-				if (System.Math.Abs (empty.ymin + num) < num6) {
-					empty.ymin = -num;
+				if (System.Math.Abs (extent.ymin + degrees90) < poleTolerance) {
+					extent.ymin = -degrees90;
 				}
 				// A horizon wider than 370 degrees is replaced in x by -400 to 1400 degrees (5 *
 				// 360 - 400), keeping the snapped y range.
-				if (empty.xmax - empty.xmin > num4) {
-					double num7 = oneDegreeGCSUnit * -400.0;
-					double num8 = num3 * 5.0 + num7;
-					empty.SetCoords (num7, empty.ymin, num8, empty.ymax);
+				if (extent.xmax - extent.xmin > degrees370) {
+					double newXmin = oneDegreeGCSUnit * -400.0;
+					double newXmax = degrees360 * 5.0 + newXmin;
+					extent.SetCoords (newXmin, extent.ymin, newXmax, extent.ymax);
 				}
-				geometry = new Envelope (empty);
+				geometry = new Envelope (extent);
 				using (new ScopedAutoLock (this.m_criSec)) {
 					this.m_gcsHorizon = geometry;
-					this.m_GCSHorisonIsInclusive = flag;
+					this.m_GCSHorisonIsInclusive = inclusive;
 				}
 			} else {
 				bool condition2 = kind == 1;
@@ -215,47 +215,47 @@ namespace aldeVio
 				OperatorUnion operatorUnion = (OperatorUnion)OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Union);
 				OperatorSimplify operatorSimplify = (OperatorSimplify)OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Simplify);
 				Polygon polygon = new Polygon ();
-				bool flag2 = this.GetPCSInfo ().isGcsHorizonMultiOverlap ();
+				bool multiOverlap = this.GetPCSInfo ().isGcsHorizonMultiOverlap ();
 				SpatialReferenceImpl spatialReference = SpatialReferenceImpl.CreateImpl (geogcs, null, SpatialReferencePrecisionDescriptor.Precision.enumInteger64);
 				// A horizon is never expected to be both inclusive and multi-overlapping.
-				bool condition3 = !flag || !flag2;
+				bool condition3 = !inclusive || !multiOverlap;
 				System.Diagnostics.Debug.Assert (condition3);
-				int num9 = 0;
-				if (num9 < nump) {
+				int i = 0;
+				if (i < nump) {
 					do {
-						if (array [num9].getKind () == 1) {
-							int size = array [num9].getSize ();
-							PeCoordinateArray peCoordinateArray2 = new PeCoordinateArray (array [num9].getCoord (), size);
-							bool condition4 = array [num9].getInclusive () > 0;
-							bool condition5 = condition4 == flag;
+						if (horizons [i].getKind () == 1) {
+							int size = horizons [i].getSize ();
+							PeCoordinateArray peCoordinateArray2 = new PeCoordinateArray (horizons [i].getCoord (), size);
+							bool condition4 = horizons [i].getInclusive () > 0;
+							bool condition5 = condition4 == inclusive;
 							System.Diagnostics.Debug.Assert (condition5);
 							// When the horizon parts may overlap, they are unioned one by one
 							// instead of added as rings of one polygon.
-							if (flag2) {
-								Polygon polygon2 = new Polygon ();
+							if (multiOverlap) {
+								Polygon part = new Polygon ();
 								// Adds size - 1 points as a closed path, leaving out the last
 								// point.
-								polygon2.AddPath (peCoordinateArray2.m_coords, size - 1, true);
-								polygon = (Polygon)operatorUnion.Execute (polygon, polygon2, spatialReference, null);
+								part.AddPath (peCoordinateArray2.m_coords, size - 1, true);
+								polygon = (Polygon)operatorUnion.Execute (polygon, part, spatialReference, null);
 							} else {
 								polygon.AddPath (peCoordinateArray2.m_coords, size - 1, true);
 							}
 						}
-						num9++;
-					} while (num9 < nump);
+						i++;
+					} while (i < nump);
 				}
 				if (this.m_GCSHorisonIsInclusive) {
 					OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Intersection).AccelerateGeometry (polygon, null, GeometryAccelerationDegree.enumMedium);
 				}
 				using (new ScopedAutoLock (this.m_criSec)) {
 					this.m_gcsHorizon = polygon;
-					this.m_GCSHorisonIsInclusive = flag;
+					this.m_GCSHorisonIsInclusive = inclusive;
 					geometry = polygon;
 				}
 			}
 			// The generated horizon array is deleted only on this path. The null return above has
 			// nothing to free.
-			PeHorizon.Delete (array);
+			PeHorizon.Delete (horizons);
 			return geometry;
 		}
 
@@ -278,49 +278,49 @@ namespace aldeVio
 			if (((PeObject)this.m_peCoordSys).getType () != 2) {
 				return null;
 			}
-			PeHorizon[] array = ((PeProjcs)this.m_peCoordSys).horizonPcsGenerate ();
-			if (array == null) {
+			PeHorizon[] horizons = ((PeProjcs)this.m_peCoordSys).horizonPcsGenerate ();
+			if (horizons == null) {
 				return null;
 			}
 			this.GetPCSInfo ();
-			int kind = array [0].getKind ();
-			int nump = array [0].getNump ();
-			bool condition = array [0].getInclusive () != 0;
+			int kind = horizons [0].getKind ();
+			int nump = horizons [0].getNump ();
+			bool condition = horizons [0].getInclusive () != 0;
 			System.Diagnostics.Debug.Assert (condition);
-			Envelope2D empty = default(Envelope2D);
-			bool flag = false;
+			Envelope2D extent = default(Envelope2D);
+			bool isPolygon = false;
 			if (kind == 0) {
 				bool condition2 = nump == 1;
 				System.Diagnostics.Debug.Assert (condition2);
-				PeHorizon peHorizon = array [0];
+				PeHorizon peHorizon = horizons [0];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
-				empty.SetFromPoints (peCoordinateArray.m_coords, 2);
+				extent.SetFromPoints (peCoordinateArray.m_coords, 2);
 				using (new ScopedAutoLock (this.m_criSec)) {
-					pCSHorizon = new Envelope (empty);
+					pCSHorizon = new Envelope (extent);
 				}
 			} else {
-				int num = -1;
+				int partIndex = -1;
 				int i = 0;
 				if (i < nump) {
 					do {
-						if (array [i].getKind () == 1) {
+						if (horizons [i].getKind () == 1) {
 							// Only one kind-1 part is expected in the projected horizon.
-							bool condition3 = num == -1;
+							bool condition3 = partIndex == -1;
 							System.Diagnostics.Debug.Assert (condition3);
-							num = i;
+							partIndex = i;
 						}
 						i++;
 					} while (i < nump);
 				}
-				bool condition4 = num > -1;
+				bool condition4 = partIndex > -1;
 				System.Diagnostics.Debug.Assert (condition4);
 				// Drops the last point of the part before adding it as a closed path.
-				int size = array [num].getSize () - 1;
-				PeHorizon peHorizon = array [num];
+				int size = horizons [partIndex].getSize () - 1;
+				PeHorizon peHorizon = horizons [partIndex];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
 				pCSHorizon = new Polygon ();
 				((MultiPath)pCSHorizon).AddPath (peCoordinateArray.m_coords, size, true);
-				flag = true;
+				isPolygon = true;
 			}
 			if (this.GetPCSInfo ().isDensificationNeeded ()) {
 				bool condition5 = kind != 0;
@@ -330,12 +330,12 @@ namespace aldeVio
 				double oneMeterPCSUnit = this.GetOneMeterPCSUnit ();
 				// Densifies the horizon to segments of 100 km in projected units. A meter unit
 				// gives 100000.
-				double num2 = oneMeterPCSUnit * 100000.0;
-				pCSHorizon = operatorDensifyByLength.Execute (pCSHorizon, num2, null);
+				double segmentLength = oneMeterPCSUnit * 100000.0;
+				pCSHorizon = operatorDensifyByLength.Execute (pCSHorizon, segmentLength, null);
 			}
-			PeHorizon.Delete (array);
+			PeHorizon.Delete (horizons);
 			// Only the polygon horizon is accelerated. The envelope horizon is not.
-			if (flag) {
+			if (isPolygon) {
 				OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Intersection).AccelerateGeometry (pCSHorizon, null, GeometryAccelerationDegree.enumMedium);
 			}
 			using (new ScopedAutoLock (this.m_criSec)) {
@@ -347,34 +347,34 @@ namespace aldeVio
 		public Point2D GetPole (bool south)
 		{
 			Point2D point2D = default(Point2D);
-			bool flag;
+			bool polesUpdated;
 			using (new ScopedAutoLock (this.m_criSec)) {
 				if (this.m_polesUpdated) {
 					point2D = (south ? this.m_southPole : this.m_northPole);
 				}
-				flag = this.m_polesUpdated;
+				polesUpdated = this.m_polesUpdated;
 			}
-			if (flag) {
+			if (polesUpdated) {
 				return point2D;
 			}
 			if (((PeObject)this.m_peCoordSys).getType () == 2) {
 				// Projects both poles in one call: longitude 0 at +90 and -90 degrees.
-				double num = this.GetOneDegreeGCSUnit () * 90.0;
+				double degrees90 = this.GetOneDegreeGCSUnit () * 90.0;
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (2);
 				peCoordinateArray.m_coords [0, 0] = 0.0;
-				peCoordinateArray.m_coords [0, 1] = num;
+				peCoordinateArray.m_coords [0, 1] = degrees90;
 				peCoordinateArray.m_coords [1, 0] = 0.0;
-				peCoordinateArray.m_coords [1, 1] = -num;
+				peCoordinateArray.m_coords [1, 1] = -degrees90;
 				PeCSTransformations.geogToProj ((PeProjcs)this.m_peCoordSys, 2, peCoordinateArray.m_coords);
 				// A pole the PCS info reports at location 0 keeps its NaN coordinates.
-				bool flag2 = this.GetPCSInfo ().getNorthPoleLocation () != 0;
-				bool flag3 = this.GetPCSInfo ().getSouthPoleLocation () != 0;
+				bool hasNorthPole = this.GetPCSInfo ().getNorthPoleLocation () != 0;
+				bool hasSouthPole = this.GetPCSInfo ().getSouthPoleLocation () != 0;
 				using (new ScopedAutoLock (this.m_criSec)) {
-					if (flag2) {
+					if (hasNorthPole) {
 						this.m_northPole.x = peCoordinateArray.m_coords [0, 0];
 						this.m_northPole.y = peCoordinateArray.m_coords [0, 1];
 					}
-					if (flag3) {
+					if (hasSouthPole) {
 						this.m_southPole.x = peCoordinateArray.m_coords [1, 0];
 						this.m_southPole.y = peCoordinateArray.m_coords [1, 1];
 					}
@@ -398,12 +398,12 @@ namespace aldeVio
 			if (type == 1) {
 				// Geographic domain is a square of plus or minus 400 degrees, which is plus or
 				// minus 400 in degree units.
-				double num = this.GetOneDegreeGCSUnit () * 400.0;
+				double degrees400 = this.GetOneDegreeGCSUnit () * 400.0;
 				Envelope2D domain = new Envelope2D {
-					xmin = -num, 
-					ymin = -num, 
-					xmax = num, 
-					ymax = num
+					xmin = -degrees400, 
+					ymin = -degrees400, 
+					xmax = degrees400, 
+					ymax = degrees400
 				};
 				domain.Normalize ();
 				return domain;
@@ -466,33 +466,33 @@ namespace aldeVio
 
 		public int GetOldID ()
 		{
-			int num;
+			int oldWkid;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				num = this.m_old_wkid;
+				oldWkid = this.m_old_wkid;
 			}
 			// Resolves the ID this system had before a code change. Without a WKID the result is
 			// 0. If no change is found, the current WKID is kept.
-			if (num < 0) {
-				num = 0;
+			if (oldWkid < 0) {
+				oldWkid = 0;
 				int wkid = this.m_wkid;
 				if (wkid > 0) {
-					num = wkid;
+					oldWkid = wkid;
 					PeFactoryCodechange peFactoryCodechange = new PeFactoryCodechange ();
 					PeFactoryCodechange value = new PeFactoryCodechange ();
 					if (PeFactoryCodechange.queryChange (((PeObject)this.m_peCoordSys).getType (), this.m_wkid, peFactoryCodechange, value) == 0) {
-						num = peFactoryCodechange.getCode ();
+						oldWkid = peFactoryCodechange.getCode ();
 						// A negative old code is stored as 0, which is cached and not looked up
 						// again.
-						if (num < 0) {
-							num = 0;
+						if (oldWkid < 0) {
+							oldWkid = 0;
 						}
 					}
 				}
 				using (new ScopedAutoLock (this.m_criSec)) {
-					this.m_old_wkid = num;
+					this.m_old_wkid = oldWkid;
 				}
 			}
-			return num;
+			return oldWkid;
 		}
 
 		public override int GetHashCode ()
