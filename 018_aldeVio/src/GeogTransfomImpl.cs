@@ -811,8 +811,7 @@ namespace aldeVio
         /// </summary>
         public static CompositeGeographicTransformationImpl CreateImpl(PeGTlistExtendedEntry[] gtTransformEx)
         {
-            byte b = (byte)((gtTransformEx != null) ? 1 : 0);
-            System.Diagnostics.Debug.Assert(0 != b);
+            System.Diagnostics.Debug.Assert(gtTransformEx != null);
             var stepCount = gtTransformEx[0].getSteps();
             if (0 == stepCount)
             {

@@ -89,8 +89,7 @@ namespace aldeVio
 			}
 			if (oneDegree == 0.0) {
 				int type = ((PeObject)this.m_peCoordSys).getType ();
-				bool condition = (type & 3) != 0;
-				System.Diagnostics.Debug.Assert (condition);
+				System.Diagnostics.Debug.Assert ((type & 3) != 0);
 				double unitFactor = ((type != 1) ? ((PeProjcs)this.m_peCoordSys).getGeogcs () : ((PeGeogcs)this.m_peCoordSys)).getUnit ().getUnitFactor ();
 				// Converts one degree to this system's angular unit. A radian unit (factor 1)
 				// gives about 0.0174533. A degree unit (factor pi/180) gives 1, which is snapped
@@ -114,8 +113,7 @@ namespace aldeVio
 			}
 			if (oneMillimeter == 0.0) {
 				int type = ((PeObject)this.m_peCoordSys).getType ();
-				bool condition = (type & 3) != 0;
-				System.Diagnostics.Debug.Assert (condition);
+				System.Diagnostics.Debug.Assert ((type & 3) != 0);
 				if (type == 2) {
 					// Projected units per millimeter. A meter unit gives 0.001.
 					oneMillimeter = 0.001 / ((PeProjcs)this.m_peCoordSys).getUnit ().getUnitFactor ();
@@ -142,8 +140,7 @@ namespace aldeVio
 					point2D.y = val2;
 					oneMillimeter = point2D.Length ();
 				}
-				bool condition2 = oneMillimeter != 0.0;
-				System.Diagnostics.Debug.Assert (condition2);
+				System.Diagnostics.Debug.Assert (oneMillimeter != 0.0);
 				using (new ScopedAutoLock (this.m_criSec)) {
 					this.m_oneMillimeter = oneMillimeter;
 				}
@@ -181,8 +178,7 @@ namespace aldeVio
 			double poleToleranceBase = degrees180 * 2E-07 / System.Math.PI;
 			Geometry geometry;
 			if (kind == 0) {
-				bool condition = nump == 1;
-				System.Diagnostics.Debug.Assert (condition);
+				System.Diagnostics.Debug.Assert (nump == 1);
 				System.Diagnostics.Debug.Assert (inclusive);
 				PeHorizon peHorizon = horizons [0];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
@@ -210,25 +206,21 @@ namespace aldeVio
 					this.m_GCSHorisonIsInclusive = inclusive;
 				}
 			} else {
-				bool condition2 = kind == 1;
-				System.Diagnostics.Debug.Assert (condition2);
+				System.Diagnostics.Debug.Assert (kind == 1);
 				OperatorUnion operatorUnion = (OperatorUnion)OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Union);
 				OperatorSimplify operatorSimplify = (OperatorSimplify)OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Simplify);
 				Polygon polygon = new Polygon ();
 				bool multiOverlap = this.GetPCSInfo ().isGcsHorizonMultiOverlap ();
 				SpatialReferenceImpl spatialReference = SpatialReferenceImpl.CreateImpl (geogcs, null, SpatialReferencePrecisionDescriptor.Precision.enumInteger64);
 				// A horizon is never expected to be both inclusive and multi-overlapping.
-				bool condition3 = !inclusive || !multiOverlap;
-				System.Diagnostics.Debug.Assert (condition3);
+				System.Diagnostics.Debug.Assert (!inclusive || !multiOverlap);
 				int i = 0;
 				if (i < nump) {
 					do {
 						if (horizons [i].getKind () == 1) {
 							int size = horizons [i].getSize ();
 							PeCoordinateArray peCoordinateArray2 = new PeCoordinateArray (horizons [i].getCoord (), size);
-							bool condition4 = horizons [i].getInclusive () > 0;
-							bool condition5 = condition4 == inclusive;
-							System.Diagnostics.Debug.Assert (condition5);
+							System.Diagnostics.Debug.Assert ((horizons [i].getInclusive () > 0) == inclusive);
 							// When the horizon parts may overlap, they are unioned one by one
 							// instead of added as rings of one polygon.
 							if (multiOverlap) {
@@ -285,13 +277,11 @@ namespace aldeVio
 			this.GetPCSInfo ();
 			int kind = horizons [0].getKind ();
 			int nump = horizons [0].getNump ();
-			bool condition = horizons [0].getInclusive () != 0;
-			System.Diagnostics.Debug.Assert (condition);
+			System.Diagnostics.Debug.Assert (horizons [0].getInclusive () != 0);
 			Envelope2D extent = default(Envelope2D);
 			bool isPolygon = false;
 			if (kind == 0) {
-				bool condition2 = nump == 1;
-				System.Diagnostics.Debug.Assert (condition2);
+				System.Diagnostics.Debug.Assert (nump == 1);
 				PeHorizon peHorizon = horizons [0];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
 				extent.SetFromPoints (peCoordinateArray.m_coords, 2);
@@ -305,15 +295,13 @@ namespace aldeVio
 					do {
 						if (horizons [i].getKind () == 1) {
 							// Only one kind-1 part is expected in the projected horizon.
-							bool condition3 = partIndex == -1;
-							System.Diagnostics.Debug.Assert (condition3);
+							System.Diagnostics.Debug.Assert (partIndex == -1);
 							partIndex = i;
 						}
 						i++;
 					} while (i < nump);
 				}
-				bool condition4 = partIndex > -1;
-				System.Diagnostics.Debug.Assert (condition4);
+				System.Diagnostics.Debug.Assert (partIndex > -1);
 				// Drops the last point of the part before adding it as a closed path.
 				int size = horizons [partIndex].getSize () - 1;
 				PeHorizon peHorizon = horizons [partIndex];
@@ -323,8 +311,7 @@ namespace aldeVio
 				isPolygon = true;
 			}
 			if (this.GetPCSInfo ().isDensificationNeeded ()) {
-				bool condition5 = kind != 0;
-				System.Diagnostics.Debug.Assert (condition5);
+				System.Diagnostics.Debug.Assert (kind != 0);
 				OperatorFactoryLocal.GetInstance ();
 				OperatorDensifyByLength operatorDensifyByLength = (OperatorDensifyByLength)OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.DensifyByLength);
 				double oneMeterPCSUnit = this.GetOneMeterPCSUnit ();
