@@ -37,7 +37,7 @@ namespace aldeVio
 			this.m_domain.xmin = (this.m_domain.ymin = double.NaN);
 			this.m_domain.xmax = (this.m_domain.ymax = 0.0);
 			this.m_peCoordSys = cs;
-			int code = ((PeObject)cs).getCode();
+			int code = cs.getCode();
 			string wKT = InternalUtils.GetWKT (cs);
 			// Hash comes from the WKT text, so instances built from identical WKT hash alike.
 			this.m_hashCode = wKT.GetHashCode ();
@@ -46,7 +46,7 @@ namespace aldeVio
 			if (code > 0) {
 				this.m_wkid = code;
 			} else {
-				this.m_wkid = ESRI.ArcGIS.PE.PeFactory.getCode ((PeObject)cs);
+				this.m_wkid = ESRI.ArcGIS.PE.PeFactory.getCode (cs);
 			}
 			// A negative code means no ID. It is stored as 0.
 			if (this.m_wkid < 0) {
@@ -67,7 +67,7 @@ namespace aldeVio
 			// A cached 0 means not computed. For a system without the projected bit, 0 is returned
 			// and never cached, so the check repeats on each call.
 			if (oneMeter == 0.0) {
-				int type = ((PeObject)this.m_peCoordSys).getType ();
+				int type = this.m_peCoordSys.getType ();
 				if ((type & 2) == 0) {
 					return 0.0;
 				}
@@ -88,7 +88,7 @@ namespace aldeVio
 				oneDegree = this.m_oneDegreeGCS;
 			}
 			if (oneDegree == 0.0) {
-				int type = ((PeObject)this.m_peCoordSys).getType ();
+				int type = this.m_peCoordSys.getType ();
 				System.Diagnostics.Debug.Assert ((type & 3) != 0);
 				double unitFactor = ((type != 1) ? ((PeProjcs)this.m_peCoordSys).getGeogcs () : ((PeGeogcs)this.m_peCoordSys)).getUnit ().getUnitFactor ();
 				// Converts one degree to this system's angular unit. A radian unit (factor 1)
@@ -112,7 +112,7 @@ namespace aldeVio
 				oneMillimeter = this.m_oneMillimeter;
 			}
 			if (oneMillimeter == 0.0) {
-				int type = ((PeObject)this.m_peCoordSys).getType ();
+				int type = this.m_peCoordSys.getType ();
 				System.Diagnostics.Debug.Assert ((type & 3) != 0);
 				if (type == 2) {
 					// Projected units per millimeter. A meter unit gives 0.001.
@@ -157,7 +157,7 @@ namespace aldeVio
 			if (gCSHorizon != null) {
 				return gCSHorizon;
 			}
-			if (((PeObject)this.m_peCoordSys).getType () != 2) {
+			if (this.m_peCoordSys.getType () != 2) {
 				return null;
 			}
 			PeProjcs peProjcs = (PeProjcs)this.m_peCoordSys;
@@ -267,7 +267,7 @@ namespace aldeVio
 			if (pCSHorizon != null) {
 				return pCSHorizon;
 			}
-			if (((PeObject)this.m_peCoordSys).getType () != 2) {
+			if (this.m_peCoordSys.getType () != 2) {
 				return null;
 			}
 			PeHorizon[] horizons = ((PeProjcs)this.m_peCoordSys).horizonPcsGenerate ();
@@ -344,7 +344,7 @@ namespace aldeVio
 			if (polesUpdated) {
 				return point2D;
 			}
-			if (((PeObject)this.m_peCoordSys).getType () == 2) {
+			if (this.m_peCoordSys.getType () == 2) {
 				// Projects both poles in one call: longitude 0 at +90 and -90 degrees.
 				double degrees90 = this.GetOneDegreeGCSUnit () * 90.0;
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (2);
@@ -381,7 +381,7 @@ namespace aldeVio
 
 		public Envelope2D GetDomainXY ()
 		{
-			int type = ((PeObject)this.m_peCoordSys).getType ();
+			int type = this.m_peCoordSys.getType ();
 			if (type == 1) {
 				// Geographic domain is a square of plus or minus 400 degrees, which is plus or
 				// minus 400 in degree units.
@@ -409,7 +409,7 @@ namespace aldeVio
 		public PePCSInfo GetPCSInfo ()
 		{
 			// Only projected systems have PCS info. All others get null.
-			if (((PeObject)this.m_peCoordSys).getType () != 2) {
+			if (this.m_peCoordSys.getType () != 2) {
 				return null;
 			}
 			PePCSInfo pPCSInfo;
@@ -431,7 +431,7 @@ namespace aldeVio
 			using (new ScopedAutoLock (this.m_criSec)) {
 				if (NumberUtils.IsNaN (this.m_primeMeridian)) {
 					PeGeogcs peGeogcs;
-					if (((PeObject)this.m_peCoordSys).getType () == 1) {
+					if (this.m_peCoordSys.getType () == 1) {
 						peGeogcs = (PeGeogcs)this.m_peCoordSys;
 					} else {
 						peGeogcs = ((PeProjcs)this.m_peCoordSys).getGeogcs ();
@@ -466,7 +466,7 @@ namespace aldeVio
 					oldWkid = wkid;
 					PeFactoryCodechange peFactoryCodechange = new PeFactoryCodechange ();
 					PeFactoryCodechange value = new PeFactoryCodechange ();
-					if (PeFactoryCodechange.queryChange (((PeObject)this.m_peCoordSys).getType (), this.m_wkid, peFactoryCodechange, value) == 0) {
+					if (PeFactoryCodechange.queryChange (this.m_peCoordSys.getType (), this.m_wkid, peFactoryCodechange, value) == 0) {
 						oldWkid = peFactoryCodechange.getCode ();
 						// A negative old code is stored as 0, which is cached and not looked up
 						// again.
@@ -497,7 +497,7 @@ namespace aldeVio
 				} else {
 					// Geographic systems are always pannable. Projected ones are pannable when the
 					// PCS info reports a pannable rectangle.
-					if (((PeObject)this.m_peCoordSys).getType () == 1) {
+					if (this.m_peCoordSys.getType () == 1) {
 						this.m_isPannable = 1;
 						result = true;
 					} else {
@@ -516,7 +516,7 @@ namespace aldeVio
 		protected virtual void Dispose (bool disposing)
 		{
 			if (disposing) {
-				((PeObject)this.m_peCoordSys).Delete ();
+				this.m_peCoordSys.Delete ();
 			}
 		}
 
