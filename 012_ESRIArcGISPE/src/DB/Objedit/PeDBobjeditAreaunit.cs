@@ -12,46 +12,46 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         internal static PeFactoryObj load(PeDatabaseInfo db, string line)
         {
             string[] strArray = PeString.parseLine(line, ",");
-            string str1 = (string)null;
-            string str2 = (string)null;
-            string str3 = (string)null;
-            string str4;
-            int num1 = 0;
-            int num2 = 1;
+            string display = (string)null;
+            string plural = (string)null;
+            string abbr = (string)null;
+            string factorText;
+            int refcode = 0;
+            int offset = 1;
             if (!PeString.equals(strArray[0], "areaunit"))
-                num2 = 0;
-            if (strArray.Length == 3 + num2)
+                offset = 0;
+            if (strArray.Length == 3 + offset)
             {
-                str4 = strArray[num2 + 2];
+                factorText = strArray[offset + 2];
             }
             else
             {
-                if (strArray.Length != 7 + num2)
+                if (strArray.Length != 7 + offset)
                     return (PeFactoryObj)null;
-                str4 = strArray[num2 + 2];
-                str1 = strArray[num2 + 3];
-                str2 = strArray[num2 + 4];
-                str3 = strArray[num2 + 5];
-                num1 = PeConvert.atoi(strArray[num2 + 6]);
+                factorText = strArray[offset + 2];
+                display = strArray[offset + 3];
+                plural = strArray[offset + 4];
+                abbr = strArray[offset + 5];
+                refcode = PeConvert.atoi(strArray[offset + 6]);
             }
             PeInteger peInteger = new PeInteger();
-            int num3 = PeFactoryDefstring.macroToCode(peInteger, strArray[num2]);
+            int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
             if ((peInteger.val & 67108864) == 0)
                 return (PeFactoryObj)null;
-            string str5 = strArray[num2 + 1];
-            double num4 = PeConvert.atod(str4);
+            string name = strArray[offset + 1];
+            double factor = PeConvert.atod(factorText);
             // The factor must be positive; zero, negative or unparsable text rejects the record.
-            if (num4 <= 0.0)
+            if (factor <= 0.0)
                 return (PeFactoryObj)null;
             PeFactoryObjAreaunit areaunit = new PeFactoryObjAreaunit();
-            areaunit.mHdr.setName(str5);
-            PeDBobjeditUtils.setCode(db, 67108864, areaunit, num3);
+            areaunit.mHdr.setName(name);
+            PeDBobjeditUtils.setCode(db, 67108864, areaunit, code);
             areaunit.mHdr.setStatus(db.dbStatus);
-            areaunit.mDisplay = str1;
-            areaunit.mPlural = str2;
-            areaunit.mAbbr = str3;
-            areaunit.mFactor = num4;
-            areaunit.mRefcode = num1;
+            areaunit.mDisplay = display;
+            areaunit.mPlural = plural;
+            areaunit.mAbbr = abbr;
+            areaunit.mFactor = factor;
+            areaunit.mRefcode = refcode;
             return (PeFactoryObj)areaunit;
         }
 
@@ -62,26 +62,26 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         internal static string save(PeFactoryObj obj, int opts)
         {
             PeFactoryObjAreaunit peFactoryObjAreaunit = (PeFactoryObjAreaunit)obj;
-            string str1 = "";
-            string str2;
-            string str3;
+            string prefix = "";
+            string delim;
+            string delim2;
             if ((opts & 2) == 0)
             {
-                str2 = ", ";
-                str3 = "\n";
+                delim = ", ";
+                delim2 = "\n";
             }
             else
             {
-                str2 = ", \\\n   ";
-                str3 = "\n\n";
+                delim = ", \\\n   ";
+                delim2 = "\n\n";
             }
             if ((opts & 4) == 0)
             {
-                string str4 = "areaunit".ToUpper();
-                str1 = str1 + str4 + ", ";
+                string keyword = "areaunit".ToUpper();
+                prefix = prefix + keyword + ", ";
             }
-            string str5 = ((str1 + PeDBobjeditUtils.toMacro(67108864, peFactoryObjAreaunit.mHdr.getCode(), opts) + str2 + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + str2 + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + str2 + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + str2 + "\"" + peFactoryObjAreaunit.mPlural + "\"" + str2 + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + str2 + (object)peFactoryObjAreaunit.mRefcode) + str3;
-            return str5;
+            string line = ((prefix + PeDBobjeditUtils.toMacro(67108864, peFactoryObjAreaunit.mHdr.getCode(), opts) + delim + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + delim + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + delim + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + delim + "\"" + peFactoryObjAreaunit.mPlural + "\"" + delim + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + delim + (object)peFactoryObjAreaunit.mRefcode) + delim2;
+            return line;
         }
     }
 }
