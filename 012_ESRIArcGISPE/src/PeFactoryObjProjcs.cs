@@ -19,7 +19,7 @@ namespace ESRI.ArcGIS.PE
             this.mMacroLinunit = 0;
             this.mParams = new PeFactoryObjParameter[16];
             for (int index = 0; index < 16; ++index)
-                this.mParams[index] = (PeFactoryObjParameter)null;
+                this.mParams[index] = null;
         }
 
         /// <summary>
@@ -36,7 +36,7 @@ namespace ESRI.ArcGIS.PE
             peFactoryObjProjcs.mParams = new PeFactoryObjParameter[16];
             for (int index = 0; index < 16; ++index)
                 peFactoryObjProjcs.mParams[index] = this.mParams[index] == null ? (PeFactoryObjParameter)null : this.mParams[index].clone();
-            return (PeFactoryObj)peFactoryObjProjcs;
+            return peFactoryObjProjcs;
         }
     }
 }

@@ -13,7 +13,7 @@ namespace ESRI.ArcGIS.PE
                 if (code == PeHTMethListTable.mList[index].mCode)
                     return PeHTMethListTable.mList[index];
             }
-            return (PeHTMethListEntry)null;
+            return null;
         }
 
         /// <summary>
@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.PE
                 if (PeString.equals(name, PeHTMethListTable.mList[index].mName))
                     return PeHTMethListTable.mList[index];
             }
-            return (PeHTMethListEntry)null;
+            return null;
         }
 
         /// <summary>
@@ -48,7 +48,7 @@ namespace ESRI.ArcGIS.PE
                 {
                 }
             }
-            return (PeHTMethod)null;
+            return null;
         }
 
         /// <summary>
@@ -68,7 +68,7 @@ namespace ESRI.ArcGIS.PE
                 {
                 }
             }
-            return (PeHTMethod)null;
+            return null;
         }
 
         /// <summary>
@@ -105,7 +105,7 @@ namespace ESRI.ArcGIS.PE
         {
             if (n >= 0 && n < PeHTMethList.getSize())
                 return PeHTMethListTable.mList[n].mName;
-            return (string)null;
+            return null;
         }
 
         public static int getSize()
@@ -125,7 +125,7 @@ namespace ESRI.ArcGIS.PE
                 if (entry != null)
                     return entry.mArray();
             }
-            return (PeArray)null;
+            return null;
         }
 
         internal static PeHTMethodFunction getForward(PeHTMethod htmethod)
@@ -136,7 +136,7 @@ namespace ESRI.ArcGIS.PE
                 if (entry != null)
                     return entry.mFwd;
             }
-            return (PeHTMethodFunction)null;
+            return null;
         }
 
         internal static PeHTMethodFunction getInverse(PeHTMethod htmethod)
@@ -147,7 +147,7 @@ namespace ESRI.ArcGIS.PE
                 if (entry != null)
                     return entry.mInv;
             }
-            return (PeHTMethodFunction)null;
+            return null;
         }
     }
 }

@@ -25,7 +25,7 @@ public abstract class PeHVDatum : PeObject
       }
       else                    throw new PeProjectionException("PeHVDatum.fromString()", 456);
     }
-    catch  (PeProjectionException) { _hvdatum = (PeHVDatum)null;}
+    catch  (PeProjectionException) { _hvdatum = null;}
     return _hvdatum;
   }
 

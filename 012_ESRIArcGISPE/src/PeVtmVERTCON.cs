@@ -40,7 +40,7 @@ namespace ESRI.ArcGIS.PE
 
         internal static PeConstants constants(string dataset_name)
         {
-            PeConstants peConstants = (PeConstants)null;
+            PeConstants peConstants = null;
             PeVtmHdr hdr = new PeVtmHdr();
             if (hdr != null && PeVtmVERTCONHdr.file_open(hdr, dataset_name) == 0)
             {

@@ -12,7 +12,7 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         private static int VERTCON_HDR_SIZE = FLOAT_FIELD_SIZE * 24;
         private static string VERTCON_SUBDIR = "vertcon";
-        private static string VERTCON_EXT = (string)null;
+        private static string VERTCON_EXT = null;
 
         internal static int file_open(PeVtmHdr hdr, string dataset_name)
         {

@@ -12,9 +12,9 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         internal static PeFactoryObj load(PeDatabaseInfo db, string line)
         {
             string[] strArray = PeString.parseLine(line, ",");
-            string display = (string)null;
-            string plural = (string)null;
-            string abbr = (string)null;
+            string display = null;
+            string plural = null;
+            string abbr = null;
             string factorText;
             int refcode = 0;
             int offset = 1;
@@ -27,7 +27,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             else
             {
                 if (strArray.Length != 7 + offset)
-                    return (PeFactoryObj)null;
+                    return null;
                 factorText = strArray[offset + 2];
                 display = strArray[offset + 3];
                 plural = strArray[offset + 4];
@@ -37,12 +37,12 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             PeInteger peInteger = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
             if ((peInteger.val & 67108864) == 0)
-                return (PeFactoryObj)null;
+                return null;
             string name = strArray[offset + 1];
             double factor = PeConvert.atod(factorText);
             // The factor must be positive; zero, negative or unparsable text rejects the record.
             if (factor <= 0.0)
-                return (PeFactoryObj)null;
+                return null;
             PeFactoryObjAreaunit areaunit = new PeFactoryObjAreaunit();
             areaunit.mHdr.setName(name);
             PeDBobjeditUtils.setCode(db, 67108864, areaunit, code);
@@ -52,7 +52,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             areaunit.mAbbr = abbr;
             areaunit.mFactor = factor;
             areaunit.mRefcode = refcode;
-            return (PeFactoryObj)areaunit;
+            return areaunit;
         }
 
         /// <summary>
@@ -80,7 +80,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 string keyword = "areaunit".ToUpper();
                 prefix = prefix + keyword + ", ";
             }
-            string line = ((prefix + PeDBobjeditUtils.toMacro(67108864, peFactoryObjAreaunit.mHdr.getCode(), opts) + delim + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + delim + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + delim + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + delim + "\"" + peFactoryObjAreaunit.mPlural + "\"" + delim + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + delim + (object)peFactoryObjAreaunit.mRefcode) + delim2;
+            string line = ((prefix + PeDBobjeditUtils.toMacro(67108864, peFactoryObjAreaunit.mHdr.getCode(), opts) + delim + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + delim + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + delim + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + delim + "\"" + peFactoryObjAreaunit.mPlural + "\"" + delim + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + delim + peFactoryObjAreaunit.mRefcode) + delim2;
             return line;
         }
     }

@@ -15,23 +15,23 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             if (!PeString.equals(strArray[0], "datum"))
                 offset = 0;
             if (strArray.Length != 3 + offset)
-                return (PeFactoryObj)null;
+                return null;
             PeInteger peInteger = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
             if ((peInteger.val & 32) == 0)
-                return (PeFactoryObj)null;
+                return null;
             string name = strArray[offset + 1];
             int spheroidCode = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 2]);
             // The third field must be a spheroid macro; its code is stored, not the spheroid
             // itself.
             if ((peInteger.val & 2048) == 0)
-                return (PeFactoryObj)null;
+                return null;
             PeFactoryObjDatum datum = new PeFactoryObjDatum();
             datum.mHdr.setName(name);
             PeDBobjeditUtils.setCode(db, 32, datum, code);
             datum.mHdr.setStatus(db.dbStatus);
             datum.mMacroSpheroid = spheroidCode;
-            return (PeFactoryObj)datum;
+            return datum;
         }
 
         /// <summary>

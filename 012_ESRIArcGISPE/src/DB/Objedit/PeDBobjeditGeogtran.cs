@@ -16,39 +16,39 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             if (!PeString.equals(strArray[0], "geogtran"))
                 offset = 0;
             if (strArray.Length < 5 + offset)
-                return (PeFactoryObj)null;
+                return null;
             PeInteger peInteger = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
             // Each macro field is checked against the type mask reported in peInteger.val; a wrong
             // type rejects the whole line.
             if ((peInteger.val & 128) == 0)
-                return (PeFactoryObj)null;
+                return null;
             string name = strArray[offset + 1];
             int geogcs1Code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 2]);
             if ((peInteger.val & 1) == 0)
-                return (PeFactoryObj)null;
+                return null;
             int geogcs2Code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 3]);
             if ((peInteger.val & 1) == 0)
-                return (PeFactoryObj)null;
+                return null;
             int methodCode = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 4]);
             if ((peInteger.val & 4096) == 0)
-                return (PeFactoryObj)null;
-            string dataset = (string)null;
+                return null;
+            string dataset = null;
             PeFactoryObjParameter[] peFactoryObjParameterArray = new PeFactoryObjParameter[16];
             for (int index = 0; index < 16; ++index)
-                peFactoryObjParameterArray[index] = (PeFactoryObjParameter)null;
+                peFactoryObjParameterArray[index] = null;
             int field = offset + 5;
             // Parameters come as name/value pairs after the five fixed fields. An odd trailing
             // name without a value rejects the whole line.
             while (field < strArray.Length)
             {
                 if (field + 1 >= strArray.Length)
-                    return (PeFactoryObj)null;
+                    return null;
                 int parameterCode = PeFactoryDefstring.macroToCode(peInteger, strArray[field]);
                 if ((peInteger.val & 32768) != 0)
                 {
                     if ((PeParmList.getType(parameterCode) & 128) == 0)
-                        return (PeFactoryObj)null;
+                        return null;
                     int slot = PeParmList.getIndex(parameterCode);
                     // Slot 15 holds the dataset name as text instead of a numeric value.
                     if (slot == 15)
@@ -63,7 +63,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                     field += 2;
                 }
                 else
-                    return (PeFactoryObj)null;
+                    return null;
             }
             PeFactoryObjGeogtran geogtran = new PeFactoryObjGeogtran();
             geogtran.mHdr.setName(name);
@@ -74,7 +74,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             geogtran.mMacroMethod = methodCode;
             geogtran.mDataset = dataset;
             geogtran.mParams = peFactoryObjParameterArray;
-            return (PeFactoryObj)geogtran;
+            return geogtran;
         }
 
         /// <summary>

@@ -102,7 +102,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             vertcs.mMacroLinunit = macroLinunit;
             vertcs.mParams = parms;
 
-            return (PeFactoryObj)vertcs;
+            return vertcs;
         }
 
         /// <summary>
