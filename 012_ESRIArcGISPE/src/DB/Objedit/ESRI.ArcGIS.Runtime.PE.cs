@@ -164,7 +164,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   int code = ESRI.ArcGIS.PE.PeFactoryDefstring.macroToCode(c_s__code_pack_parameter, args[offset]);
 	   // Only codes whose macro allows the linear unit type, mask 256, are accepted. The same mask
 	   // is passed to setCode and toMacro.
-	   if ((c_s__code_pack_parameter.val & 256) == 0)
+	   if ((c_s__code_pack_parameter.val & PeDefs.PE_TYPE_LINUNIT) == 0)
 	   {
 	    return null;
 	   }
@@ -182,7 +182,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   ESRI.ArcGIS.PE.PeFactoryObjLinunit obj = new ESRI.ArcGIS.PE.PeFactoryObjLinunit();
 	   obj.mHdr.setName(name);
 	   // The code is set only after the scale check, so a failed line leaves db untouched.
-	   ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.setCode(db, 256, obj, code);
+	   ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_LINUNIT, obj, code);
 	   obj.mHdr.setStatus(db.dbStatus);
 	   obj.mDisplay = display;
 	   obj.mPlural = plural;
@@ -223,7 +223,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 	   }
 
 	   s = s
-	   + ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.toMacro(256,
+	   + ESRI.ArcGIS.PE.DB.Objedit.PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_LINUNIT,
 		unit.mHdr.getCode(),
 		opts) + sep
 

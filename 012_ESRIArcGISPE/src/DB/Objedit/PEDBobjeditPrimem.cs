@@ -286,7 +286,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             int code = PeFactoryDefstring.macroToCode(outInt, toks[0+off]);
             // 1024 is the prime meridian type bit reported by macroToCode, so codes of other
             // object types are refused here.
-            if ((outInt.val & 1024) == 0)
+            if ((outInt.val & PeDefs.PE_TYPE_PRIMEM) == 0)
                 return null;
             String name = toks[1+off];
             double lon = PeConvert.atod(toks[2+off]);
@@ -295,7 +295,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 return null;
             PeFactoryObjPrimem curPrimem = new PeFactoryObjPrimem();
             curPrimem.mHdr.setName(name);
-            PeDBobjeditUtils.setCode(db, 1024, curPrimem, code);
+            PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_PRIMEM, curPrimem, code);
             // A loaded record takes the database's current status rather than a value from the
             // line.
             curPrimem.mHdr.setStatus(db.dbStatus);
@@ -332,7 +332,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             // The name is quoted but not escaped, so a name that itself contains a quote would
             // break the quoting when the line is read back.
-            s += PeDBobjeditUtils.toMacro(1024, primem.mHdr.getCode(), opts) 
+            s += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PRIMEM, primem.mHdr.getCode(), opts) 
                 + sep1 + "\"" + primem.mHdr.getName() + "\"" + sep1
                 + PeConvert.dtoa(primem.mLongitude) + sep2;
             return s;

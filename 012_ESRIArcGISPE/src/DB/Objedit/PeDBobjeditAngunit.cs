@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
       idtype=PeFactoryDefstring.macroToCode(idtype_o, s[o+0]);
  
       // Code must be of angular unit type (512), otherwise the line is rejected.
-      if ((idtype_o.val & 512)==0)
+      if ((idtype_o.val & PeDefs.PE_TYPE_ANGUNIT)==0)
         return null;
  
       name=s[o+1];
@@ -63,7 +63,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
       obj=new PeFactoryObjAngunit();
       obj.mHdr.setName(name);
 
-      PeDBobjeditUtils.setCode(db, 512,
+      PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_ANGUNIT,
                                obj, idtype);
       obj.mHdr.setStatus(db.dbStatus);
       obj.mDisplay=dn;
@@ -103,7 +103,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
         }
 
       // Optional strings that are null are written as empty quotes.
-      s=s + PeDBobjeditUtils.toMacro(512,
+      s=s + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_ANGUNIT,
                                      obj2.mHdr.getCode(), opts) +
         delim + "\"" + obj2.mHdr.getName() + "\"" + delim +
         PeConvert.dtoa(obj2.mFactor) + delim + "\"" + obj2.mDisplay + "\"" + delim +

@@ -36,7 +36,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             PeInteger peInteger = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
-            if ((peInteger.val & 67108864) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_AREAUNIT) == 0)
                 return null;
             string name = strArray[offset + 1];
             double factor = PeConvert.atod(factorText);
@@ -45,7 +45,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 return null;
             PeFactoryObjAreaunit areaunit = new PeFactoryObjAreaunit();
             areaunit.mHdr.setName(name);
-            PeDBobjeditUtils.setCode(db, 67108864, areaunit, code);
+            PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_AREAUNIT, areaunit, code);
             areaunit.mHdr.setStatus(db.dbStatus);
             areaunit.mDisplay = display;
             areaunit.mPlural = plural;
@@ -80,7 +80,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 string keyword = "areaunit".ToUpper();
                 prefix = prefix + keyword + ", ";
             }
-            string line = ((prefix + PeDBobjeditUtils.toMacro(67108864, peFactoryObjAreaunit.mHdr.getCode(), opts) + delim + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + delim + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + delim + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + delim + "\"" + peFactoryObjAreaunit.mPlural + "\"" + delim + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + delim + peFactoryObjAreaunit.mRefcode) + delim2;
+            string line = ((prefix + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_AREAUNIT, peFactoryObjAreaunit.mHdr.getCode(), opts) + delim + "\"" + peFactoryObjAreaunit.mHdr.getName() + "\"") + delim + PeConvert.dtoa(peFactoryObjAreaunit.mFactor) + delim + "\"" + peFactoryObjAreaunit.mDisplay + "\"" + delim + "\"" + peFactoryObjAreaunit.mPlural + "\"" + delim + "\"" + peFactoryObjAreaunit.mAbbr + "\"" + delim + peFactoryObjAreaunit.mRefcode) + delim2;
             return line;
         }
     }

@@ -18,17 +18,17 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 return null;
             PeInteger peInteger = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
-            if ((peInteger.val & 32) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_DATUM) == 0)
                 return null;
             string name = strArray[offset + 1];
             int spheroidCode = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 2]);
             // The third field must be a spheroid macro; its code is stored, not the spheroid
             // itself.
-            if ((peInteger.val & 2048) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_SPHEROID) == 0)
                 return null;
             PeFactoryObjDatum datum = new PeFactoryObjDatum();
             datum.mHdr.setName(name);
-            PeDBobjeditUtils.setCode(db, 32, datum, code);
+            PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_DATUM, datum, code);
             datum.mHdr.setStatus(db.dbStatus);
             datum.mMacroSpheroid = spheroidCode;
             return datum;
@@ -59,7 +59,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 string keyword = "datum".ToUpper();
                 prefix = prefix + keyword + ", ";
             }
-            string line = ((prefix + PeDBobjeditUtils.toMacro(32, peFactoryObjDatum.mHdr.getCode(), opts)) + delim + "\"" + peFactoryObjDatum.mHdr.getName() + "\"") + delim + PeDBobjeditUtils.toMacro(2048, peFactoryObjDatum.mMacroSpheroid, opts) + delim2;
+            string line = ((prefix + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_DATUM, peFactoryObjDatum.mHdr.getCode(), opts)) + delim + "\"" + peFactoryObjDatum.mHdr.getName() + "\"") + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_SPHEROID, peFactoryObjDatum.mMacroSpheroid, opts) + delim2;
             return line;
         }
     }

@@ -21,17 +21,17 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             int code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset]);
             // Each macro field is checked against the type mask reported in peInteger.val; a wrong
             // type rejects the whole line.
-            if ((peInteger.val & 128) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_GEOGTRAN) == 0)
                 return null;
             string name = strArray[offset + 1];
             int geogcs1Code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 2]);
-            if ((peInteger.val & 1) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_GEOGCS) == 0)
                 return null;
             int geogcs2Code = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 3]);
-            if ((peInteger.val & 1) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_GEOGCS) == 0)
                 return null;
             int methodCode = PeFactoryDefstring.macroToCode(peInteger, strArray[offset + 4]);
-            if ((peInteger.val & 4096) == 0)
+            if ((peInteger.val & PeDefs.PE_TYPE_METHOD) == 0)
                 return null;
             string dataset = null;
             PeFactoryObjParameter[] peFactoryObjParameterArray = new PeFactoryObjParameter[16];
@@ -45,7 +45,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 if (field + 1 >= strArray.Length)
                     return null;
                 int parameterCode = PeFactoryDefstring.macroToCode(peInteger, strArray[field]);
-                if ((peInteger.val & 32768) != 0)
+                if ((peInteger.val & PeDefs.PE_TYPE_PARAMETER) != 0)
                 {
                     if ((PeParmList.getType(parameterCode) & 128) == 0)
                         return null;
@@ -67,7 +67,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             }
             PeFactoryObjGeogtran geogtran = new PeFactoryObjGeogtran();
             geogtran.mHdr.setName(name);
-            PeDBobjeditUtils.setCode(db, 128, geogtran, code);
+            PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_GEOGTRAN, geogtran, code);
             geogtran.mHdr.setStatus(db.dbStatus);
             geogtran.mMacroGeogcs1 = geogcs1Code;
             geogtran.mMacroGeogcs2 = geogcs2Code;
@@ -102,19 +102,19 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 string keyword = "geogtran".ToUpper();
                 prefix = prefix + keyword + ", ";
             }
-            string line = ((prefix + PeDBobjeditUtils.toMacro(128, geogtran.mHdr.getCode(), opts)) + delim + "\"" + geogtran.mHdr.getName() + "\"") + delim + PeDBobjeditUtils.toMacro(1, geogtran.mMacroGeogcs1, opts) + delim + PeDBobjeditUtils.toMacro(1, geogtran.mMacroGeogcs2, opts) + delim + PeDBobjeditUtils.toMacro(4096, geogtran.mMacroMethod, opts);
+            string line = ((prefix + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_GEOGTRAN, geogtran.mHdr.getCode(), opts)) + delim + "\"" + geogtran.mHdr.getName() + "\"") + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_GEOGCS, geogtran.mMacroGeogcs1, opts) + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_GEOGCS, geogtran.mMacroGeogcs2, opts) + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_METHOD, geogtran.mMacroMethod, opts);
             for (int index = 0; index < 16; ++index)
             {
                 if (geogtran.mParams[index] != null)
                 {
-                    line = line + delim + PeDBobjeditUtils.toMacro(32768, geogtran.mParams[index].mCode, opts) + ", " + PeConvert.dtoa(geogtran.mParams[index].mValue);
+                    line = line + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PARAMETER, geogtran.mParams[index].mCode, opts) + ", " + PeConvert.dtoa(geogtran.mParams[index].mValue);
                 }
             }
             // The dataset is written last, under parameter code 100047, after the 16 numeric
             // slots, so load puts it back in slot 15.
             if (geogtran.mDataset != null)
             {
-                line = line + delim + PeDBobjeditUtils.toMacro(32768, 100047, opts) + ", " + geogtran.mDataset;
+                line = line + delim + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PARAMETER, 100047, opts) + ", " + geogtran.mDataset;
             }
             string record = line + delim2;
             return record;

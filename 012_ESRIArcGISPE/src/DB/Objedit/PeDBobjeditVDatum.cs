@@ -28,7 +28,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             int vdatum_code = PeFactoryDefstring.macroToCode(defn, parts[o]);
             // The macro must resolve to a definition flagged with bit 64, the same category passed
             // to setCode and toMacro. A macro of any other kind is rejected.
-            if ((defn.val & 64) == 0)
+            if ((defn.val & PeDefs.PE_TYPE_VDATUM) == 0)
                 return null;
             // name
             String name = parts[o + 1];
@@ -76,7 +76,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 output += cap + ", ";
             }
 
-            output += PeDBobjeditUtils.toMacro(64, p.mHdr.getCode(), opts) + s;
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_VDATUM, p.mHdr.getCode(), opts) + s;
             // The name is written in quotes as it stands; any quote character inside it is not
             // escaped.
             output += "\"" + p.mHdr.getName() + "\"" + q;
@@ -112,7 +112,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             PeInteger defn = new PeInteger();
             int spheroid_code = PeFactoryDefstring.macroToCode(defn, parts[o]);
             // The code macro has to carry the spheroid category bit 2048.
-            if ((defn.val & 2048) == 0)
+            if ((defn.val & PeDefs.PE_TYPE_SPHEROID) == 0)
                 return null;
             // name
             String name = parts[o + 1];
@@ -166,7 +166,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 output += cap + ", ";
             }
 
-            output += PeDBobjeditUtils.toMacro(2048, p.mHdr.getCode(), opts) + s;
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_SPHEROID, p.mHdr.getCode(), opts) + s;
             output += "\"" + p.mHdr.getName() + "\"" + s;
             // The flattening is written back as the inverse flattening that load_ reads; 0 stays 0
             // for a sphere.
@@ -205,7 +205,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             /* get macros and code */
             PeInteger defn = new PeInteger();
             int code = PeFactoryDefstring.macroToCode(defn, parts[o]);
-            if ((defn.val & 2) == 0)
+            if ((defn.val & PeDefs.PE_TYPE_PROJCS) == 0)
                 return null;
             String name = parts[o + 1];
 
@@ -213,10 +213,10 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             // Each macro must match its own category: 2 for the projected system, 1 for the
             // geographic system and 16384 for the projection.
             int geogcs = PeFactoryDefstring.macroToCode(defn, parts[o + 2]);
-            if ((defn.val & 1) == 0)
+            if ((defn.val & PeDefs.PE_TYPE_GEOGCS) == 0)
                 return null;
             int projection = PeFactoryDefstring.macroToCode(defn, parts[o + 3]);
-            if ((defn.val & 16384) == 0)
+            if ((defn.val & PeDefs.PE_TYPE_PROJECTION) == 0)
                 return null;
 
             /* get linunit and parameters */
@@ -238,7 +238,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             while (loop_i < parts.Length)
             {
                 tmp_macro = PeFactoryDefstring.macroToCode(defn, parts[loop_i]);
-                if ((defn.val & 32768) != 0)
+                if ((defn.val & PeDefs.PE_TYPE_PARAMETER) != 0)
                 {
                     // The parameter type must include bit 2 before its value is taken. A parameter
                     // given twice keeps the last value.
@@ -252,7 +252,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                     params_[j] = new PeFactoryObjParameter(tmp_macro, val);
                     loop_i += 2;
                 }
-                else if ((defn.val & 256) != 0)
+                else if ((defn.val & PeDefs.PE_TYPE_LINUNIT) != 0)
                 {
                     linunit = tmp_macro;
                     loop_i += 1;
@@ -301,12 +301,12 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
                 output += cap1 + ", ";
             }
 
-            output += PeDBobjeditUtils.toMacro(2, p.mHdr.getCode(), opts) + cap;
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PROJCS, p.mHdr.getCode(), opts) + cap;
             output += "\"" + p.mHdr.getName() + "\"" + cap;
-            output += PeDBobjeditUtils.toMacro(1, p.mMacroGeogcs, opts) + cap;
-            output += PeDBobjeditUtils.toMacro(16384, p.mMacroProjection, opts) + cap;
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_GEOGCS, p.mMacroGeogcs, opts) + cap;
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PROJECTION, p.mMacroProjection, opts) + cap;
             // The unit is written before the parameters, and load_ accepts either order.
-            output += PeDBobjeditUtils.toMacro(256, p.mMacroLinunit, opts);
+            output += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_LINUNIT, p.mMacroLinunit, opts);
 
             // Parameters are written in slot order, so their order in the text can differ from the
             // order they were loaded in.
@@ -314,7 +314,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
             {
                 if (p.mParams[j] != null)
                 {
-                    output += cap + PeDBobjeditUtils.toMacro(32768, p.mParams[j].mCode, opts) + ", ";
+                    output += cap + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PARAMETER, p.mParams[j].mCode, opts) + ", ";
                     output += PeConvert.dtoa(p.mParams[j].mValue);
                 }
             }

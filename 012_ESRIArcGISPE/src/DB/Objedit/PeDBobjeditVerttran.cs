@@ -18,25 +18,25 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 
 			PeInteger type = new PeInteger();
 			int horiz = PeFactoryDefstring.macroToCode(type, fields[verttran]);
-			if ((type.val & 524288) == 0)
+			if ((type.val & PeDefs.PE_TYPE_VERTTRAN) == 0)
 				return null;
 			String name = fields[verttran + 1];
 
 			int coordsys = PeFactoryDefstring.macroToCode(type, fields[verttran + 2]);
 			// A coordinate system code of zero or less skips the kind check.
-			if (coordsys > 0 && (type.val & 3) == 0)
+			if (coordsys > 0 && (type.val & PeDefs.PE_TYPE_COORDSYS) == 0)
 				return null;
 
 			int vertcs1 = PeFactoryDefstring.macroToCode(type, fields[verttran + 3]);
-			if ((type.val & 8) == 0)
+			if ((type.val & PeDefs.PE_TYPE_VERTCS) == 0)
 				return null;
 
 			int vertcs2 = PeFactoryDefstring.macroToCode(type, fields[verttran + 4]);
-			if ((type.val & 8) == 0)
+			if ((type.val & PeDefs.PE_TYPE_VERTCS) == 0)
 				return null;
 
 			int vtMethod = PeFactoryDefstring.macroToCode(type, fields[verttran + 5]);
-			if ((type.val & 1048576) == 0)
+			if ((type.val & PeDefs.PE_TYPE_VTMETHOD) == 0)
 				return null;
 
 			String dataset  = null;
@@ -46,7 +46,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 			int j = verttran + 6;
 			while (j < fields.Length) {
 				int parm = PeFactoryDefstring.macroToCode(type, fields[j]);
-				if ((type.val & 32768) != 0) {
+				if ((type.val & PeDefs.PE_TYPE_PARAMETER) != 0) {
 					if ((PeParmList.getType(parm) & 524288) == 0)
 						return null;
 					else
@@ -71,7 +71,7 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 			}
 			PeFactoryObjVerttran obj = new PeFactoryObjVerttran();
 			obj.mHdr.setName(name);
-			PeDBobjeditUtils.setCode(db, 524288, obj, horiz);
+			PeDBobjeditUtils.setCode(db, PeDefs.PE_TYPE_VERTTRAN, obj, horiz);
 			obj.mHdr.setStatus(db.dbStatus);
 			obj.mMacroCoordsys = coordsys;
 			obj.mMacroVertcs1 = vertcs1;
@@ -97,21 +97,21 @@ namespace ESRI.ArcGIS.PE.DB.Objedit
 			    String prefix = "verttran".ToUpper();
 			    ret += prefix + ", ";
 		    }
-		    ret += PeDBobjeditUtils.toMacro(524288, S.mHdr.getCode(), opts) + prefix1 +
+		    ret += PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_VERTTRAN, S.mHdr.getCode(), opts) + prefix1 +
 		      "\"" + S. mHdr.getName() + "\"" + prefix1 +
-		      PeDBobjeditUtils.toMacro(3, S.mMacroCoordsys, opts) + prefix1 +
-		      PeDBobjeditUtils.toMacro(8, S.mMacroVertcs1, opts) + prefix1 +
-		      PeDBobjeditUtils.toMacro(8, S.mMacroVertcs2, opts) + prefix1 +
-		      PeDBobjeditUtils.toMacro(1048576, S.mMacroVTMethod, opts);
+		      PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_COORDSYS, S.mMacroCoordsys, opts) + prefix1 +
+		      PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_VERTCS, S.mMacroVertcs1, opts) + prefix1 +
+		      PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_VERTCS, S.mMacroVertcs2, opts) + prefix1 +
+		      PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_VTMETHOD, S.mMacroVTMethod, opts);
 		    // Parameters come out in index order, not in the order they were read.
 		    for (int p = 0; p < 16; p++)
 			if (S.mParams[p] != null)
-		{	ret += prefix1 + PeDBobjeditUtils.toMacro(32768, S.mParams[p].mCode, opts) + ", " +
+		{	ret += prefix1 + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PARAMETER, S.mParams[p].mCode, opts) + ", " +
 			    PeConvert.dtoa(S.mParams[p].mValue);
 		}
 		if (S.mDataset != null)
 		{
-		ret += prefix1 + PeDBobjeditUtils.toMacro(32768, 100047, opts) + ", " + S.mDataset;
+		ret += prefix1 + PeDBobjeditUtils.toMacro(PeDefs.PE_TYPE_PARAMETER, 100047, opts) + ", " + S.mDataset;
 		}
 		    ret += sep;
 		    return ret;
