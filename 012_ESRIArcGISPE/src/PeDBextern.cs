@@ -69,10 +69,10 @@ namespace ESRI.ArcGIS.PE
 			{
 				PeFactoryObjMetadata peFactoryObjMetadata = (PeFactoryObjMetadata)v1;
 				PeFactoryObjMetadata peFactoryObjMetadata2 = (PeFactoryObjMetadata)v2;
-				int num = peFactoryObjMetadata.mType - peFactoryObjMetadata2.mType;
-				if (num != 0)
+				int typeDiff = peFactoryObjMetadata.mType - peFactoryObjMetadata2.mType;
+				if (typeDiff != 0)
 				{
-					return num;
+					return typeDiff;
 				}
 				return peFactoryObjMetadata.mHdr.getCode() - peFactoryObjMetadata2.mHdr.getCode();
 			}
@@ -104,11 +104,11 @@ namespace ESRI.ArcGIS.PE
 		}
 		/// <summary>
 		/// Reads record type 1 for one object type, skips null entries and sorts the list. The list
-		/// may then hold fewer than num items, and Index reloads whenever the two differ.
+		/// may then hold fewer than count items, and Index reloads whenever the two differ.
 		/// </summary>
-		private static void loadData(PeDatabaseInfo ext, List<PeFactoryObj> list, int num, int objtype)
+		private static void loadData(PeDatabaseInfo ext, List<PeFactoryObj> list, int count, int objtype)
 		{
-			for (int i = 0; i < num; i++)
+			for (int i = 0; i < count; i++)
 			{
 				PeFactoryObj peFactoryObj = ext.Index(objtype, 1, i);
 				if (peFactoryObj != null)
@@ -125,9 +125,9 @@ namespace ESRI.ArcGIS.PE
 			}
 			list.Sort(new PeDBextern.PeDBexternCompareCode());
 		}
-		private static void loadChgs(PeDatabaseInfo ext, List<PeFactoryObjCodechange> list, int num, int objtype)
+		private static void loadChgs(PeDatabaseInfo ext, List<PeFactoryObjCodechange> list, int count, int objtype)
 		{
-			for (int i = 0; i < num; i++)
+			for (int i = 0; i < count; i++)
 			{
 				PeFactoryObjCodechange peFactoryObjCodechange = (PeFactoryObjCodechange)ext.Index(objtype, 2, i);
 				if (peFactoryObjCodechange != null)
@@ -137,9 +137,9 @@ namespace ESRI.ArcGIS.PE
 			}
 			list.Sort(new PeDBextern.PeDBexternCompareCodechange());
 		}
-		private static void loadDeps(PeDatabaseInfo ext, List<PeFactoryObjDeprecated> list, int num, int objtype)
+		private static void loadDeps(PeDatabaseInfo ext, List<PeFactoryObjDeprecated> list, int count, int objtype)
 		{
-			for (int i = 0; i < num; i++)
+			for (int i = 0; i < count; i++)
 			{
 				PeFactoryObjDeprecated peFactoryObjDeprecated = (PeFactoryObjDeprecated)ext.Index(objtype, 3, i);
 				if (peFactoryObjDeprecated != null)
@@ -149,9 +149,9 @@ namespace ESRI.ArcGIS.PE
 			}
 			list.Sort(new PeDBextern.PeDBexternCompareDeprecated());
 		}
-		private static void loadSyns(PeDatabaseInfo ext, List<PeFactoryObjSynonym> list, int num, int objtype)
+		private static void loadSyns(PeDatabaseInfo ext, List<PeFactoryObjSynonym> list, int count, int objtype)
 		{
-			for (int i = 0; i < num; i++)
+			for (int i = 0; i < count; i++)
 			{
 				PeFactoryObjSynonym peFactoryObjSynonym = (PeFactoryObjSynonym)ext.Index(objtype, 4, i);
 				if (peFactoryObjSynonym != null)
@@ -169,50 +169,50 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
 			List<PeDBextern.PeDBexternData> list = (List<PeDBextern.PeDBexternData>)db.dbReservedObj;
-			int num = peDatabaseInfo.Count(objtype, 1);
-			int num2 = peDatabaseInfo.Count(objtype, 2);
-			int num3 = peDatabaseInfo.Count(objtype, 3);
-			int num4 = peDatabaseInfo.Count(objtype, 4);
+			int dataCount = peDatabaseInfo.Count(objtype, 1);
+			int chgCount = peDatabaseInfo.Count(objtype, 2);
+			int depCount = peDatabaseInfo.Count(objtype, 3);
+			int synCount = peDatabaseInfo.Count(objtype, 4);
 			// An object type with no records of any kind gets no entry, so findData returns null
 			// for it and every call goes to the database.
-			if (num != 0 || num2 != 0 || num3 != 0 || num4 != 0)
+			if (dataCount != 0 || chgCount != 0 || depCount != 0 || synCount != 0)
 			{
 				PeDBextern.PeDBexternData peDBexternData = new PeDBextern.PeDBexternData(objtype);
 				list.Add(peDBexternData);
-				peDBexternData.num_data = num;
-				peDBexternData.num_chgs = num2;
-				peDBexternData.num_deps = num3;
-				peDBexternData.num_syns = num4;
-				if (num != 0)
+				peDBexternData.num_data = dataCount;
+				peDBexternData.num_chgs = chgCount;
+				peDBexternData.num_deps = depCount;
+				peDBexternData.num_syns = synCount;
+				if (dataCount != 0)
 				{
-					peDBexternData.vec_data = new List<PeFactoryObj>(num);
+					peDBexternData.vec_data = new List<PeFactoryObj>(dataCount);
 					if (doLoad)
 					{
-						PeDBextern.loadData(peDatabaseInfo, peDBexternData.vec_data, num, objtype);
+						PeDBextern.loadData(peDatabaseInfo, peDBexternData.vec_data, dataCount, objtype);
 					}
 				}
-				if (num2 != 0)
+				if (chgCount != 0)
 				{
-					peDBexternData.vec_chgs = new List<PeFactoryObjCodechange>(num2);
+					peDBexternData.vec_chgs = new List<PeFactoryObjCodechange>(chgCount);
 					if (doLoad)
 					{
-						PeDBextern.loadChgs(peDatabaseInfo, peDBexternData.vec_chgs, num2, objtype);
+						PeDBextern.loadChgs(peDatabaseInfo, peDBexternData.vec_chgs, chgCount, objtype);
 					}
 				}
-				if (num3 != 0)
+				if (depCount != 0)
 				{
-					peDBexternData.vec_deps = new List<PeFactoryObjDeprecated>(num3);
+					peDBexternData.vec_deps = new List<PeFactoryObjDeprecated>(depCount);
 					if (doLoad)
 					{
-						PeDBextern.loadDeps(peDatabaseInfo, peDBexternData.vec_deps, num3, objtype);
+						PeDBextern.loadDeps(peDatabaseInfo, peDBexternData.vec_deps, depCount, objtype);
 					}
 				}
-				if (num4 != 0)
+				if (synCount != 0)
 				{
-					peDBexternData.vec_syns = new List<PeFactoryObjSynonym>(num4);
+					peDBexternData.vec_syns = new List<PeFactoryObjSynonym>(synCount);
 					if (doLoad)
 					{
-						PeDBextern.loadSyns(peDatabaseInfo, peDBexternData.vec_syns, num4, objtype);
+						PeDBextern.loadSyns(peDatabaseInfo, peDBexternData.vec_syns, synCount, objtype);
 					}
 				}
 			}
@@ -270,8 +270,8 @@ namespace ESRI.ArcGIS.PE
 			PeDatabaseInfo peDatabaseInfo = new PeDatabaseInfo(db);
 			peDatabaseInfo.dbVector = peDatabaseRoutineVector;
 			db.dbData = peDatabaseInfo;
-			int num = peDatabaseInfo.Open();
-			if (num != 0)
+			int rc = peDatabaseInfo.Open();
+			if (rc != 0)
 			{
 				db.dbReservedObj = null;
 				return -1;
@@ -300,10 +300,10 @@ namespace ESRI.ArcGIS.PE
 				// object type to cache.
 				for (int i = 0; i < 31; i++)
 				{
-					int num2 = 1 << i;
-					if ((num2 & db.dbMode) != 0)
+					int objtype = 1 << i;
+					if ((objtype & db.dbMode) != 0)
 					{
-						PeDBextern.Load(db, num2, doLoad);
+						PeDBextern.Load(db, objtype, doLoad);
 					}
 				}
 			}
@@ -340,13 +340,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Create(objtype, rectype);
-			if (num == 0)
+			int rc = peDatabaseInfo.Create(objtype, rectype);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		internal static int Delete(PeDatabaseInfo db, int objtype, int rectype)
 		{
@@ -356,13 +356,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Delete(objtype, rectype);
-			if (num == 0)
+			int rc = peDatabaseInfo.Delete(objtype, rectype);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		internal static int Flush(PeDatabaseInfo db, int objtype, int rectype)
 		{
@@ -372,13 +372,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Flush(objtype, rectype);
-			if (num == 0)
+			int rc = peDatabaseInfo.Flush(objtype, rectype);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		internal static int Addrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
@@ -388,13 +388,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Addrec(objtype, rectype, obj);
-			if (num == 0)
+			int rc = peDatabaseInfo.Addrec(objtype, rectype, obj);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		internal static int Updrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
@@ -404,13 +404,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Updrec(objtype, rectype, obj);
-			if (num == 0)
+			int rc = peDatabaseInfo.Updrec(objtype, rectype, obj);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		internal static int Delrec(PeDatabaseInfo db, int objtype, int rectype, PeDatabaseKey key)
 		{
@@ -420,13 +420,13 @@ namespace ESRI.ArcGIS.PE
 				return -1;
 			}
 			PeDBextern.checkLock(db);
-			int num = peDatabaseInfo.Delrec(objtype, rectype, key);
-			if (num == 0)
+			int rc = peDatabaseInfo.Delrec(objtype, rectype, key);
+			if (rc == 0)
 			{
 				db.dbMask = peDatabaseInfo.dbMask;
 			}
 			PeDBextern.checkUnlock(db);
-			return num;
+			return rc;
 		}
 		/// <summary>
 		/// Cached counts come from Open time and are not refreshed by writes; any other rectype
@@ -547,16 +547,16 @@ namespace ESRI.ArcGIS.PE
 			}
 			if (peDBexternData != null)
 			{
-				int num = 0;
-				int num2 = 0;
-				int num3 = -1;
+				int recordCount = 0;
+				int cachedCount = 0;
+				int position = -1;
 				PeDBextern.Lock(db);
 				switch (rectype)
 				{
 				case 1:
-					num = peDBexternData.num_data;
-					num2 = peDBexternData.vec_data.Count;
-					if (num2 > 0)
+					recordCount = peDBexternData.num_data;
+					cachedCount = peDBexternData.vec_data.Count;
+					if (cachedCount > 0)
 					{
 						switch (keytype)
 						{
@@ -565,7 +565,7 @@ namespace ESRI.ArcGIS.PE
 							PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
 							PeFactoryObj peFactoryObj2 = new PeFactoryObj(objtype);
 							peFactoryObj2.mHdr.setCode(peDatabaseKeyCode.code, null, null);
-							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObj2, new PeDBextern.PeDBexternCompareCode());
+							position = peDBexternData.vec_data.BinarySearch(peFactoryObj2, new PeDBextern.PeDBexternCompareCode());
 							break;
 						}
 						case 2:
@@ -573,7 +573,7 @@ namespace ESRI.ArcGIS.PE
 							PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
 							PeFactoryObj peFactoryObj3 = new PeFactoryObj(objtype);
 							peFactoryObj3.mHdr.setName(peDatabaseKeyName.name);
-							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObj3, new PeDBextern.PeDBexternCompareName());
+							position = peDBexternData.vec_data.BinarySearch(peFactoryObj3, new PeDBextern.PeDBexternCompareName());
 							break;
 						}
 						case 3:
@@ -582,68 +582,68 @@ namespace ESRI.ArcGIS.PE
 							PeFactoryObjMetadata peFactoryObjMetadata = new PeFactoryObjMetadata();
 							peFactoryObjMetadata.mHdr.setCode(peDatabaseKeyTypeCode.code, null, null);
 							peFactoryObjMetadata.mType = peDatabaseKeyTypeCode.type;
-							num3 = peDBexternData.vec_data.BinarySearch(peFactoryObjMetadata, new PeDBextern.PeDBexternCompareTypeCode());
+							position = peDBexternData.vec_data.BinarySearch(peFactoryObjMetadata, new PeDBextern.PeDBexternCompareTypeCode());
 							break;
 						}
 						}
-						if (num3 >= 0)
+						if (position >= 0)
 						{
-							peFactoryObj = peDBexternData.vec_data[num3];
+							peFactoryObj = peDBexternData.vec_data[position];
 						}
 					}
 					break;
 				case 2:
 				{
-					num = peDBexternData.num_chgs;
-					num2 = peDBexternData.vec_chgs.Count;
-					if (num2 > 0)
+					recordCount = peDBexternData.num_chgs;
+					cachedCount = peDBexternData.vec_chgs.Count;
+					if (cachedCount > 0)
 					{
 						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
-						for (int i = 0; i < num2; i++)
+						for (int i = 0; i < cachedCount; i++)
 						{
 							// Code changes are sorted by old code only, but a key may match either
 							// the old or the new code, so this is a linear scan.
 							if (peDBexternData.vec_chgs[i].old_code == peDatabaseKeyCode.code || peDBexternData.vec_chgs[i].new_code == peDatabaseKeyCode.code)
 							{
-								num3 = i;
+								position = i;
 								break;
 							}
 						}
-						if (num3 >= 0)
+						if (position >= 0)
 						{
-							peFactoryObj = peDBexternData.vec_chgs[num3];
+							peFactoryObj = peDBexternData.vec_chgs[position];
 						}
 					}
 					break;
 				}
 				case 3:
 				{
-					num = peDBexternData.num_deps;
-					num2 = peDBexternData.vec_deps.Count;
-					if (num2 > 0)
+					recordCount = peDBexternData.num_deps;
+					cachedCount = peDBexternData.vec_deps.Count;
+					if (cachedCount > 0)
 					{
 						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
 						PeFactoryObjDeprecated peFactoryObjDeprecated = new PeFactoryObjDeprecated(objtype, peDatabaseKeyCode.code, 0);
-						num3 = peDBexternData.vec_deps.BinarySearch(peFactoryObjDeprecated, new PeDBextern.PeDBexternCompareDeprecated());
-						if (num3 >= 0)
+						position = peDBexternData.vec_deps.BinarySearch(peFactoryObjDeprecated, new PeDBextern.PeDBexternCompareDeprecated());
+						if (position >= 0)
 						{
-							peFactoryObj = peDBexternData.vec_deps[num3];
+							peFactoryObj = peDBexternData.vec_deps[position];
 						}
 					}
 					break;
 				}
 				case 4:
 				{
-					num = peDBexternData.num_syns;
-					num2 = peDBexternData.vec_syns.Count;
-					if (num2 > 0)
+					recordCount = peDBexternData.num_syns;
+					cachedCount = peDBexternData.vec_syns.Count;
+					if (cachedCount > 0)
 					{
 						PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
 						PeFactoryObjSynonym peFactoryObjSynonym = new PeFactoryObjSynonym(objtype, peDatabaseKeyName.name, null, null, false);
-						num3 = peDBexternData.vec_syns.BinarySearch(peFactoryObjSynonym, new PeDBextern.PeDBexternCompareSynonym());
-						if (num3 >= 0)
+						position = peDBexternData.vec_syns.BinarySearch(peFactoryObjSynonym, new PeDBextern.PeDBexternCompareSynonym());
+						if (position >= 0)
 						{
-							peFactoryObj = peDBexternData.vec_syns[num3];
+							peFactoryObj = peDBexternData.vec_syns[position];
 						}
 					}
 					break;
@@ -655,7 +655,7 @@ namespace ESRI.ArcGIS.PE
 					return peFactoryObj;
 				}
 				// Every record is already cached, so the database cannot hold a match.
-				if (num2 == num)
+				if (cachedCount == recordCount)
 				{
 					return null;
 				}
