@@ -580,17 +580,17 @@ namespace ESRI.ArcGIS.PE
 			for (int i = 0; i < PeDatabase.dbList.Count; i++)
 			{
 				PeDatabaseInfo peDatabaseInfo = PeDatabase.dbList[i];
-				bool flag = true;
+				bool eligible = true;
 				if (!peDatabaseInfo.dbEnabled || (peDatabaseInfo.dbMask & objtype) == 0 || (id > 0 && id != peDatabaseInfo.dbID))
 				{
-					flag = false;
+					eligible = false;
 				}
 				// lang filters only in the all-databases search (id 0).
-				if (flag && id == 0 && lang != null && !PeString.equals(lang, peDatabaseInfo.dbLang))
+				if (eligible && id == 0 && lang != null && !PeString.equals(lang, peDatabaseInfo.dbLang))
 				{
-					flag = false;
+					eligible = false;
 				}
-				if (flag)
+				if (eligible)
 				{
 					PeFactoryObj peFactoryObj = peDatabaseInfo.Search(objtype, rectype, key, keytype);
 					if (peFactoryObj != null)

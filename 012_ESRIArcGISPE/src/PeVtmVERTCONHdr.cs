@@ -27,12 +27,12 @@ namespace ESRI.ArcGIS.PE
 
         internal static int from_file(PeVtmHdr hdr, int type)
         {
-            byte[] numArray = new byte[FLOAT_FIELD_SIZE * 16];
-            char[] chArray = new char[FLOAT_FIELD_SIZE * 16];
-            bool flag = false;
+            byte[] infoBytes = new byte[FLOAT_FIELD_SIZE * 16];
+            char[] infoChars = new char[FLOAT_FIELD_SIZE * 16];
+            bool byteFlip = false;
             try
             {
-                hdr.rfp.Read(numArray, 0, FLOAT_FIELD_SIZE * 16);
+                hdr.rfp.Read(infoBytes, 0, FLOAT_FIELD_SIZE * 16);
                 int ncols = hdr.rfp.ReadInt32();
                 int nrows = hdr.rfp.ReadInt32();
                 int mode = hdr.rfp.ReadInt32();
@@ -45,7 +45,7 @@ namespace ESRI.ArcGIS.PE
                 // only compared with 1.
                 if (mode != 1)
                 {
-                    flag = true;
+                    byteFlip = true;
                     ncols = PeSwap.pe_swap4_int(ncols);
                     nrows = PeSwap.pe_swap4_int(nrows);
                     lonmin = PeSwap.pe_swap4_flt(lonmin);
@@ -62,22 +62,22 @@ namespace ESRI.ArcGIS.PE
                 // Defaults are applied before the fields read above are stored, so they only fill
                 // what the file does not set.
                 PeVtmVERTCONHdr.default_hdr(hdr, type);
-                int num = 0;
+                int infoLength = 0;
                 // The 64-byte text field is cut at the first zero byte; an empty field keeps the
                 // default info.
-                for (i = 0; i < numArray.Length && numArray[i] != 0; ++i)
+                for (i = 0; i < infoBytes.Length && infoBytes[i] != 0; ++i)
                 {
-                    chArray[i] = (char)numArray[i];
-                    ++num;
+                    infoChars[i] = (char)infoBytes[i];
+                    ++infoLength;
                 }
-                if (num > 0)
-                    hdr.info = new string(chArray, 0, num);
+                if (infoLength > 0)
+                    hdr.info = new string(infoChars, 0, infoLength);
                 hdr.ncols = ncols;
                 hdr.nrows = nrows;
                 // Every row carries one extra float ahead of the ncols values (see l_pad), so a
                 // record is (ncols + 1) floats.
                 hdr.hdrlen = hdr.reclen = (ncols + 1) * FLOAT_FIELD_SIZE;
-                hdr.qbyteflip = flag;
+                hdr.qbyteflip = byteFlip;
                 hdr.lonmin = (double)lonmin;
                 // The extent spans ncols - 1 steps. Example: lonmin -130, step 0.05, 461 columns
                 // gives lonmax -107.

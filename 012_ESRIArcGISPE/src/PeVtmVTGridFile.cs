@@ -9,8 +9,8 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         private static int transform(double[] sph, double unit_factor, double longitude, double axis1_direction, double axis2_direction, double[] parm, string dataset_name, int[] iconst, float[] fconst, double[] dconst, int transform_direction, int n, double[,] coord, double[] h)
         {
-            double num = parm[0];
-            int num2 = 0;
+            double offset = parm[0];
+            int changed = 0;
             for (int i = 0; i < n; i++)
             {
                 switch (transform_direction)
@@ -18,21 +18,21 @@ namespace ESRI.ArcGIS.PE
                     case 0:
                         // Forward: h' = (h·axis1 + offset)·axis2. For example, h=10, axis1=1,
                         // offset=2.5, axis2=−1 gives −12.5.
-                        h[i] = ((h[i] * axis1_direction) + num) * axis2_direction;
-                        num2++;
+                        h[i] = ((h[i] * axis1_direction) + offset) * axis2_direction;
+                        changed++;
                         break;
 
                     case 1:
                         // Inverse: h = (h'·axis2 − offset)·axis1. It undoes the forward step when
                         // each axis direction is ±1: (−12.5·−1 − 2.5)·1 = 10.
-                        h[i] = ((h[i] * axis2_direction) - num) * axis1_direction;
-                        num2++;
+                        h[i] = ((h[i] * axis2_direction) - offset) * axis1_direction;
+                        changed++;
                         break;
                 }
             }
             // Returns the count of points changed; any other direction value changes nothing and
             // returns 0.
-            return num2;
+            return changed;
         }
         
         internal static int forward(double[] sph, double unit_factor, double longitude, double axis1_direction, double axis2_direction, double[] parm, string dataset_name, int[] iconst, float[] fconst, double[] dconst, int n, double[,] coord, double[] h)

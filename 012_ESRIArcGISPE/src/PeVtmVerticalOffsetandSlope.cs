@@ -18,36 +18,36 @@ namespace ESRI.ArcGIS.PE
 		{
 			double a = sph[0];
 			double b = sph[1];
-			double num = parm[0];
-			double num2 = parm[13];
-			double num3 = parm[14];
-			double num4 = parm[6];
-			double num5 = parm[2];
-			double num6 = PeMath.m(a, b, num4);
-			double num7 = PeMath.m(a, b, num4);
-			int num8 = 0;
+			double offset = parm[0];
+			double northSlope = parm[13];
+			double eastSlope = parm[14];
+			double lat0 = parm[6];
+			double lon0 = parm[2];
+			double northFactor = PeMath.m(a, b, lat0);
+			double eastFactor = PeMath.m(a, b, lat0);
+			int changed = 0;
 			for (int i = 0; i < n; i++)
 			{
-				double num9 = coord[i, 0] * unit_factor;
-				double num10 = coord[i, 1] * unit_factor;
+				double lon = coord[i, 0] * unit_factor;
+				double lat = coord[i, 1] * unit_factor;
 				// The difference from the origin is passed through PeMath.delta before it is used.
-				double x = PeMath.delta(num9 - num5);
-				double x2 = PeMath.delta(num10 - num4);
+				double dLon = PeMath.delta(lon - lon0);
+				double dLat = PeMath.delta(lat - lat0);
 				switch (transform_direction)
 				{
 				case 0:
-					h[i] = (h[i] * axis1_direction + num2 * num6 * x2 + num3 * num7 * x * System.Math.Cos(num10)) * axis2_direction + num;
-					num8++;
+					h[i] = (h[i] * axis1_direction + northSlope * northFactor * dLat + eastSlope * eastFactor * dLon * System.Math.Cos(lat)) * axis2_direction + offset;
+					changed++;
 					break;
 				case 1:
 					// Removes the offset and second axis sign first, then the slope terms and first axis
 					// sign, which makes this the inverse of direction 0 when both axis directions are ±1.
-					h[i] = ((h[i] - num) * axis2_direction - num2 * num6 * x2 - num3 * num7 * x * System.Math.Cos(num10)) * axis1_direction;
-					num8++;
+					h[i] = ((h[i] - offset) * axis2_direction - northSlope * northFactor * dLat - eastSlope * eastFactor * dLon * System.Math.Cos(lat)) * axis1_direction;
+					changed++;
 					break;
 				}
 			}
-			return num8;
+			return changed;
 		}
 		internal static int forward(double[] sph, double unit_factor, double longitude, double axis1_direction, double axis2_direction, double[] parm, string dataset_name, int[] iconst, float[] fconst, double[] dconst, int n, double[,] coord, double[] h)
 		{
