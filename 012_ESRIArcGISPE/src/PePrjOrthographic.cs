@@ -16,10 +16,10 @@ namespace ESRI.ArcGIS.PE
 
 			// With no precomputed constants, derive them from parm; if that fails, nothing is
 			// converted and 0 is returned.
-			if ((object)dconst == null)
+			if (dconst == null)
 			{
 				constParams = constants(sph, parm);
-				if ((object)constParams == null)
+				if (constParams == null)
 				{
 					return 0;
 				}
@@ -82,10 +82,10 @@ namespace ESRI.ArcGIS.PE
 			double lat0 = parm[11];
 
 
-			if ((object)dconst == null)
+			if (dconst == null)
 			{
 				constParams = constants(sph, parm);
-				if ((object)constParams == null)
+				if (constParams == null)
 				{
 					return 0;
 				}
