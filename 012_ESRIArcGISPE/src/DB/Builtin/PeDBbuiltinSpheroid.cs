@@ -19,16 +19,16 @@ using ESRI.ArcGIS.PE;
 
         internal override PeFactoryObj toObj()
         {
-            PeFactoryObjSpheroid obj2 = new PeFactoryObjSpheroid();
+            PeFactoryObjSpheroid obj = new PeFactoryObjSpheroid();
             // The authority name and version are looked up from the code range for category 0x800
             // that contains this code, so the record itself stores no authority.
             PeFactoryCodeRangeEntry range = PeFactoryCodeRanges.getRange(0x800, this.mCode);
-            obj2.mHdr.setName(this.mName);
-            obj2.mHdr.setCode(this.mCode, range.getAuthName(), range.getAuthVersion());
+            obj.mHdr.setName(this.mName);
+            obj.mHdr.setCode(this.mCode, range.getAuthName(), range.getAuthVersion());
             // Axis and flattening are copied unchanged, with no unit conversion or range check.
-            obj2.mAxis = this.mAxis;
-            obj2.mFlattening = this.mFlattening;
-            return obj2;
+            obj.mAxis = this.mAxis;
+            obj.mFlattening = this.mFlattening;
+            return obj;
         }
 
 
