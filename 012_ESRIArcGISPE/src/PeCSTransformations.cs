@@ -267,29 +267,29 @@ namespace ESRI.ArcGIS.PE
         /// </summary>
         public static int projGeog(PeProjcs projcs, int n, double[] coord, int direction)
         {
-            int num = 0;
+            int status = 0;
             switch (direction)
             {
                 case 0:
-                    num = projToGeog(projcs, n, coord);
+                    status = projToGeog(projcs, n, coord);
                     break;
 
 
                 case 1:
-                    num = geogToProj(projcs, n, coord);
+                    status = geogToProj(projcs, n, coord);
                     break;
             }
-            return num;
+            return status;
         }
         
         public static int geogToProj(PeProjcs projcs, int n, double[] coord)
         {
             double[,] coord2 = new double[n, 2];
-            int num = 0;
+            int status = 0;
             PeArrays.toDoubleDimension(coord, coord2, n);
-            num = geogToProj(projcs, n, coord2);
+            status = geogToProj(projcs, n, coord2);
             PeArrays.toSingleDimension(coord2, coord, n);
-            return num;
+            return status;
         }
         
         public static int projToGeog(PeProjcs projcs, int n, double[] coord)
@@ -301,9 +301,9 @@ namespace ESRI.ArcGIS.PE
         {
             double[,] coord2 = new double[n, 2];
             PeArrays.toDoubleDimension(coord, coord2, n);
-            int num = projToGeogCenter(projcs, n, coord2, center_lam);
+            int status = projToGeogCenter(projcs, n, coord2, center_lam);
             PeArrays.toSingleDimension(coord2, coord, n);
-            return num;
+            return status;
         }
     }
 }

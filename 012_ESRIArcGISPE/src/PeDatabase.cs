@@ -412,14 +412,14 @@ namespace ESRI.ArcGIS.PE
 		/// </summary>
 		public static int Mask(int id)
 		{
-			int num = 0;
+			int mask = 0;
 			PeDatabase.init(null, 0);
 			if (id > 0)
 			{
 				PeDatabaseInfo peDatabaseInfo = PeDatabase.findDB(id);
 				if (peDatabaseInfo != null)
 				{
-					num = peDatabaseInfo.Mask();
+					mask = peDatabaseInfo.Mask();
 				}
 			}
 			else if (PeDatabase.dbList != null)
@@ -427,10 +427,10 @@ namespace ESRI.ArcGIS.PE
 				for (int i = 0; i < PeDatabase.dbList.Count; i++)
 				{
 					PeDatabaseInfo peDatabaseInfo = PeDatabase.dbList[i];
-					num |= peDatabaseInfo.Mask();
+					mask |= peDatabaseInfo.Mask();
 				}
 			}
-			return num;
+			return mask;
 		}
 
 		public static int Create(int id, int objtype, int rectype)
@@ -518,13 +518,13 @@ namespace ESRI.ArcGIS.PE
 		public static int Count(int id, string lang, int objtype, int rectype)
 		{
 			PeDatabase.init(null, 0);
-			int num = 0;
+			int count = 0;
 			if (id > 0)
 			{
 				PeDatabaseInfo peDatabaseInfo = PeDatabase.findDB(id);
 				if (peDatabaseInfo != null)
 				{
-					num = peDatabaseInfo.Count(objtype, rectype);
+					count = peDatabaseInfo.Count(objtype, rectype);
 				}
 			}
 			else if (PeDatabase.dbList != null)
@@ -534,11 +534,11 @@ namespace ESRI.ArcGIS.PE
 					PeDatabaseInfo peDatabaseInfo = PeDatabase.dbList[i];
 					if (peDatabaseInfo.dbEnabled && (peDatabaseInfo.dbMask & objtype) != 0 && (lang == null || PeString.equals(lang, peDatabaseInfo.dbLang)))
 					{
-						num += peDatabaseInfo.Count(objtype, rectype);
+						count += peDatabaseInfo.Count(objtype, rectype);
 					}
 				}
 			}
-			return num;
+			return count;
 		}
 
 		public static PeFactoryObj Index(int id, int objtype, int rectype, int index)

@@ -12,24 +12,24 @@ namespace ESRI.ArcGIS.PE
         private static int transform(double[] sph, double unit_factor, double longitude, double axis1_direction, double axis2_direction, double[] parm, string dataset_name, int[] iconst, float[] fconst, double[] dconst, int transform_direction, int interp, int n, double[,] coord, double[] h)
         {
             PeVtmHdr hdr = new PeVtmHdr();
-            int num = 0;
+            int changed = 0;
             if ((iconst != null) && ((fconst != null) && (dconst != null)))
             {
                 if (hdr.from_data(iconst, fconst, dconst) == 0)
                 {
-                    num = PeVtm.std_transform(hdr, interp, unit_factor, longitude, axis1_direction, axis2_direction, transform_direction, n, coord, h);
+                    changed = PeVtm.std_transform(hdr, interp, unit_factor, longitude, axis1_direction, axis2_direction, transform_direction, n, coord, h);
                 }
-                return num;
+                return changed;
             }
             if (PeVtmEGM84Hdr.file_open(hdr, dataset_name) == 0)
             {
                 if (PeVtmEGM84Hdr.from_file(hdr, 0) == 0)
                 {
-                    num = PeVtm.std_transform(hdr, interp, unit_factor, longitude, axis1_direction, axis2_direction, transform_direction, n, coord, h);
+                    changed = PeVtm.std_transform(hdr, interp, unit_factor, longitude, axis1_direction, axis2_direction, transform_direction, n, coord, h);
                 }
                 hdr.close();
             }
-            return num;
+            return changed;
         }
         
         internal static int forward(double[] sph, double unit_factor, double longitude, double axis1_direction, double axis2_direction, double[] parm, string dataset_name, int[] iconst, float[] fconst, double[] dconst, int n, double[,] coord, double[] h)

@@ -45,10 +45,10 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
                 return null;
             }
             PeDBbuiltinAreacode item = new PeDBbuiltinAreacode(code);
-            int num = Array.BinarySearch<PeDBbuiltinAreacode>(list, 0, list.Length, item, new CodeCompare());
-            if (num >= 0)
+            int index = Array.BinarySearch<PeDBbuiltinAreacode>(list, 0, list.Length, item, new CodeCompare());
+            if (index >= 0)
             {
-                return list[num];
+                return list[index];
             }
             return null;
         }

@@ -52,10 +52,10 @@ namespace ESRI.ArcGIS.PE.DB.Builtin
                 return null;
             }
             PeDBbuiltinMDAentry item = new PeDBbuiltinMDAentry(code);
-            int num = Array.BinarySearch<PeDBbuiltinMDAentry>(list, 0, list.Length, item, new CodeCompareMDA());
-            if (num >= 0)
+            int index = Array.BinarySearch<PeDBbuiltinMDAentry>(list, 0, list.Length, item, new CodeCompareMDA());
+            if (index >= 0)
             {
-                return list[num];
+                return list[index];
             }
             return null;
         }
