@@ -683,15 +683,15 @@ namespace aldeVio
                 throw new GeometryException(GeometryException.Reason.invalid_call);
             }
             compositeGeographicTransformationImpl.m_transforms.Resize(m_transforms.Size());
-            int num = 0;
+            int i = 0;
             if (0 < m_transforms.Size())
             {
                 do
                 {
-                    compositeGeographicTransformationImpl.m_transforms.Set(num, (GeographicTransformation)m_transforms.Get(num).Clone());
-                    num++;
+                    compositeGeographicTransformationImpl.m_transforms.Set(i, (GeographicTransformation)m_transforms.Get(i).Clone());
+                    i++;
                 }
-                while (num < m_transforms.Size());
+                while (i < m_transforms.Size());
             }
         }
 
@@ -702,15 +702,15 @@ namespace aldeVio
         public override CompositeGeographicTransformation GetInverse()
         {
             var compositeGeographicTransformationImpl = (CompositeGeographicTransformationImpl)Clone();
-            int num = 0;
+            int i = 0;
             if (0 < compositeGeographicTransformationImpl.Count())
             {
                 do
                 {
-                    ((GeographicTransformationImpl)compositeGeographicTransformationImpl.GetGeogTran(num)).Invert();
-                    num++;
+                    ((GeographicTransformationImpl)compositeGeographicTransformationImpl.GetGeogTran(i)).Invert();
+                    i++;
                 }
-                while (num < compositeGeographicTransformationImpl.Count());
+                while (i < compositeGeographicTransformationImpl.Count());
             }
             compositeGeographicTransformationImpl.m_transforms.Reverse(0, compositeGeographicTransformationImpl.Count(), 1);
             return compositeGeographicTransformationImpl;
@@ -879,13 +879,13 @@ namespace aldeVio
             {
                 return false;
             }
-            int num = 0;
+            int i = 0;
             if (0 < m_transforms.Size())
             {
-                while (m_transforms.Get(num).Equals(compositeGeographicTransformationImpl.m_transforms.Get(num)))
+                while (m_transforms.Get(i).Equals(compositeGeographicTransformationImpl.m_transforms.Get(i)))
                 {
-                    num++;
-                    if (num < m_transforms.Size())
+                    i++;
+                    if (i < m_transforms.Size())
                     {
                         continue;
                     }
