@@ -268,8 +268,7 @@ namespace aldeVio
                 }
                 else
                 {
-                    byte b = (byte)((geogTran == null) ? 1 : 0);
-                    System.Diagnostics.Debug.Assert(0 != b);
+                    System.Diagnostics.Debug.Assert(geogTran == null);
                     // The assert above is debug-only. Release builds reach this throw when a datum
                     // conversion is passed for CS type 0.
                     if (geogTran != null)
@@ -373,8 +372,7 @@ namespace aldeVio
 
         public GeographicTransformationImpl(PeGeogtran geogTran)
         {
-            byte b = (byte)((geogTran != null) ? 1 : 0);
-            System.Diagnostics.Debug.Assert(0 != b);
+            System.Diagnostics.Debug.Assert(geogTran != null);
             m_geogTranWrapper = new GeogtranWrapper(geogTran);
             m_bInverted = false;
             // The hash comes from the text and ignores direction. It must be recomputed wherever
@@ -486,15 +484,13 @@ namespace aldeVio
         /// </summary>
         public void Invert()
         {
-            sbyte b = (sbyte)((!m_bInverted) ? 1 : 0);
-            m_bInverted = (0 != b);
+            m_bInverted = !m_bInverted;
         }
 
         public override GeographicTransformation GetInverse()
         {
             GeographicTransformationImpl geographicTransformationImpl = (GeographicTransformationImpl)Clone();
-            sbyte b = (sbyte)((!geographicTransformationImpl.m_bInverted) ? 1 : 0);
-            geographicTransformationImpl.m_bInverted = (0 != b);
+            geographicTransformationImpl.m_bInverted = !geographicTransformationImpl.m_bInverted;
             return geographicTransformationImpl;
         }
 

@@ -379,8 +379,7 @@ namespace aldeVio
 				{
 					// Reached when rings, paths or points was read. Those keys take priority, and
 					// any x, y or extent keys in the same object are ignored.
-					var b = geometry != null;
-					System.Diagnostics.Debug.Assert(b);
+					System.Diagnostics.Debug.Assert(geometry != null);
 
 					MultiVertexGeometryImpl multi_vertex_geometry_impl = (MultiVertexGeometryImpl)geometry._GetImpl();
 					Envelope geometryEnvelope = new Envelope();
@@ -522,8 +521,7 @@ namespace aldeVio
 				{
 					// Reached only when rings was read, so geometry holds the polygon built from
 					// them. Without rings, geometry stays null.
-					var b = geometry != null;
-					System.Diagnostics.Debug.Assert(b);
+					System.Diagnostics.Debug.Assert(geometry != null);
 
 					MultiVertexGeometryImpl multi_vertex_geometry_impl = (MultiVertexGeometryImpl)geometry._GetImpl();
 					Envelope geometryEnvelope = new Envelope();
@@ -656,8 +654,7 @@ namespace aldeVio
 				if (bPaths)
 				{
 					// Reached only when paths was read. Without paths, geometry stays null.
-					var b = geometry != null;
-					System.Diagnostics.Debug.Assert(b);
+					System.Diagnostics.Debug.Assert(geometry != null);
 
 					MultiVertexGeometryImpl multi_vertex_geometry_impl = (MultiVertexGeometryImpl)geometry._GetImpl();
 					Envelope geometryEnvelope = new Envelope();
@@ -790,8 +787,7 @@ namespace aldeVio
 				if (bPoints)
 				{
 					// Reached only when points was read. Without points, geometry stays null.
-					var b = geometry != null;
-					System.Diagnostics.Debug.Assert(b);
+					System.Diagnostics.Debug.Assert(geometry != null);
 
 					MultiVertexGeometryImpl multi_vertex_geometry_impl = (MultiVertexGeometryImpl)geometry._GetImpl();
 					Envelope geometryEnvelope = new Envelope();
