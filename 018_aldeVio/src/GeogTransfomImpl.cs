@@ -119,13 +119,13 @@ namespace aldeVio
                         var pcs = inputSR.GetPECoordSys();
                         var outPcs = outputSR.GetPECoordSys();
                         var coordCount = new PeInteger(1);
-                        var array = PeGTlistExtended.getGTlist(pcs, outPcs, 2, 15, peGCSExtent, coordCount);
-                        if (array != null)
+                        var gtList = PeGTlistExtended.getGTlist(pcs, outPcs, 2, 15, peGCSExtent, coordCount);
+                        if (gtList != null)
                         {
-                            compositeGeographicTransformationImpl = CompositeGeographicTransformationImpl.CreateImpl(array);
+                            compositeGeographicTransformationImpl = CompositeGeographicTransformationImpl.CreateImpl(gtList);
                             // The PE list can be deleted here because CreateImpl cloned every
                             // geogtran it kept.
-                            PeGTlistExtendedEntry.Delete(array);
+                            PeGTlistExtendedEntry.Delete(gtList);
                             // A zero-step result is registered as an empty composite. Later id
                             // lookups then get the answer "no conversion" without asking PE again,
                             // and that empty composite becomes null just below.
