@@ -59,16 +59,16 @@ namespace aldeVio
                 // unchanged.
                 var env = new Envelope2D();
                 env.SetCoords(envelope2D);
-                SpatialReference.CSType coordinateSystemType = inputSR.GetCoordinateSystemType();
-                SpatialReference.CSType coordinateSystemType2 = outputSR.GetCoordinateSystemType();
-                if (coordinateSystemType != 0 && coordinateSystemType2 != 0)
+                SpatialReference.CSType inputCSType = inputSR.GetCoordinateSystemType();
+                SpatialReference.CSType outputCSType = outputSR.GetCoordinateSystemType();
+                if (inputCSType != 0 && outputCSType != 0)
                 {
-                    int iD = inputSR.GetGCS().GetID();
-                    int iD2 = outputSR.GetGCS().GetID();
+                    int inputGcsId = inputSR.GetGCS().GetID();
+                    int outputGcsId = outputSR.GetGCS().GetID();
                     // The same positive GCS id on both sides needs no datum conversion. This
                     // result is neither looked up nor stored in the cache. An id of 0 never
                     // matches here.
-                    if (iD > 0 && iD == iD2)
+                    if (inputGcsId > 0 && inputGcsId == outputGcsId)
                     {
                         var proj = new ProjectionTransformationImpl();
                         proj._Init(inputSR, outputSR, null);
@@ -91,12 +91,12 @@ namespace aldeVio
                     // For a projected input, the envelope is projected into the input's GCS so
                     // that PE receives a geographic extent. The cache key keeps the envelope as
                     // given.
-                    if (!NumberUtils.IsNaN(env.xmin) && coordinateSystemType == SpatialReference.CSType.Projected)
+                    if (!NumberUtils.IsNaN(env.xmin) && inputCSType == SpatialReference.CSType.Projected)
                     {
-                        var sR2 = inputSR.GetGCS();
+                        var inputGcs = inputSR.GetGCS();
                         var geometry = new Envelope(env);
                         var operatorFactoryLocal = OperatorFactoryLocal.GetInstance();
-                        var projectionTransformation = ProjectionTransformation.CreateEx(inputSR, sR2, null);
+                        var projectionTransformation = ProjectionTransformation.CreateEx(inputSR, inputGcs, null);
                         var op = (OperatorProject)operatorFactoryLocal.GetOperator(Operator.OperatorType.Project);
                         geometry = (Envelope)op.Execute(geometry, projectionTransformation, null);
                         geometry.QueryEnvelope(ref env);
@@ -105,9 +105,9 @@ namespace aldeVio
                     // The quick cache is keyed only by the two GCS ids. It is therefore read and
                     // written only when no envelope is given, because an extent can change which
                     // datum conversion is chosen.
-                    if (envelope2D.IsEmpty() && iD > 0 && iD2 > 0)
+                    if (envelope2D.IsEmpty() && inputGcsId > 0 && outputGcsId > 0)
                     {
-                        compositeGeographicTransformationImpl = (CompositeGeographicTransformationImpl)(GeogTranQuickIdCache.Lookup(iD, iD2));
+                        compositeGeographicTransformationImpl = (CompositeGeographicTransformationImpl)(GeogTranQuickIdCache.Lookup(inputGcsId, outputGcsId));
                     }
                     if (compositeGeographicTransformationImpl == null)
                     {
@@ -133,12 +133,12 @@ namespace aldeVio
                             {
                                 if (compositeGeographicTransformationImpl != null)
                                 {
-                                    GeogTranQuickIdCache.Register(iD, iD2, compositeGeographicTransformationImpl);
+                                    GeogTranQuickIdCache.Register(inputGcsId, outputGcsId, compositeGeographicTransformationImpl);
                                 }
                                 else
                                 {
-                                    var compositeGeographicTransformationImpl3 = new CompositeGeographicTransformationImpl();
-                                    GeogTranQuickIdCache.Register(iD, iD2, compositeGeographicTransformationImpl3);
+                                    var emptyComposite = new CompositeGeographicTransformationImpl();
+                                    GeogTranQuickIdCache.Register(inputGcsId, outputGcsId, emptyComposite);
                                 }
                             }
                         }

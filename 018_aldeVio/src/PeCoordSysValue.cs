@@ -38,9 +38,9 @@ namespace aldeVio
 			this.m_domain.xmax = (this.m_domain.ymax = 0.0);
 			this.m_peCoordSys = cs;
 			int code = cs.getCode();
-			string wKT = InternalUtils.GetWKT (cs);
+			string wkt = InternalUtils.GetWKT (cs);
 			// Hash comes from the WKT text, so instances built from identical WKT hash alike.
-			this.m_hashCode = wKT.GetHashCode ();
+			this.m_hashCode = wkt.GetHashCode ();
 			this.m_northPole.x = (this.m_northPole.y = (this.m_southPole.x = (this.m_southPole.y = double.NaN)));
 			this.m_primeMeridian = double.NaN;
 			if (code > 0) {
@@ -150,12 +150,12 @@ namespace aldeVio
 
 		public Geometry GetGCSHorizon ()
 		{
-			Geometry gCSHorizon;
+			Geometry gcsHorizon;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				gCSHorizon = this.m_gcsHorizon;
+				gcsHorizon = this.m_gcsHorizon;
 			}
-			if (gCSHorizon != null) {
-				return gCSHorizon;
+			if (gcsHorizon != null) {
+				return gcsHorizon;
 			}
 			if (this.m_peCoordSys.getType () != 2) {
 				return null;
@@ -260,12 +260,12 @@ namespace aldeVio
 
 		public Geometry GetPCSHorizon ()
 		{
-			Geometry pCSHorizon;
+			Geometry pcsHorizon;
 			using (new ScopedAutoLock (this.m_criSec)) {
-				pCSHorizon = this.m_pcsHorizon;
+				pcsHorizon = this.m_pcsHorizon;
 			}
-			if (pCSHorizon != null) {
-				return pCSHorizon;
+			if (pcsHorizon != null) {
+				return pcsHorizon;
 			}
 			if (this.m_peCoordSys.getType () != 2) {
 				return null;
@@ -286,7 +286,7 @@ namespace aldeVio
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
 				extent.SetFromPoints (peCoordinateArray.m_coords, 2);
 				using (new ScopedAutoLock (this.m_criSec)) {
-					pCSHorizon = new Envelope (extent);
+					pcsHorizon = new Envelope (extent);
 				}
 			} else {
 				int partIndex = -1;
@@ -306,8 +306,8 @@ namespace aldeVio
 				int size = horizons [partIndex].getSize () - 1;
 				PeHorizon peHorizon = horizons [partIndex];
 				PeCoordinateArray peCoordinateArray = new PeCoordinateArray (peHorizon.getCoord (), peHorizon.getSize ());
-				pCSHorizon = new Polygon ();
-				((MultiPath)pCSHorizon).AddPath (peCoordinateArray.m_coords, size, true);
+				pcsHorizon = new Polygon ();
+				((MultiPath)pcsHorizon).AddPath (peCoordinateArray.m_coords, size, true);
 				isPolygon = true;
 			}
 			if (this.GetPCSInfo ().isDensificationNeeded ()) {
@@ -318,17 +318,17 @@ namespace aldeVio
 				// Densifies the horizon to segments of 100 km in projected units. A meter unit
 				// gives 100000.
 				double segmentLength = oneMeterPCSUnit * 100000.0;
-				pCSHorizon = operatorDensifyByLength.Execute (pCSHorizon, segmentLength, null);
+				pcsHorizon = operatorDensifyByLength.Execute (pcsHorizon, segmentLength, null);
 			}
 			PeHorizon.Delete (horizons);
 			// Only the polygon horizon is accelerated. The envelope horizon is not.
 			if (isPolygon) {
-				OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Intersection).AccelerateGeometry (pCSHorizon, null, GeometryAccelerationDegree.enumMedium);
+				OperatorFactoryLocal.GetInstance ().GetOperator (Operator.OperatorType.Intersection).AccelerateGeometry (pcsHorizon, null, GeometryAccelerationDegree.enumMedium);
 			}
 			using (new ScopedAutoLock (this.m_criSec)) {
-				this.m_pcsHorizon = pCSHorizon;
+				this.m_pcsHorizon = pcsHorizon;
 			}
-			return pCSHorizon;
+			return pcsHorizon;
 		}
 
 		public Point2D GetPole (bool south)
@@ -402,8 +402,8 @@ namespace aldeVio
 				}
 				throw new GeometryException (GeometryException.Reason.internal_error);
 			}
-			PePCSInfo pCSInfo = this.GetPCSInfo ();
-			return Envelope2D.Construct (pCSInfo.getDomainMinx (), pCSInfo.getDomainMiny (), pCSInfo.getDomainMaxx (), pCSInfo.getDomainMaxy ());
+			PePCSInfo pcsInfo = this.GetPCSInfo ();
+			return Envelope2D.Construct (pcsInfo.getDomainMinx (), pcsInfo.getDomainMiny (), pcsInfo.getDomainMaxx (), pcsInfo.getDomainMaxy ());
 		}
 
 		public PePCSInfo GetPCSInfo ()
