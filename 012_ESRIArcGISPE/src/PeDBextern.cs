@@ -563,17 +563,17 @@ namespace ESRI.ArcGIS.PE
 						case 1:
 						{
 							PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
-							PeFactoryObj peFactoryObj2 = new PeFactoryObj(objtype);
-							peFactoryObj2.mHdr.setCode(peDatabaseKeyCode.code, null, null);
-							position = peDBexternData.vec_data.BinarySearch(peFactoryObj2, new PeDBextern.PeDBexternCompareCode());
+							PeFactoryObj probe = new PeFactoryObj(objtype);
+							probe.mHdr.setCode(peDatabaseKeyCode.code, null, null);
+							position = peDBexternData.vec_data.BinarySearch(probe, new PeDBextern.PeDBexternCompareCode());
 							break;
 						}
 						case 2:
 						{
 							PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
-							PeFactoryObj peFactoryObj3 = new PeFactoryObj(objtype);
-							peFactoryObj3.mHdr.setName(peDatabaseKeyName.name);
-							position = peDBexternData.vec_data.BinarySearch(peFactoryObj3, new PeDBextern.PeDBexternCompareName());
+							PeFactoryObj probe = new PeFactoryObj(objtype);
+							probe.mHdr.setName(peDatabaseKeyName.name);
+							position = peDBexternData.vec_data.BinarySearch(probe, new PeDBextern.PeDBexternCompareName());
 							break;
 						}
 						case 3:

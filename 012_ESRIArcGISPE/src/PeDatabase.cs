@@ -374,14 +374,14 @@ namespace ESRI.ArcGIS.PE
 					}
 				}
 			}
-			PeDatabaseInfo peDatabaseInfo2 = new PeDatabaseInfo(def);
-			if (peDatabaseInfo2 == null)
+			PeDatabaseInfo opened = new PeDatabaseInfo(def);
+			if (opened == null)
 			{
 				return -1;
 			}
 			PeDatabase.dbInit = true;
 			PeDatabase.setupLangs();
-			return PeDatabase.Load(peDatabaseInfo2);
+			return PeDatabase.Load(opened);
 		}
 
 		/// <summary>
@@ -608,11 +608,11 @@ namespace ESRI.ArcGIS.PE
 								// key, not objtype.
 								type = (key as PeDatabaseKeyTypeCode).type;
 							}
-							PeDatabaseKeyCode key2 = new PeDatabaseKeyCode(peFactoryObj.mHdr.getCode());
-							PeFactoryObj peFactoryObj2 = peDatabaseInfo.Search(type, 3, key2, 1);
-							if (peFactoryObj2 != null)
+							PeDatabaseKeyCode codeKey = new PeDatabaseKeyCode(peFactoryObj.mHdr.getCode());
+							PeFactoryObj deprecation = peDatabaseInfo.Search(type, 3, codeKey, 1);
+							if (deprecation != null)
 							{
-								peFactoryObj.mHdr.setStatus((peFactoryObj2 as PeFactoryObjDeprecated).status);
+								peFactoryObj.mHdr.setStatus((deprecation as PeFactoryObjDeprecated).status);
 							}
 							else if (peFactoryObj.mHdr.getStatus() == 0)
 							{
@@ -637,13 +637,13 @@ namespace ESRI.ArcGIS.PE
 
 		public static int copyObj(int dbinp, int dbout, int objtype, int code, bool recurse)
 		{
-			PeDatabaseInfo peDatabaseInfo = PeDatabase.findDB(dbinp);
-			PeDatabaseInfo peDatabaseInfo2 = PeDatabase.findDB(dbout);
-			if (peDatabaseInfo == null || peDatabaseInfo2 == null)
+			PeDatabaseInfo inputDb = PeDatabase.findDB(dbinp);
+			PeDatabaseInfo outputDb = PeDatabase.findDB(dbout);
+			if (inputDb == null || outputDb == null)
 			{
 				return -1;
 			}
-			return PeDatabaseObj.copy(peDatabaseInfo, peDatabaseInfo2, objtype, code, recurse);
+			return PeDatabaseObj.copy(inputDb, outputDb, objtype, code, recurse);
 		}
 	}
 }
