@@ -110,7 +110,7 @@ namespace ESRI.ArcGIS.PE
 		{
 			for (int i = 0; i < count; i++)
 			{
-				PeFactoryObj peFactoryObj = ext.Index(objtype, 1, i);
+				PeFactoryObj peFactoryObj = ext.Index(objtype, PeDatabase.DB_REC_OBJ, i);
 				if (peFactoryObj != null)
 				{
 					list.Add(peFactoryObj);
@@ -118,7 +118,7 @@ namespace ESRI.ArcGIS.PE
 			}
 			// This object type is keyed by type and code, so it needs its own sort order to match
 			// key type 3 in Search.
-			if (objtype == 16777216)
+			if (objtype == PeDefs.PE_TYPE_METADATA)
 			{
 				list.Sort(new PeDBextern.PeDBexternCompareTypeCode());
 				return;
@@ -129,7 +129,7 @@ namespace ESRI.ArcGIS.PE
 		{
 			for (int i = 0; i < count; i++)
 			{
-				PeFactoryObjCodechange peFactoryObjCodechange = (PeFactoryObjCodechange)ext.Index(objtype, 2, i);
+				PeFactoryObjCodechange peFactoryObjCodechange = (PeFactoryObjCodechange)ext.Index(objtype, PeDatabase.DB_REC_CHG, i);
 				if (peFactoryObjCodechange != null)
 				{
 					list.Add(peFactoryObjCodechange);
@@ -141,7 +141,7 @@ namespace ESRI.ArcGIS.PE
 		{
 			for (int i = 0; i < count; i++)
 			{
-				PeFactoryObjDeprecated peFactoryObjDeprecated = (PeFactoryObjDeprecated)ext.Index(objtype, 3, i);
+				PeFactoryObjDeprecated peFactoryObjDeprecated = (PeFactoryObjDeprecated)ext.Index(objtype, PeDatabase.DB_REC_DEP, i);
 				if (peFactoryObjDeprecated != null)
 				{
 					list.Add(peFactoryObjDeprecated);
@@ -153,7 +153,7 @@ namespace ESRI.ArcGIS.PE
 		{
 			for (int i = 0; i < count; i++)
 			{
-				PeFactoryObjSynonym peFactoryObjSynonym = (PeFactoryObjSynonym)ext.Index(objtype, 4, i);
+				PeFactoryObjSynonym peFactoryObjSynonym = (PeFactoryObjSynonym)ext.Index(objtype, PeDatabase.DB_REC_SYN, i);
 				if (peFactoryObjSynonym != null)
 				{
 					list.Add(peFactoryObjSynonym);
@@ -169,10 +169,10 @@ namespace ESRI.ArcGIS.PE
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
 			List<PeDBextern.PeDBexternData> list = (List<PeDBextern.PeDBexternData>)db.dbReservedObj;
-			int dataCount = peDatabaseInfo.Count(objtype, 1);
-			int chgCount = peDatabaseInfo.Count(objtype, 2);
-			int depCount = peDatabaseInfo.Count(objtype, 3);
-			int synCount = peDatabaseInfo.Count(objtype, 4);
+			int dataCount = peDatabaseInfo.Count(objtype, PeDatabase.DB_REC_OBJ);
+			int chgCount = peDatabaseInfo.Count(objtype, PeDatabase.DB_REC_CHG);
+			int depCount = peDatabaseInfo.Count(objtype, PeDatabase.DB_REC_DEP);
+			int synCount = peDatabaseInfo.Count(objtype, PeDatabase.DB_REC_SYN);
 			// An object type with no records of any kind gets no entry, so findData returns null
 			// for it and every call goes to the database.
 			if (dataCount != 0 || chgCount != 0 || depCount != 0 || synCount != 0)
@@ -241,7 +241,7 @@ namespace ESRI.ArcGIS.PE
 		}
 		private static void checkLock(PeDatabaseInfo db)
 		{
-			if ((db.dbMode & 2) != 0)
+			if ((db.dbMode & PeDatabase.DB_MODE_MUTEX) != 0)
 			{
 				PeDBextern.Lock(db);
 			}
@@ -251,7 +251,7 @@ namespace ESRI.ArcGIS.PE
 		}
 		private static void checkUnlock(PeDatabaseInfo db)
 		{
-			if ((db.dbMode & 2) != 0)
+			if ((db.dbMode & PeDatabase.DB_MODE_MUTEX) != 0)
 			{
 				PeDBextern.Unlock(db);
 			}
@@ -283,17 +283,17 @@ namespace ESRI.ArcGIS.PE
 			db.dbVerRelease = peDatabaseInfo.dbVerRelease;
 			// In writable mode (bit 1) both caching bits (16 and 32) are cleared and bit 2 is set,
 			// so a writable database is never cached.
-			if ((db.dbMode & 1) != 0)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) != 0)
 			{
 				db.dbMode &= -33;
 				db.dbMode &= -17;
-				db.dbMode |= 2;
+				db.dbMode |= PeDatabase.DB_MODE_MUTEX;
 			}
 			// Bit 16 loads all records now; bit 32 only creates the entries and fills them on
 			// demand. In both cases the object type bits are read from the same dbMode word.
-			if ((db.dbMode & 32) != 0 || (db.dbMode & 16) != 0)
+			if ((db.dbMode & PeDatabase.DB_MODE_LOADLAZY) != 0 || (db.dbMode & PeDatabase.DB_MODE_LOADDATA) != 0)
 			{
-				bool doLoad = (db.dbMode & 16) != 0;
+				bool doLoad = (db.dbMode & PeDatabase.DB_MODE_LOADDATA) != 0;
 				List<PeDBextern.PeDBexternData> value = new List<PeDBextern.PeDBexternData>();
 				db.dbReservedObj = value;
 				// Stops at bit 30 so that 1 << i stays a positive int; each set bit names one
@@ -335,7 +335,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Create(PeDatabaseInfo db, int objtype, int rectype)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -351,7 +351,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Delete(PeDatabaseInfo db, int objtype, int rectype)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -367,7 +367,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Flush(PeDatabaseInfo db, int objtype, int rectype)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -383,7 +383,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Addrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -399,7 +399,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Updrec(PeDatabaseInfo db, int objtype, int rectype, PeFactoryObj obj)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -415,7 +415,7 @@ namespace ESRI.ArcGIS.PE
 		internal static int Delrec(PeDatabaseInfo db, int objtype, int rectype, PeDatabaseKey key)
 		{
 			PeDatabaseInfo peDatabaseInfo = (PeDatabaseInfo)db.dbData;
-			if ((db.dbMode & 1) == 0 || peDatabaseInfo == null)
+			if ((db.dbMode & PeDatabase.DB_MODE_WRITE) == 0 || peDatabaseInfo == null)
 			{
 				return -1;
 			}
@@ -444,13 +444,13 @@ namespace ESRI.ArcGIS.PE
 			{
 				switch (rectype)
 				{
-				case 1:
+				case PeDatabase.DB_REC_OBJ:
 					return peDBexternData.num_data;
-				case 2:
+				case PeDatabase.DB_REC_CHG:
 					return peDBexternData.num_chgs;
-				case 3:
+				case PeDatabase.DB_REC_DEP:
 					return peDBexternData.num_deps;
-				case 4:
+				case PeDatabase.DB_REC_SYN:
 					return peDBexternData.num_syns;
 				}
 			}
@@ -473,7 +473,7 @@ namespace ESRI.ArcGIS.PE
 				PeDBextern.Lock(db);
 				switch (rectype)
 				{
-				case 1:
+				case PeDatabase.DB_REC_OBJ:
 					// A count that differs from the list size means the list was lazily allocated
 					// or only partly filled, so it is rebuilt in full before indexing.
 					if (peDBexternData.num_data != peDBexternData.vec_data.Count)
@@ -488,7 +488,7 @@ namespace ESRI.ArcGIS.PE
 						peFactoryObj = peDBexternData.vec_data[index];
 					}
 					break;
-				case 2:
+				case PeDatabase.DB_REC_CHG:
 					if (peDBexternData.num_chgs != peDBexternData.vec_chgs.Count)
 					{
 						peDBexternData.vec_chgs.Clear();
@@ -499,7 +499,7 @@ namespace ESRI.ArcGIS.PE
 						peFactoryObj = peDBexternData.vec_chgs[index];
 					}
 					break;
-				case 3:
+				case PeDatabase.DB_REC_DEP:
 					if (peDBexternData.num_deps != peDBexternData.vec_deps.Count)
 					{
 						peDBexternData.vec_deps.Clear();
@@ -510,7 +510,7 @@ namespace ESRI.ArcGIS.PE
 						peFactoryObj = peDBexternData.vec_deps[index];
 					}
 					break;
-				case 4:
+				case PeDatabase.DB_REC_SYN:
 					if (peDBexternData.num_syns != peDBexternData.vec_syns.Count)
 					{
 						peDBexternData.vec_syns.Clear();
@@ -553,14 +553,14 @@ namespace ESRI.ArcGIS.PE
 				PeDBextern.Lock(db);
 				switch (rectype)
 				{
-				case 1:
+				case PeDatabase.DB_REC_OBJ:
 					recordCount = peDBexternData.num_data;
 					cachedCount = peDBexternData.vec_data.Count;
 					if (cachedCount > 0)
 					{
 						switch (keytype)
 						{
-						case 1:
+						case PeDatabase.DB_KEY_CODE:
 						{
 							PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
 							PeFactoryObj probe = new PeFactoryObj(objtype);
@@ -568,7 +568,7 @@ namespace ESRI.ArcGIS.PE
 							position = peDBexternData.vec_data.BinarySearch(probe, new PeDBextern.PeDBexternCompareCode());
 							break;
 						}
-						case 2:
+						case PeDatabase.DB_KEY_NAME:
 						{
 							PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
 							PeFactoryObj probe = new PeFactoryObj(objtype);
@@ -576,7 +576,7 @@ namespace ESRI.ArcGIS.PE
 							position = peDBexternData.vec_data.BinarySearch(probe, new PeDBextern.PeDBexternCompareName());
 							break;
 						}
-						case 3:
+						case PeDatabase.DB_KEY_TYPECODE:
 						{
 							PeDatabaseKeyTypeCode peDatabaseKeyTypeCode = (PeDatabaseKeyTypeCode)key;
 							PeFactoryObjMetadata peFactoryObjMetadata = new PeFactoryObjMetadata();
@@ -592,7 +592,7 @@ namespace ESRI.ArcGIS.PE
 						}
 					}
 					break;
-				case 2:
+				case PeDatabase.DB_REC_CHG:
 				{
 					recordCount = peDBexternData.num_chgs;
 					cachedCount = peDBexternData.vec_chgs.Count;
@@ -616,7 +616,7 @@ namespace ESRI.ArcGIS.PE
 					}
 					break;
 				}
-				case 3:
+				case PeDatabase.DB_REC_DEP:
 				{
 					recordCount = peDBexternData.num_deps;
 					cachedCount = peDBexternData.vec_deps.Count;
@@ -632,7 +632,7 @@ namespace ESRI.ArcGIS.PE
 					}
 					break;
 				}
-				case 4:
+				case PeDatabase.DB_REC_SYN:
 				{
 					recordCount = peDBexternData.num_syns;
 					cachedCount = peDBexternData.vec_syns.Count;
@@ -665,16 +665,16 @@ namespace ESRI.ArcGIS.PE
 			PeDBextern.checkUnlock(db);
 			// Caches a hit by appending and resorting the whole list. A record found again after a
 			// partial load can appear twice.
-			if (peFactoryObj != null && peDBexternData != null && (db.dbMode & 32) != 0)
+			if (peFactoryObj != null && peDBexternData != null && (db.dbMode & PeDatabase.DB_MODE_LOADLAZY) != 0)
 			{
 				PeDBextern.Lock(db);
 				switch (rectype)
 				{
-				case 1:
+				case PeDatabase.DB_REC_OBJ:
 					peDBexternData.vec_data.Add(peFactoryObj);
 					// The sort order is chosen from keytype, so it must agree with the order
 					// loadData used for this object type.
-					if (keytype == 3)
+					if (keytype == PeDatabase.DB_KEY_TYPECODE)
 					{
 						peDBexternData.vec_data.Sort(new PeDBextern.PeDBexternCompareTypeCode());
 					}
@@ -683,15 +683,15 @@ namespace ESRI.ArcGIS.PE
 						peDBexternData.vec_data.Sort(new PeDBextern.PeDBexternCompareCode());
 					}
 					break;
-				case 2:
+				case PeDatabase.DB_REC_CHG:
 					peDBexternData.vec_chgs.Add((PeFactoryObjCodechange)peFactoryObj);
 					peDBexternData.vec_chgs.Sort(new PeDBextern.PeDBexternCompareCodechange());
 					break;
-				case 3:
+				case PeDatabase.DB_REC_DEP:
 					peDBexternData.vec_deps.Add((PeFactoryObjDeprecated)peFactoryObj);
 					peDBexternData.vec_deps.Sort(new PeDBextern.PeDBexternCompareDeprecated());
 					break;
-				case 4:
+				case PeDatabase.DB_REC_SYN:
 					peDBexternData.vec_syns.Add((PeFactoryObjSynonym)peFactoryObj);
 					peDBexternData.vec_syns.Sort(new PeDBextern.PeDBexternCompareSynonym());
 					break;

@@ -165,9 +165,9 @@ namespace ESRI.ArcGIS.PE
 			peDatabaseInfo.dbID = PeDatabase.dbCurID;
 			// A writable database gets the MUTEX bit and loses LOADLAZY (-33 clears 32) and
 			// LOADDATA (-17 clears 16).
-			if ((peDatabaseInfo.dbMode & 1) != 0)
+			if ((peDatabaseInfo.dbMode & PeDatabase.DB_MODE_WRITE) != 0)
 			{
-				peDatabaseInfo.dbMode |= 2;
+				peDatabaseInfo.dbMode |= PeDatabase.DB_MODE_MUTEX;
 				peDatabaseInfo.dbMode &= -33;
 				peDatabaseInfo.dbMode &= -17;
 			}
@@ -326,7 +326,7 @@ namespace ESRI.ArcGIS.PE
 			{
 				return null;
 			}
-			return new PeDatabaseDef(peDatabaseInfo.dbModule, peDatabaseInfo.dbName, peDatabaseInfo.dbUopt, peDatabaseInfo.dbLang, peDatabaseInfo.dbMask, peDatabaseInfo.dbMode & 496, peDatabaseInfo.dbStatus, peDatabaseInfo.dbAuthName, peDatabaseInfo.dbAuthVersion);
+			return new PeDatabaseDef(peDatabaseInfo.dbModule, peDatabaseInfo.dbName, peDatabaseInfo.dbUopt, peDatabaseInfo.dbLang, peDatabaseInfo.dbMask, peDatabaseInfo.dbMode & PeDatabase.DB_MODE_USERMASK, peDatabaseInfo.dbStatus, peDatabaseInfo.dbAuthName, peDatabaseInfo.dbAuthVersion);
 		}
 
 		public static int getMode(int id)
@@ -368,7 +368,7 @@ namespace ESRI.ArcGIS.PE
 				for (int i = 0; i < PeDatabase.dbList.Count; i++)
 				{
 					PeDatabaseInfo peDatabaseInfo = PeDatabase.dbList[i];
-					if (peDatabaseInfo.dbModule.Equals(def.dbModule) && (peDatabaseInfo.dbName.Equals(def.dbName) || (peDatabaseInfo.dbMode & 4) != 0) && peDatabaseInfo.dbLang.Equals(def.dbLang))
+					if (peDatabaseInfo.dbModule.Equals(def.dbModule) && (peDatabaseInfo.dbName.Equals(def.dbName) || (peDatabaseInfo.dbMode & PeDatabase.DB_MODE_NONAME) != 0) && peDatabaseInfo.dbLang.Equals(def.dbLang))
 					{
 						return peDatabaseInfo.dbID;
 					}
@@ -599,17 +599,17 @@ namespace ESRI.ArcGIS.PE
 						// For object records, deprecation status comes from the same database's
 						// deprecation record under the object's code. With no such record, status
 						// 0 falls back to the database default.
-						if (rectype == 1)
+						if (rectype == PeDatabase.DB_REC_OBJ)
 						{
 							int type = objtype;
-							if (keytype == 3)
+							if (keytype == PeDatabase.DB_KEY_TYPECODE)
 							{
 								// With a type-code key the deprecation lookup uses the type in the
 								// key, not objtype.
 								type = (key as PeDatabaseKeyTypeCode).type;
 							}
 							PeDatabaseKeyCode codeKey = new PeDatabaseKeyCode(peFactoryObj.mHdr.getCode());
-							PeFactoryObj deprecation = peDatabaseInfo.Search(type, 3, codeKey, 1);
+							PeFactoryObj deprecation = peDatabaseInfo.Search(type, PeDatabase.DB_REC_DEP, codeKey, PeDatabase.DB_KEY_CODE);
 							if (deprecation != null)
 							{
 								peFactoryObj.mHdr.setStatus((deprecation as PeFactoryObjDeprecated).status);
@@ -621,7 +621,7 @@ namespace ESRI.ArcGIS.PE
 						}
 						return peFactoryObj;
 					}
-					if ((peDatabaseInfo.dbMode & 64) != 0)
+					if ((peDatabaseInfo.dbMode & PeDatabase.DB_MODE_RESTRICT) != 0)
 					{
 						return null;
 					}
