@@ -528,18 +528,18 @@ namespace aldeVio
             GeographicTransformationImpl geographicTransformationImpl = (GeographicTransformationImpl)other;
             if (0 >= GetID() || GetID() != geographicTransformationImpl.GetID())
             {
-                GeogtranWrapper geogtranWrapper = geographicTransformationImpl.m_geogTranWrapper;
-                PeGeogtran peGeogtran;
-                if (geogtranWrapper != null)
+                GeogtranWrapper otherWrapper = geographicTransformationImpl.m_geogTranWrapper;
+                PeGeogtran otherGeogtran;
+                if (otherWrapper != null)
                 {
-                    peGeogtran = geogtranWrapper.m_geogTran;
+                    otherGeogtran = otherWrapper.m_geogTran;
                 }
                 else
                 {
-                    peGeogtran = null;
+                    otherGeogtran = null;
                 }
-                GeogtranWrapper geogtranWrapper2 = m_geogTranWrapper;
-                if (!(((geogtranWrapper2 != null) ? geogtranWrapper2.m_geogTran : null).isEqual(peGeogtran)))
+                GeogtranWrapper thisWrapper = m_geogTranWrapper;
+                if (!(((thisWrapper != null) ? thisWrapper.m_geogTran : null).isEqual(otherGeogtran)))
                 {
                     return false;
                 }

@@ -128,16 +128,16 @@ namespace aldeVio
 					double flattening = spheroid.getFlattening ();
 					double axis = spheroid.getAxis ();
 					Point2D point2D = default(Point2D);
-					PeDouble peDouble = new PeDouble ();
-					PeDouble peDouble2 = new PeDouble ();
+					PeDouble lon = new PeDouble ();
+					PeDouble lat = new PeDouble ();
 					// Measures a 1 mm geodesic step east (azimuth pi/2) from lat 0, lon 0. (2 - f)
 					// * f is the eccentricity squared from the flattening. The resulting offset is
 					// converted to this system's units, and its length is the result.
-					PeLineType.geodesic_coordinate (axis, (2.0 - flattening) * flattening, 0.0, 0.0, 0.001, 1.5707963267948966, peDouble, peDouble2);
-					double val = peDouble.val * unitsPerRadian;
-					double val2 = peDouble2.val * unitsPerRadian;
-					point2D.x = val;
-					point2D.y = val2;
+					PeLineType.geodesic_coordinate (axis, (2.0 - flattening) * flattening, 0.0, 0.0, 0.001, 1.5707963267948966, lon, lat);
+					double x = lon.val * unitsPerRadian;
+					double y = lat.val * unitsPerRadian;
+					point2D.x = x;
+					point2D.y = y;
 					oneMillimeter = point2D.Length ();
 				}
 				System.Diagnostics.Debug.Assert (oneMillimeter != 0.0);
