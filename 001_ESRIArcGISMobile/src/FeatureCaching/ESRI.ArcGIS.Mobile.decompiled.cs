@@ -183,33 +183,33 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 		FeatureSourceColumnMapping = new List<int>(columnNames.Count);
 		Columns = new List<SourceDataColumn>(columnNames.Count);
 		int i = 0;
-		int num = 0;
+		int readerIndex = 0;
 		for (; i < columnNames.Count; i++)
 		{
-			string text = columnNames[i];
-			if (string.IsNullOrEmpty(text))
+			string columnName = columnNames[i];
+			if (string.IsNullOrEmpty(columnName))
 			{
 				continue;
 			}
-			int num2 = -1;
+			int sourceIndex = -1;
 			for (int j = 0; j < count; j++)
 			{
-				if (string.Compare(text, columns[j].ColumnName, ignoreCase: true) == 0)
+				if (string.Compare(columnName, columns[j].ColumnName, ignoreCase: true) == 0)
 				{
-					num2 = j;
+					sourceIndex = j;
 					break;
 				}
 			}
-			if (num2 < 0)
+			if (sourceIndex < 0)
 			{
 				throw new ArgumentException(ESRI.ArcGIS.Mobile.Properties.Resources.ArgumentException_InvalidColumn);
 			}
-			// The reader index num counts only added columns, so skipped blanks leave no gap. For
+			// The reader index counts only added columns, so skipped blanks leave no gap. For
 			// example, {"", "NAME"} puts NAME at reader index 0.
-			SetSpecialColumnIndexes(num2, num);
-			FeatureSourceColumnMapping.Add(num2);
-			Columns.Add(columns[num2]);
-			num++;
+			SetSpecialColumnIndexes(sourceIndex, readerIndex);
+			FeatureSourceColumnMapping.Add(sourceIndex);
+			Columns.Add(columns[sourceIndex]);
+			readerIndex++;
 		}
 		// The fid is always exposed. If it was not requested it is appended last, so
 		// "NAME","SHAPE" gives the fid reader index 2.
@@ -228,13 +228,13 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 		FeatureSourceColumnMapping = new List<int>(count);
 		Columns = new List<SourceDataColumn>(count);
 		int i = 0;
-		int num = 0;
+		int readerIndex = 0;
 		for (; i < count; i++)
 		{
-			SetSpecialColumnIndexes(i, num);
+			SetSpecialColumnIndexes(i, readerIndex);
 			FeatureSourceColumnMapping.Add(i);
 			Columns.Add(columns[i]);
-			num++;
+			readerIndex++;
 		}
 	}
 
@@ -385,20 +385,20 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 		{
 			whereClause = QueryFilter.WhereClause;
 		}
-		int[] array;
+		int[] fids;
 		if (QueryFilter.HasFidFilter)
 		{
-			array = new int[QueryFilter.Fids.Count];
-			QueryFilter.Fids.CopyTo(array, 0);
+			fids = new int[QueryFilter.Fids.Count];
+			QueryFilter.Fids.CopyTo(fids, 0);
 		}
 		else
 		{
 			// An empty array stands for no fid filter.
-			array = new int[0];
+			fids = new int[0];
 		}
 		try
 		{
-			ReaderNativeHandle = ESRI.ArcGIS.Mobile.CoreApi.NativeMethods.FeatureSource_CreateFeatureReader(FeatureSource.NativeHandle, _requestedEditState, extent, whereClause, array, LockedRead);
+			ReaderNativeHandle = ESRI.ArcGIS.Mobile.CoreApi.NativeMethods.FeatureSource_CreateFeatureReader(FeatureSource.NativeHandle, _requestedEditState, extent, whereClause, fids, LockedRead);
 			if (ReaderNativeHandle == IntPtr.Zero)
 			{
 				throw new InvalidOperationException();
@@ -456,10 +456,10 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 			return;
 		}
 		Geometry geometry = featureDataRecord.GetGeometry();
-		string text = FeatureSource.GeometryValidationErrorMessage(geometry);
-		if (!string.IsNullOrEmpty(text))
+		string errorMessage = FeatureSource.GeometryValidationErrorMessage(geometry);
+		if (!string.IsNullOrEmpty(errorMessage))
 		{
-			throw new InvalidOperationException(text);
+			throw new InvalidOperationException(errorMessage);
 		}
 		// Null checks use reader column order, and the error message reports that reader index.
 		for (int i = 0; i < Columns.Count; i++)
@@ -590,10 +590,10 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 		dataTable.Columns.Add(SchemaTableColumn.BaseTableName, typeof(string));
 		dataTable.Columns.Add(SchemaTableColumn.BaseColumnName, typeof(string));
 		dataTable.Columns.Add(SchemaTableOptionalColumn.DefaultValue, typeof(object));
-		bool flag = false;
-		bool flag2 = false;
-		bool flag3 = false;
-		bool flag4 = false;
+		bool isReadOnly = false;
+		bool isKey = false;
+		bool isUnique = false;
+		bool isAutoIncrement = false;
 		for (int i = 0; i < FieldCount; i++)
 		{
 			DataColumn dataColumn = Columns[i];
@@ -601,17 +601,17 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 			// auto-increment, whatever the column itself says.
 			if (i == FidColumnIndex || i == GlobalIdColumnIndex)
 			{
-				flag = true;
-				flag2 = true;
-				flag3 = true;
-				flag4 = false;
+				isReadOnly = true;
+				isKey = true;
+				isUnique = true;
+				isAutoIncrement = false;
 			}
 			else
 			{
-				flag = dataColumn.ReadOnly;
-				flag2 = false;
-				flag3 = dataColumn.Unique;
-				flag4 = dataColumn.AutoIncrement;
+				isReadOnly = dataColumn.ReadOnly;
+				isKey = false;
+				isUnique = dataColumn.Unique;
+				isAutoIncrement = dataColumn.AutoIncrement;
 			}
 			DataRow dataRow = dataTable.NewRow();
 			dataRow[SchemaTableColumn.ColumnName] = dataColumn.ColumnName;
@@ -624,11 +624,11 @@ public sealed class FeatureDataReader : IDataReader, IDisposable, IFeatureDataRe
 			dataRow[SchemaTableColumn.ProviderType] = -1;
 			dataRow[SchemaTableColumn.IsLong] = false;
 			dataRow[SchemaTableColumn.AllowDBNull] = dataColumn.AllowDBNull;
-			dataRow[SchemaTableOptionalColumn.IsReadOnly] = flag;
+			dataRow[SchemaTableOptionalColumn.IsReadOnly] = isReadOnly;
 			dataRow[SchemaTableOptionalColumn.IsRowVersion] = false;
-			dataRow[SchemaTableColumn.IsUnique] = flag3;
-			dataRow[SchemaTableColumn.IsKey] = flag2;
-			dataRow[SchemaTableOptionalColumn.IsAutoIncrement] = flag4;
+			dataRow[SchemaTableColumn.IsUnique] = isUnique;
+			dataRow[SchemaTableColumn.IsKey] = isKey;
+			dataRow[SchemaTableOptionalColumn.IsAutoIncrement] = isAutoIncrement;
 			dataRow[SchemaTableOptionalColumn.DefaultValue] = dataColumn.DefaultValue;
 			dataTable.Rows.Add(dataRow);
 		}

@@ -30,7 +30,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
             this._valueString = valueString;
             int count = this._renderer.ColumnNames.Count;
             this._values = new Dictionary<string, object>(count);
-            string[] strArray;
+            string[] parts;
             // With a single column the delimiter is never applied, so the whole string is that
             // column's value even if it contains the delimiter.
             if (count > 1)
@@ -39,31 +39,31 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                 // items. For "A,1" with delimiter "," the result is "A", ",", "1". The delimiter
                 // is escaped, so regex metacharacters in it are matched literally.
                 Regex regex = new Regex("(" + Regex.Escape(this._renderer.ColumnDelimiter) + ")");
-                strArray = regex.Split(valueString);
+                parts = regex.Split(valueString);
             }
             else
             {
-                strArray = new string[] { valueString };
+                parts = new string[] { valueString };
             }
-            int num2 = 0;
-            int num3 = 0;
-            int length = strArray.Length;
-            while (num2 < length)
+            int partIndex = 0;
+            int columnIndex = 0;
+            int length = parts.Length;
+            while (partIndex < length)
             {
                 // Delimiter items are skipped here, so only value items advance the column index.
                 // An empty item between two delimiters still counts as a value.
-                if (string.Compare(strArray[num2], this._renderer.ColumnDelimiter, false) != 0)
+                if (string.Compare(parts[partIndex], this._renderer.ColumnDelimiter, false) != 0)
                 {
                     // More values than columns means a value contained the delimiter. Fewer values
                     // leaves the remaining columns absent from the dictionary.
-                    if (num3 >= count)
+                    if (columnIndex >= count)
                     {
                         throw new InvalidOperationException("Invalid value, verify if the value contains the field delimiter.");
                     }
-                    string columnName = this._renderer.ColumnNames[num3++];
+                    string columnName = this._renderer.ColumnNames[columnIndex++];
                     // The null marker is matched case-insensitively and stored as DBNull.Value
                     // without type conversion.
-                    if (string.Compare(strArray[num2], "<Null>", true) == 0)
+                    if (string.Compare(parts[partIndex], "<Null>", true) == 0)
                     {
                         this._values.Add(columnName, DBNull.Value);
                     }
@@ -74,8 +74,8 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                         {
                             // Conversion uses the invariant culture, so decimals must use "."
                             // whatever the device locale is.
-                            object obj2 = Convert.ChangeType(strArray[num2], column.DataType, CultureInfo.InvariantCulture);
-                            this._values.Add(columnName, obj2);
+                            object convertedValue = Convert.ChangeType(parts[partIndex], column.DataType, CultureInfo.InvariantCulture);
+                            this._values.Add(columnName, convertedValue);
                         }
                         catch
                         {
@@ -85,7 +85,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                         }
                     }
                 }
-                num2++;
+                partIndex++;
             }
         }
 

@@ -713,19 +713,19 @@ namespace ESRI.ArcGIS.Mobile.Geometries
     {
       lock (this)
       {
-        int num = Count + additionalSize;
+        int requiredSize = Count + additionalSize;
         // Grows when the new count would reach the capacity, so there is always at least one free
         // slot after an add.
-        if (num < Items.Length)
+        if (requiredSize < Items.Length)
           return;
 
         // Growth doubles the capacity, starting from 4, or jumps straight to the required size if
         // doubling is not enough; from capacity 4 with 4 items the next add grows it to 8.
-        int num2 = Items.Length == 0 ? 4 : Items.Length << 1;
-        if (num2 < num)
-          num2 = num;
+        int newCapacity = Items.Length == 0 ? 4 : Items.Length << 1;
+        if (newCapacity < requiredSize)
+          newCapacity = requiredSize;
 
-        SetCapacity(num2);
+        SetCapacity(newCapacity);
       }
     }
 
