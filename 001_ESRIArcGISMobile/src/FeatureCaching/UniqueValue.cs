@@ -63,7 +63,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                     string columnName = this._renderer.ColumnNames[columnIndex++];
                     // The null marker is matched case-insensitively and stored as DBNull.Value
                     // without type conversion.
-                    if (string.Compare(parts[partIndex], "<Null>", true) == 0)
+                    if (string.Compare(parts[partIndex], NullString, true) == 0)
                     {
                         this._values.Add(columnName, DBNull.Value);
                     }
