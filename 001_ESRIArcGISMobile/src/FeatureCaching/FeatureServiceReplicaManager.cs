@@ -2676,9 +2676,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
     #region Security
     private void GenerateToken()
     {
-      // TokenCredential is cast to object so the null test is a reference test and cannot go
-      // through any overloaded equality operator.
-      if ((object)TokenCredential == null || _token != null)
+      if (TokenCredential == null || _token != null)
         return;
 
       try
@@ -2698,7 +2696,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         _token = null;
         // Only a 403 from the token service is raised as a TokenCredentialException. Other web
         // failures leave _token null, and requests then go out without a token parameter.
-        if ((object)witch.Response != null && ((HttpWebResponse)witch.Response).StatusCode == HttpStatusCode.Forbidden)
+        if (witch.Response != null && ((HttpWebResponse)witch.Response).StatusCode == HttpStatusCode.Forbidden)
           throw new TokenCredentialException(witch.Message, (int)((HttpWebResponse)witch.Response).StatusCode);
       }
     }
