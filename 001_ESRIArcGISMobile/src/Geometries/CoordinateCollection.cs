@@ -531,9 +531,9 @@ namespace ESRI.ArcGIS.Mobile.Geometries
       // The handler is detached before the slot is overwritten by the shift, while the reference
       // is still at this index.
       DetachCoordinatePropertyChanged(Items[index]);
-      int num = Count - 1;
-      if (index < num)
-        Array.Copy(Items, index + 1, Items, index, num - index);
+      int lastIndex = Count - 1;
+      if (index < lastIndex)
+        Array.Copy(Items, index + 1, Items, index, lastIndex - index);
 
       Count--;
       // Clears the now-unused last slot so the backing array does not keep the removed coordinate
