@@ -1999,7 +1999,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         writer.WriteStartArray();
         writer.WriteStartElement();
 
-        int count3 = 0;
+        int exportedCount = 0;
         foreach (KeyValuePair<int, SyncOption> sourceInfo in featureSources)
         {
           FeatureSource fsource = GetFeatureSource(sourceInfo.Key);
@@ -2026,10 +2026,10 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
           // them.
           if (sourceInfo.Value.SyncDirection != SyncDirection.DownloadOnly)
           {
-            if (count3 > 0)
+            if (exportedCount > 0)
               writer.WriteSeperator();
 
-            count3++;
+            exportedCount++;
 
             writer.WriteElementValue<int>("id", fsource.Id);
             writer.WriteSeperator();
@@ -2691,13 +2691,13 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
         if (_serverCatalog.IsTokenBasedSecurity)
           _token = TokenGenerator.GenerateToken(_serverCatalog.TokenServicesUrl, TokenCredential);
       }
-      catch (WebException witch)
+      catch (WebException ex)
       {
         _token = null;
         // Only a 403 from the token service is raised as a TokenCredentialException. Other web
         // failures leave _token null, and requests then go out without a token parameter.
-        if (witch.Response != null && ((HttpWebResponse)witch.Response).StatusCode == HttpStatusCode.Forbidden)
-          throw new TokenCredentialException(witch.Message, (int)((HttpWebResponse)witch.Response).StatusCode);
+        if (ex.Response != null && ((HttpWebResponse)ex.Response).StatusCode == HttpStatusCode.Forbidden)
+          throw new TokenCredentialException(ex.Message, (int)((HttpWebResponse)ex.Response).StatusCode);
       }
     }
     #endregion

@@ -307,9 +307,9 @@ namespace ESRI.ArcGIS.Mobile.Geometries
     {
       // The reader's base stream is cast to MemoryStream and the whole buffer is taken, so this
       // import only works when the shape sits in a MemoryStream.
-      aldeVio.ByteBuffer esrigeomtemp =  new aldeVio.ByteBuffer((br.BaseStream as MemoryStream).ToArray());
-      aldeVio.OperatorImportFromESRIShape opifesrish = (aldeVio.OperatorImportFromESRIShape)aldeVio.OperatorFactoryLocal.GetInstance().GetOperator(aldeVio.Operator.OperatorType.ImportFromESRIShape);
-      aldeVio.Geometry geom = opifesrish.Execute(0, aldeVio.Geometry.GeometryType.Polygon, esrigeomtemp, null);
+      aldeVio.ByteBuffer byteBuffer =  new aldeVio.ByteBuffer((br.BaseStream as MemoryStream).ToArray());
+      aldeVio.OperatorImportFromESRIShape importOperator = (aldeVio.OperatorImportFromESRIShape)aldeVio.OperatorFactoryLocal.GetInstance().GetOperator(aldeVio.Operator.OperatorType.ImportFromESRIShape);
+      aldeVio.Geometry geom = importOperator.Execute(0, aldeVio.Geometry.GeometryType.Polygon, byteBuffer, null);
       RaiseEvents = false;
       try
       {
@@ -341,14 +341,14 @@ namespace ESRI.ArcGIS.Mobile.Geometries
     {
       aldeVio.Geometry esrigeometry = ((IGeometry)this).ConvertGeometry();
       aldeVio.OperatorExportToESRIShape oEsriShape = (aldeVio.OperatorExportToESRIShape)aldeVio.OperatorFactoryLocal.GetInstance().GetOperator(aldeVio.Operator.OperatorType.ExportToESRIShape);
-      aldeVio.ByteBuffer esriesemtemp = oEsriShape.Execute(0, esrigeometry, null);
-      byte[] esribyteemtemp = new byte[esriesemtemp.Size()];
-      for (int j = 0; j < esribyteemtemp.Length; j++)
+      aldeVio.ByteBuffer esriShapeBuffer = oEsriShape.Execute(0, esrigeometry, null);
+      byte[] buffer = new byte[esriShapeBuffer.Size()];
+      for (int j = 0; j < buffer.Length; j++)
       {
-        esribyteemtemp.SetValue(esriesemtemp.ReadByte(j), j);
+        buffer.SetValue(esriShapeBuffer.ReadByte(j), j);
       }
-      esriesemtemp.Dispose();
-      return esribyteemtemp;      
+      esriShapeBuffer.Dispose();
+      return buffer;      
     }
 
     public override GeometryDimension Dimension
