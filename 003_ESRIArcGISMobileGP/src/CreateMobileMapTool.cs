@@ -480,10 +480,9 @@ namespace ESRI.ArcGIS.Mobile.GP
                 string ampPath = Path.Combine(output, diO.Name + ".amp");
 
                 IGeoProcessorSettings gpSettings = (IGeoProcessorSettings)envMgr;
-                bool overwriteOutput1 = gpSettings.OverwriteOutput;
                 // With overwrite on, the earlier cache folder and .amp are removed first. Any
                 // failure stops the tool with an error, before anything new is written.
-                if (overwriteOutput1)
+                if (gpSettings.OverwriteOutput)
                 {
                     // delete the MobileCache folder if overwrite output is true
                     try
