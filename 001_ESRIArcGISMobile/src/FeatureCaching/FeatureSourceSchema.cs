@@ -619,7 +619,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
                 if (schemaIndex == FidColumnIndex)
                 {
                     // Fixed code written without consulting column.DataType.
-                    binaryWriter.Write((byte)6);
+                    binaryWriter.Write((byte)NativeFieldType.Oid);
                     continue;
                 }
 
