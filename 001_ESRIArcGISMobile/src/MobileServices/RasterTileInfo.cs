@@ -16,7 +16,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         /// The layer is kept so DeleteTile can remove tiles through its handle and raise its
         /// deleted-tile notice.
         /// </summary>
-        private RasterLayer m_rld;
+        private RasterLayer m_layer;
         private Envelope m_extent;
         #endregion
 
@@ -31,7 +31,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         /// <param name="height"></param>
         internal RasterTileInfo(RasterLayer layer, Envelope extent, int width, int height)
         {
-            m_rld = layer;
+            m_layer = layer;
             var size = new Size(width, height);
             // This object owns the native handle and frees it in Dispose. The handle is zero if
             // creation failed, which makes IsValid false.
@@ -45,7 +45,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
         /// <param name="level"></param>
         internal RasterTileInfo(RasterLayer layer, int level)
         {
-            m_rld = layer;
+            m_layer = layer;
             m_nativeHandle = NativeMethods.RasterLayer_CreateFullsizeUpdateInfo(layer.NativeHandle, level);
         }
 
@@ -94,11 +94,11 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
             if (!IsValid)
                 return false;
 
-            bool retVal = NativeMethods.RasterLayer_RemoveRasterTiles(m_rld.NativeHandle, this.NativeHandle);
+            bool retVal = NativeMethods.RasterLayer_RemoveRasterTiles(m_layer.NativeHandle, this.NativeHandle);
 
             // The layer is told of the deletion only when the native removal succeeds.
             if (retVal)
-                m_rld.InvokeDeletedTile(this);
+                m_layer.InvokeDeletedTile(this);
 
             return retVal;
         }
