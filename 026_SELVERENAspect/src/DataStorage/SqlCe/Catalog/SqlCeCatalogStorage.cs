@@ -502,54 +502,54 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
 
         public bool DoesAdditionalInfoFieldExist(string partTypeName, string additionalInfoFieldName)
         {
-            bool flag;
+            bool exists;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
             {
                 using (SqlCeResultSet matchingResultSet = base.GetMatchingResultSet(sqlCeCommand, "AdditionalInfoFields", "PK_AdditionalInfoFields", new object[] { additionalInfoFieldName, partTypeName }))
                 {
-                    flag = matchingResultSet.Read();
+                    exists = matchingResultSet.Read();
                 }
             }
-            return flag;
+            return exists;
         }
 
         public bool DoesCategoryExist(CatalogAttributeKey catalogAttribute)
         {
-            bool flag;
+            bool exists;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
             {
                 using (SqlCeResultSet matchingResultSet = base.GetMatchingResultSet(sqlCeCommand, "Categories", "PK_Categories", new object[] { catalogAttribute.CategoryName, catalogAttribute.PartTypeName }))
                 {
-                    flag = matchingResultSet.Read();
+                    exists = matchingResultSet.Read();
                 }
             }
-            return flag;
+            return exists;
         }
 
         public bool DoesCategoryValueExist(Key partKey, CatalogAttributeKey catalogAttributeKey)
         {
-            bool flag;
+            bool exists;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
             {
                 using (SqlCeResultSet matchingResultSet = base.GetMatchingResultSet(sqlCeCommand, "CategoryValues", "PK_CategoryValues", new object[] { partKey.Id, partKey.ClientId, catalogAttributeKey.CategoryName, catalogAttributeKey.PartTypeName }))
                 {
-                    flag = matchingResultSet.Read();
+                    exists = matchingResultSet.Read();
                 }
             }
-            return flag;
+            return exists;
         }
 
         public bool DoesPartTypeExist(string partTypeName)
         {
-            bool flag;
+            bool exists;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
             {
                 using (SqlCeResultSet matchingResultSet = base.GetMatchingResultSet(sqlCeCommand, "PartTypes", "PK_PartTypes", new object[] { partTypeName }))
                 {
-                    flag = matchingResultSet.Read();
+                    exists = matchingResultSet.Read();
                 }
             }
-            return flag;
+            return exists;
         }
 
         public IList<InFieldAttribute> GetAdditionalInfoFields(string partTypeName)
