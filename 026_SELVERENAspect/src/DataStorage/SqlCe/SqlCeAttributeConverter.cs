@@ -87,7 +87,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe
             else
             {
                 // A null value is stored as DBNull.
-                object value = attribute.GetValue() ?? (object)System.DBNull.Value;
+                object value = attribute.GetValue() ?? System.DBNull.Value;
                 record[InheritedValueOrdinal] = value;
             }
 
@@ -138,7 +138,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe
             }
             else
             {
-                object value = attribute.GetValue() ?? (object)System.DBNull.Value;
+                object value = attribute.GetValue() ?? System.DBNull.Value;
                 resultSet.SetValue(InheritedValueOrdinal, value);
             }
 
