@@ -83,7 +83,7 @@ namespace SELVEREN.Aspect.Mobile.Views
       scrollBar.UpButtonHeight = scrollBarButtonHeight;
       // Leaves a 1-pixel gap above and below the thumb and no side margin.
       scrollBar.ThumbMargins = new Resco.Controls.ScrollBar.MarginPadding(
-          (int)0, (int)verticalMargin, (int)0, (int)verticalMargin);
+          0, verticalMargin, 0, verticalMargin);
     }
 
     private void WhenFormIsLoaded(object sender, EventArgs e)
