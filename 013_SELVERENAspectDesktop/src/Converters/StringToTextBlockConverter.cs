@@ -87,8 +87,8 @@ namespace SELVEREN.Aspect.Desktop.Converters
                 // original text is kept in order around each link.
                 if (match.Index != lastPosition)
                 {
-                    var value2 = content.Substring(lastPosition, match.Index - lastPosition);
-                    textBlock.Inlines.Add(new Run(value2));
+                    var plainText = content.Substring(lastPosition, match.Index - lastPosition);
+                    textBlock.Inlines.Add(new Run(plainText));
                 }
 
                 try

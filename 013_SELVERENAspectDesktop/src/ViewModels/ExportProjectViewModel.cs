@@ -182,11 +182,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
             {
                 return;
             }
-            object value, value2;
-            bundle.TryGetValue(EXPORT_TYPE_KEY, out value2);
-            if (value2 is ExportFileType)
+            object partTypes, exportType;
+            bundle.TryGetValue(EXPORT_TYPE_KEY, out exportType);
+            if (exportType is ExportFileType)
             {
-                SetExportFileType((ExportFileType)value2);
+                SetExportFileType((ExportFileType)exportType);
             }
             // Adds " - 2", " - 3" and so on until no such directory exists, giving up after " -
             // 11". The extension is appended to the file name, so it checks a folder such as
@@ -201,24 +201,24 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     break;
                 }
             }
-            bundle.TryGetValue(VISIBLE_PART_TYPES_KEY, out value);
+            bundle.TryGetValue(VISIBLE_PART_TYPES_KEY, out partTypes);
             // Coverages are only read when part types came in as strings; if not,
             // ExportCoverageList keeps its earlier value.
-            if (value is IEnumerable<string>)
+            if (partTypes is IEnumerable<string>)
             {
-                object value3;
-                bundle.TryGetValue(VISIBLE_COVERAGES_KEY, out value3);
-                if (value3 is IEnumerable<string>)
+                object coverages;
+                bundle.TryGetValue(VISIBLE_COVERAGES_KEY, out coverages);
+                if (coverages is IEnumerable<string>)
                 {
-                    ExportCoverageList = (IEnumerable<string>) value3;
+                    ExportCoverageList = (IEnumerable<string>) coverages;
                 }
                 else
                 {
                     ExportCoverageList = null;
                 }
-                ExportPartTypeList = value as IEnumerable<string>;
+                ExportPartTypeList = partTypes as IEnumerable<string>;
                 // Each part type goes on its own tooltip line; non-string items are skipped.
-                foreach (var o in (IEnumerable)value)
+                foreach (var o in (IEnumerable)partTypes)
                 {
                     var s = o as string;
                     if (s != null)
@@ -233,9 +233,9 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                         }
                     }
                 }
-                if (value3 != null)
+                if (coverages != null)
                 {
-                    foreach (var o in (IEnumerable)value3)
+                    foreach (var o in (IEnumerable)coverages)
                     {
                         // Coverage names get " Coverage" added unless they already contain the
                         // word in any case, so "Roads" shows as "Roads Coverage".

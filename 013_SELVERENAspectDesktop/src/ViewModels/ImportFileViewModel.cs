@@ -61,14 +61,14 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 		/// <param name="bundle">Each lightbox can be passed specific information; this is called the input argument.</param>
 		protected override void OnReset(Dictionary<string, object> bundle)
 		{
-			object value1;
-			bundle.TryGetValue(LAYER_MANAGER_KEY, out value1);
+			object layerManager;
+			bundle.TryGetValue(LAYER_MANAGER_KEY, out layerManager);
 
-			object value2;
-			bundle.TryGetValue(MAP_KEY, out value2);
+			object map;
+			bundle.TryGetValue(MAP_KEY, out map);
 
-			_layerManager = value1 as MultiLayerManager;
-			_map = value2 as Map;
+			_layerManager = layerManager as MultiLayerManager;
+			_map = map as Map;
 
 			// A bundle without both a layer manager and a map hides the lightbox instead of
 			// throwing later.
