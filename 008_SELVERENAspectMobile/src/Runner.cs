@@ -365,8 +365,7 @@ namespace SELVEREN.Aspect.Mobile
                 if (_mutex == IntPtr.Zero)
                     throw new ApplicationException("Failure creating mutex: " + Marshal.GetLastWin32Error().ToString("X"));
 
-                // 183 = ERROR_ALREADY_EXISTS
-                if (Marshal.GetLastWin32Error() != 183)
+                if (Marshal.GetLastWin32Error() != NativeMethods.NATIVE_ERROR_ALREADY_EXISTS)
                     return _mutex;
 
 
