@@ -741,10 +741,10 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     {
                         LabelGraphic labelGr = layer.LabelsLayer.FindGraphic(feature.Key);
                         SpatialFeatureGraphic partGr = _layerManager.FindPartGraphicFromProjectPart(feature);
-                        FilterableLayer layer1 = layer.FeaturesLayer;
+                        FilterableLayer featuresLayer = layer.FeaturesLayer;
                         // Parts whose graphic is currently filtered out of the features layer are
                         // skipped, so the list matches what the map shows.
-                        if(layer1 != null && !layer1.VisibleGraphics.ContainsKey(feature.Key))
+                        if(featuresLayer != null && !featuresLayer.VisibleGraphics.ContainsKey(feature.Key))
                             continue;
                         // A part is kept when either its label or its own geometry falls inside
                         // the view. For example, a line running off screen whose label is still

@@ -1024,27 +1024,27 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 }
             }
 
-            List<string> stringList1;
-            List<string> stringList2;
+            List<string> visiblePartTypeNames;
+            List<string> visibleCoverages;
             // These lists are computed before the switch. The GDB path computes them again inside
             // StartGdbExporterApp.
-            GetVisiblePartData(out stringList1, out stringList2);
+            GetVisiblePartData(out visiblePartTypeNames, out visibleCoverages);
 
             switch (selected)
             {
                 case SHAPE_FILE:
                     {
-                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Shape, stringList1, stringList2));
+                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Shape, visiblePartTypeNames, visibleCoverages));
                         break;
                     }
                 case KML_FILE:
                     {
-                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Kml, stringList1, stringList2));
+                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Kml, visiblePartTypeNames, visibleCoverages));
                         break;
                     }
                 case CSV_FILE:
                     {
-                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Csv, stringList1, stringList2));
+                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Csv, visiblePartTypeNames, visibleCoverages));
                         break;
                     }
                 case GDB_FILE:
@@ -1055,7 +1055,7 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                     }
                 case IMAGE_EXPORT:
                     {
-                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Images, stringList1, stringList2));
+                        ShowLightbox(Lightboxes.ExportProjectLightbox, ExportProjectViewModel.GetLightboxBundle(ExportFileType.Images, visiblePartTypeNames, visibleCoverages));
                         break;
                     }
                 // An unknown format string does nothing.

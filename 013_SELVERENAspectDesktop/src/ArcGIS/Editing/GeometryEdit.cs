@@ -177,15 +177,15 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Editing
 				geometryAttribute.Value = GeometryBridge.ToMobileSdk(geometry);
 				this._storage.Modify(geometryAttribute);
 			}
-			GeometryAttribute geometryAttribute2 = this._storage.GetAttributeByName<GeometryAttribute>(this._graphic.SpatialFeature.Key, this._labelPositionAttributeName);
-			if (geometryAttribute2 == null)
+			GeometryAttribute labelPositionAttribute = this._storage.GetAttributeByName<GeometryAttribute>(this._graphic.SpatialFeature.Key, this._labelPositionAttributeName);
+			if (labelPositionAttribute == null)
 			{
-				geometryAttribute2 = new GeometryAttribute(this._labelPositionAttributeName, GeometryBridge.ToMobileSdk(labelPosition));
-				this._storage.Add(this._graphic.SpatialFeature, geometryAttribute2);
+				labelPositionAttribute = new GeometryAttribute(this._labelPositionAttributeName, GeometryBridge.ToMobileSdk(labelPosition));
+				this._storage.Add(this._graphic.SpatialFeature, labelPositionAttribute);
 				return;
 			}
-			geometryAttribute2.Value = GeometryBridge.ToMobileSdk(labelPosition);
-			this._storage.Modify(geometryAttribute2);
+			labelPositionAttribute.Value = GeometryBridge.ToMobileSdk(labelPosition);
+			this._storage.Modify(labelPositionAttribute);
 		}
 		/// <summary>
 		/// Assumes the feature and its label already exist in storage. A missing label causes a
