@@ -846,13 +846,13 @@ namespace SELVEREN.Aspect.GdbExporterApp
             normalized = normalized.Replace('/', '_');
             string result = normalized.Replace(" ", "_").Trim();
 
-            var charArray = new string(result.ToCharArray());
+            var output = new string(result.ToCharArray());
 
             // go through and replace any non-alphanumeric, single underscore characters
-            charArray = result.Where(ch => !char.IsLetter(ch) && ch != '_' && !char.IsDigit(ch))
-                              .Aggregate(charArray, (current, ch) => current.Replace(ch, '_'));
+            output = result.Where(ch => !char.IsLetter(ch) && ch != '_' && !char.IsDigit(ch))
+                              .Aggregate(output, (current, ch) => current.Replace(ch, '_'));
 
-            return charArray;
+            return output;
         }
 
         private Index GetOidIndex()

@@ -110,7 +110,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             _partTypeNamesExported.Clear();
         }
 
-        private void ExportPartType(SpatialFeatureType partType, ParallelLoopState arg2, long arg3)
+        private void ExportPartType(SpatialFeatureType partType, ParallelLoopState loopState, long index)
         {
             if (CancelPending)
             {
