@@ -667,8 +667,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        CatalogInfo catalogInfo1 = this._catalogInfoConverter.GetCatalogInfo(resultSetForTable);
-                        catalogInfo = catalogInfo1;
+                        catalogInfo = this._catalogInfoConverter.GetCatalogInfo(resultSetForTable);
                     }
                 }
             }
@@ -725,8 +724,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        CatalogAttributeValue categoryValue = this._categoryValueConverter.GetCategoryValue(matchingResultSet);
-                        catalogAttributeValue = categoryValue;
+                        catalogAttributeValue = this._categoryValueConverter.GetCategoryValue(matchingResultSet);
                     }
                 }
             }
@@ -907,8 +905,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        CatalogFeature category = this._partConverter.GetPart(readerForSqlCommand, catalogId);
-                        part = category;
+                        part = this._partConverter.GetPart(readerForSqlCommand, catalogId);
                     }
                 }
             }
@@ -929,8 +926,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        CatalogFeatureType catalogFeatureType = this._partTypeConverter.GetPartType(matchingResultSet, catalogId);
-                        partType = catalogFeatureType;
+                        partType = this._partTypeConverter.GetPartType(matchingResultSet, catalogId);
                     }
                 }
             }
@@ -1031,8 +1027,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        SymbolSettings symbolSetting1 = this._symbolSettingsConverter.GetSymbolSettings(matchingResultSet);
-                        symbolSetting = symbolSetting1;
+                        symbolSetting = this._symbolSettingsConverter.GetSymbolSettings(matchingResultSet);
                     }
                 }
             }
@@ -1246,8 +1241,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     }
                     else
                     {
-                        SchemaUpdateList schemaUpdateList1 = SchemaUpdateList.Deserialize(manifestResourceStream);
-                        schemaUpdateList = schemaUpdateList1;
+                        schemaUpdateList = SchemaUpdateList.Deserialize(manifestResourceStream);
                     }
                 }
             }
