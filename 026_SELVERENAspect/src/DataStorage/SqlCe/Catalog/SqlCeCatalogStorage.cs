@@ -149,9 +149,9 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     {
                         if (readerForSqlCommand.Read())
                         {
-                            int int32 = readerForSqlCommand.GetInt32(0);
-                            int num = readerForSqlCommand.GetInt32(1);
-                            schemaVersion = new SchemaVersion(int32, num);
+                            int major = readerForSqlCommand.GetInt32(0);
+                            int minor = readerForSqlCommand.GetInt32(1);
+                            schemaVersion = new SchemaVersion(major, minor);
                         }
                         else
                         {
@@ -184,9 +184,9 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     {
                         if (readerForSqlCommand.Read())
                         {
-                            int int32 = readerForSqlCommand.GetInt32(0);
-                            int num = readerForSqlCommand.GetInt32(1);
-                            schemaVersion = new SchemaVersion(int32, num);
+                            int major = readerForSqlCommand.GetInt32(0);
+                            int minor = readerForSqlCommand.GetInt32(1);
+                            schemaVersion = new SchemaVersion(major, minor);
                         }
                         else
                         {
@@ -584,8 +584,8 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                 {
                     while (matchingResultSet.Read())
                     {
-                        string str = matchingResultSet.GetString(matchingResultSet.GetOrdinal("Value"));
-                        distinct.Add(str);
+                        string storedValue = matchingResultSet.GetString(matchingResultSet.GetOrdinal("Value"));
+                        distinct.Add(storedValue);
                     }
                 }
             }
@@ -831,8 +831,8 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                 {
                     while (matchingResultSet.Read())
                     {
-                        string str = matchingResultSet.GetString(matchingResultSet.GetOrdinal("Value"));
-                        if (string.Compare(str, value, StringComparison.OrdinalIgnoreCase) != 0)
+                        string storedValue = matchingResultSet.GetString(matchingResultSet.GetOrdinal("Value"));
+                        if (string.Compare(storedValue, value, StringComparison.OrdinalIgnoreCase) != 0)
                         {
                             continue;
                         }
@@ -853,7 +853,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
             IList<Key> keys;
             if (partKeys != null)
             {
-                List<Key> keys1 = new List<Key>();
+                List<Key> matchingKeys = new List<Key>();
                 using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
                 {
                     using (SqlCeDataReader tableDirectReader = base.GetTableDirectReader(sqlCeCommand, "CategoryValues", "PK_CategoryValues"))
@@ -870,16 +870,16 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                             {
                                 continue;
                             }
-                            string str = tableDirectReader.GetString(tableDirectReader.GetOrdinal("Value"));
-                            if (string.Compare(str, value, StringComparison.OrdinalIgnoreCase) != 0)
+                            string storedValue = tableDirectReader.GetString(tableDirectReader.GetOrdinal("Value"));
+                            if (string.Compare(storedValue, value, StringComparison.OrdinalIgnoreCase) != 0)
                             {
                                 continue;
                             }
-                            keys1.Add(partKey);
+                            matchingKeys.Add(partKey);
                         }
                     }
                 }
-                keys = keys1;
+                keys = matchingKeys;
             }
             else
             {
@@ -996,22 +996,22 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
 
         public IList<string> GetSelectableValues(string partTypeName, string fieldName)
         {
-            IList<string> strs;
+            IList<string> selectableValues;
             using (SqlCeCommand sqlCeCommand = base.GetTableDirectCommand())
             {
                 using (SqlCeResultSet matchingResultSet = base.GetMatchingResultSet(sqlCeCommand, "SelectableValues", "IX_SelectableValues", new object[] { fieldName, partTypeName }))
                 {
-                    List<string> strs1 = new List<string>();
+                    List<string> values = new List<string>();
                     while (matchingResultSet.Read())
                     {
                         // Column 2 holds the value. Columns 0 and 1 are the field name and the
                         // part type name.
-                        strs1.Add(matchingResultSet.GetString(2));
+                        values.Add(matchingResultSet.GetString(2));
                     }
-                    strs = strs1;
+                    selectableValues = values;
                 }
             }
-            return strs;
+            return selectableValues;
         }
 
         public SymbolSettings GetSymbolSettings(Key symbolSettingsKey)
@@ -1201,7 +1201,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
         {
             // The timestamp is written inside the transaction, after the caller's work, so a
             // rolled-back change never leaves a newer LastEdited value behind.
-            Action action1 = () =>
+            Action timeStampedAction = () =>
             {
                 action();
                 if (!this.DeferTimeStamp)
@@ -1209,7 +1209,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
                     this.SetTimeStamp();
                 }
             };
-            base.ExecuteInTransaction(action1, commitMode);
+            base.ExecuteInTransaction(timeStampedAction, commitMode);
             // The info file is written only after the base transaction returns. Writing it earlier
             // could put data on disk that a failed commit then discards.
             if (!this.DeferTimeStamp)
