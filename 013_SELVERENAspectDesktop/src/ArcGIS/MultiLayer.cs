@@ -611,8 +611,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                     // the label layer.
                     if (FeaturesLayer != null)
                     {
-                        GraphicsLayer l1 = FeaturesLayer;
-                        IEnumerable<Graphic> fl = l1.SelectedGraphics;
+                        GraphicsLayer featuresLayer = FeaturesLayer;
+                        IEnumerable<Graphic> fl = featuresLayer.SelectedGraphics;
                         IEnumerable<Graphic> ll = LabelsLayer != null ? LabelsLayer.SelectedGraphics : null;
                         // Always an empty list rather than null when nothing is selected.
                         if (fl == null && ll == null) SelectedGraphics = new List<Graphic>();

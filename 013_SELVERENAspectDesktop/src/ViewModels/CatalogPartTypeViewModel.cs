@@ -811,31 +811,31 @@ namespace SELVEREN.Aspect.Desktop.ViewModels {
         /// <summary>
         /// Check to see in the Manual Select or Geo Select Attribute Move Up is Available
         /// </summary>
-        /// <param name="obj">
+        /// <param name="selectableValue">
         /// The Selectable Value.
         /// </param>
         /// <returns>
         /// A bool value
         /// </returns>
-        private bool CanMoveSelectableValueUp(string obj) {
+        private bool CanMoveSelectableValueUp(string selectableValue) {
             if (SelectableAttributeValues == null) {
                 return false;
             }
 
             // IndexOf returns -1 for a value that is not in the list and 0 for the first value.
             // Both cases disable Move Up.
-            int index = SelectableAttributeValues.IndexOf(obj);
+            int index = SelectableAttributeValues.IndexOf(selectableValue);
             return index > 0;
         }
 
         /// <summary>
         /// Move the Manual Select or Geo Select Attribute Move Up
         /// </summary>
-        /// <param name="obj">
+        /// <param name="selectableValue">
         /// The Selectable Value.
         /// </param>
-        private void MoveSelectableValueUp(string obj) {
-            int index = SelectableAttributeValues.IndexOf(obj);
+        private void MoveSelectableValueUp(string selectableValue) {
+            int index = SelectableAttributeValues.IndexOf(selectableValue);
             // Arguments are evaluated left to right, so the old index is passed first and the
             // decremented one second. For example, index 3 becomes Move(3, 2), which swaps the
             // value with the one above it.
@@ -1088,11 +1088,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels {
         /// <summary>
         /// The OnMouseOverAttributeValue.
         /// </summary>
-        /// <param name="obj">The Text Edit button user is hovering over<see cref="TextEditBase"/>.</param> 
-        private void OnMouseOverAttributeValue(TextEdit obj) {
+        /// <param name="textEdit">The Text Edit button user is hovering over<see cref="TextEditBase"/>.</param> 
+        private void OnMouseOverAttributeValue(TextEdit textEdit) {
             // The hovered box's text is matched exactly against field names. When nothing matches,
             // the current attribute and the shown values stay as they were.
-            var match = SelectableAttributes.FirstOrDefault(x => x.FieldName == obj.Text);
+            var match = SelectableAttributes.FirstOrDefault(x => x.FieldName == textEdit.Text);
             if (match != null) {
                 _currentSelectableAttribute = match;
                 this.NewSelectableAttributeName = _currentSelectableAttribute.FieldName;
