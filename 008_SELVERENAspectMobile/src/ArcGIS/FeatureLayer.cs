@@ -491,8 +491,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 
 						if(this._partsLabelPositions.ContainsKey(entry.Key))
 						{
-							Coordinate coordinate = this._partsLabelPositions[entry.Key];
-							labelPosition = coordinate;
+							labelPosition = this._partsLabelPositions[entry.Key];
 						}
 
 						bool selected = (SelectedPart != null && SelectedPart == entry.Key);

@@ -544,8 +544,7 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             switch (this._contextFeature.Geometry.GeometryType)
             {
                 case GeometryType.Point:
-                    Point point = (Point)this._contextFeature.Geometry;
-                    searchPoint = point;
+                    searchPoint = (Point)this._contextFeature.Geometry;
                     break;
                 case GeometryType.Polyline:
                     // GetNearestVertex fills this coordinate in place, so it must be a new
