@@ -74,12 +74,12 @@ namespace SELVEREN.Common.Power
 
         // Private Methods (3) 
 
-        private static PowerState GetPowerState(uint flag)
+        private static PowerState GetPowerState(uint flags)
         {
-            flag &= 0x00FF0000; // keep only the power state bits
+            flags &= 0x00FF0000; // keep only the power state bits
             // Enum.ToObject does not validate, so masked bits that match no PowerState member
             // still convert to an unnamed value.
-            var powerState = flag == 0 ? 0 : (PowerState)Enum.ToObject(typeof(PowerState), flag);
+            var powerState = flags == 0 ? 0 : (PowerState)Enum.ToObject(typeof(PowerState), flags);
             return powerState;
         }
 
