@@ -31,7 +31,7 @@ namespace SELVEREN.Aspect.Synchronization {
             CatalogInfo catalogInfo = null;
             // Catalogs older than schema 1.3 must be upgraded before their info can be read.
             var oldestUsableVersion = new SchemaVersion(1, 3);
-            using (var catalog = new SqlCeCatalog(itemFile, (LockFile)null))
+            using (var catalog = new SqlCeCatalog(itemFile, null))
             {
                 catalog.Open();
                 if (catalog.GetProjectVersionInfo().ProjectVersion < oldestUsableVersion)
@@ -55,7 +55,7 @@ namespace SELVEREN.Aspect.Synchronization {
                     // so a failed upgrade can be restored by VerifyItemSanity.
                     CreateBackup(itemDir, itemName);
                     CreateSyncLockFile(itemDir);
-                    using (var catalog = new SqlCeCatalog(itemFile, (LockFile)null))
+                    using (var catalog = new SqlCeCatalog(itemFile, null))
                     {
                         catalog.Open();
                         catalog.Update();
@@ -94,7 +94,7 @@ namespace SELVEREN.Aspect.Synchronization {
         /// <param name="itemFile">The project file to extract the project version info from. It is a local file, which means the file system operations can be used on that file</param>
         /// <returns>The extracted project version info</returns>
         protected override ProjectVersionInfo ExtractItemVersionInfoFromItemFile(string itemFile) {
-            using (var storage = new SqlCeCatalog(itemFile, (LockFile)null)) {
+            using (var storage = new SqlCeCatalog(itemFile, null)) {
                 storage.Open();
                 return storage.GetProjectVersionInfo();
             }
@@ -106,7 +106,7 @@ namespace SELVEREN.Aspect.Synchronization {
         /// <returns>The project info that was inserted</returns>
         protected override CatalogInfo InsertItemInfoIntoItemFile(string itemFile, CatalogInfo itemInfo)
         {
-            using (var catalog = new SqlCeCatalog(itemFile, (LockFile)null))
+            using (var catalog = new SqlCeCatalog(itemFile, null))
             {
                 catalog.Open();
                 // The info is read back after Update so the caller gets what the file actually
