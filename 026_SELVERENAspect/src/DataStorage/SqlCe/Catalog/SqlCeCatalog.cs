@@ -69,7 +69,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Catalog
         /// <summary>
         /// A catalog opened without a lock file.
         /// </summary>
-        public SqlCeCatalog(string projectPath) : this(projectPath, (LockFile)null)
+        public SqlCeCatalog(string projectPath) : this(projectPath, null)
         {
         }
 
