@@ -54,10 +54,10 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
                     {
                         // Column 0 is PartId and column 1 is PartClientId, in the order the SELECT
                         // lists them.
-                        var kfid = _handler.GetInt32(0, reader);
-                        var cid = _handler.GetGuid(1, reader);
+                        var partId = _handler.GetInt32(0, reader);
+                        var clientId = _handler.GetGuid(1, reader);
 
-                        results.Add(new Key(kfid, cid));
+                        results.Add(new Key(partId, clientId));
                     }
                 }
             }
