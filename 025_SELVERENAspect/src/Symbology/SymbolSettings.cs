@@ -112,8 +112,8 @@ namespace SELVEREN.Aspect.Symbology {
             // A round trip through XmlSerializer copies only public read/write properties, so any
             // state not exposed that way is lost in the clone.
             using (MemoryStream stream = new MemoryStream()) {
-                Type stuffType = typeof(SymbolSettings);
-                XmlSerializer s = new XmlSerializer(stuffType);
+                Type settingsType = typeof(SymbolSettings);
+                XmlSerializer s = new XmlSerializer(settingsType);
                 s.Serialize(stream, symbolSettings);
                 // The stream must be rewound after writing, or Deserialize would start reading at
                 // its end.
