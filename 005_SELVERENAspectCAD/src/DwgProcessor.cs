@@ -393,7 +393,7 @@ namespace SELVEREN.Aspect.CAD
         {
             // Only model space is searched; entities on the layer in paper space or inside block
             // definitions are not found.
-            List<ObjectId> allmsent = new List<ObjectId>();
+            List<ObjectId> entityIds = new List<ObjectId>();
 
             using (BlockTable bt = _curDwg.BlockTableId.Open(OpenMode.ForRead) as BlockTable)
             {
@@ -406,13 +406,13 @@ namespace SELVEREN.Aspect.CAD
                             // The match is an exact, case-sensitive string comparison, and a
                             // non-entity in model space would make dbo null here.
                             if (dbo.Layer == layerName)
-                                allmsent.Add(dbo.ObjectId);
+                                entityIds.Add(dbo.ObjectId);
                         }
                     }
                 }
             }
 
-            return allmsent;
+            return entityIds;
         }
 
         /// <summary>
