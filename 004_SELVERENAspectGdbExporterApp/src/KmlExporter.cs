@@ -374,7 +374,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     // create a label with the color associated with this feature label
                     placemarkStyle.Label = new LabelStyle();
                     var label = ColorHelper.GetColorFromHexString(featureLabel.Color);
-                    ((ColorStyle) placemarkStyle.Label).Color = new Color32(label.A, label.B, label.G, label.R);
+                    placemarkStyle.Label.Color = new Color32(label.A, label.B, label.G, label.R);
                     // The label text combined with the feature key Id gives each feature-specific
                     // style its own id within the folder.
                     placemarkStyle.Id = featureLabel.Text.ToFileSafeString() + feature.Key.Id;
@@ -571,11 +571,11 @@ namespace SELVEREN.Aspect.GdbExporterApp
                     // 153. A value of 0 or 100 falls through and keeps the fill colour's own alpha
                     // instead.
                     var intTransparency = (byte) (255 - Math.Floor(percentAlpha*255));
-                    ((ColorStyle) style.Polygon).Color = new Color32(intTransparency, fillColor.B, fillColor.G, fillColor.R);
+                    style.Polygon.Color = new Color32(intTransparency, fillColor.B, fillColor.G, fillColor.R);
                 }
                 else
                 {
-                    ((ColorStyle) style.Polygon).Color = new Color32(fillColor.A, fillColor.B, fillColor.G, fillColor.R);
+                    style.Polygon.Color = new Color32(fillColor.A, fillColor.B, fillColor.G, fillColor.R);
                 }
                 // A border thinner than 1 turns the polygon outline off.
                 bool outline = symbolSettings.BorderThickness >= 1;
@@ -587,15 +587,15 @@ namespace SELVEREN.Aspect.GdbExporterApp
             {
                 var borderColor = symbolSettings.BorderColor != null ? ColorHelper.GetColorFromHexString(symbolSettings.BorderColor) : Colors.White;
                 style.Line = new LineStyle();
-                ((ColorStyle)style.Line).Color = new Color32(borderColor.A, borderColor.B, borderColor.G, borderColor.R);
+                style.Line.Color = new Color32(borderColor.A, borderColor.B, borderColor.G, borderColor.R);
                 style.Line.Width = symbolSettings.BorderThickness;
             }
 
             if (geometryType == GeometryType.Point)
             {
                 style.Icon = new IconStyle();
-                ((ColorStyle) style.Icon).Color = new Color32(fillColor.A, fillColor.B, fillColor.G, fillColor.R);
-                ((ColorStyle) style.Icon).ColorMode = ColorMode.Normal;
+                style.Icon.Color = new Color32(fillColor.A, fillColor.B, fillColor.G, fillColor.R);
+                style.Icon.ColorMode = ColorMode.Normal;
 
                 // Simple and Icon symbols may change this default scale later based on SymbolSize.
                 style.Icon.Scale = 1;
@@ -686,8 +686,8 @@ namespace SELVEREN.Aspect.GdbExporterApp
                             style.Icon.Icon = new IconStyle.IconLink(new Uri(imageFileRelativePath, UriKind.Relative));
 
                             // unset color and color mode
-                            ((ColorStyle) style.Icon).Color = null;
-                            ((ColorStyle) style.Icon).ColorMode = null;
+                            style.Icon.Color = null;
+                            style.Icon.ColorMode = null;
 
                             // scale it to the symbol size
                             ScaleIconToSymbolSize(style.Icon, symbolSettings.SymbolSize);
@@ -702,8 +702,8 @@ namespace SELVEREN.Aspect.GdbExporterApp
                                     new Uri("http://maps.google.com/mapfiles/kml/paddle/wht-blank.png"));
 
                     // unset color and color mode
-                    ((ColorStyle) style.Icon).Color = null;
-                    ((ColorStyle) style.Icon).ColorMode = null;
+                    style.Icon.Color = null;
+                    style.Icon.ColorMode = null;
 
                     // save the image file
                     if (IncludeIcons)
