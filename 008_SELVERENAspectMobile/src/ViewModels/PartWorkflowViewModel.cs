@@ -231,7 +231,7 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
                 waitCursor.Enable();
                 using (var partPropertiesForm = new PartPropertiesForm
                 {
-                    Owner = (Form)ParentForm
+                    Owner = ParentForm
                 })
                 {
                     PartPropertiesController partPropertiesController;
@@ -527,7 +527,7 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
                             }
                             using (var pvForm = new PictureViewForm
                             {
-                                Owner = (Form)ParentForm
+                                Owner = ParentForm
                             })
                             {
                                 var pvController = new PictureViewController(_imageDataTags) { View = pvForm };
@@ -688,7 +688,7 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
                     {
                         Geometry = geometryCaptureController.View.CurrentGeometry;
                         // Clears the label location after the geometry changes.
-                        _featureLabel.Location = (ESRI.ArcGIS.Mobile.Geometries.Point)null;
+                        _featureLabel.Location = null;
 
                         if (_newPart)
                         {
