@@ -64,7 +64,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS {
         ESRI.ArcGIS.Client.Geometry.MapPoint arcGeom =
           GeometryBridge.ToArcGISRuntime( positionAttribute.Value ) as ESRI.ArcGIS.Client.Geometry.MapPoint;
         if( arcGeom != null ) {
-          labelPosition = (ESRI.ArcGIS.Client.Geometry.MapPoint)arcGeom;
+          labelPosition = arcGeom;
         }
       } else {
         FeatureOwnedGraphic attachedGraphic = this.FindOrCreateGraphic( spatialFeature );

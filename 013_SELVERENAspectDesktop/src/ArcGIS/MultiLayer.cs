@@ -534,7 +534,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
                 spatial.Filter = null;
                 return;
             }
-            var label = FeaturesLayer as LabeledLayer;
+            var label = FeaturesLayer;
             
             if (label != null)
 

@@ -31,7 +31,7 @@ namespace SELVEREN.Aspect.Desktop.Google_Geocode
                 var toReturn =
                         results.Results.Select(result => new AddressResult(result.FormattedAddress,
                                                                            SELVEREN.Aspect.ArcGIS.GeometryBridge.ToArcGISRuntime(LatLongConverter.ConvertToPoint(new LatLongConverter.Wgs84Coordinate(Convert.ToDouble(result.Geometry.Location.Lat), Convert.ToDouble(result.Geometry.Location.Lng)))),
-                                                                           (global::ESRI.ArcGIS.Client.Geometry.Geometry)GeometryBridge.ToArcGISRuntime(LatLongConverter.ConvertToPolyLine(new LatLongConverter.Wgs84Coordinate(Convert.ToDouble(result.Geometry.Viewport.Southwest.Lat), Convert.ToDouble(result.Geometry.Viewport.Southwest.Lng)), new LatLongConverter.Wgs84Coordinate(Convert.ToDouble(result.Geometry.Viewport.Northeast.Lat), Convert.ToDouble(result.Geometry.Viewport.Northeast.Lng)))))
+                                                                           GeometryBridge.ToArcGISRuntime(LatLongConverter.ConvertToPolyLine(new LatLongConverter.Wgs84Coordinate(Convert.ToDouble(result.Geometry.Viewport.Southwest.Lat), Convert.ToDouble(result.Geometry.Viewport.Southwest.Lng)), new LatLongConverter.Wgs84Coordinate(Convert.ToDouble(result.Geometry.Viewport.Northeast.Lat), Convert.ToDouble(result.Geometry.Viewport.Northeast.Lng)))))
                             ).ToList();
                 return toReturn;
             }

@@ -1190,13 +1190,13 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
                 {
                     visibleCoverages.AddRange(LayerManager.ObjectLayers.Where(
                             layer =>
-                            layer.LayerName.Contains(((FeatureType)partType).Name) && layer.FeaturesVisible == true &&
-                            layer.LayerName.ToLower().Contains("coverage")).Select(layer => ((FeatureType)partType).Name));
+                            layer.LayerName.Contains(partType.Name) && layer.FeaturesVisible == true &&
+                            layer.LayerName.ToLower().Contains("coverage")).Select(layer => partType.Name));
                 }
 
             }
 
-            visiblePartTypeNames = visiblePartTypes.Select(partType => ((FeatureType)partType).Name).ToList();
+            visiblePartTypeNames = visiblePartTypes.Select(partType => partType.Name).ToList();
         }
 
         public bool IsPartTypeVisible(LayerKey layerKey)
