@@ -135,8 +135,8 @@ namespace SELVEREN.Aspect.Synchronization {
                 // Sync provisioning is removed before the schema Update, and the version is read
                 // after Update, so the new version is reported.
                 provisioner.Deprovision(storage);
-                ((Database)storage).Update();
-                return ((Database)storage).GetProjectVersionInfo();
+                storage.Update();
+                return storage.GetProjectVersionInfo();
             }
         }
     }

@@ -58,8 +58,8 @@ namespace SELVEREN.Aspect.Synchronization
             MobileProject.Update(_localCatalogInfo);
             DesktopProject.Update(_remoteCatalogInfo);
 
-            ((Database)MobileProject). Compact();
-            ((Database)DesktopProject).Compact();
+            MobileProject. Compact();
+            DesktopProject.Compact();
         }
 
         #endregion

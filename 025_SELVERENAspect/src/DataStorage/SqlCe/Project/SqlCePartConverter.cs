@@ -88,7 +88,7 @@ namespace SELVEREN.Aspect.DataStorage.SqlCe.Project
             var partTypeCatalogID = SqlCeAttributeParser.GetGuidFromAttribute(dataReader[PART_TYPE_CATALOG_ID_ORDINAL]);
             // The stored short is cast straight to GeometryType. A value outside the enum is kept
             // as it is and raises no error.
-            var geomType = (GeometryType)Enum.ToObject(typeof(GeometryType), (short)SqlCeAttributeParser.GetShortFromAttribute(dataReader[GEOMETRY_TYPE_ORDINAL]));
+            var geomType = (GeometryType)Enum.ToObject(typeof(GeometryType), SqlCeAttributeParser.GetShortFromAttribute(dataReader[GEOMETRY_TYPE_ORDINAL]));
             var partType = new SpatialFeatureType(partTypeName, geomType, partTypeCatalogID);
 
             var partID = SqlCeAttributeParser.GetIntFromAttribute(dataReader[PART_ID_ORDINAL]);
