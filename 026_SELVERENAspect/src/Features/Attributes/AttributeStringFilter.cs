@@ -24,7 +24,7 @@ namespace SELVEREN.Aspect.Features.Attributes
         /// </summary>
         protected bool Equals(AttributeStringFilter other)
         {
-            return base.Equals((AttributeFilter)other)
+            return base.Equals(other)
                 && Comparison == other.Comparison
                 && string.Equals(ComparisonValue, other.ComparisonValue);
         }
