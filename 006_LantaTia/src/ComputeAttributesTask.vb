@@ -325,7 +325,7 @@ Friend Class ComputeAttributesTask
         _pointEntries.Take(1000).AsParallel.ForAll(Sub(p)
                                                        If p.PreviousPointEntry IsNot Nothing AndAlso p.Time IsNot Nothing AndAlso p.PreviousPointEntry.Time IsNot Nothing Then
                                                            Dim seconds = (p.Time.Value - p.PreviousPointEntry.Time.Value).TotalSeconds
-                                                           If seconds > 0 AndAlso seconds < 500 Then
+                                                           If seconds > 0 AndAlso seconds < MAXIMUM_INTERVAL Then
                                                                frequencyInSeconds.Enqueue(seconds)
                                                            End If
                                                        End If
@@ -511,7 +511,7 @@ Friend Class ComputeAttributesTask
         Dim shakes = shakeData.Split("|"c)
         ' Exactly 15 "|"-separated fields are required. GetShakeTotal reads the value after the
         ' last ":" in fields 3 to 10.
-        Return (shakes.Count = 15)
+        Return (shakes.Count = Constants.SHAKE_COLUMN_COUNT)
     End Function
 
     Private Function IsShakePause(entry As PointEntry, frequence As Double) As Boolean
