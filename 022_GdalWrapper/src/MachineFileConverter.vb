@@ -154,7 +154,7 @@ Public Class MachineFileConverter
                     Dim latFieldIndex As Integer = reader.GetOrdinal("Y_coord")
                     Dim epsgFieldIndex As Integer = reader.GetOrdinal("valvobex_prj_wkid")
 
-                    Dim unknowProjectionInfos As New Dictionary(Of Integer, ProjectionInfo)
+                    Dim projectionInfosByWkid As New Dictionary(Of Integer, ProjectionInfo)
 
                     While Await reader.ReadAsync()
                         ' A row that fails to read, parse or reproject is skipped and the loop
@@ -184,8 +184,8 @@ Public Class MachineFileConverter
 
                             ' Each row carries its own wkid, so one ProjectionInfo is built per
                             ' distinct code and reused for the rest of the rows.
-                            If Not unknowProjectionInfos.ContainsKey(sourceWkid) Then unknowProjectionInfos(sourceWkid) = ProjectionInfo.FromEpsgCode(sourceWkid)
-                            Dim entryProjection As ProjectionInfo = unknowProjectionInfos(sourceWkid)
+                            If Not projectionInfosByWkid.ContainsKey(sourceWkid) Then projectionInfosByWkid(sourceWkid) = ProjectionInfo.FromEpsgCode(sourceWkid)
+                            Dim entryProjection As ProjectionInfo = projectionInfosByWkid(sourceWkid)
 
                             Dim coordArray() As Double = {easting, northing}
                             ' Each row is first brought from its own projection to WGS84 degrees,

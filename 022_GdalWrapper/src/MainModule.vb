@@ -229,11 +229,11 @@ Public Module MainModule
             builder.DataSource = mbtilesFile
             Using tilesConnection As SQLiteConnection = New SQLiteConnection(builder.ToString())
                 tilesConnection.Open()
-                Using selectCommand2 As New SQLiteCommand("SELECT value FROM metadata WHERE name='maxzoom'",
+                Using selectCommand As New SQLiteCommand("SELECT value FROM metadata WHERE name='maxzoom'",
                                                           tilesConnection)
-                    Using tilesReader2 As SQLiteDataReader = selectCommand2.ExecuteReader()
-                        tilesReader2.Read()
-                        Dim level = Integer.Parse(tilesReader2.GetString(0))
+                    Using tilesReader As SQLiteDataReader = selectCommand.ExecuteReader()
+                        tilesReader.Read()
+                        Dim level = Integer.Parse(tilesReader.GetString(0))
                         maxZoom = math.max(level, maxZoom)
                     End Using
                 End Using
@@ -267,7 +267,7 @@ Public Module MainModule
         Dim current As Double
         Dim total As Double
 
-        Dim vrtPath = ""
+        Dim callbackData = ""
         Dim boundingBoxes As New Dictionary(Of String, Rectangle)()
         For Each inputFile As String In inputFiles
             Using ds As OSGeo.GDAL.Dataset = Gdal.Open(inputFile, Access.GA_ReadOnly)
@@ -351,7 +351,7 @@ Finished:
                 Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
                     Console.WriteLine((complete + current * 2) / total)
                     Return 1
-                End Function, vrtPath)
+                End Function, callbackData)
                 Dim options As New GDALTranslateOptions(New String() _
                         {"-of", "MBTILES", "GDAL_NUM_THREADS=ALL_CPUS"})
                 Dim tmpMbtilesPath = File.GetUniqueTempFile(".mbtiles")
@@ -359,7 +359,7 @@ Finished:
                     Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
                         Console.WriteLine((complete + current * 2 + 1) / total)
                         Return 1
-                    End Function, vrtPath)
+                    End Function, callbackData)
                     Try
                         ' Factors run from 2 to 2^22 (4,194,304). Any exception from this step is
                         ' discarded, and BuildRemainingOverviews then fills the levels from the
@@ -368,7 +368,7 @@ Finished:
                             Convert.ToInt32(2 ^ i)).ToArray(), _
                             Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
                                 Return 1
-                            End Function, vrtPath)
+                            End Function, callbackData)
                     Catch ex As Exception
 
                     End Try
@@ -386,7 +386,7 @@ Finished:
     Private Function BuildTilesWithoutVRT(inputFile As String) As String
         Dim current As Double = 0
         Dim total As Double = 2.0
-        Dim uselessPath = ""
+        Dim callbackData = ""
         Using pdfDataset As Dataset = Gdal.Open(inputFile, Access.GA_ReadOnly)
             ' A PDF without a projection is rejected here, before any package is created.
             If String.IsNullOrEmpty(pdfDataset.GetProjection()) Then
@@ -400,12 +400,12 @@ Finished:
                             ' to 1.0.
                             Console.WriteLine((complete + current * 2 + 1) / total)
                             Return 1
-                        End Function, uselessPath)
+                        End Function, callbackData)
                     Try
                         mbtilesDataset.BuildOverviews("average", Enumerable.Range(1, 22).Select(Function(i) Convert.ToInt32(2 ^ i)).ToArray(), _
                             Function(complete As Double, message As IntPtr, data As IntPtr) As Integer
                                 Return 1
-                            End Function, uselessPath)
+                            End Function, callbackData)
                     Catch e As Exception
 
                     End Try
@@ -465,17 +465,17 @@ Finished:
                     builder.DataSource = file
                     Using tilesConnection As SQLiteConnection = New SQLiteConnection(builder.ToString())
                         tilesConnection.Open()
-                        Using selectCommand2 As New SQLiteCommand("SELECT * FROM Tiles", tilesConnection)
-                            Using tilesReader2 As SQLiteDataReader = selectCommand2.ExecuteReader()
-                                While tilesReader2.Read()
-                                    Dim zoomLevel2 As Integer = tilesReader2("zoom_level")
-                                    Dim tileRow2 As Integer = tilesReader2("tile_row")
-                                    Dim tileColumn2 As Integer = tilesReader2("tile_column")
-                                    Dim tileData As Byte() = tilesReader2("tile_data")
+                        Using sourceTilesCommand As New SQLiteCommand("SELECT * FROM Tiles", tilesConnection)
+                            Using sourceTilesReader As SQLiteDataReader = sourceTilesCommand.ExecuteReader()
+                                While sourceTilesReader.Read()
+                                    Dim sourceZoomLevel As Integer = sourceTilesReader("zoom_level")
+                                    Dim sourceTileRow As Integer = sourceTilesReader("tile_row")
+                                    Dim sourceTileColumn As Integer = sourceTilesReader("tile_column")
+                                    Dim tileData As Byte() = sourceTilesReader("tile_data")
 
-                                    zoomLevel.Value = zoomLevel2
-                                    tileRow.Value = tileRow2
-                                    tileColumn.Value = tileColumn2
+                                    zoomLevel.Value = sourceZoomLevel
+                                    tileRow.Value = sourceTileRow
+                                    tileColumn.Value = sourceTileColumn
 
                                     ' Later files are drawn over the tile already stored. Their
                                     ' opaque pixels win and their transparent pixels keep the
@@ -494,15 +494,15 @@ Finished:
                                             Using g As Graphics = Graphics.FromImage(existingTileBitmap)
                                                 g.DrawImage(newTileBitmap, New Rectangle(0, 0, newTileBitmap.Width, newTileBitmap.Height))
                                             End Using
-                                            zoomLevelUpdate.Value = zoomLevel2
-                                            tileRowUpdate.Value = tileRow2
-                                            tileColumnUpdate.Value = tileColumn2
+                                            zoomLevelUpdate.Value = sourceZoomLevel
+                                            tileRowUpdate.Value = sourceTileRow
+                                            tileColumnUpdate.Value = sourceTileColumn
                                             tileDataUpdate.Value = BitmapToBlob(existingTileBitmap)
                                             updateCommand.ExecuteNonQuery()
                                         Else
-                                            zoomLevelInsert.Value = zoomLevel2
-                                            tileRowInsert.Value = tileRow2
-                                            tileColumnInsert.Value = tileColumn2
+                                            zoomLevelInsert.Value = sourceZoomLevel
+                                            tileRowInsert.Value = sourceTileRow
+                                            tileColumnInsert.Value = sourceTileColumn
                                             tileDataInsert.Value = tileData
 
                                             insertCommand.ExecuteNonQuery()
@@ -524,19 +524,19 @@ Finished:
         builder.DataSource = path
         Using cn As SQLiteConnection = New SQLiteConnection(builder.ToString())
             cn.Open()
-            Dim mz As Integer
-            Using mz1 As New SQLiteCommand("SELECT min(zoom_level) from tiles", cn)
-                Using reader As SQLiteDataReader = mz1.ExecuteReader()
+            Dim minZoom As Integer
+            Using minZoomCommand As New SQLiteCommand("SELECT min(zoom_level) from tiles", cn)
+                Using reader As SQLiteDataReader = minZoomCommand.ExecuteReader()
                     If Not reader.Read() Then
                         Return
                     End If
-                    mz = reader(0)
+                    minZoom = reader(0)
                 End Using
             End Using
             ' Builds downward one level at a time, from the lowest stored zoom to 0, and each pass
             ' reads the level the previous pass inserted. If the lowest level is already 0 the
             ' loop does not run.
-            For z As Integer = mz - 1 To 0 Step -1
+            For z As Integer = minZoom - 1 To 0 Step -1
                 Dim tiles As New List(Of Tile)
                 Using selectCommand As New SQLiteCommand(
                     $"SELECT tile_column, tile_row, tile_data from tiles WHERE zoom_level = {z + 1}", cn)
@@ -601,13 +601,13 @@ Finished:
         builder.DataSource = path
         Using cn As SQLiteConnection = New SQLiteConnection(builder.ToString())
             cn.Open()
-            Dim mz As Integer
-            Using mz1 As New SQLiteCommand("SELECT max(zoom_level) from tiles", cn)
-                Using reader As SQLiteDataReader = mz1.ExecuteReader()
+            Dim storedMaxZoom As Integer
+            Using maxZoomCommand As New SQLiteCommand("SELECT max(zoom_level) from tiles", cn)
+                Using reader As SQLiteDataReader = maxZoomCommand.ExecuteReader()
                     If Not reader.Read() Then
                         Return
                     End If
-                    mz = reader(0)
+                    storedMaxZoom = reader(0)
                 End Using
             End Using
             Using transaction = cn.BeginTransaction()
@@ -623,7 +623,7 @@ Finished:
                     ' upsampling chains level by level. Example: a file whose max level is 14,
                     ' with maxZoom 16, gains 4 tiles per source tile at 15 and 16 at 16. When
                     ' maxZoom is not above the file's own max level, nothing is added.
-                    For z As Integer = mz To maxZoom - 1
+                    For z As Integer = storedMaxZoom To maxZoom - 1
                         zoomLevel.Value = z + 1
                         Using selectCommand As New SQLiteCommand(
                             $"SELECT tile_column, tile_row, tile_data from tiles WHERE zoom_level = {z}", cn, transaction)
