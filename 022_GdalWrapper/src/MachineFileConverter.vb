@@ -250,8 +250,7 @@ Public Class MachineFileConverter
         }
         ' The caller owns the writer and must dispose it to finish the files. ConvertToShapefile
         ' does this with Using.
-        Dim writer = Shapefile.OpenWrite(shpPath, shpOptions)
-        Return writer
+        Return Shapefile.OpenWrite(shpPath, shpOptions)
     End Function
 
     Public Shared Sub ExportEntriesToShapefile(entries As IEnumerable(Of Entry), timeZone As TimeZoneInfo,

@@ -141,7 +141,6 @@ Public Module MainModule
         ' projection, one path per line.
         For Each inputFile As String In inputFiles
             Using ds As Dataset = Gdal.Open(inputFile, Access.GA_ReadOnly)
-                Dim padfTransform(6) As Double
                 Dim prj = ds.GetProjection()
                 If prj = "" Then
                     err.Add(inputFile)
