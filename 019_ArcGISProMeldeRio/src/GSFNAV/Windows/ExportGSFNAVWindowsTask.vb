@@ -152,7 +152,7 @@ Namespace GSFNAV.Windows
                         Dim targetTable As String = GSFNAVWindows.GetTargetFeatureLayerNameInTemplate(DirectCast(entry.FeatureLayer, BasicFeatureLayer).ShapeType, entry.ScaleEntry, entry.PriorityEntry)
                         ' Several entries can map to the same table by shape type, scale and
                         ' priority. IF NOT EXISTS lets them share it and add their rows.
-                        Using command = New SQLiteCommand($"CREATE TABLE IF NOT EXISTS {targetTable} (geometry BLOB, COULEUR text, ident text)", CType(transaction.Connection, SQLiteConnection), CType(transaction, SQLiteTransaction))
+                        Using command = New SQLiteCommand($"CREATE TABLE IF NOT EXISTS {targetTable} (geometry BLOB, COULEUR text, ident text)", transaction.Connection, transaction)
                             Await command.ExecuteNonQueryAsync()
                         End Using
 
@@ -160,7 +160,7 @@ Namespace GSFNAV.Windows
                         Dim labelAsString = If(TypeOf entry.LabelEntry Is FieldLabelEntry, CType(entry.LabelEntry, FieldLabelEntry).Label, "")
 
                         While searchCursor.MoveNext()
-                            Using command = New SQLiteCommand($"INSERT INTO {targetTable} (geometry, COULEUR, ident) VALUES (@geometry,@COULEUR,@ident)", CType(transaction.Connection, SQLiteConnection), CType(transaction, SQLiteTransaction))
+                            Using command = New SQLiteCommand($"INSERT INTO {targetTable} (geometry, COULEUR, ident) VALUES (@geometry,@COULEUR,@ident)", transaction.Connection, transaction)
                                 'Add parameters
                                 Dim geometryParameter As SQLiteParameter = command.Parameters.Add("@geometry", DbType.Binary)
                                 Dim couleurParameter As SQLiteParameter = command.Parameters.Add("@COULEUR", DbType.String)
