@@ -42,26 +42,26 @@ Public Class GenerateGraphicGridTask
 
     Private Sub GenerateGrid(polygon As Polygon, gridSizeX As Double, gridSizeY As Double, offset As Windows.Vector, angle As Double)
         Const graphicsLayerName As String = "Graphics"
-        Dim glp1 = New GraphicsLayerCreationParams With {
+        Dim layerParams = New GraphicsLayerCreationParams With {
             .Name = graphicsLayerName
         }
         ' Each call creates a new layer named Graphics, so each result gets its own layer. This
         ' requires an active map view.
-        Dim l As GraphicsLayer = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(glp1, MapView.Active.Map)
+        Dim graphicsLayer As GraphicsLayer = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(layerParams, MapView.Active.Map)
 
         ' One symbol is built per grid and referenced by all of its lines.
         Dim simplelinesymbol = SymbolFactory.Instance.ConstructLineSymbol(ColorFactory.Instance.BlackRGB, 1.0, SimpleLineStyle.Solid)
 
         'Add list of graphics to the graphics layer
-        Dim grap As New List(Of CIMGraphic)
+        Dim graphics As New List(Of CIMGraphic)
         For Each line As Polyline In SondageManager.GetPolylineGridFromPolygon(polygon, gridSizeX, gridSizeY, offset, angle)
-            grap.Add(New CIMLineGraphic With {
+            graphics.Add(New CIMLineGraphic With {
                      .Line = line,
                      .Symbol = simplelinesymbol.MakeSymbolReference()
                 })
         Next
         ' All lines of one grid are added in a single call.
-        l.AddElementsWithLimitCheck(grap)
+        graphicsLayer.AddElementsWithLimitCheck(graphics)
     End Sub
 
     Protected Overrides Sub CleanUpAfterException()

@@ -288,20 +288,20 @@ Public Class ExportAndroidTask
         ' This must produce the same file name as _outputPathGeo, because the project file written
         ' afterwards refers to the geodatabase by that name. For example, D:\Export\zone1.x gives
         ' D:\Export\zone1.geo.
-        Dim gdbFullPath2 As String = Path.Combine(Path.GetDirectoryName(_outputPathNav),
+        Dim geoFullPath As String = Path.Combine(Path.GetDirectoryName(_outputPathNav),
                                                          Path.GetFileNameWithoutExtension(_outputPathNav) & ".geo")
         Using archive As ZipArchive = ZipFile.OpenRead(zipFullPath)
             For Each entry As ZipArchiveEntry In archive.Entries
                 ' The match is a case-sensitive substring test. Each matching entry overwrites the
                 ' same .geo file, so the last match wins. If nothing matches, no .geo file is
                 ' written here and the update below has no GDB_ServiceItems table to change.
-                If entry.FullName.Contains("tempandroid.geodatabase") = True Then entry.ExtractToFile(gdbFullPath2, True)
+                If entry.FullName.Contains("tempandroid.geodatabase") = True Then entry.ExtractToFile(geoFullPath, True)
             Next
         End Using
 
         ' The extracted runtime geodatabase is read-only until its service capabilities are
         ' rewritten.
-        SetRuntimeGeodatabaseEditable(gdbFullPath2)
+        SetRuntimeGeodatabaseEditable(geoFullPath)
 
     End Function
 

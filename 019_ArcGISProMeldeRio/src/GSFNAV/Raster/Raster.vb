@@ -69,7 +69,7 @@ Namespace GSFNAV.Raster
 
             Dim mapExtent As Envelope = MapView.Active.Extent
 
-            Dim Exent1 As Envelope = Nothing
+            Dim rasterExtent As Envelope = Nothing
 
             Await QueuedTask.Run(
                 Sub()
@@ -79,7 +79,7 @@ Namespace GSFNAV.Raster
 
                         'get the extents of the Raster Layer
 
-                        Exent1 = rstDataset.GetExtent()
+                        rasterExtent = rstDataset.GetExtent()
 
                     End Using
 
@@ -87,9 +87,9 @@ Namespace GSFNAV.Raster
 
             ' Both envelopes must share one spatial reference before their coordinates are
             ' compared with Math.Max and Math.Min.
-            If Not Exent1.SpatialReference.IsEqual(mapExtent.SpatialReference) Then
+            If Not rasterExtent.SpatialReference.IsEqual(mapExtent.SpatialReference) Then
 
-                Exent1 = GeometryEngine.Instance.Project(Exent1, mapExtent.SpatialReference) 'reproject
+                rasterExtent = GeometryEngine.Instance.Project(rasterExtent, mapExtent.SpatialReference) 'reproject
 
             End If
 
@@ -98,13 +98,13 @@ Namespace GSFNAV.Raster
 
             'get the common extent
             ' left
-            Dim rasterIntersect_xLeft As Double = Math.Max(mapExtent.XMin, Exent1.XMin)
+            Dim rasterIntersect_xLeft As Double = Math.Max(mapExtent.XMin, rasterExtent.XMin)
             'bottom
-            Dim rasterIntersect_xBottom As Double = Math.Max(mapExtent.YMin, Exent1.YMin)
+            Dim rasterIntersect_xBottom As Double = Math.Max(mapExtent.YMin, rasterExtent.YMin)
             'right
-            Dim rasterIntersect_xRight As Double = Math.Min(mapExtent.XMax, Exent1.XMax)
+            Dim rasterIntersect_xRight As Double = Math.Min(mapExtent.XMax, rasterExtent.XMax)
             'top
-            Dim rasterIntersect_xTop As Double = Math.Min(mapExtent.YMax, Exent1.YMax)
+            Dim rasterIntersect_xTop As Double = Math.Min(mapExtent.YMax, rasterExtent.YMax)
 
 
             'Create an envelope using the min/max points of that intersect.
@@ -230,7 +230,7 @@ Namespace GSFNAV.Raster
 
             Dim mapExtent As Envelope = MapView.Active.Extent
 
-            Dim Exent1 As Envelope = Nothing
+            Dim rasterExtent As Envelope = Nothing
 
             Await QueuedTask.Run(Sub()
 
@@ -238,15 +238,15 @@ Namespace GSFNAV.Raster
 
                                          'get the extents of the Raster Layer
 
-                                         Exent1 = rstDataset.GetExtent()
+                                         rasterExtent = rstDataset.GetExtent()
 
                                      End Using
 
                                  End Sub)
 
-            If Not Exent1.SpatialReference.IsEqual(mapExtent.SpatialReference) Then
+            If Not rasterExtent.SpatialReference.IsEqual(mapExtent.SpatialReference) Then
 
-                Exent1 = GeometryEngine.Instance.Project(Exent1, mapExtent.SpatialReference) 'reproject
+                rasterExtent = GeometryEngine.Instance.Project(rasterExtent, mapExtent.SpatialReference) 'reproject
 
             End If
 
@@ -255,13 +255,13 @@ Namespace GSFNAV.Raster
 
             'get the common extent
             'x left
-            Dim rasterIntersect_xLeft = Math.Max(mapExtent.XMin, Exent1.XMin)
+            Dim rasterIntersect_xLeft = Math.Max(mapExtent.XMin, rasterExtent.XMin)
             'y bottom
-            Dim rasterIntersect_xBottom = Math.Max(mapExtent.YMin, Exent1.YMin)
+            Dim rasterIntersect_xBottom = Math.Max(mapExtent.YMin, rasterExtent.YMin)
             'x right
-            Dim rasterIntersect_xRight = Math.Min(mapExtent.XMax, Exent1.XMax)
+            Dim rasterIntersect_xRight = Math.Min(mapExtent.XMax, rasterExtent.XMax)
             'y top
-            Dim rasterIntersect_xTop = Math.Min(mapExtent.YMax, Exent1.YMax)
+            Dim rasterIntersect_xTop = Math.Min(mapExtent.YMax, rasterExtent.YMax)
 
 
             'Create an envelope using the min/max points of that intersect.
