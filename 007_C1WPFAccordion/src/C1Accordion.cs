@@ -514,32 +514,32 @@ namespace C1.WPF.Accordion
             // be in Children.
             if (this.Panel != null)
             {
-                C1Expander? temp = null;
-                foreach (UIElement item2 in this.Panel.Children)
+                C1Expander? firstExpander = null;
+                foreach (UIElement child in this.Panel.Children)
                 {
                     // get first expandable item
-                    var itemExpander = item2 as C1Expander;
+                    var itemExpander = child as C1Expander;
                     if (itemExpander != null && element != itemExpander)
                     {
                         if (itemExpander.IsExpanded)
                         {
                             // found an item that is already expanded
                             // no need to set any item to expanded
-                            temp = null;
+                            firstExpander = null;
                             break;
                         }
-                        else if (temp == null)
+                        else if (firstExpander == null)
                         {
-                            temp = itemExpander;
+                            firstExpander = itemExpander;
                         }
                     }
                 }
 
-                if (temp != null)
+                if (firstExpander != null)
                 {
                     // Opening this expander raises IsExpandedChanged, so tracking moves to it
                     // through OnItemIsExpandedChanged.
-                    temp.IsExpanded = true;
+                    firstExpander.IsExpanded = true;
                 }
             }
         }
