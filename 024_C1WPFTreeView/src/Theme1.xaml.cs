@@ -1015,7 +1015,7 @@ namespace C1.WPF.TreeView
     {
       if (this.PropertyChanged == null)
         return;
-      this.PropertyChanged((object)this,
+      this.PropertyChanged(this,
         new System.ComponentModel.PropertyChangedEventArgs(propertyName));
     }
   }
