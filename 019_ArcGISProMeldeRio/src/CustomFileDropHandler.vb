@@ -23,18 +23,18 @@ Public Class CustomFileDropHandler
 
     Public Overrides Sub OnDrop(dropInfo As DropInfo)
         Dim strPath As String
-        Dim strPaths As New List(Of ArcGIS.Desktop.Core.ClipboardItem)
-        Dim blah As New ObservableCollection(Of String)
+        Dim clipboardItems As New List(Of ArcGIS.Desktop.Core.ClipboardItem)
+        Dim droppedPaths As New ObservableCollection(Of String)
         Dim win As Window
 
         ' Catalog drags arrive as a list of ClipboardItem. For any other drop, each item's
         ' Data is read as a path string.
         If TypeOf dropInfo.Data Is List(Of ArcGIS.Desktop.Core.ClipboardItem) Then
-            strPaths = TryCast(dropInfo.Data, List(Of ArcGIS.Desktop.Core.ClipboardItem))
+            clipboardItems = TryCast(dropInfo.Data, List(Of ArcGIS.Desktop.Core.ClipboardItem))
             ' An empty list passes this All check and reaches the window as an empty path
             ' list.
-            If strPaths.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".img") Then
-                For Each p In strPaths
+            If clipboardItems.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".img") Then
+                For Each p In clipboardItems
                     Dim strFileType As String
                     strFileType = p.ItemInfoValue.typeID
                     ' Only items typed raster_file_general are collected. Other .img items are
@@ -42,19 +42,19 @@ Public Class CustomFileDropHandler
                     Select Case strFileType
                         Case "raster_file_general"
                             strPath = p.CatalogPath
-                            blah.Add(strPath)
+                            droppedPaths.Add(strPath)
                         Case Else
                             dropInfo.Handled = False
                     End Select
                 Next
 
             Else
-                If strPaths.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".geogsf") Then
+                If clipboardItems.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".geogsf") Then
                     ' Only one .geogsf file may be dropped at a time. More than one shows a
                     ' message and stops before the window is called.
-                    If strPaths.Count = 1 Then
-                        strPath = strPaths.FirstOrDefault.CatalogPath
-                        blah.Add(strPath)
+                    If clipboardItems.Count = 1 Then
+                        strPath = clipboardItems.FirstOrDefault.CatalogPath
+                        droppedPaths.Add(strPath)
                     Else
                         MessageBox.Show("Vous ne pouvez ajouter qu'un seul fichier geogsf.")
                         Exit Sub
@@ -76,7 +76,7 @@ Public Class CustomFileDropHandler
                         Dim fileInfo As FileInfo
                         strPath = it.Data.ToString()
                         fileInfo = New FileInfo(strPath)
-                        blah.Add(strPath)
+                        droppedPaths.Add(strPath)
                     Next
                 End If
             Else
@@ -92,7 +92,7 @@ Public Class CustomFileDropHandler
 
         Dim winDropHandler = TryCast(win, IDragDropHandler)
         If winDropHandler IsNot Nothing Then
-            winDropHandler.OnPathDrop(blah.ToList())
+            winDropHandler.OnPathDrop(droppedPaths.ToList())
         End If
 
         dropInfo.Handled = True

@@ -155,8 +155,8 @@ Public Class ExportGSFLOGTask
             End If
         End If
 
-        Dim tabAttrib As New List(Of Dictionary(Of String, Object))
-        tabAttrib.Add(New Dictionary(Of String, Object) From {
+        Dim metadataValues As New List(Of Dictionary(Of String, Object))
+        metadataValues.Add(New Dictionary(Of String, Object) From {
                      {"@name", "name"},
                      {"@value", _outputName}
                  })
@@ -164,11 +164,11 @@ Public Class ExportGSFLOGTask
 
         Dim rectangle As Envelope = Nothing
         For Each layer As FeatureLayer In _layersToTransfer.Select(Function(x) x.FeatureLayer)
-            Dim layerExtend = layer.GetFeatureClass.GetExtent()
+            Dim layerExtent = layer.GetFeatureClass.GetExtent()
             If rectangle Is Nothing Then
-                rectangle = layerExtend
+                rectangle = layerExtent
             Else
-                rectangle = rectangle.Union(layerExtend)
+                rectangle = rectangle.Union(layerExtent)
             End If
         Next
 
@@ -176,12 +176,12 @@ Public Class ExportGSFLOGTask
         ' projected so bounds and center are longitude/latitude.
         rectangle = GeometryEngine.Instance.Project(rectangle, SpatialReferences.WGS84)
 
-        tabAttrib.Add(New Dictionary(Of String, Object) From {
+        metadataValues.Add(New Dictionary(Of String, Object) From {
                {"@name", "bounds"},
                {"@value", String.Join(",", {rectangle.XMin, rectangle.YMin, rectangle.XMax, rectangle.YMax}.Select(Function(d) d.ToString(System.Globalization.CultureInfo.InvariantCulture)))
 }
            })
-        tabAttrib.Add(New Dictionary(Of String, Object) From {
+        metadataValues.Add(New Dictionary(Of String, Object) From {
 {"@name", "center"},
 {"@value", String.Join(",", {rectangle.Center.X, rectangle.Center.Y}.Select(Function(d) d.ToString(System.Globalization.CultureInfo.InvariantCulture)))
 }
@@ -189,7 +189,7 @@ Public Class ExportGSFLOGTask
 
         ' UPDATE only changes rows that already exist, so name, bounds and center must already be
         ' in metadata. Alerts and date are added with INSERT instead.
-        Await SQLiteEditor.ExecuteMultiCommandAsync("UPDATE metadata SET value=@value WHERE name=@name", tabAttrib, mbTilePath)
+        Await SQLiteEditor.ExecuteMultiCommandAsync("UPDATE metadata SET value=@value WHERE name=@name", metadataValues, mbTilePath)
 
         Dim valuesdate As New Dictionary(Of String, Object) From {
             {"@name", "date"},

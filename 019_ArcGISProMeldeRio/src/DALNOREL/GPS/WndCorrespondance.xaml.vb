@@ -28,12 +28,12 @@ Public Class WndCorrespondance
 
             ' Trims spaces and trailing semicolons before building the name, so " M1 ; " becomes
             ' "M1".
-            Dim gad = FeatureClassHelper.FeatureClassHelper.GetValidFeatureClassName(machine.Trim.TrimEnd(";"c).Trim, False)
+            Dim layerName = FeatureClassHelper.FeatureClassHelper.GetValidFeatureClassName(machine.Trim.TrimEnd(";"c).Trim, False)
 
             Dim listOfFCProcessingOutput As New List(Of ProcessingOutput)
             ' The new-layer option is always first, so the list is never empty and the fallback
             ' below always picks it.
-            listOfFCProcessingOutput.Add(New ProcessingOutputNewLayer(gad, ""))
+            listOfFCProcessingOutput.Add(New ProcessingOutputNewLayer(layerName, ""))
             For Each layer In MapLayerManager.GetMapFeatureLayers(esriGeometryType.esriGeometryPoint)
                 ' Working layers are skipped by exact, case-sensitive name match.
                 If tempLayers.Contains(layer.Name) Then
@@ -44,13 +44,13 @@ Public Class WndCorrespondance
 
             Next
 
-            Dim newItem As New MachineLayerCorrespondance(machine, gad, listOfFCProcessingOutput)
+            Dim newItem As New MachineLayerCorrespondance(machine, layerName, listOfFCProcessingOutput)
             ' Prefer an exact case-insensitive name match, then a layer whose name contains the
             ' generated name.
-            Dim propOutputByName = listOfFCProcessingOutput.OfType(Of ProcessingOutputExistingLayer)().FirstOrDefault(Function(p) p.FeatureLayer.Name.ToLower = gad.ToLower)
+            Dim propOutputByName = listOfFCProcessingOutput.OfType(Of ProcessingOutputExistingLayer)().FirstOrDefault(Function(p) p.FeatureLayer.Name.ToLower = layerName.ToLower)
 
             If propOutputByName Is Nothing Then
-                propOutputByName = listOfFCProcessingOutput.OfType(Of ProcessingOutputExistingLayer)().FirstOrDefault(Function(p) p.FeatureLayer.Name.ToLower.Contains(gad.ToLower))
+                propOutputByName = listOfFCProcessingOutput.OfType(Of ProcessingOutputExistingLayer)().FirstOrDefault(Function(p) p.FeatureLayer.Name.ToLower.Contains(layerName.ToLower))
             End If
 
             If propOutputByName IsNot Nothing Then

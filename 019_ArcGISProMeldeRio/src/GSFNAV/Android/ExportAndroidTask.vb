@@ -319,9 +319,9 @@ Public Class ExportAndroidTask
         Dim outputTokenSource As New Threading.CancellationTokenSource
 
         ' The geodatabase name is fixed, so every run relies on a fresh temp folder.
-        Dim cfgdb_ = New ToolboxManager.CreateFileGDB(tempPathLocal, fileName, version)
+        Dim createFileGdb = New ToolboxManager.CreateFileGDB(tempPathLocal, fileName, version)
 
-        Dim createFileGDBManager As New ToolboxManager(cfgdb_, Nothing, outputTokenSource.Token, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
+        Dim createFileGDBManager As New ToolboxManager(createFileGdb, Nothing, outputTokenSource.Token, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
 
         Await createFileGDBManager.ExecuteAsync()
 
@@ -363,10 +363,10 @@ Public Class ExportAndroidTask
 
             Dim source As New ToolboxManager.FeatureClassToGeodatabase(layer.FeatureLayer, gdbFullPath)
 
-            Dim cfgd_manager As New ToolboxManager(source, envArguments, Nothing, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
+            Dim featureClassToGeodatabaseManager As New ToolboxManager(source, envArguments, Nothing, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
 
 
-            Await cfgd_manager.ExecuteAsync()
+            Await featureClassToGeodatabaseManager.ExecuteAsync()
         Next
     End Function
 
@@ -402,9 +402,9 @@ Public Class ExportAndroidTask
             Dim MODELTOOL_SOURCE_FULLPATH As String = Path.GetFullPath(Path.Combine(Android.TemplateGdbPath, layerName))
 
             Dim source As New ToolboxManager.FeatureClassToGeodatabase(MODELTOOL_SOURCE_FULLPATH, gdbFullPath)
-            Dim cfgd_manager As New ToolboxManager(source, Nothing, Nothing, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
+            Dim featureClassToGeodatabaseManager As New ToolboxManager(source, Nothing, Nothing, GPExecuteToolFlags.AddOutputsToMap Or GPExecuteToolFlags.RefreshProjectItems)
 
-            Await cfgd_manager.ExecuteAsync()
+            Await featureClassToGeodatabaseManager.ExecuteAsync()
 
             'Add the layer file of the template layer
             Dim layerfilePath As String = Path.GetFullPath(Path.Combine(Android.LyrFilesPath, layerName & ".lyrx"))

@@ -21,44 +21,44 @@ Namespace GSFNAV.Raster
 
         Private Shared Sub CheckResults(geoprocessing As String, results As IGPResult)
 
-            Dim CloseWarning = (From it In results.Messages Where it.Type = GPMessageType.Warning)
+            Dim warnings = (From it In results.Messages Where it.Type = GPMessageType.Warning)
 
-            Dim WARN As String = String.Empty
+            Dim warningText As String = String.Empty
 
-            If CloseWarning.Count = 0 Then
-                WARN = "Aucun avertissement."
+            If warnings.Count = 0 Then
+                warningText = "Aucun avertissement."
             Else
-                For Each Item In CloseWarning
-                    WARN = WARN + Item.Text + " et "
+                For Each Item In warnings
+                    warningText = warningText + Item.Text + " et "
                 Next
             End If
 
-            Dim Closeerr = (From it In results.Messages Where it.Type = GPMessageType.Error)
+            Dim errors = (From it In results.Messages Where it.Type = GPMessageType.Error)
 
-            Dim ERR As String = String.Empty
+            Dim errorText As String = String.Empty
 
-            If Closeerr.Count = 0 AndAlso results.ErrorMessages.Count = 0 Then
-                ERR = "Aucune erreur."
+            If errors.Count = 0 AndAlso results.ErrorMessages.Count = 0 Then
+                errorText = "Aucune erreur."
             Else
-                For Each Item In Closeerr
-                    ERR = ERR + Item.Text + " et "
+                For Each Item In errors
+                    errorText = errorText + Item.Text + " et "
                 Next
                 For Each Item In results.ErrorMessages
-                    ERR = ERR + Item.Text + " et "
+                    errorText = errorText + Item.Text + " et "
                 Next
             End If
 
 
-            Dim ER = results.ErrorCode
+            Dim errorCode = results.ErrorCode
 
 
             ' This method never returns normally; every call ends in an ApplicationException. Each
             ' message list is joined with a trailing " et ", and an empty list is replaced by a
             ' fixed sentence.
             Throw New ApplicationException("Géotraitement:  " + geoprocessing + vbNewLine +
-                                            "Avertissement: " + WARN.ToString() + vbNewLine +
-                                            "Erreurs: " + ERR.ToString() + vbNewLine +
-                                            "Code d'erreur: " & ER)
+                                            "Avertissement: " + warningText.ToString() + vbNewLine +
+                                            "Erreurs: " + errorText.ToString() + vbNewLine +
+                                            "Code d'erreur: " & errorCode)
 
         End Sub
 
