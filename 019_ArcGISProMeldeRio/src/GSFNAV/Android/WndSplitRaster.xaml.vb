@@ -127,10 +127,10 @@ Public Class WndSplitRaster
 
     Protected Overrides Async Function ReloadLayers() As Task
         Me.ListOfLayers.Clear()
-        Dim l As New List(Of RasterLayer)
+        Dim connectedLayers As New List(Of RasterLayer)
         ' Only connected raster layers are offered.
-        l = MapView.Active.Map.GetLayersAsFlattenedList.OfType(Of RasterLayer)().Where(Function(x) x.ConnectionStatus = ConnectionStatus.Connected).ToList
-        Me.ListOfLayers.AddRange(l)
+        connectedLayers = MapView.Active.Map.GetLayersAsFlattenedList.OfType(Of RasterLayer)().Where(Function(x) x.ConnectionStatus = ConnectionStatus.Connected).ToList
+        Me.ListOfLayers.AddRange(connectedLayers)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("ListOfLayers"))
         ' An empty list selects Nothing, which ValidateUI rejects.
         cboLayers.SelectedItem = ListOfLayers.FirstOrDefault
@@ -161,8 +161,8 @@ Public Class WndSplitRaster
                 outputExtent = MapView.Active.Extent
             End If
 
-            Dim s As New SplitRasterTask(inputLayer, outputFolder, height, width, outputExtent, outputSR, Me, False)
-            Await s.Execute()
+            Dim splitTask As New SplitRasterTask(inputLayer, outputFolder, height, width, outputExtent, outputSR, Me, False)
+            Await splitTask.Execute()
 
             ArcGIS.Desktop.Framework.Dialogs.MessageBox.Show(My.Resources.OpérationTerminée, Title)
         Catch ex As ApplicationException
