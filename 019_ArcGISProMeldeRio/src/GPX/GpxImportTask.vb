@@ -430,8 +430,7 @@ Public Class GpxImportTask
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolyline = PolylineBuilderEx.CreatePolyline(listOfMapPoints)
-        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
-        Return result
+        Return New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolyline, featureAttributes)
 
     End Function
 
@@ -441,8 +440,7 @@ Public Class GpxImportTask
         Dim featureAttributes As Dictionary(Of String, Object) = GetFeatureAttributesFromGpxPoint(listOfGpxPoints.First)
         Dim listOfMapPoints = Await GetListOfMapPointsFromListOfGpxPointsAsync(listOfGpxPoints)
         Dim resultPolygon = PolygonBuilderEx.CreatePolygon(listOfMapPoints)
-        Dim result = New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
-        Return result
+        Return New KeyValuePair(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))(resultPolygon, featureAttributes)
 
     End Function
 

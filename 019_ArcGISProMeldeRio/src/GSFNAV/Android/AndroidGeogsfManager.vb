@@ -135,8 +135,7 @@ Public Class AndroidGeogsfManager
     Public Shared Async Function GetGeometryType(ByVal path As String) As Task(Of ArcGIS.Core.CIM.esriGeometryType)
         ' The full table is read here, then disposed once the type has been taken from it.
         Using tbl = Await GetDataTable(path)
-            Dim type As ArcGIS.Core.CIM.esriGeometryType = GetGeometryType(tbl)
-            Return type
+            Return GetGeometryType(tbl)
         End Using
     End Function
     ''' <summary>

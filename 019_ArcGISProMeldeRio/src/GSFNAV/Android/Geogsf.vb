@@ -27,8 +27,7 @@ Friend Class Geogsf
 
     Public Overrides ReadOnly Property LargeImage As ImageSource
         Get
-            Dim img = New BitmapImage(New Uri($"pack://application:,,,/ArcGISPro_MeldeRio;component/Images/geogsf_Android_large.png"))
-            Return img
+            Return New BitmapImage(New Uri($"pack://application:,,,/ArcGISPro_MeldeRio;component/Images/geogsf_Android_large.png"))
         End Get
     End Property
 

@@ -14,16 +14,14 @@ Namespace UIElement.LayerEntries
         Public ReadOnly Property SelectionRatio() As String
             Get
                 ' For 3 selected out of 120 features this gives "3/120".
-                Dim label As String = SelectedFeatureCount.ToString & "/" & FeatureCount.ToString
-                Return label
+                Return SelectedFeatureCount.ToString & "/" & FeatureCount.ToString
             End Get
         End Property
 
         Public ReadOnly Property FullRatio() As String
             Get
                 ' The total is used on both sides, so 120 features gives "120/120".
-                Dim label As String = FeatureCount.ToString & "/" & FeatureCount.ToString
-                Return label
+                Return FeatureCount.ToString & "/" & FeatureCount.ToString
             End Get
         End Property
 
