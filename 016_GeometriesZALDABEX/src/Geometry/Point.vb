@@ -35,25 +35,25 @@ Public Class Point
     Friend Function GetDistanceTo(segment As Segment) As Double
 
         ' I (dans segment1)
-        Dim anWorkParam As Double = (((X - segment.StartPoint.X) * (segment.EndPoint.X - segment.StartPoint.X)) + ((Y - segment.StartPoint.Y) * (segment.EndPoint.Y - segment.StartPoint.Y))) / (((segment.EndPoint.X - segment.StartPoint.X) * (segment.EndPoint.X - segment.StartPoint.X)) + ((segment.EndPoint.Y - segment.StartPoint.Y) * (segment.EndPoint.Y - segment.StartPoint.Y)))
+        Dim projectionParameter As Double = (((X - segment.StartPoint.X) * (segment.EndPoint.X - segment.StartPoint.X)) + ((Y - segment.StartPoint.Y) * (segment.EndPoint.Y - segment.StartPoint.Y))) / (((segment.EndPoint.X - segment.StartPoint.X) * (segment.EndPoint.X - segment.StartPoint.X)) + ((segment.EndPoint.Y - segment.StartPoint.Y) * (segment.EndPoint.Y - segment.StartPoint.Y)))
 
-        ' anWorkParam is the projection parameter of this point on the segment, 0 at StartPoint
+        ' projectionParameter places the foot of this point on the segment, 0 at StartPoint
         ' and 1 at EndPoint. Point (1,1) on (0,0)-(2,0) gives 0.5, foot (1,0), distance 1. Point
         ' (3,1) gives 1.5, which is clamped to EndPoint, distance √2. A zero-length segment gives
         ' 0/0 = NaN, reaches the last branch and returns NaN.
-        If anWorkParam <= 0 Then
+        If projectionParameter <= 0 Then
             ' Le projeté du Point sur segment1 est au-delà de startPoint de segement1
             Return Me.GetDistanceTo(segment.StartPoint)
 
-        ElseIf anWorkParam >= 1 Then
+        ElseIf projectionParameter >= 1 Then
             ' Le projeté du Point sur segment1 est au-delà de EndPoint de segement1
             Return Me.GetDistanceTo(segment.EndPoint)
 
         Else
             ' Le projeté du Point sur segment1 se trouve entre les deux extrémités de segement1
             ' Coordonnées du projeté
-            Dim xP As Double = segment.StartPoint.X + anWorkParam * (segment.EndPoint.X - segment.StartPoint.X)
-            Dim yP As Double = segment.StartPoint.Y + anWorkParam * (segment.EndPoint.Y - segment.StartPoint.Y)
+            Dim xP As Double = segment.StartPoint.X + projectionParameter * (segment.EndPoint.X - segment.StartPoint.X)
+            Dim yP As Double = segment.StartPoint.Y + projectionParameter * (segment.EndPoint.Y - segment.StartPoint.Y)
             ' Retour de la distance entre le point courant et son projeté
             Return Math.Sqrt((X - xP) ^ 2 + (Y - yP) ^ 2)
         End If
