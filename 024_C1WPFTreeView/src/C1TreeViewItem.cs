@@ -1984,37 +1984,37 @@ namespace C1.WPF.TreeView
 		}
 
 		/// <summary>
-		/// The first figure is a vertical run at x 6.5 from m1 to p1. The second is a horizontal
-		/// stub at y p2 starting at x 6.5 and ending at x 15; the local named height is that end x,
-		/// not a height.
+		/// The first figure is a vertical run at x lineX (6.5) from verticalStartY to verticalEndY.
+		/// The second is a horizontal stub at y stubEndY starting at x lineX and ending at x stubEndX
+		/// (15).
 		/// </summary>
-		private PathGeometry LineData(double m1, double p1, double m2, double p2)
+		private PathGeometry LineData(double verticalStartY, double verticalEndY, double stubStartY, double stubEndY)
 		{
-			double width = 6.5;
-			double height = 15;
+			double lineX = 6.5;
+			double stubEndX = 15;
 			PathGeometry geomFill = new PathGeometry();
 			geomFill.Figures = new PathFigureCollection()
 							{
 								new PathFigure()
 								{
-									StartPoint = new Point(width, m1),
+									StartPoint = new Point(lineX, verticalStartY),
 									Segments = new PathSegmentCollection()
 									{
 										new PolyLineSegment()
 										{
-											Points = new PointCollection() { new Point(width, p1) }
+											Points = new PointCollection() { new Point(lineX, verticalEndY) }
 										}
 									}
 								},
 
 								new PathFigure()
 								{
-									StartPoint = new Point(width, m2),
+									StartPoint = new Point(lineX, stubStartY),
 									Segments = new PathSegmentCollection()
 									{
 										new PolyLineSegment()
 										{
-											Points = new PointCollection() { new Point(height, p2) }
+											Points = new PointCollection() { new Point(stubEndX, stubEndY) }
 										}
 									}
 								}
