@@ -76,41 +76,41 @@ namespace C1.WPF.TreeView
         }
         private IndexOffset<T> FindByLength(T length, int levelBegin, int levelCount)
         {
-            var IO = new IndexOffset<T>();
+            var result = new IndexOffset<T>();
             if (levelCount > _factor)
-                IO = FindByLength(length, levelBegin + levelCount, (levelCount + _factor - 1) / _factor);
-            IO.Index *= _factor;
-            while (IO.Index < levelCount)
+                result = FindByLength(length, levelBegin + levelCount, (levelCount + _factor - 1) / _factor);
+            result.Index *= _factor;
+            while (result.Index < levelCount)
             {
-                var nextOffset = _agr.Sum(IO.Offset, _array[levelBegin + IO.Index]);
+                var nextOffset = _agr.Sum(result.Offset, _array[levelBegin + result.Index]);
                 if (_agr.Compare(nextOffset, length) > 0)
                     break;
-                IO.Offset = nextOffset;
-                IO.Index++;
+                result.Offset = nextOffset;
+                result.Index++;
             }
-            return IO;
+            return result;
         }
         
         public void Update(int index, T newLength)
         {
             var levelBegin = 0;
             var i = index;
-            var l = _count;
+            var levelCount = _count;
             var val = newLength;
             while(true)
             {
                 _array[levelBegin + i] = val;
-                if (l == 1)
+                if (levelCount == 1)
                     break;
                 var modulo = i % _factor;
                 var newi = i / _factor;
                 val = _zero;
-                for(var j = i - modulo; j < Math.Min(i - modulo + _factor, l); j++)
+                for(var j = i - modulo; j < Math.Min(i - modulo + _factor, levelCount); j++)
                 {
                     val = _agr.Sum(val, _array[levelBegin + j]);
                 }
-                levelBegin += l;
-                l = (l + _factor - 1) / _factor;
+                levelBegin += levelCount;
+                levelCount = (levelCount + _factor - 1) / _factor;
                 i = newi;
             }
         }
