@@ -492,7 +492,6 @@ namespace C1.WPF.Accordion
         protected override void ClearContainerForItemOverride(DependencyObject element, object item)
         {
             (element as C1Expander)!.IsExpandedChanged -= new EventHandler<C1.WPF.Core.PropertyChangedEventArgs<bool>>(OnIsItemExpandedChanged);
-            var dependencyObjectElement = (element as DependencyObject)!;
             if (this._expanded == element)
             {
                 this._expanded = null;
@@ -500,14 +499,14 @@ namespace C1.WPF.Accordion
 
             base.ClearContainerForItemOverride(element, item);
 
-            dependencyObjectElement.ClearValue(StyleProperty);
-            dependencyObjectElement.ClearValue(BackgroundProperty);
-            dependencyObjectElement.ClearValue(HeaderStyleProperty);
-            dependencyObjectElement.ClearValue(HeaderTemplateProperty);
-            dependencyObjectElement.ClearValue(ExpandIconAlignmentProperty);
-            dependencyObjectElement.ClearValue(ExpandIconStyleProperty);
-            dependencyObjectElement.ClearValue(ExpandIconTemplateProperty);
-            dependencyObjectElement.ClearValue(ExpandIconAlignmentProperty);
+            element.ClearValue(StyleProperty);
+            element.ClearValue(BackgroundProperty);
+            element.ClearValue(HeaderStyleProperty);
+            element.ClearValue(HeaderTemplateProperty);
+            element.ClearValue(ExpandIconAlignmentProperty);
+            element.ClearValue(ExpandIconStyleProperty);
+            element.ClearValue(ExpandIconTemplateProperty);
+            element.ClearValue(ExpandIconAlignmentProperty);
 
             // This runs in every mode. After a container is removed, if no remaining expander is
             // open, the first one is opened. The removed element is skipped because it can still
