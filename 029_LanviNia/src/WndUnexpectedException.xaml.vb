@@ -12,13 +12,13 @@ Partial Public Class WndUnexpectedException
     ''' <summary>
     ''' This is private, so instances come only through Show, which always opens modally.
     ''' </summary>
-    Private Sub New(litsenceManager As LicenseManager, exception As Exception)
+    Private Sub New(licenseManager As LicenseManager, exception As Exception)
         InitializeComponent()
-        _licenseManager = litsenceManager
+        _licenseManager = licenseManager
         _exception = exception
-        ' CreateExpectionMessage reads _licenseManager, so the assignment above must come first.
-        txtDetails.Text = CreateExpectionMessage(exception)
-        Icon = litsenceManager._applicationIcon
+        ' CreateExceptionMessage reads _licenseManager, so the assignment above must come first.
+        txtDetails.Text = CreateExceptionMessage(exception)
+        Icon = licenseManager._applicationIcon
     End Sub
 
     Private Sub btnExit_Click(sender As Object, e As RoutedEventArgs) Handles btnExit.Click
@@ -29,7 +29,7 @@ Partial Public Class WndUnexpectedException
         ' {1} is the application name in the subject, and {0} is the report in the body. CRLF
         ' becomes %0A so line breaks survive in the mailto URI.
         Dim proc As Process = Process.Start(String.Format("mailto:contact@product.example?subject=Error report for software : {1}&body=Here is the error message that I retrieved :%0A%0A{0}",
-                                                        CreateExpectionMessage(_exception).Replace(vbCrLf, "%0A"),
+                                                        CreateExceptionMessage(_exception).Replace(vbCrLf, "%0A"),
                                                         _licenseManager._applicationName.Replace(vbCrLf, "%0A")))
     End Sub
 
@@ -43,14 +43,14 @@ Partial Public Class WndUnexpectedException
     ''' stack trace. An exception that was never thrown has no stack trace, which concatenates as
     ''' empty.
     ''' </summary>
-    Private Function CreateExpectionMessage(exception As Exception) As String
-        Dim r As String = ""
-        r &= _licenseManager._applicationName & vbCrLf & _licenseManager._applicationVersion & vbCrLf
-        r &= vbCrLf
-        r &= exception.GetType().ToString() & vbCrLf
-        r &= exception.Message & vbCrLf
-        r &= exception.StackTrace
-        Return r
+    Private Function CreateExceptionMessage(exception As Exception) As String
+        Dim message As String = ""
+        message &= _licenseManager._applicationName & vbCrLf & _licenseManager._applicationVersion & vbCrLf
+        message &= vbCrLf
+        message &= exception.GetType().ToString() & vbCrLf
+        message &= exception.Message & vbCrLf
+        message &= exception.StackTrace
+        Return message
     End Function
 
 End Class
