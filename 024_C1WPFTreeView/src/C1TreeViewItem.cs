@@ -866,8 +866,8 @@ namespace C1.WPF.TreeView
 		{
 			// Focus is read from the active window. Editing ends only when focus moves to an
 			// element outside this item, including popups that belong to it.
-			var targ = Application.Current.Windows.OfType<Window>().SingleOrDefault(x => x.IsActive);
-			var focusedElem = FocusManager.GetFocusedElement(targ) as FrameworkElement;
+			var activeWindow = Application.Current.Windows.OfType<Window>().SingleOrDefault(x => x.IsActive);
+			var focusedElem = FocusManager.GetFocusedElement(activeWindow) as FrameworkElement;
 
 			// avoid ending editing when something in the C1TreeViewItem is focused
 			if (focusedElem != null && focusedElem != this 

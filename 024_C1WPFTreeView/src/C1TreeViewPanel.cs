@@ -509,10 +509,10 @@ namespace C1.WPF.TreeView
             }
 
             var item = ContainerFromIndex(_bringIntoViewFirstIndex);
-            bool isMeasuing = false;
-            var itemActualHeight = item.MeasureItem(viewportHeight, DefaultItemSize.Value.Height, ref isMeasuing);
+            bool isOutOfView = false;
+            var itemActualHeight = item.MeasureItem(viewportHeight, DefaultItemSize.Value.Height, ref isOutOfView);
 
-            if (isMeasuing)
+            if (isOutOfView)
               break;
 
             viewportHeight -= itemActualHeight;
@@ -527,10 +527,10 @@ namespace C1.WPF.TreeView
             }
 
             var item = ContainerFromIndex(_bringIntoViewLastIndex);
-            bool isMeasuing = false;
-            var itemActualHeight = item.MeasureItem(viewportHeight, DefaultItemSize.Value.Height, ref isMeasuing);
+            bool isOutOfView = false;
+            var itemActualHeight = item.MeasureItem(viewportHeight, DefaultItemSize.Value.Height, ref isOutOfView);
 
-            if (isMeasuing)
+            if (isOutOfView)
               break;
 
             viewportHeight -= itemActualHeight;
@@ -567,10 +567,10 @@ namespace C1.WPF.TreeView
             }
 
             var item = ContainerFromIndex(_bringIntoViewFirstIndex);
-            bool isMeasuing = false;
-            var itemActualHeight = item.MeasureItem(actualHeight, DefaultItemSize.Value.Height, ref isMeasuing);
+            bool isOutOfView = false;
+            var itemActualHeight = item.MeasureItem(actualHeight, DefaultItemSize.Value.Height, ref isOutOfView);
 
-            if (isMeasuing)
+            if (isOutOfView)
               break;
 
             actualHeight -= itemActualHeight;
@@ -590,10 +590,10 @@ namespace C1.WPF.TreeView
           }
 
           var item = ContainerFromIndex(_bringIntoViewLastIndex);
-          bool isMeasuing = false;
-          var itemActualHeight = item.MeasureItem(actualHeight, DefaultItemSize.Value.Height, ref isMeasuing);
+          bool isOutOfView = false;
+          var itemActualHeight = item.MeasureItem(actualHeight, DefaultItemSize.Value.Height, ref isOutOfView);
 
-          if (isMeasuing)
+          if (isOutOfView)
             break;
 
           actualHeight -= itemActualHeight;
@@ -798,9 +798,9 @@ namespace C1.WPF.TreeView
           // desired height.
           var offset = ScrollingTable.FindByIndex(index).Offset;
           // With an infinite final width, each child keeps its own desired width.
-          var childWith = double.IsInfinity(width) ? element.DesiredSize.Width : width;
+          var childWidth = double.IsInfinity(width) ? element.DesiredSize.Width : width;
           var height = ScrollingTable.GetLength(index);
-          var childRect = new System.Windows.Rect(0, (offset), childWith, height);
+          var childRect = new System.Windows.Rect(0, (offset), childWidth, height);
           element.Arrange(childRect);
         }
       }
