@@ -296,8 +296,7 @@ Public Class MobileFileEntry
         _ListOfLayers = FTPentry.ListOfLayers
 
         'Repair processing settings...
-        Dim pOutput = FTPentry.ProcessingOutput
-        ProcessingOutput = pOutput
+        ProcessingOutput = FTPentry.ProcessingOutput
     End Sub
 
     ''' <summary>
