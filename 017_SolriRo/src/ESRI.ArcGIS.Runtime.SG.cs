@@ -105,7 +105,7 @@ internal partial class Module {
                 tgtRec.maxx = tgtRec.maxx / unitFactor;
                 tgtRec.maxy = tgtRec.maxy / unitFactor;
 
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
 
                 status = ht(srcShape, ref tgtRec, shpRecPnt);
                 if (0 != status) return status;
@@ -113,7 +113,7 @@ internal partial class Module {
         }
 
         if (((ESRI.ArcGIS.PE.PeObject)coordRef.cs).getType() == ProjectedCsType) {
-            status = kj(out tgtShape.coord_ref);
+            status = LocalCoordRefInit(out tgtShape.coord_ref);
             if (status != 0) return status;
 
             tgtShape.coord_ref.object_flags = 1;
@@ -130,7 +130,7 @@ internal partial class Module {
             pcsDomain.maxx = pcsDomain.maxx / unitFactor;
             pcsDomain.maxy = pcsDomain.maxy / unitFactor;
 
-            status = ku(tgtShape.coord_ref, ref pcsDomain);
+            status = LocalCoordRefRubberSheetFrom(tgtShape.coord_ref, ref pcsDomain);
             if (0 != status) return status;
 
             // The target keeps the z and m scaling and the cluster tolerances of the source copy,
@@ -148,10 +148,10 @@ internal partial class Module {
             tgtShape.coord_ref.zClusterTol = shpRecPnt.coord_ref.zClusterTol;
             tgtShape.coord_ref.mClusterTol = shpRecPnt.coord_ref.mClusterTol;
 
-            status = kn(tgtShape.coord_ref, coordRef.cs);
+            status = LocalCoordRefPutCoordSys(tgtShape.coord_ref, coordRef.cs);
             if (0 != status) return status;
         } else {
-            lb(tgtShape.coord_ref, coordRef);
+            CoordRefTarget(tgtShape.coord_ref, coordRef);
         }
 
         // A projected source needs its domain info to detect parts that wrap across the date line.
@@ -188,21 +188,21 @@ internal partial class Module {
 
             // A shape with no parts clears the target and returns -2008. A part with fewer than
             // one point does the same.
-            pntsCnt = lm(shpRecPnt);
+            pntsCnt = ShapeNumRingsPath(shpRecPnt);
             if (pntsCnt < 1) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return -2008;
             }
 
             status = gl(shpRecPnt, ref entity);
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return status;
             }
 
             status = gh(tgtShape.coord_ref, out iShapeRec);
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return status;
             }
 
@@ -218,7 +218,7 @@ internal partial class Module {
             for (j = 0; j < pntsCnt; j += 1) {
                 s = ls(shpRecPnt, envelopePos);
                 if (s < 1) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return -2008;
                 }
 
@@ -228,7 +228,7 @@ internal partial class Module {
                 if (1 == duplicateShift) {
                     status = ba(srcShape.coord_ref, geogTran, tranMode, pcsInfo, entity, s, pt, inPts, ref duplicateDir);
                     if (status != 0) {
-                        ll(tgtShape);
+                        ShapeMakeEmpty(tgtShape);
                         return status;
                     }
 
@@ -266,7 +266,7 @@ internal partial class Module {
                         // A count equal to s, or 0, is treated as success. Any other count means
                         // some points failed, and the result is -2026.
                         if (s != status && 0 != status) {
-                            ll(tgtShape);
+                            ShapeMakeEmpty(tgtShape);
                             return -2026;
                         }
                     }
@@ -305,19 +305,19 @@ internal partial class Module {
                             // -2000 from the polygon fallback leaves this part empty instead of
                             // failing the whole shape.
                             if (-2000 == status) {
-                                ll(iShapeRec);
+                                ShapeMakeEmpty(iShapeRec);
                                 status = 0;
                             }
                         }
                         break;
                     // Unknown entity types contribute an empty part and do not fail.
                     default:
-                        ll(iShapeRec);
+                        ShapeMakeEmpty(iShapeRec);
                         status = 0;
                         break;
                 }
                 if (status != 0) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return status;
                 }
 
@@ -325,7 +325,7 @@ internal partial class Module {
                 // and for each duplicate.
                 status = mi(iShapeRec, tgtShape);
                 if (status != 0) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return status;
                 }
 
@@ -358,24 +358,24 @@ internal partial class Module {
                             if (-2035 == status) {
                                 status = hf(s, 1, null, pt, zpnt, mval, iShapeRec);
                                 if (-2000 == status) {
-                                    ll(iShapeRec);
+                                    ShapeMakeEmpty(iShapeRec);
                                     status = 0;
                                 }
                             }
                             break;
                         default:
-                            ll(iShapeRec);
+                            ShapeMakeEmpty(iShapeRec);
                             status = 0;
                             break;
                     }
                     if (status != 0) {
-                        ll(tgtShape);
+                        ShapeMakeEmpty(tgtShape);
                         return status;
                     }
 
                     status = mi(iShapeRec, tgtShape);
                     if (status != 0) {
-                        ll(tgtShape);
+                        ShapeMakeEmpty(tgtShape);
                         return status;
                     }
                 }
@@ -410,7 +410,7 @@ internal partial class Module {
                     break;
             }
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 // -2000 and -2008 from the rebuild are reported to callers as -2004.
                 if ((-2000 == status) || (-2008 == status)) status = -2004;
             }
@@ -441,7 +441,7 @@ internal partial class Module {
         // When gu reports a nonzero result, the target is cleared and success is returned without
         // projecting anything.
         if (0 != gu(srcShape)) {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return 0;
         }
 
@@ -460,21 +460,21 @@ internal partial class Module {
         using (tmpPtsBuf = new PePointsBuffer(srcShape.numofpts)) {
             ptBuf = PePointsBuffer.s_Points;
 
-            pntsCnt = lm(srcShape);
+            pntsCnt = ShapeNumRingsPath(srcShape);
             if (pntsCnt < 1) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return -2008;
             }
 
             status = gl(srcShape, ref entity);
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return status;
             }
 
             status = gh(tgtShape.coord_ref, out newf);
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return status;
             }
 
@@ -488,7 +488,7 @@ internal partial class Module {
             for (j = 0; j < pntsCnt; j += 1) {
                 s = ls(srcShape, envelopePos);
                 if (s < 1) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return -2008;
                 }
 
@@ -504,14 +504,14 @@ internal partial class Module {
                 if (0 != fromPCS) {
                     status = ESRI.ArcGIS.PE.PeCSTransformations.projToGeog((ESRI.ArcGIS.PE.PeProjcs)srcShape.coord_ref.cs, s, ptBuf);
                     if (s != status) {
-                        ll(tgtShape);
+                        ShapeMakeEmpty(tgtShape);
                         return -2026;
                     }
                 }
 
                 status = ESRI.ArcGIS.PE.PeCSTransformations.geogToProj((ESRI.ArcGIS.PE.PeProjcs)tgtShape.coord_ref.cs, s, ptBuf);
                 if (s != status) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return -2026;
                 }
 
@@ -543,24 +543,24 @@ internal partial class Module {
                         if (-2035 == status) {
                             status = hf(s, 1, null, pt, zpt, mval, newf);
                             if (-2000 == status) {
-                                ll(newf);
+                                ShapeMakeEmpty(newf);
                                 status = 0;
                             }
                         }
                         break;
                     default:
-                        ll(newf);
+                        ShapeMakeEmpty(newf);
                         status = 0;
                         break;
                 } // switch
                 if (status != 0) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return status;
                 }
 
                 status = mi(newf, tgtShape);
                 if (status != 0) {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return status;
                 }
 
@@ -596,7 +596,7 @@ internal partial class Module {
                     break;
             }
             if (status != 0) {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 if ((-2000 == status) || (-2008 == status)) status = -2004;
             }
 
@@ -661,7 +661,7 @@ internal partial class Module {
         // Only the first horizon is used. A null horizon list clears the target and returns -2018.
         tmp = ((ESRI.ArcGIS.PE.PeProjcs)tgtShape.coord_ref.cs).horizonPcsGenerate();
         if (tmp == null) {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return -2018;
         }
 

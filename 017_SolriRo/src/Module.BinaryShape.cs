@@ -132,8 +132,8 @@ FINISH :
     int i;
     SolriRo.OVERLAYINFO overlayInfo;
     overlayInfo = new SolriRo.OVERLAYINFO();
-    ll(primaryRemainder);
-    ll(secondaryRemainder);
+    ShapeMakeEmpty(primaryRemainder);
+    ShapeMakeEmpty(secondaryRemainder);
     commonShapes = null;
     SolriRo.SgShapeRecord identityPrimary = null;
     retval = dy(primaryShape,secondaryShape,overlayInfo,ref identityPrimary);
@@ -172,14 +172,14 @@ FINISH :
       retval = gh(primaryShape.coord_ref,out commonShapes[i]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
       retval = ij(overlayInfo.common_area,commonShapes[i]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         goto FINISH;
       }
       i++;
@@ -189,14 +189,14 @@ FINISH :
       retval = gh(primaryShape.coord_ref,out commonShapes[i]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
       retval = ij(identityPrimary,commonShapes[i]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         goto FINISH;
       }
       i++;
@@ -208,8 +208,8 @@ FINISH :
       {
         // A failure on the last step clears both remainders. Common shapes already filled stay in
         // commonShapes.
-        ll(primaryRemainder);
-        ll(secondaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
+        ShapeMakeEmpty(secondaryRemainder);
         goto FINISH;
       }
     }
@@ -230,8 +230,8 @@ FINISH :
     int retval;
     SolriRo.OVERLAYINFO overlayInfo;
     overlayInfo = new SolriRo.OVERLAYINFO();
-    ll(lineRemainder);
-    ll(polyRemainder);
+    ShapeMakeEmpty(lineRemainder);
+    ShapeMakeEmpty(polyRemainder);
     commonShapes = null;
     // The polygon is passed as primary and the line as secondary, so the overlay's primary
     // remainder is the leftover line. polyRemainder is cleared but never filled here.
@@ -254,14 +254,14 @@ FINISH :
       retval = gh(lineShape.coord_ref,out commonShapes[0]);
       if(retval != 0)
       {
-        ll(lineRemainder);
+        ShapeMakeEmpty(lineRemainder);
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
       retval = ij(overlayInfo.common_area,commonShapes[0]);
       if(retval != 0)
       {
-        ll(lineRemainder);
+        ShapeMakeEmpty(lineRemainder);
         goto FINISH;
       }
     }
@@ -283,8 +283,8 @@ FINISH :
     int retval;
     SolriRo.OVERLAYINFO overlayInfo;
     overlayInfo = new SolriRo.OVERLAYINFO();
-    ll(primaryRemainder);
-    ll(secondaryRemainder);
+    ShapeMakeEmpty(primaryRemainder);
+    ShapeMakeEmpty(secondaryRemainder);
     commonShapes = null;
     int radius_option;
     double radius;
@@ -328,14 +328,14 @@ FINISH :
       retval = gh(primaryShape.coord_ref,out commonShapes[0]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
       retval = ij(overlayInfo.common_area,commonShapes[0]);
       if(retval != 0)
       {
-        ll(primaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
         goto FINISH;
       }
       if((commonShapes[0].status_mask & (int)SolriRo.ShapeStates.eSgShapeFormalyGood) != 0)
@@ -349,8 +349,8 @@ FINISH :
       retval = ij(overlayInfo.secondary_remainder,secondaryRemainder);
       if(retval != 0)
       {
-        ll(primaryRemainder);
-        ll(secondaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
+        ShapeMakeEmpty(secondaryRemainder);
         goto FINISH;
       }
       if((secondaryRemainder.status_mask & (int)SolriRo.ShapeStates.eSgShapeFormalyGood) != 0)
@@ -429,7 +429,7 @@ FINISH :
           }
         }
       }
-      ll(tgtShape);
+      ShapeMakeEmpty(tgtShape);
       if(null != pZeds)
       {
         bZeds = 1;
@@ -550,7 +550,7 @@ FINISH :
     else
     {
       int bZeds,bMeasures;
-      ll(tgtShape);
+      ShapeMakeEmpty(tgtShape);
       if(null != pZeds)
       {
         bZeds = 1;
@@ -621,7 +621,7 @@ FINISH :
     }
     else
     {
-      ll(tgtShape);
+      ShapeMakeEmpty(tgtShape);
       tgtShape.zpt = null;
       tgtShape.mval = null;
       retval = lt(tgtShape,5,0,0);
@@ -723,7 +723,7 @@ FINISH :
     }
     // The target is cleared before the type word is read. Any failure after this point leaves
     // shape emptied rather than holding its old contents.
-    ll(shape);
+    ShapeMakeEmpty(shape);
     jq(pShapeReader,byte_order,ref readtype);
     shape_type = (SolriRo.SgESRIBinaryShapeType)readtype;
     switch(shape_type)
@@ -926,7 +926,7 @@ FINISH :
         }
         break;
       // Any type word outside the known set is rejected as bad binary input. The shape has already
-      // been reset by ll at this point.
+      // been reset by ShapeMakeEmpty at this point.
       default :
         retval = SolriRo.ErrorIndication.eSgBADBINARYINPUT;
         break;

@@ -77,17 +77,17 @@ internal partial class Module
      *
      *	Core code for Init()
      ****************************************************************************/
-    internal static Int32 kj(out SgCoordRefRecord rCoordRef)
+    internal static Int32 LocalCoordRefInit(out SgCoordRefRecord rCoordRef)
     {
         int kjReturn;
         int esriEntityStatus = 0;
 
-        // A new record is marked valid with 1234, the marker la checks, and then given its
+        // A new record is marked valid with 1234, the marker LocalCoordRefIsValid checks, and then given its
         // defaults. The status returned is always 0.
         rCoordRef = new SgCoordRefRecord();
         rCoordRef.active = (1234);
 
-        lc(rCoordRef);
+        LocalCoordRefInitDefaults(rCoordRef);
 
         kjReturn = (esriEntityStatus);
         return kjReturn;
@@ -98,21 +98,21 @@ internal partial class Module
      *
      *	Core code for RubberSheetTo()
      ****************************************************************************/
-    internal static Int32 kk(SgCoordRefRecord srcCoordRef, SgCoordRefRecord tgtCoordRef)
+    internal static Int32 LocalCoordRefRubberSheetTo(SgCoordRefRecord srcCoordRef, SgCoordRefRecord tgtCoordRef)
     {
         int kkReturn = 0;
 
         // Both references must be valid. The return stays 0 whether or not anything is copied.
-        if (la(srcCoordRef) == 0 || la(tgtCoordRef) == 0) { kkReturn = (-2023); }
+        if (LocalCoordRefIsValid(srcCoordRef) == 0 || LocalCoordRefIsValid(tgtCoordRef) == 0) { kkReturn = (-2023); }
         else
         {
             // The copy is skipped only when both sides share the same nonzero srId, or when their
             // fields already compare equal.
             if (0 == srcCoordRef.srId || 0 == tgtCoordRef.srId || srcCoordRef.srId != tgtCoordRef.srId)
             {
-                if (ky(tgtCoordRef, srcCoordRef) == 0)
+                if (LocalCoordRefIsEqualTo(tgtCoordRef, srcCoordRef) == 0)
                 {
-                    lb(tgtCoordRef, srcCoordRef);
+                    CoordRefTarget(tgtCoordRef, srcCoordRef);
                 }
             }
         }
@@ -124,11 +124,11 @@ internal partial class Module
      *
      *	Core code for AsPrecision()
      ****************************************************************************/
-    internal static Int32 kl(SgCoordRefRecord coordRef, ref Int32 precision)
+    internal static Int32 LocalCoordRefAsPrecision(SgCoordRefRecord coordRef, ref Int32 precision)
     {
         int klReturn = 0;
 
-        if (la(coordRef) == 0) { klReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { klReturn = (-2023); }
         else
         {
             // Bit 2 takes priority over bit 1 when both are set.
@@ -147,11 +147,11 @@ internal partial class Module
      *
      *	Core code for GetXYDomain()
      ****************************************************************************/
-    internal static Int32 km(SgCoordRefRecord coordRef, ref Double pFalseX, ref Double pFalseY, ref Double pXYUnits)
+    internal static Int32 LocalCoordRefGetXYDomain(SgCoordRefRecord coordRef, ref Double pFalseX, ref Double pFalseY, ref Double pXYUnits)
     {
         int kmReturn = 0;
 
-        if (la(coordRef) == 0) { kmReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kmReturn = (-2023); }
         else
         {
             pFalseX = (coordRef.falseX);
@@ -166,11 +166,11 @@ internal partial class Module
      *
      *	Core code for PutCoordSys()
      ****************************************************************************/
-    internal static Int32 kn(SgCoordRefRecord coordRef, PeCoordsys cs)
+    internal static Int32 LocalCoordRefPutCoordSys(SgCoordRefRecord coordRef, PeCoordsys cs)
     {
         int knReturn = 0;
 
-        if (la(coordRef) == 0) { knReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { knReturn = (-2023); }
         else
         {
             // Any change to the definition resets srId to 0, so later comparisons fall back to the
@@ -188,11 +188,11 @@ internal partial class Module
      *
      *	Core code for PutVertCoordSys()
      ****************************************************************************/
-    internal static Int32 ko(SgCoordRefRecord coordRef, PeVertcs vcs)
+    internal static Int32 LocalCoordRefPutVertCoordSys(SgCoordRefRecord coordRef, PeVertcs vcs)
     {
         int koReturn = 0;
 
-        if (la(coordRef) == 0) { koReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { koReturn = (-2023); }
         else
         {
             coordRef.vcs = null;
@@ -213,11 +213,11 @@ internal partial class Module
      *
      *	Core code for PutCoordRef()
      ****************************************************************************/
-    internal static Int32 kp(SgCoordRefRecord coordRef, String pDescription)
+    internal static Int32 LocalCoordRefPutCoordRef(SgCoordRefRecord coordRef, String pDescription)
     {
         int kpReturn = 0;
 
-        if (la(coordRef) == 0)
+        if (LocalCoordRefIsValid(coordRef) == 0)
         {
             kpReturn = (-2023);
         }
@@ -273,11 +273,11 @@ internal partial class Module
      *
      *	Core code for PutFalseMUnits()
      ****************************************************************************/
-    internal static Int32 kq(SgCoordRefRecord coordRef, Double falseM, Double mUnits)
+    internal static Int32 LocalCoordRefPutFalseMUnits(SgCoordRefRecord coordRef, Double falseM, Double mUnits)
     {
         int kqReturn = 0;
 
-        if (la(coordRef) == 0) { kqReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kqReturn = (-2023); }
         else
         {
             // Units below 1 are rejected, so the rounding helpers always receive at least 1.0.
@@ -300,14 +300,14 @@ internal partial class Module
      *
      *	Core code for PutMClusterTol()
      ****************************************************************************/
-    internal static Int32 kr(SgCoordRefRecord coordRef, Double mClusterTol)
+    internal static Int32 LocalCoordRefPutMClusterTol(SgCoordRefRecord coordRef, Double mClusterTol)
     {
         int krReturn = 0;
 
-        if (la(coordRef) == 0) { krReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { krReturn = (-2023); }
         else
         {
-            // Zero is allowed for a cluster tolerance, and it is also the default set in lc.
+            // Zero is allowed for a cluster tolerance, and it is also the default set in LocalCoordRefInitDefaults.
             if (mClusterTol < 0.0) { krReturn = (-2003); }
             else
             {
@@ -323,11 +323,11 @@ internal partial class Module
      *
      *	Core code for PutPrecision()
      ****************************************************************************/
-    internal static Int32 ks(SgCoordRefRecord coordRef, Int32 precision)
+    internal static Int32 LocalCoordRefPutPrecision(SgCoordRefRecord coordRef, Int32 precision)
     {
         int ksReturn = 0;
 
-        if (la(coordRef) == 0) { ksReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { ksReturn = (-2023); }
         else
         {
             // Negative precision is rejected. Other values besides 0, 32 and 64 fall through both
@@ -337,7 +337,7 @@ internal partial class Module
             {
                 // Asking for the precision already in force returns success without touching units
                 // or flags. Flag bit 2 means precision 0, bit 1 means 64, and neither means 32,
-                // which mirrors kl.
+                // which mirrors LocalCoordRefAsPrecision.
                 if ((0 == precision && 0 != (coordRef.object_flags & 2) || (32 == precision && 0 == (coordRef.object_flags & 2) && 0 == (coordRef.object_flags & 1) || (64 == precision && 0 == (coordRef.object_flags & 2) && 0 != (coordRef.object_flags & 1)))))
                 {
                     ksReturn = (0);
@@ -355,11 +355,11 @@ internal partial class Module
                             if (0 != (coordRef.object_flags & 1))
                             {
                                 if (0 != (coordRef.local_flags & 1))
-                                    coordRef.mUnits = (lh(coordRef.mUnits));
+                                    coordRef.mUnits = (LocalCoordRefAdjustUnitsFrom64(coordRef.mUnits));
                                 if (0 != (coordRef.local_flags & 2))
-                                    coordRef.xyUnits = (lh(coordRef.xyUnits));
+                                    coordRef.xyUnits = (LocalCoordRefAdjustUnitsFrom64(coordRef.xyUnits));
                                 if (0 != (coordRef.local_flags & 4))
-                                    coordRef.zUnits = (lh(coordRef.zUnits));
+                                    coordRef.zUnits = (LocalCoordRefAdjustUnitsFrom64(coordRef.zUnits));
                                 coordRef.object_flags &= ~1;
                             }
                             int switchita6e = precision;
@@ -377,11 +377,11 @@ internal partial class Module
                         // bit, so bits 1 and 2 are never both set after this call.
                         case 64:
                             if (0 != (coordRef.local_flags & 1))
-                                coordRef.mUnits = (li(coordRef.mUnits));
+                                coordRef.mUnits = (LocalCoordRefAdjustUnitsTo64(coordRef.mUnits));
                             if (0 != (coordRef.local_flags & 2))
-                                coordRef.xyUnits = (li(coordRef.xyUnits));
+                                coordRef.xyUnits = (LocalCoordRefAdjustUnitsTo64(coordRef.xyUnits));
                             if (0 != (coordRef.local_flags & 4))
-                                coordRef.zUnits = (li(coordRef.zUnits));
+                                coordRef.zUnits = (LocalCoordRefAdjustUnitsTo64(coordRef.zUnits));
                             coordRef.object_flags |= (1);
                             coordRef.object_flags &= ~2;
                             break;
@@ -397,11 +397,11 @@ internal partial class Module
      *
      *	Core code for PutFalseXYUnits()
      ****************************************************************************/
-    internal static Int32 kt(SgCoordRefRecord coordRef, Double falseX, Double falseY, Double xyUnits)
+    internal static Int32 LocalCoordRefPutFalseXYUnits(SgCoordRefRecord coordRef, Double falseX, Double falseY, Double xyUnits)
     {
         int ktReturn = 0;
 
-        if (la(coordRef) == 0) { ktReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { ktReturn = (-2023); }
         else
         {
             if (xyUnits < 1.0) { ktReturn = (-2003); }
@@ -424,11 +424,11 @@ internal partial class Module
      *
      *	Core code for RubberSheetFrom()
      ****************************************************************************/
-    internal static Int32 ku(SgCoordRefRecord coordRef, ref SgShapeEnvelope Extent)
+    internal static Int32 LocalCoordRefRubberSheetFrom(SgCoordRefRecord coordRef, ref SgShapeEnvelope Extent)
     {
         int kuReturn = 0;
 
-        if (la(coordRef) == 0) { kuReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kuReturn = (-2023); }
         else
         {
             // An empty or inverted extent on either axis is rejected before any division, because
@@ -447,18 +447,18 @@ internal partial class Module
                 // helper instead of the 32-bit one.
                 if (0 != (coordRef.object_flags & 1))
                 {
-                    coordRef.xyUnits = (lf(eMaxx_ - (Extent.minx)));
+                    coordRef.xyUnits = (LocalCoordRefMakeUnitsGTDelta64(eMaxx_ - (Extent.minx)));
                 }
-                else coordRef.xyUnits = le(eMaxx_ - (Extent.minx));
+                else coordRef.xyUnits = LocalCoordRefMakeUnitsGTDelta(eMaxx_ - (Extent.minx));
 
-                // The units must be set before the false origins, because lg divides by the new
+                // The units must be set before the false origins, because LocalCoordRefMakeFalseOffset divides by the new
                 // xyUnits.
-                coordRef.falseX = (lg(Extent.minx, coordRef.xyUnits));
-                coordRef.falseY = (lg(Extent.miny, (coordRef.xyUnits)));
+                coordRef.falseX = (LocalCoordRefMakeFalseOffset(Extent.minx, coordRef.xyUnits));
+                coordRef.falseY = (LocalCoordRefMakeFalseOffset(Extent.miny, (coordRef.xyUnits)));
                 nm(coordRef.xyUnits, ref coordRef.xyCRound);
                 nn(coordRef.xyCRound, ref coordRef.xyHalfSU);
                 coordRef.srId = (0);
-                // Local flag 2 records that xyUnits was derived here, so ks rescales it when
+                // Local flag 2 records that xyUnits was derived here, so LocalCoordRefPutPrecision rescales it when
                 // precision changes.
                 coordRef.local_flags |= (2);
             }
@@ -471,11 +471,11 @@ internal partial class Module
      *
      *	Core code for PutXYClusterTol()
      ****************************************************************************/
-    internal static Int32 kv(SgCoordRefRecord coordRef, Double xyClusterTol)
+    internal static Int32 LocalCoordRefPutXYClusterTol(SgCoordRefRecord coordRef, Double xyClusterTol)
     {
         int kvReturn = 0;
 
-        if (la(coordRef) == 0) { kvReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kvReturn = (-2023); }
         else
         {
             if (xyClusterTol < 0.0) { kvReturn = (-2003); }
@@ -493,11 +493,11 @@ internal partial class Module
      *
      *	Core code for PutFalseZUnits()
      ****************************************************************************/
-    internal static Int32 kw(SgCoordRefRecord coordRef, Double falseZ, Double zUnits)
+    internal static Int32 LocalCoordRefPutFalseZUnits(SgCoordRefRecord coordRef, Double falseZ, Double zUnits)
     {
         int kwReturn = 0;
 
-        if (la(coordRef) == 0) { kwReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kwReturn = (-2023); }
         else
         {
             if (zUnits < 1.0) { kwReturn = (-2003); }
@@ -518,11 +518,11 @@ internal partial class Module
      *
      *	Core code for PutZClusterTol()
      ****************************************************************************/
-    internal static Int32 kx(SgCoordRefRecord coordRef, Double zClusterTol)
+    internal static Int32 LocalCoordRefPutZClusterTol(SgCoordRefRecord coordRef, Double zClusterTol)
     {
         int kxReturn = 0;
 
-        if (la(coordRef) == 0) { kxReturn = (-2023); }
+        if (LocalCoordRefIsValid(coordRef) == 0) { kxReturn = (-2023); }
         else
         {
             if (zClusterTol < 0.0) { kxReturn = (-2003); }
@@ -540,7 +540,7 @@ internal partial class Module
      *
      *	Core code for IsEqualTo()
      ****************************************************************************/
-    internal static Int32 ky(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB)
+    internal static Int32 LocalCoordRefIsEqualTo(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB)
     {
         int kyReturn = kz(coordRefA, coordRefB, 0);
         return kyReturn;
@@ -559,7 +559,7 @@ internal partial class Module
         // stays within it.
         double Tol = 5.551115123125784e-17;
 
-        if (la(coordRefA) == 0 || la(coordRefB) == 0) { kzReturn = (0); }
+        if (LocalCoordRefIsValid(coordRefA) == 0 || LocalCoordRefIsValid(coordRefB) == 0) { kzReturn = (0); }
         else
         {
             // When both references carry a nonzero srId, the ids alone decide the result and no
@@ -798,10 +798,10 @@ internal partial class Module
      *
      *	Core code for IsValid()
      ****************************************************************************/
-    internal static Int32 la(SgCoordRefRecord coordRef)
+    internal static Int32 LocalCoordRefIsValid(SgCoordRefRecord coordRef)
     {
         int laReturn;
-        // A record is valid only when it is non-null and carries the 1234 marker set by kj.
+        // A record is valid only when it is non-null and carries the 1234 marker set by LocalCoordRefInit.
         if (null == coordRef || ((coordRef.active) != 1234))
             laReturn = (0);
         else laReturn = (1);
@@ -813,7 +813,7 @@ internal partial class Module
      *
      *	Core code for Target()
      ****************************************************************************/
-    internal static void lb(SgCoordRefRecord tgtCoordRef, SgCoordRefRecord srcCoordRef)
+    internal static void CoordRefTarget(SgCoordRefRecord tgtCoordRef, SgCoordRefRecord srcCoordRef)
     {
         // Copying a reference onto itself is skipped, because clearing cs and vcs below would
         // erase the source.
@@ -863,7 +863,7 @@ internal partial class Module
      *
      *	Core code for Init()
      ****************************************************************************/
-    internal static void lc(SgCoordRefRecord coordRef)
+    internal static void LocalCoordRefInitDefaults(SgCoordRefRecord coordRef)
     {
         coordRef.xyUnits = (1.0);
         coordRef.xyCRound = (1.0);
@@ -894,7 +894,7 @@ internal partial class Module
      *	Returns units greater than delta where delta is the maximum
      *	difference between point positions.
      ****************************************************************************/
-    internal static Double le(Double delta)
+    internal static Double LocalCoordRefMakeUnitsGTDelta(Double delta)
     {
         // Scales so the largest span maps to just under the 32-bit integer limit; e.g. delta 1000
         // gives units of about 2147483.645, so 1000 * units is about 2147483645.
@@ -908,7 +908,7 @@ internal partial class Module
      * Returns units greater than delta where delta is the maximum
      * difference between point positions. Values are in 64-bit scale.
      ****************************************************************************/
-    internal static Double lf(Double delta)
+    internal static Double LocalCoordRefMakeUnitsGTDelta64(Double delta)
     {
         // Same idea on a 53-bit integer scale; delta 1000 gives units of about 9007199254740.99.
         double LGTDReturn = 9007199254740990.0 / delta;
@@ -919,7 +919,7 @@ internal partial class Module
      *
      *	Core code for Init()
      ****************************************************************************/
-    internal static Double lg(Double minValue, Double units)
+    internal static Double LocalCoordRefMakeFalseOffset(Double minValue, Double units)
     {
         // Puts the false origin one storage unit below the minimum, so the minimum itself maps to
         // a coordinate of 1 rather than 0. With min 100 and units 10, the origin is 99.9.
@@ -932,9 +932,9 @@ internal partial class Module
      *
      * Convert units from being represented in 64-bit format.
      ****************************************************************************/
-    internal static Double lh(Double units)
+    internal static Double LocalCoordRefAdjustUnitsFrom64(Double units)
     {
-        // Inverse of li, so a value passed through li and then lh comes back to roughly its
+        // Inverse of LocalCoordRefAdjustUnitsTo64, so a value passed through LocalCoordRefAdjustUnitsTo64 and then LocalCoordRefAdjustUnitsFrom64 comes back to roughly its
         // starting value.
         Double AUFReturn = 0.00000023841857876849565 * units;
         return AUFReturn;
@@ -945,7 +945,7 @@ internal partial class Module
      *
      * Convert units to be represented in 64-bit format.
      ****************************************************************************/
-    internal static Double li(Double units)
+    internal static Double LocalCoordRefAdjustUnitsTo64(Double units)
     {
         // Scales 32-bit units up to the 64-bit scale; units of 1.0 become about 4194304.006.
         Double AUTReturn = 4194304.005859374 * units;
@@ -958,7 +958,7 @@ internal partial class Module
      * Remainder of |dividend| divided by |divisor|, carrying the sign
      * of the dividend.
      ****************************************************************************/
-    internal static Double lj(Double dividend, Double divisor)
+    internal static Double ModPositive(Double dividend, Double divisor)
     {
         // Gives a result with the dividend's sign; e.g. (-7, 3) gives -1. A divisor of 0 gives
         // NaN.
@@ -972,7 +972,7 @@ internal partial class Module
      *
      * Fill an SgSimpleIntLine from two consecutive points.
      ****************************************************************************/
-    internal static void lk(ref SgSimpleIntLine L, SgSimpleIntPoint[] pts, int ipt)
+    internal static void SgCreateSimpleIntLineFromIntPoints(ref SgSimpleIntLine L, SgSimpleIntPoint[] pts, int ipt)
     {
         // Reads pts[ipt + 1], so ipt must be less than pts.Length - 1.
         L.p1 = pts[ipt];
@@ -984,7 +984,7 @@ internal partial class Module
      *
      *      Core code for MakeEmpty()
      *****************************************************************************/
-    internal static void ll(SgShapeRecord shape)
+    internal static void ShapeMakeEmpty(SgShapeRecord shape)
     {
         shape.layer = (0);
         shape.fid = (0);
@@ -1025,7 +1025,7 @@ internal partial class Module
      *
      *	Core code for NumRingsPath()
      ****************************************************************************/
-    internal static Int32 lm(SgShapeRecord shape)
+    internal static Int32 ShapeNumRingsPath(SgShapeRecord shape)
     {
         Int32 i;
         Int32 res = (1);
@@ -1059,7 +1059,7 @@ internal partial class Module
      *
      *	Core code for NumRings()
      ****************************************************************************/
-    internal static Int32 ln(SgShapeRecord shape, Int32 partStart, Int32 partEnd)
+    internal static Int32 ShapeNumRings(SgShapeRecord shape, Int32 partStart, Int32 partEnd)
     {
         PointReference[] pmRefPts = default;
         Int32 i, j;
@@ -1166,7 +1166,7 @@ internal partial class Module
                 {
                     return;
                 }
-                Int32 numComponentParts = ln(shape, partStart, partEnd);
+                Int32 numComponentParts = ShapeNumRings(shape, partStart, partEnd);
                 // One malformed part discards the whole count, leaving both outputs at 0.
                 if (numComponentParts <= 0)
                 {
@@ -1180,7 +1180,7 @@ internal partial class Module
         }
         else
         {
-            Int32 status = lm(shape);
+            Int32 status = ShapeNumRingsPath(shape);
             numParts = status;
             numSubParts = status;
         }
@@ -1193,7 +1193,7 @@ internal partial class Module
      *
      *      Core code for GetRingsPathStart()
      *****************************************************************************/
-    internal static Int32 lp(SgShapeRecord shape, Int32 partNum)
+    internal static Int32 ShapeGetRingsPathStart(SgShapeRecord shape, Int32 partNum)
     {
         Int32 ptNum = (0);
         Int32 curPart = (1);

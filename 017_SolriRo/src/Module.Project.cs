@@ -26,9 +26,9 @@ internal partial class Module
         }
         // Clears the target before any early return, so a failed call never leaves stale points in
         // it.
-        ll(tgtShape);
+        ShapeMakeEmpty(tgtShape);
         tgtShape.entity = srcShape.entity;
-        lb(tgtShape.coord_ref, coordRef);
+        CoordRefTarget(tgtShape.coord_ref, coordRef);
         if (0 == tgtShape.entity)
         {
             return 0;
@@ -50,7 +50,7 @@ internal partial class Module
         }
         else
         {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return -2023;
         }
         PeGeogcs tgtGeogSys;
@@ -68,7 +68,7 @@ internal partial class Module
         }
         else
         {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return -2023;
         }
         result = fu(srcShape);
@@ -91,22 +91,22 @@ internal partial class Module
             result = gj(srcShape, tgtShape);
             if (0 != result)
             {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return result;
             }
             result = ft(tgtShape);
             if (0 != result)
             {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return result;
             }
             // Sets coordRef again after the copy, because the copy brought in the source
             // reference.
-            lb(tgtShape.coord_ref, coordRef);
-            int numParts = lm(tgtShape);
+            CoordRefTarget(tgtShape.coord_ref, coordRef);
+            int numParts = ShapeNumRingsPath(tgtShape);
             if (numParts < 1)
             {
-                ll(tgtShape);
+                ShapeMakeEmpty(tgtShape);
                 return -2008;
             }
             // Parts of an entity with bit 1 set are packed back to back. Other parts are followed
@@ -128,7 +128,7 @@ internal partial class Module
                 int numSegs = ls(srcShape, segStart);
                 if (numSegs < 1)
                 {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return -2008;
                 }
                 SgSimpleShapePoint[] pointSegment = new SgSimpleShapePoint[numSegs];
@@ -234,7 +234,7 @@ internal partial class Module
                 {
                     return result;
                 }
-                lb(fromGeogShape.coord_ref, coordRef);
+                CoordRefTarget(fromGeogShape.coord_ref, coordRef);
                 result = ar(srcShape.coord_ref, fromGeogShape, geogTran, tranMode);
                 if (0 != result)
                 {
@@ -327,7 +327,7 @@ internal partial class Module
                 }
                 if (0 != result)
                 {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return result;
                 }
                 if (tgtIsProj != 0)
@@ -335,7 +335,7 @@ internal partial class Module
                     result = gh(fromGeogShape.coord_ref, out toGeogShape);
                     if (0 != result)
                     {
-                        ll(tgtShape);
+                        ShapeMakeEmpty(tgtShape);
                         return result;
                     }
                 }
@@ -351,7 +351,7 @@ internal partial class Module
                 result = az(fromGeogShape, tmpShape);
                 if (0 != result)
                 {
-                    ll(tgtShape);
+                    ShapeMakeEmpty(tgtShape);
                     return result;
                 }
                 SgShapeRecord projSrcShape;
@@ -382,7 +382,7 @@ internal partial class Module
                         }
                         if (0 != result)
                         {
-                            ll(tgtShape);
+                            ShapeMakeEmpty(tgtShape);
                         }
                         return result;
                     }
@@ -429,16 +429,16 @@ internal partial class Module
         {
             return result;
         }
-        lb(clipShape.coord_ref, srcCoordRef);
-        result = kj(out savedCoordRef);
+        CoordRefTarget(clipShape.coord_ref, srcCoordRef);
+        result = LocalCoordRefInit(out savedCoordRef);
         if (0 != result)
         {
             return result;
         }
         // Saves the caller's reference, clips using the source reference, and then puts the saved
         // one back, on success and on failure alike.
-        lb(savedCoordRef, tgtShape.coord_ref);
-        lb(tgtShape.coord_ref, srcCoordRef);
+        CoordRefTarget(savedCoordRef, tgtShape.coord_ref);
+        CoordRefTarget(tgtShape.coord_ref, srcCoordRef);
         // The limits are in radians and are divided by the unit factor. With degrees (about
         // 0.01745 rad), the longitude limit is about ±179.9982.
         unitFactor = ((PeGeogcs)srcCoordRef.cs).getUnit().getUnitFactor();
@@ -451,16 +451,16 @@ internal partial class Module
         extent.maxy = extent.maxy / unitFactor;
         extent.miny = extent.miny / unitFactor;
         result = ht(clipShape, ref extent, tgtShape);
-        lb(tgtShape.coord_ref, savedCoordRef);
+        CoordRefTarget(tgtShape.coord_ref, savedCoordRef);
         if (0 != result)
         {
             return result;
         }
-        numParts = lm(tgtShape);
+        numParts = ShapeNumRingsPath(tgtShape);
         // If clipping removed everything, the result is an empty shape and success, not an error.
         if (numParts == 0)
         {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return 0;
         }
         if (numParts < 0)
@@ -637,10 +637,10 @@ internal partial class Module
         xSteps = (int)(width / step - 1.0);
         if (xSteps > 0)
         {
-            // One more inner point is added when lj reports a remainder greater than half a step.
+            // One more inner point is added when ModPositive reports a remainder greater than half a step.
             // For a span narrower than one step, one inner point is added when the span is greater
             // than half a step.
-            if (lj(width, step) > halfStep)
+            if (ModPositive(width, step) > halfStep)
             {
                 xSteps++;
             }
@@ -655,7 +655,7 @@ internal partial class Module
         int ySteps = (int)(height / step - 1.0);
         if (ySteps > 0)
         {
-            if (lj(height, step) > halfStep)
+            if (ModPositive(height, step) > halfStep)
             {
                 ySteps++;
             }

@@ -21,20 +21,20 @@ internal partial class Module {
         if (0 != err) {
             return err;
         }
-        ll(resultShape);
+        ShapeMakeEmpty(resultShape);
         // An empty shape (entity 0) contributes nothing. The result is a copy of the other shape
         // and takes that shape's coord_ref. When both are empty, control falls to the else branch
         // and the switch matches no case.
         if (0 == primaryShape.entity && 0 != secondaryShape.entity) {
-            lb(resultShape.coord_ref, secondaryShape.coord_ref);
+            CoordRefTarget(resultShape.coord_ref, secondaryShape.coord_ref);
             err = ij(secondaryShape, resultShape);
         } else if (0 != primaryShape.entity && 0 == secondaryShape.entity) {
-            lb(resultShape.coord_ref, primaryShape.coord_ref);
+            CoordRefTarget(resultShape.coord_ref, primaryShape.coord_ref);
             err = ij(primaryShape, resultShape);
         } else {
             // Both shapes must share a compatible coordinate reference before any geometry is
             // combined. -2020 is returned otherwise.
-            if (0 == ky(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+            if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
                 return -2020;
             }
             // Masking with 0xFF drops the high flag bits (257 vs 1, 260 vs 4), so types compare by
@@ -46,7 +46,7 @@ internal partial class Module {
             } else if ((0xFF & primaryShape.entity) != (0xFF & secondaryShape.entity)) {
                 return -2007;
             }
-            lb(resultShape.coord_ref, primaryShape.coord_ref);
+            CoordRefTarget(resultShape.coord_ref, primaryShape.coord_ref);
             switch (primaryShape.entity) {
                 case 1:
                 case 257:
@@ -68,12 +68,12 @@ internal partial class Module {
                     // of every point.
                     err = lt(resultShape, primaryShape.numofpts + secondaryShape.numofpts, i, j);
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     err = eg(primaryShape, secondaryShape, resultShape);
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     break;
@@ -136,7 +136,7 @@ internal partial class Module {
                     }
                     err = ij(pFeature, resultShape);
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     // Only remainder pieces whose base kind is 2 or 4 are merged in. The first
@@ -150,7 +150,7 @@ internal partial class Module {
                                 err = ij(ppRemainder[i], resultShape);
                             }
                             if (0 != err) {
-                                ll(resultShape);
+                                ShapeMakeEmpty(resultShape);
                                 return err;
                             }
                         }
@@ -161,7 +161,7 @@ internal partial class Module {
                         err = ij(pResult, resultShape);
                     }
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     break;
@@ -185,7 +185,7 @@ internal partial class Module {
                     // extra vertices that combining areas can create.
                     err = lt(resultShape, (primaryShape.numofpts + secondaryShape.numofpts) * 2, i, j);
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     // Shapes not yet flagged by ly are passed through ej first and then flagged
@@ -209,7 +209,7 @@ internal partial class Module {
                     err = en(primaryShape, secondaryShape, resultShape);
 
                     if (0 != err) {
-                        ll(resultShape);
+                        ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     break;
@@ -217,7 +217,7 @@ internal partial class Module {
 
             // coord_ref is set again after the switch so the result carries the primary shape's
             // reference whatever the case code did.
-            lb(resultShape.coord_ref, primaryShape.coord_ref);
+            CoordRefTarget(resultShape.coord_ref, primaryShape.coord_ref);
         }
 
         return err;
@@ -245,7 +245,7 @@ internal partial class Module {
         if ((0 == primaryShape.entity) || (0 == secondaryShape.entity)) {
             return 0;
         }
-        if (0 == ky(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+        if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
             return -2020;
         }
         err = fu(primaryShape);
@@ -275,10 +275,10 @@ internal partial class Module {
             }
         }
 
-        lb(primaryRemainder.coord_ref, primaryShape.coord_ref);
+        CoordRefTarget(primaryRemainder.coord_ref, primaryShape.coord_ref);
         // Both remainders take the primary shape's reference. The two references were already
-        // checked as compatible by ky.
-        lb(secondaryRemainder.coord_ref, primaryShape.coord_ref);
+        // checked as compatible by LocalCoordRefIsEqualTo.
+        CoordRefTarget(secondaryRemainder.coord_ref, primaryShape.coord_ref);
         // Any entity pair that mj cannot classify is reported as -2004 instead of mj's own code.
         err = mj(primaryShape.entity, secondaryShape.entity, ref combination);
         if (0 != err) {
@@ -326,7 +326,7 @@ internal partial class Module {
             return -2001;
         }
 
-        if (0 == ky(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+        if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
             return -2020;
         }
 
@@ -363,7 +363,7 @@ internal partial class Module {
         if ((0 == Module.ie(srcShape)) || (0 == Module.ie(tgtShape))) {
             return -2001;
         }
-        if (0 == Module.la(coordRef)) {
+        if (0 == Module.LocalCoordRefIsValid(coordRef)) {
             return -2023;
         }
         if (0 != Module.ja(tgtShape)) {
@@ -391,9 +391,9 @@ internal partial class Module {
     internal static int ih(SolriRo.SgCoordRefRecord coordRef, SolriRo.SgShapeRecord shape) {
         shape.entity = 0;
         shape.numofpts = 0;
-        int sga54_Retval = kj(out shape.coord_ref);
+        int sga54_Retval = LocalCoordRefInit(out shape.coord_ref);
         if ((0 == sga54_Retval) && (null != coordRef)) {
-            sga54_Retval = kk(coordRef, shape.coord_ref);
+            sga54_Retval = LocalCoordRefRubberSheetTo(coordRef, shape.coord_ref);
         }
 
         // The marker is set only once the coordinate reference exists, so a failed setup leaves
@@ -463,9 +463,9 @@ internal partial class Module {
             }
         }
 
-        // coord_ref is copied only when the references differ under ky.
-        if (0 == ky(tgt_f.coord_ref, src_f.coord_ref)) {
-            lb(tgt_f.coord_ref, src_f.coord_ref);
+        // coord_ref is copied only when the references differ under LocalCoordRefIsEqualTo.
+        if (0 == LocalCoordRefIsEqualTo(tgt_f.coord_ref, src_f.coord_ref)) {
+            CoordRefTarget(tgt_f.coord_ref, src_f.coord_ref);
         }
         if (0 != Module.gy(src_f)) {
             if (tgt_f.param_shape == null) {
@@ -507,7 +507,7 @@ internal partial class Module {
         err = lt(tgtShape, numPoints, j, i);
 
         if (0 != err) {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return err;
         }
 
@@ -534,7 +534,7 @@ internal partial class Module {
         // -2008 are reported as -2004.
         err = no(tgtShape);
         if (0 != err) {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             if (-2000 == err || -2008 == err) {
                 err = -2004;
             }
@@ -620,7 +620,7 @@ internal partial class Module {
         SolriRo.FeatureCallback pAdd2 = new SolriRo.FeatureCallback(Module.io);
         int rtn = n(envelopeShape, srcShape, pLine2, pAdd2, tgtShape);
         if (rtn < 0) {
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             return rtn;
         }
         return 0;
@@ -686,8 +686,8 @@ internal partial class Module {
         // Every output is sized to the larger input count, e.g. 5 and 8 points reserve 8 each. No
         // point split can produce more points than that for a single output.
         int nPoints = (primaryShape.numofpts <= secondaryShape.numofpts) ? (secondaryShape.numofpts) : (primaryShape.numofpts);
-        ll(primaryRemainder);
-        ll(secondaryRemainder);
+        ShapeMakeEmpty(primaryRemainder);
+        ShapeMakeEmpty(secondaryRemainder);
         err = lt(primaryRemainder, nPoints, 0, 0);
         if (0 != err) {
             return err;
@@ -710,10 +710,10 @@ internal partial class Module {
     /// <summary>Replacement for sg035_RemoveInterior()</summary>
     internal static void it(SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
         if (null != primaryRemainder) {
-            ll(primaryRemainder);
+            ShapeMakeEmpty(primaryRemainder);
         }
         if (null != secondaryRemainder) {
-            ll(secondaryRemainder);
+            ShapeMakeEmpty(secondaryRemainder);
         }
     }
     /// <summary>Replacement for sg035_TPointPoint()</summary>

@@ -20,7 +20,7 @@ internal partial class Module {
         } else {
             // The target is cleared before the source is checked, so a later failure still leaves
             // it empty.
-            ll(tgtShape);
+            ShapeMakeEmpty(tgtShape);
             e = fu(srcShape);
             if (0 != e) {
                 r = e;
@@ -93,7 +93,7 @@ internal partial class Module {
                                         break;
                                     }
                                     if (e != -2004 && e != -2000) {
-                                        ll(tgtShape);
+                                        ShapeMakeEmpty(tgtShape);
                                         break;
                                     }
                                 }
@@ -127,7 +127,7 @@ internal partial class Module {
                                         e = no(tgtShape);
                                     }
                                     if (0 != e) {
-                                        ll(tgtShape);
+                                        ShapeMakeEmpty(tgtShape);
                                         // Errors -2000 and -2008 from the fallback are reported as
                                         // -2004, and the target is cleared first.
                                         if (-2000 == e || -2008 == e) {
@@ -143,7 +143,7 @@ internal partial class Module {
                             // The source coordinate reference is copied to the result only on
                             // success.
                             if (0 == e) {
-                                lb(tgtShape.coord_ref, srcShape.coord_ref);
+                                CoordRefTarget(tgtShape.coord_ref, srcShape.coord_ref);
                             }
                             r = e;
                         }
@@ -165,7 +165,7 @@ internal partial class Module {
         } else if (ja(shape) != 0) {
             e = -2036;
         } else {
-            ll(shape);
+            ShapeMakeEmpty(shape);
             e = r;
         }
         return e;
@@ -208,7 +208,7 @@ internal partial class Module {
             r = 1;
         } else if (primaryShape.entity == 0 || secondaryShape.entity == 0) {
             r = 0;
-        } else if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
+        } else if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
             r = 0;
         } else {
             int b = fu(primaryShape);
@@ -316,7 +316,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity || (primaryShape.entity & 1) != 0 && (secondaryShape.entity & 1) != 0) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity || (primaryShape.entity & 1) != 0 && (secondaryShape.entity & 1) != 0) {
             // Any failed precondition, mh error or relation-parse error gives 0. Only an fu
             // failure returns its own nonzero code, which callers must not read as true.
             r = 0;
@@ -358,7 +358,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -395,7 +395,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -432,7 +432,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -469,7 +469,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -506,7 +506,7 @@ internal partial class Module {
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -549,7 +549,7 @@ internal partial class Module {
         sectdims = new int[3, 3];
         if (ie(primaryShape) == 0 || ie(secondaryShape) == 0) {
             r = -2001;
-        } else if (ky(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
+        } else if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
             r = -2020;
         } else {
             e = fu(primaryShape);
@@ -608,8 +608,8 @@ internal partial class Module {
         } else {
             // The target takes the source coordinate reference before being cleared. This is
             // unlike hi, which copies it only on success.
-            lb(tgtShape.coord_ref, srcShape.coord_ref);
-            ll(tgtShape);
+            CoordRefTarget(tgtShape.coord_ref, srcShape.coord_ref);
+            ShapeMakeEmpty(tgtShape);
             e = fu(srcShape);
             if (0 != e) {
                 r = e;
@@ -664,7 +664,7 @@ internal partial class Module {
                         if (0 == e) {
                             e = no(tgtShape);
                             if (0 != e) {
-                                ll(tgtShape);
+                                ShapeMakeEmpty(tgtShape);
                                 if (-2000 == e || -2008 == e) {
                                     e = -2004;
                                 }
@@ -740,8 +740,8 @@ internal partial class Module {
                 if (0 != e) {
                     r = e;
                 } else {
-                    lb(tgtShape.coord_ref, primaryShape.coord_ref);
-                    ll(tgtShape);
+                    CoordRefTarget(tgtShape.coord_ref, primaryShape.coord_ref);
+                    ShapeMakeEmpty(tgtShape);
                     if (primaryShape.entity == 0) {
                         e = hj(tgtShape);
                         r = e;
@@ -813,8 +813,8 @@ internal partial class Module {
                 if (0 != e) {
                     r = e;
                 } else {
-                    lb(tgtShape.coord_ref, primaryShape.coord_ref);
-                    ll(tgtShape);
+                    CoordRefTarget(tgtShape.coord_ref, primaryShape.coord_ref);
+                    ShapeMakeEmpty(tgtShape);
                     if (primaryShape.entity == 0 && secondaryShape.entity != 0) {
                         e = ij(secondaryShape, tgtShape);
                         r = e;
@@ -866,12 +866,12 @@ internal partial class Module {
                                         if (newgeom0.numofpts > 0) {
                                             e = mi(newgeom0, tgtShape);
                                             if (0 != e) {
-                                                ll(tgtShape);
+                                                ShapeMakeEmpty(tgtShape);
                                                 return e;
                                             }
                                             e = no(tgtShape);
                                             if (0 != e) {
-                                                ll(tgtShape);
+                                                ShapeMakeEmpty(tgtShape);
                                                 if (-2000 == e || -2008 == e) {
                                                     e = -2004;
                                                 }

@@ -28,8 +28,8 @@ internal class cliplinetestdata : linetestdatabase
         int ends = 0;
         int hits = 0;
         crossed = 0;
-        Module.lk(ref pfLine, clip.pf.feat.pt, compLine.iline1);
-        Module.lk(ref sfLine, clip.sf.feat.pt, compLine.iline2);
+        Module.SgCreateSimpleIntLineFromIntPoints(ref pfLine, clip.pf.feat.pt, compLine.iline1);
+        Module.SgCreateSimpleIntLineFromIntPoints(ref sfLine, clip.sf.feat.pt, compLine.iline2);
         // Resets the m value of the next free slot before any point may be stored in it.
         clip.ipbase[clip.iintersect_point].ip.m = -1L;
         // All four touch checks run independently, so a touch value can combine bits from both pf

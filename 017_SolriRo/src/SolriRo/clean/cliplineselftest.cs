@@ -145,8 +145,8 @@ internal class ovselflinetestdata : linetestdatabase
         touch = 0;
         ref SE_SHELL firstShell = ref this.m_ov.pf._shells[firstShellIndex];
         ref SE_SHELL secondShell = ref this.m_ov.pf._shells[secondShellIndex];
-        Module.lk(ref firstLine, this.m_ov.pf.feat.pt, compLine.iline1);
-        Module.lk(ref secondLine, this.m_ov.pf.feat.pt, compLine.iline2);
+        Module.SgCreateSimpleIntLineFromIntPoints(ref firstLine, this.m_ov.pf.feat.pt, compLine.iline1);
+        Module.SgCreateSimpleIntLineFromIntPoints(ref secondLine, this.m_ov.pf.feat.pt, compLine.iline2);
         markbase = data.markbase1;
         mode = 1;
         // Segments that share an index or are neighbours in the point list meet by construction,

@@ -99,8 +99,8 @@ namespace SolriRo.overlay
 
             SgSimpleIntPoint minpt = new SgSimpleIntPoint();
 
-            Module.lk(ref pf, m_ov.pf.feat.pt, A_1.iline1);
-            Module.lk(ref sf, m_ov.sf.feat.pt, A_1.iline2);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, A_1.iline1);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, A_1.iline2);
 
             /***************************************************/
             /*********** check for identical points ************/
@@ -323,8 +323,8 @@ namespace SolriRo.loverlay
             /*********** check for identical points ************/
             /***************************************************/
 
-            Module.lk(ref pf, m_ov.pf.feat.pt, A_1.iline1);
-            Module.lk(ref sf, m_ov.sf.feat.pt, A_1.iline2);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, A_1.iline1);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, A_1.iline2);
             idx1 = A_1.iline1;
             pfz = a.pf.feat.zpt;
             idx2 = A_1.iline2;
