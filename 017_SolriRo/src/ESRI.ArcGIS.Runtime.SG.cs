@@ -76,7 +76,7 @@ internal partial class Module {
             pcsDomain.maxx = pcsDomain.maxx / unitFactor;
             pcsDomain.maxy = pcsDomain.maxy / unitFactor;
 
-            status = gp(srcShape, 0, ref srcRec);
+            status = ShapeGetExtent(srcShape, 0, ref srcRec);
             if (0 != status) return status;
 
             status = gl(srcShape, ref entity);
@@ -107,13 +107,13 @@ internal partial class Module {
 
                 ShapeMakeEmpty(tgtShape);
 
-                status = ht(srcShape, ref tgtRec, shpRecPnt);
+                status = ShapeClip(srcShape, ref tgtRec, shpRecPnt);
                 if (0 != status) return status;
             }
         }
 
         if (((ESRI.ArcGIS.PE.PeObject)coordRef.cs).getType() == ProjectedCsType) {
-            status = LocalCoordRefInit(out tgtShape.coord_ref);
+            status = CoordRefCreate(out tgtShape.coord_ref);
             if (status != 0) return status;
 
             tgtShape.coord_ref.object_flags = 1;
@@ -148,7 +148,7 @@ internal partial class Module {
             tgtShape.coord_ref.zClusterTol = shpRecPnt.coord_ref.zClusterTol;
             tgtShape.coord_ref.mClusterTol = shpRecPnt.coord_ref.mClusterTol;
 
-            status = LocalCoordRefPutCoordSys(tgtShape.coord_ref, coordRef.cs);
+            status = CoordRefSetCoordSys(tgtShape.coord_ref, coordRef.cs);
             if (0 != status) return status;
         } else {
             CoordRefTarget(tgtShape.coord_ref, coordRef);
@@ -282,26 +282,26 @@ internal partial class Module {
                 switch (entity) {
                     case 1:
                     case 257:
-                        status = ha(s, pt, zpnt, mval, iShapeRec);
+                        status = ShapeGeneratePoint(s, pt, zpnt, mval, iShapeRec);
                         break;
                     case 2:
                     case 258:
-                        status = hb(s, 1, null, pt, zpnt, mval, iShapeRec);
+                        status = ShapeGenerateLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                         break;
                     case 4:
                     case 260:
-                        status = hc(s, 1, null, pt, zpnt, mval, iShapeRec);
+                        status = ShapeGenerateSimpleLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                         // -2035 from the first builder triggers the second builder on the same
                         // points.
                         if (-2035 == status) {
-                            status = hd(s, 1, null, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGenerateCleanSimpleLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                         }
                         break;
                     case 8:
                     case 264:
-                        status = he(s, 1, null, pt, zpnt, mval, iShapeRec);
+                        status = ShapeGeneratePolygon(s, 1, null, pt, zpnt, mval, iShapeRec);
                         if (-2035 == status) {
-                            status = hf(s, 1, null, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGenerateCleanPolygon(s, 1, null, pt, zpnt, mval, iShapeRec);
                             // -2000 from the polygon fallback leaves this part empty instead of
                             // failing the whole shape.
                             if (-2000 == status) {
@@ -339,24 +339,24 @@ internal partial class Module {
                     switch (entity) {
                         case 1:
                         case 257:
-                            status = ha(s, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGeneratePoint(s, pt, zpnt, mval, iShapeRec);
                             break;
                         case 2:
                         case 258:
-                            status = hb(s, 1, null, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGenerateLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                             break;
                         case 4:
                         case 260:
-                            status = hc(s, 1, null, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGenerateSimpleLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                             if (-2035 == status) {
-                                status = hd(s, 1, null, pt, zpnt, mval, iShapeRec);
+                                status = ShapeGenerateCleanSimpleLine(s, 1, null, pt, zpnt, mval, iShapeRec);
                             }
                             break;
                         case 8:
                         case 264:
-                            status = he(s, 1, null, pt, zpnt, mval, iShapeRec);
+                            status = ShapeGeneratePolygon(s, 1, null, pt, zpnt, mval, iShapeRec);
                             if (-2035 == status) {
-                                status = hf(s, 1, null, pt, zpnt, mval, iShapeRec);
+                                status = ShapeGenerateCleanPolygon(s, 1, null, pt, zpnt, mval, iShapeRec);
                                 if (-2000 == status) {
                                     ShapeMakeEmpty(iShapeRec);
                                     status = 0;
@@ -384,7 +384,7 @@ internal partial class Module {
             }
 
             // -2034, -2035 and -2027 from the final check trigger a rebuild. The target is copied,
-            // rebuilt through hx into a fresh record, and copied back.
+            // rebuilt through ShapeUnion into a fresh record, and copied back.
             status = no(tgtShape);
             switch (status) {
                 case -2034:
@@ -402,7 +402,7 @@ internal partial class Module {
                         shpRecPnt = null;
                     }
                     if (status == 0) {
-                        status = hx(tgtShape, shpRecPnt, iShapeRec);
+                        status = ShapeUnion(tgtShape, shpRecPnt, iShapeRec);
                     }
                     if (status == 0) {
                         status = gj(iShapeRec, tgtShape);
@@ -438,9 +438,9 @@ internal partial class Module {
         double[] mval;
         double[,] ptBuf;
 
-        // When gu reports a nonzero result, the target is cleared and success is returned without
+        // When ShapeIsEmpty reports a nonzero result, the target is cleared and success is returned without
         // projecting anything.
-        if (0 != gu(srcShape)) {
+        if (0 != ShapeIsEmpty(srcShape)) {
             ShapeMakeEmpty(tgtShape);
             return 0;
         }
@@ -524,24 +524,24 @@ internal partial class Module {
                 switch (entity) {
                     case 1:
                     case 257:
-                        status = ha(s, pt, zpt, mval, newf);
+                        status = ShapeGeneratePoint(s, pt, zpt, mval, newf);
                         break;
                     case 2:
                     case 258:
-                        status = hb(s, 1, null, pt, zpt, mval, newf);
+                        status = ShapeGenerateLine(s, 1, null, pt, zpt, mval, newf);
                         break;
                     case 4:
                     case 260:
-                        status = hc(s, 1, null, pt, zpt, mval, newf);
+                        status = ShapeGenerateSimpleLine(s, 1, null, pt, zpt, mval, newf);
                         if (-2035 == status) {
-                            status = hd(s, 1, null, pt, zpt, mval, newf);
+                            status = ShapeGenerateCleanSimpleLine(s, 1, null, pt, zpt, mval, newf);
                         }
                         break;
                     case 8:
                     case 264:
-                        status = he(s, 1, null, pt, zpt, mval, newf);
+                        status = ShapeGeneratePolygon(s, 1, null, pt, zpt, mval, newf);
                         if (-2035 == status) {
-                            status = hf(s, 1, null, pt, zpt, mval, newf);
+                            status = ShapeGenerateCleanPolygon(s, 1, null, pt, zpt, mval, newf);
                             if (-2000 == status) {
                                 ShapeMakeEmpty(newf);
                                 status = 0;
@@ -583,12 +583,12 @@ internal partial class Module {
                     } else {
                         shpRecPnt = null;
                     }
-                    // The target is copied into the work record a second time before hx runs.
+                    // The target is copied into the work record a second time before ShapeUnion runs.
                     if (status == 0) {
                         status = gj(tgtShape, shpRecPnt);
                     }
                     if (status == 0) {
-                        status = hx(tgtShape, shpRecPnt, newf);
+                        status = ShapeUnion(tgtShape, shpRecPnt, newf);
                     }
                     if (status == 0) {
                         status = gj(newf, tgtShape);
@@ -673,7 +673,7 @@ internal partial class Module {
                 tgtLimits.miny = tmp[0].getCoord()[0, 1];
                 tgtLimits.maxx = tmp[0].getCoord()[1, 0];
                 tgtLimits.maxy = tmp[0].getCoord()[1, 1];
-                status = hh(ref tgtLimits, tgtShape);
+                status = ShapeGenerateRectangle(ref tgtLimits, tgtShape);
                 break;
 
             case HorizonKindPolygon:
@@ -683,14 +683,14 @@ internal partial class Module {
                     ptBuf[i].x = tmp4d[i, 0];
                     ptBuf[i].y = tmp4d[i, 1];
                 }
-                status = he(tmp[0].getSize(), 1, null, ptBuf, null, null, tgtShape);
+                status = ShapeGeneratePolygon(tmp[0].getSize(), 1, null, ptBuf, null, null, tgtShape);
                 break;
 
             default:
                 break;
         }
 
-        // The return is always 0, even when hh or he fails or the horizon kind is not recognized.
+        // The return is always 0, even when ShapeGenerateRectangle or ShapeGeneratePolygon fails or the horizon kind is not recognized.
         return 0;
     }
 

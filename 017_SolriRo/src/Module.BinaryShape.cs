@@ -143,7 +143,7 @@ FINISH :
     }
     if(overlayInfo.primary_remainder != null)
     {
-      retval = ij(overlayInfo.primary_remainder,primaryRemainder);
+      retval = sg_CopyShape(overlayInfo.primary_remainder,primaryRemainder);
       if(retval != 0)
       {
         goto FINISH;
@@ -176,7 +176,7 @@ FINISH :
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
-      retval = ij(overlayInfo.common_area,commonShapes[i]);
+      retval = sg_CopyShape(overlayInfo.common_area,commonShapes[i]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -193,7 +193,7 @@ FINISH :
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
-      retval = ij(identityPrimary,commonShapes[i]);
+      retval = sg_CopyShape(identityPrimary,commonShapes[i]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -203,7 +203,7 @@ FINISH :
     }
     if(overlayInfo.secondary_remainder != null)
     {
-      retval = ij(overlayInfo.secondary_remainder,secondaryRemainder);
+      retval = sg_CopyShape(overlayInfo.secondary_remainder,secondaryRemainder);
       if(retval != 0)
       {
         // A failure on the last step clears both remainders. Common shapes already filled stay in
@@ -242,7 +242,7 @@ FINISH :
     }
     if(null != overlayInfo.primary_remainder)
     {
-      retval = ij(overlayInfo.primary_remainder,lineRemainder);
+      retval = sg_CopyShape(overlayInfo.primary_remainder,lineRemainder);
       if(retval != 0)
       {
         goto FINISH;
@@ -258,7 +258,7 @@ FINISH :
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
-      retval = ij(overlayInfo.common_area,commonShapes[0]);
+      retval = sg_CopyShape(overlayInfo.common_area,commonShapes[0]);
       if(retval != 0)
       {
         ShapeMakeEmpty(lineRemainder);
@@ -306,7 +306,7 @@ FINISH :
     }
     if(null != overlayInfo.primary_remainder)
     {
-      retval = ij(overlayInfo.primary_remainder,primaryRemainder);
+      retval = sg_CopyShape(overlayInfo.primary_remainder,primaryRemainder);
       if(retval != 0)
       {
         goto FINISH;
@@ -332,7 +332,7 @@ FINISH :
         retval = SolriRo.ErrorIndication.eSgAPINULLREF;
         goto FINISH;
       }
-      retval = ij(overlayInfo.common_area,commonShapes[0]);
+      retval = sg_CopyShape(overlayInfo.common_area,commonShapes[0]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -346,7 +346,7 @@ FINISH :
     }
     if(null != overlayInfo.secondary_remainder)
     {
-      retval = ij(overlayInfo.secondary_remainder,secondaryRemainder);
+      retval = sg_CopyShape(overlayInfo.secondary_remainder,secondaryRemainder);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -395,7 +395,7 @@ FINISH :
   {
     int retval,i,bPoints,bZeds,bMeasures;
     int part_start,part_size;
-    if(ie(tgtShape) == 0)
+    if(sg_IsShape(tgtShape) == 0)
     {
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
     }
@@ -528,7 +528,7 @@ FINISH :
                          SolriRo.SgShapeRecord tgtShape)
   {
     int retval;
-    if(ie(tgtShape) == 0)
+    if(sg_IsShape(tgtShape) == 0)
     {
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
     }
@@ -605,7 +605,7 @@ FINISH :
     int retval;
     SolriRo.SgSimpleShapePoint[] pPoints = new SolriRo.SgSimpleShapePoint[2];
     SolriRo.SgSimpleIntPoint[] pBuffer = new SolriRo.SgSimpleIntPoint[2];
-    if(ie(tgtShape) == 0)
+    if(sg_IsShape(tgtShape) == 0)
     {
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
     }
@@ -665,7 +665,7 @@ FINISH :
 
 
 
-  internal static int je(byte[] pShapeReader,out SolriRo.SgESRIBinaryShapeType shape_type,SolriRo.SgShapeRecord shape)
+  internal static int ShapeFromBinary(byte[] pShapeReader,out SolriRo.SgESRIBinaryShapeType shape_type,SolriRo.SgShapeRecord shape)
   {
     int retval = 0;
     MemoryStream stream;
@@ -706,12 +706,12 @@ FINISH :
     int retval = 0;
     uint readtype = 0;
     SolriRo.SgShapeRecord inv_helper = default(SolriRo.SgShapeRecord);
-    if(ie(shape) == 0)
+    if(sg_IsShape(shape) == 0)
     {
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
       goto FINISH;
     }
-    if(gz(shape) != 0)
+    if(ShapeIs3D(shape) != 0)
     {
       retval = SolriRo.ErrorIndication.eSgBADREADONLYOBJECT;
       goto FINISH;
@@ -1037,7 +1037,7 @@ FINISH :
     double[] zvalues,measures;
     SolriRo.SgShapeEnvelope env = default(SolriRo.SgShapeEnvelope);
 
-    if(ie(shape) == 0)
+    if(sg_IsShape(shape) == 0)
     {
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
       return retval;
@@ -1057,7 +1057,7 @@ FINISH :
     {
       goto FINISH;
     }
-    retval = gp(shape,0,ref env);
+    retval = ShapeGetExtent(shape,0,ref env);
     if(0 != retval)
     {
       goto FINISH;
@@ -1087,7 +1087,7 @@ FINISH :
         bHasZ = 1;
       }
       lo(shape,ref bNumZ,ref bNumM);
-      retval = gn(shape,0,0,out numParts);
+      retval = ShapeGetNumPoints(shape,0,0,out numParts);
       if(0 != retval)
       {
         goto FINISH;
@@ -1119,14 +1119,14 @@ FINISH :
     {
       parts = null;
     }
-    // numParts here is the vertex count returned by gn, not a part count. The point, Z and M
+    // numParts here is the vertex count returned by ShapeGetNumPoints, not a part count. The point, Z and M
     // buffers are sized by it, and the multipoint writer uses it as its point count.
     if(numParts > 0)
     {
       points = new SolriRo.SgSimpleShapePoint[numParts];
       if(bHasZ != 0)
       {
-        retval = gq(shape,0,ref zmin,ref zmax);
+        retval = ShapeGetZExtent(shape,0,ref zmin,ref zmax);
         if(0 != retval)
         {
           goto FINISH;
@@ -1141,7 +1141,7 @@ FINISH :
       }
       if(bHasM != 0)
       {
-        retval = gr(shape,0,ref mmin,ref mmax);
+        retval = ShapeGetMeasureExtent(shape,0,ref mmin,ref mmax);
         if(0 != retval)
         {
           goto FINISH;
@@ -1156,10 +1156,10 @@ FINISH :
         gg(ref mmax);
         measures = null;
       }
-      // go fills the caller's buffers in right-hand rotation order. The part offsets, vertices and
+      // ShapeGetAllPoints fills the caller's buffers in right-hand rotation order. The part offsets, vertices and
       // optional Z/M values it writes must line up index for index with what jo and jv write out
       // below.
-      retval = go(shape,SgRotationType.eSgRightHandRotation,null,parts,points,zvalues,measures);
+      retval = ShapeGetAllPoints(shape,SgRotationType.eSgRightHandRotation,null,parts,points,zvalues,measures);
       if(0 != retval)
       {
         goto FINISH;

@@ -77,7 +77,7 @@ internal partial class Module
      *
      *	Core code for Init()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefInit(out SgCoordRefRecord rCoordRef)
+    internal static Int32 CoordRefCreate(out SgCoordRefRecord rCoordRef)
     {
         int kjReturn;
         int esriEntityStatus = 0;
@@ -98,7 +98,7 @@ internal partial class Module
      *
      *	Core code for RubberSheetTo()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefRubberSheetTo(SgCoordRefRecord srcCoordRef, SgCoordRefRecord tgtCoordRef)
+    internal static Int32 CoordRefDuplicate(SgCoordRefRecord srcCoordRef, SgCoordRefRecord tgtCoordRef)
     {
         int kkReturn = 0;
 
@@ -110,7 +110,7 @@ internal partial class Module
             // fields already compare equal.
             if (0 == srcCoordRef.srId || 0 == tgtCoordRef.srId || srcCoordRef.srId != tgtCoordRef.srId)
             {
-                if (LocalCoordRefIsEqualTo(tgtCoordRef, srcCoordRef) == 0)
+                if (CoordRefIsEqual(tgtCoordRef, srcCoordRef) == 0)
                 {
                     CoordRefTarget(tgtCoordRef, srcCoordRef);
                 }
@@ -124,7 +124,7 @@ internal partial class Module
      *
      *	Core code for AsPrecision()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefAsPrecision(SgCoordRefRecord coordRef, ref Int32 precision)
+    internal static Int32 CoordRefGetPrecision(SgCoordRefRecord coordRef, ref Int32 precision)
     {
         int klReturn = 0;
 
@@ -147,7 +147,7 @@ internal partial class Module
      *
      *	Core code for GetXYDomain()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefGetXYDomain(SgCoordRefRecord coordRef, ref Double pFalseX, ref Double pFalseY, ref Double pXYUnits)
+    internal static Int32 CoordRefGetXY(SgCoordRefRecord coordRef, ref Double pFalseX, ref Double pFalseY, ref Double pXYUnits)
     {
         int kmReturn = 0;
 
@@ -166,7 +166,7 @@ internal partial class Module
      *
      *	Core code for PutCoordSys()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutCoordSys(SgCoordRefRecord coordRef, PeCoordsys cs)
+    internal static Int32 CoordRefSetCoordSys(SgCoordRefRecord coordRef, PeCoordsys cs)
     {
         int knReturn = 0;
 
@@ -188,7 +188,7 @@ internal partial class Module
      *
      *	Core code for PutVertCoordSys()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutVertCoordSys(SgCoordRefRecord coordRef, PeVertcs vcs)
+    internal static Int32 CoordRefSetVertCs(SgCoordRefRecord coordRef, PeVertcs vcs)
     {
         int koReturn = 0;
 
@@ -213,7 +213,7 @@ internal partial class Module
      *
      *	Core code for PutCoordRef()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutCoordRef(SgCoordRefRecord coordRef, String pDescription)
+    internal static Int32 CoordRefSetByDescription(SgCoordRefRecord coordRef, String pDescription)
     {
         int kpReturn = 0;
 
@@ -273,7 +273,7 @@ internal partial class Module
      *
      *	Core code for PutFalseMUnits()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutFalseMUnits(SgCoordRefRecord coordRef, Double falseM, Double mUnits)
+    internal static Int32 CoordRefSetM(SgCoordRefRecord coordRef, Double falseM, Double mUnits)
     {
         int kqReturn = 0;
 
@@ -300,7 +300,7 @@ internal partial class Module
      *
      *	Core code for PutMClusterTol()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutMClusterTol(SgCoordRefRecord coordRef, Double mClusterTol)
+    internal static Int32 CoordRefSetMClusterTol(SgCoordRefRecord coordRef, Double mClusterTol)
     {
         int krReturn = 0;
 
@@ -323,7 +323,7 @@ internal partial class Module
      *
      *	Core code for PutPrecision()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutPrecision(SgCoordRefRecord coordRef, Int32 precision)
+    internal static Int32 CoordRefSetPrecision(SgCoordRefRecord coordRef, Int32 precision)
     {
         int ksReturn = 0;
 
@@ -337,7 +337,7 @@ internal partial class Module
             {
                 // Asking for the precision already in force returns success without touching units
                 // or flags. Flag bit 2 means precision 0, bit 1 means 64, and neither means 32,
-                // which mirrors LocalCoordRefAsPrecision.
+                // which mirrors CoordRefGetPrecision.
                 if ((0 == precision && 0 != (coordRef.object_flags & 2) || (32 == precision && 0 == (coordRef.object_flags & 2) && 0 == (coordRef.object_flags & 1) || (64 == precision && 0 == (coordRef.object_flags & 2) && 0 != (coordRef.object_flags & 1)))))
                 {
                     ksReturn = (0);
@@ -397,7 +397,7 @@ internal partial class Module
      *
      *	Core code for PutFalseXYUnits()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutFalseXYUnits(SgCoordRefRecord coordRef, Double falseX, Double falseY, Double xyUnits)
+    internal static Int32 CoordRefSetXY(SgCoordRefRecord coordRef, Double falseX, Double falseY, Double xyUnits)
     {
         int ktReturn = 0;
 
@@ -458,7 +458,7 @@ internal partial class Module
                 nm(coordRef.xyUnits, ref coordRef.xyCRound);
                 nn(coordRef.xyCRound, ref coordRef.xyHalfSU);
                 coordRef.srId = (0);
-                // Local flag 2 records that xyUnits was derived here, so LocalCoordRefPutPrecision rescales it when
+                // Local flag 2 records that xyUnits was derived here, so CoordRefSetPrecision rescales it when
                 // precision changes.
                 coordRef.local_flags |= (2);
             }
@@ -471,7 +471,7 @@ internal partial class Module
      *
      *	Core code for PutXYClusterTol()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutXYClusterTol(SgCoordRefRecord coordRef, Double xyClusterTol)
+    internal static Int32 CoordRefSetXYClusterTol(SgCoordRefRecord coordRef, Double xyClusterTol)
     {
         int kvReturn = 0;
 
@@ -493,7 +493,7 @@ internal partial class Module
      *
      *	Core code for PutFalseZUnits()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutFalseZUnits(SgCoordRefRecord coordRef, Double falseZ, Double zUnits)
+    internal static Int32 CoordRefSetZ(SgCoordRefRecord coordRef, Double falseZ, Double zUnits)
     {
         int kwReturn = 0;
 
@@ -518,7 +518,7 @@ internal partial class Module
      *
      *	Core code for PutZClusterTol()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefPutZClusterTol(SgCoordRefRecord coordRef, Double zClusterTol)
+    internal static Int32 CoordRefSetZClusterTol(SgCoordRefRecord coordRef, Double zClusterTol)
     {
         int kxReturn = 0;
 
@@ -540,9 +540,9 @@ internal partial class Module
      *
      *	Core code for IsEqualTo()
      ****************************************************************************/
-    internal static Int32 LocalCoordRefIsEqualTo(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB)
+    internal static Int32 CoordRefIsEqual(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB)
     {
-        int kyReturn = kz(coordRefA, coordRefB, 0);
+        int kyReturn = CoordRefIsEqualEx(coordRefA, coordRefB, 0);
         return kyReturn;
     }
     /// <summary>
@@ -550,7 +550,7 @@ internal partial class Module
     /// even when compared with itself. When testCaseCode is 1, the cluster tolerances are left out
     /// of the check.
     /// </summary>
-    internal static Int32 kz(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB, int testCaseCode)
+    internal static Int32 CoordRefIsEqualEx(SgCoordRefRecord coordRefA, SgCoordRefRecord coordRefB, int testCaseCode)
     {
         int kzReturn = 0;
 
@@ -801,7 +801,7 @@ internal partial class Module
     internal static Int32 LocalCoordRefIsValid(SgCoordRefRecord coordRef)
     {
         int laReturn;
-        // A record is valid only when it is non-null and carries the 1234 marker set by LocalCoordRefInit.
+        // A record is valid only when it is non-null and carries the 1234 marker set by CoordRefCreate.
         if (null == coordRef || ((coordRef.active) != 1234))
             laReturn = (0);
         else laReturn = (1);
@@ -1005,9 +1005,9 @@ internal partial class Module
         shape.area = (0.0);
         shape.len = (0.0);
 
-        // param_shape is cleared only when gy reports nonzero. The entity type is reset last,
+        // param_shape is cleared only when ShapeIsParametric reports nonzero. The entity type is reset last,
         // after mm.
-        if (0 != gy(shape))
+        if (0 != ShapeIsParametric(shape))
         {
             shape.param_shape = null;
         }

@@ -226,7 +226,7 @@ internal partial class Module
         SolriRo.PointReference pRef = new SolriRo.PointReference();
         SolriRo.PointReference pRefEnd = new SolriRo.PointReference();
 
-        if (gy(f) != 0)
+        if (ShapeIsParametric(f) != 0)
             return fo(f);
 
         fShell = 0;
@@ -343,7 +343,7 @@ internal partial class Module
         double len, qlen;
 
         len = 0;
-        if (gy(f) != 0)
+        if (ShapeIsParametric(f) != 0)
         {
             qlen = fn(f);
         }

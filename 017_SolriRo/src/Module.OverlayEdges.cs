@@ -978,12 +978,12 @@ internal partial class Module
 
     // The secondary remainder is built only when the primary one succeeds; the first nonzero code
     // is returned.
-    if ((size = ij(primary, ovdata.primary_remainder)) != 0)
+    if ((size = sg_CopyShape(primary, ovdata.primary_remainder)) != 0)
     {
       return size;
     }
 
-    size = ij(secondary, ovdata.secondary_remainder);
+    size = sg_CopyShape(secondary, ovdata.secondary_remainder);
 
     return size;
   }

@@ -739,7 +739,7 @@ partial class Module
 			return ret;
 		}
 
-		if (gy(feat) != 0)
+		if (ShapeIsParametric(feat) != 0)
 		{
 			ret = fm(feat);
 			return ret;

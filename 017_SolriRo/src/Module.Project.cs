@@ -240,9 +240,9 @@ internal partial class Module
                 {
                     return result;
                 }
-                // A nonzero result from gu stops here and returns success, without running az into
+                // A nonzero result from ShapeIsEmpty stops here and returns success, without running az into
                 // tgtShape.
-                if (gu(fromGeogShape) != 0)
+                if (ShapeIsEmpty(fromGeogShape) != 0)
                 {
                     return 0;
                 }
@@ -430,7 +430,7 @@ internal partial class Module
             return result;
         }
         CoordRefTarget(clipShape.coord_ref, srcCoordRef);
-        result = LocalCoordRefInit(out savedCoordRef);
+        result = CoordRefCreate(out savedCoordRef);
         if (0 != result)
         {
             return result;
@@ -450,7 +450,7 @@ internal partial class Module
         extent.minx = extent.minx / unitFactor;
         extent.maxy = extent.maxy / unitFactor;
         extent.miny = extent.miny / unitFactor;
-        result = ht(clipShape, ref extent, tgtShape);
+        result = ShapeClip(clipShape, ref extent, tgtShape);
         CoordRefTarget(tgtShape.coord_ref, savedCoordRef);
         if (0 != result)
         {
@@ -742,7 +742,7 @@ internal partial class Module
             case 0:
             {
                 SgShapeEnvelope extent = horizonEntry.envelope;
-                result = hh(ref extent, horizonShape);
+                result = ShapeGenerateRectangle(ref extent, horizonShape);
                 break;
             }
             case 1:
@@ -755,7 +755,7 @@ internal partial class Module
                     points[pointIndex].x = coords[pointIndex, 0];
                     points[pointIndex].y = coords[pointIndex, 1];
                 }
-                result = he(size, 1, null, points, null, null, horizonShape);
+                result = ShapeGeneratePolygon(size, 1, null, points, null, null, horizonShape);
                 break;
             }
             case 1001:
@@ -765,7 +765,7 @@ internal partial class Module
                 {
                     return result;
                 }
-                result = he(numPoints, 1, null, points, null, null, horizonShape);
+                result = ShapeGeneratePolygon(numPoints, 1, null, points, null, null, horizonShape);
                 break;
             }
         }
@@ -813,9 +813,9 @@ internal partial class Module
             return result;
         }
         srcPoints = new SgSimpleShapePoint[shiftedShape.numofpts];
-        // When gv is nonzero and gt is zero, parts are split at separator points with x -1 and y
+        // When ShapeIsMultipart is nonzero and gt is zero, parts are split at separator points with x -1 and y
         // 0, and the separators themselves are never re-encoded.
-        if (gv(srcShape) != 0 && gt(srcShape) == 0)
+        if (ShapeIsMultipart(srcShape) != 0 && gt(srcShape) == 0)
         {
             partStart = 0;
             do

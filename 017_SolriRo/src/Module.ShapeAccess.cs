@@ -7,7 +7,7 @@ internal partial class Module
   /// Returns the point count of a part, or of a sub-part when subPartNum &gt; 0. Part 0 is the
   /// whole shape without its markers. Status 0 means success; negative codes are errors.
   /// </summary>
-  internal static int gn(SgShapeRecord shape, int partNum, int subPartNum, out int rNumPoints)
+  internal static int ShapeGetNumPoints(SgShapeRecord shape, int partNum, int subPartNum, out int rNumPoints)
   {
         int returnStatus, returnValue;
         returnValue = 0;
@@ -135,7 +135,7 @@ internal partial class Module
   /// indexes, or sub-part indexes when sub-parts are also requested. pPoints is required, and the
   /// arrays must be large enough for the points and offsets.
   /// </summary>
-  internal static int go(SgShapeRecord shape, SgRotationType rotation, int[] pPartOffsets, int[] pSubPartOffsets, SgSimpleShapePoint[] pPoints, double[] pZeds, double[] pMeasures)
+  internal static int ShapeGetAllPoints(SgShapeRecord shape, SgRotationType rotation, int[] pPartOffsets, int[] pSubPartOffsets, SgSimpleShapePoint[] pPoints, double[] pZeds, double[] pMeasures)
   {
     int  i, returnValue, returnStatus, numSubParts, numParts;
     int  pointsCopied, rightHand, r, subPartStart, subPartEnd, subPartPoints;
@@ -346,7 +346,7 @@ internal partial class Module
   /// <summary>
   /// Fills Extent for the whole shape (part 0) or for one part, in real-world units.
   /// </summary>
-  internal static int gp(SgShapeRecord shape, int partNum, ref SgShapeEnvelope Extent)
+  internal static int ShapeGetExtent(SgShapeRecord shape, int partNum, ref SgShapeEnvelope Extent)
   {
     int returnStatus, returnValue;
     ENVELOPE tempWindow;
@@ -406,7 +406,7 @@ internal partial class Module
       }
       else
       {
-        if( 0 != gy(shape) )
+        if( 0 != ShapeIsParametric(shape) )
         {
           returnStatus = returnValue;
           return returnStatus;
@@ -477,7 +477,7 @@ internal partial class Module
   /// <summary>
   /// Gives the Z range of the whole shape or of one part, in real-world units.
   /// </summary>
-  internal static int gq(SgShapeRecord shape, 
+  internal static int ShapeGetZExtent(SgShapeRecord shape, 
                          int partNum, 
                          ref double pMinZ, 
                          ref double pMaxZ)
@@ -533,9 +533,9 @@ internal partial class Module
       {
         int i, startOfPart, numPoints, partEnd;
 
-        if( 0 != gy(shape) ) 
+        if( 0 != ShapeIsParametric(shape) ) 
         {
-          // Shapes flagged by gy take their per-part Z range from a separate routine, and its
+          // Shapes flagged by ShapeIsParametric take their per-part Z range from a separate routine, and its
           // status is returned directly.
           returnStatus = _ComputeBoostPartZRange(shape, partNum, ref pMinZ, ref pMaxZ);
           return returnStatus;
@@ -586,7 +586,7 @@ internal partial class Module
   /// Gives the measure range of the whole shape or of one part, skipping points that have no
   /// measure.
   /// </summary>
-  internal static int gr(SgShapeRecord shape, 
+  internal static int ShapeGetMeasureExtent(SgShapeRecord shape, 
                          int partNum, 
                          ref double pMinMeasure, 
                          ref double pMaxMeasure)
@@ -649,9 +649,9 @@ internal partial class Module
       {
         int startOfPart, numPoints, i, partEnd;
 
-        if( 0 != gy(shape) )
+        if( 0 != ShapeIsParametric(shape) )
         {
-          // As with Z, shapes flagged by gy take their per-part measure range from a separate
+          // As with Z, shapes flagged by ShapeIsParametric take their per-part measure range from a separate
           // routine.
           returnStatus = _ComputeBoostPartMeasureRange(shape, partNum, ref pMinMeasure, ref pMaxMeasure);
           return returnStatus;
@@ -715,7 +715,7 @@ internal partial class Module
     return returnStatus;
   }
 
-  internal static int gs(SgShapeRecord shape, SgCoordRefRecord coordRef)
+  internal static int ShapeGetCoordRef(SgShapeRecord shape, SgCoordRefRecord coordRef)
   {
     int returnStatus, returnValue;
 
@@ -759,7 +759,7 @@ internal partial class Module
   /// <summary>
   /// Returns 1 only for an assigned shape with entity 0, meaning it holds no geometry.
   /// </summary>
-  internal static int gu(SgShapeRecord shape)
+  internal static int ShapeIsEmpty(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -778,7 +778,7 @@ internal partial class Module
   /// <summary>
   /// Returns 1 when bit 256 (multi-part) is set.
   /// </summary>
-  internal static int gv(SgShapeRecord shape)
+  internal static int ShapeIsMultipart(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -797,7 +797,7 @@ internal partial class Module
   /// <summary>
   /// Returns 1 when the shape carries Z values.
   /// </summary>
-  internal static int gw(SgShapeRecord shape)
+  internal static int ShapeHasZ(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -816,7 +816,7 @@ internal partial class Module
   /// <summary>
   /// Returns 1 when the shape carries measures.
   /// </summary>
-  internal static int gx(SgShapeRecord shape)
+  internal static int ShapeHasMeasures(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -837,7 +837,7 @@ internal partial class Module
   /// Unlike the other flag queries, this one does not check whether the shape is assigned. It needs
   /// both param_shape and status bit 256.
   /// </summary>
-  internal static int gy(SgShapeRecord shape)
+  internal static int ShapeIsParametric(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -854,7 +854,7 @@ internal partial class Module
   }
 
 
-  internal static int gz(SgShapeRecord shape)
+  internal static int ShapeIs3D(SgShapeRecord shape)
   {
     int returnStatus;
 
@@ -874,7 +874,7 @@ internal partial class Module
   /// Builds a point shape and validates it. On a failed check the target is cleared, and internal
   /// codes -2000 and -2008 are reported as -2004.
   /// </summary>
-  internal static int ha(int numPoints, 
+  internal static int ShapeGeneratePoint(int numPoints, 
                 SgSimpleShapePoint [] pPoints,
                 double[] pZeds, 
                 double[] pMeasures, 
@@ -901,7 +901,7 @@ internal partial class Module
     return returnStatus;
   }
 
-  internal static int hb(int numPoints,
+  internal static int ShapeGenerateLine(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -912,7 +912,7 @@ internal partial class Module
     int returnStatus;
 
     // Line and polygon builders share this generator and differ only in the type code passed: 2
-    // here, 4 in hc.
+    // here, 4 in ShapeGenerateSimpleLine.
     returnStatus = _ZLineGen2Line(numPoints, 
                                   numParts, 
                                   pPartOffsets,
@@ -924,7 +924,7 @@ internal partial class Module
     return returnStatus;
   }
 
-  internal static int hc(int numPoints,
+  internal static int ShapeGenerateSimpleLine(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -945,7 +945,7 @@ internal partial class Module
     return returnStatus;
   }
 
-  internal static int hd(int numPoints,
+  internal static int ShapeGenerateCleanSimpleLine(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -1016,7 +1016,7 @@ internal partial class Module
   /// Builds a polygon in one pass and falls back to a part-by-part build if the check fails. A 3D
   /// target returns -2036.
   /// </summary>
-  internal static int he(int numPoints,
+  internal static int ShapeGeneratePolygon(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -1162,9 +1162,9 @@ internal partial class Module
       // retry by building the shape part by part
       int reportOriginalError = -2035 == returnValue ? 1 : 0;
       _ZapShape(tgtShape);
-      // The retry goes through hg, which packs and checks each part on its own before joining
+      // The retry goes through ShapeGeneratePolygonByParts, which packs and checks each part on its own before joining
       // them.
-      returnValue = hg(numPoints, numParts, pPartOffsets, pPoints, pZeds, pMeasures, tgtShape);
+      returnValue = ShapeGeneratePolygonByParts(numPoints, numParts, pPartOffsets, pPoints, pZeds, pMeasures, tgtShape);
       if( 0 != returnValue )
       {
         if( reportOriginalError != 0 )
@@ -1199,7 +1199,7 @@ internal partial class Module
   /// Builds a polygon by packing and snapping, then rebuilding the shape through a point work
   /// shape.
   /// </summary>
-  internal static int hf(int numPoints,
+  internal static int ShapeGenerateCleanPolygon(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -1374,7 +1374,7 @@ internal partial class Module
   /// <summary>
   /// Builds a polygon by packing, snapping and checking each part alone, then joining the parts.
   /// </summary>
-  internal static int hg(int numPoints,
+  internal static int ShapeGeneratePolygonByParts(int numPoints,
                int numParts, 
                int [] pPartOffsets,
                SgSimpleShapePoint [] pPoints,
@@ -1585,7 +1585,7 @@ internal partial class Module
    /// Builds a rectangle from Extent and validates it. On a failed check the target is cleared, and
    /// -2000 and -2008 are reported as -2004.
    /// </summary>
-   internal static int hh(ref SgShapeEnvelope Extent, SgShapeRecord tgtShape)
+   internal static int ShapeGenerateRectangle(ref SgShapeEnvelope Extent, SgShapeRecord tgtShape)
    {
      int returnStatus, returnValue;
      returnValue = _CreateRectShape(ref Extent, tgtShape);

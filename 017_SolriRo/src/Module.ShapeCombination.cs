@@ -1,13 +1,13 @@
 internal partial class Module {
     /// <summary>Replacement for sg035_xFeature()</summary>
-    internal static int hx(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord resultShape) {
+    internal static int ShapeUnion(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord resultShape) {
         int i, j, err;
         int pointFlag = 0;
         int secondaryPointFlag = 0;
         SolriRo.SgShapeRecord pFeature;
         SolriRo.SgShapeRecord pResult;
         SolriRo.SgShapeRecord[] ppRemainder = null;
-        if (0 == ie(primaryShape) || 0 == ie(secondaryShape) || 0 == ie(resultShape)) {
+        if (0 == sg_IsShape(primaryShape) || 0 == sg_IsShape(secondaryShape) || 0 == sg_IsShape(resultShape)) {
             return -2001;
         }
         if (0 != ja(resultShape)) {
@@ -27,14 +27,14 @@ internal partial class Module {
         // and the switch matches no case.
         if (0 == primaryShape.entity && 0 != secondaryShape.entity) {
             CoordRefTarget(resultShape.coord_ref, secondaryShape.coord_ref);
-            err = ij(secondaryShape, resultShape);
+            err = sg_CopyShape(secondaryShape, resultShape);
         } else if (0 != primaryShape.entity && 0 == secondaryShape.entity) {
             CoordRefTarget(resultShape.coord_ref, primaryShape.coord_ref);
-            err = ij(primaryShape, resultShape);
+            err = sg_CopyShape(primaryShape, resultShape);
         } else {
             // Both shapes must share a compatible coordinate reference before any geometry is
             // combined. -2020 is returned otherwise.
-            if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+            if (0 == CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref)) {
                 return -2020;
             }
             // Masking with 0xFF drops the high flag bits (257 vs 1, 260 vs 4), so types compare by
@@ -134,20 +134,20 @@ internal partial class Module {
                     if (0 != err) {
                         return err;
                     }
-                    err = ij(pFeature, resultShape);
+                    err = sg_CopyShape(pFeature, resultShape);
                     if (0 != err) {
                         ShapeMakeEmpty(resultShape);
                         return err;
                     }
                     // Only remainder pieces whose base kind is 2 or 4 are merged in. The first
-                    // piece is copied with ij because resultShape is still empty; later pieces are
+                    // piece is copied with sg_CopyShape because resultShape is still empty; later pieces are
                     // appended with mi.
                     for (i = 0; (ppRemainder != null) && (i < ppRemainder.Length); ++i) {
                         if ((2 == (ppRemainder[i].entity & 0xFF)) || (4 == (ppRemainder[i].entity & 0xFF))) {
                             if (resultShape.numofpts > 0) {
                                 err = mi(ppRemainder[i], resultShape);
                             } else {
-                                err = ij(ppRemainder[i], resultShape);
+                                err = sg_CopyShape(ppRemainder[i], resultShape);
                             }
                             if (0 != err) {
                                 ShapeMakeEmpty(resultShape);
@@ -158,7 +158,7 @@ internal partial class Module {
                     if (resultShape.numofpts > 0) {
                         err = mi(pResult, resultShape);
                     } else {
-                        err = ij(pResult, resultShape);
+                        err = sg_CopyShape(pResult, resultShape);
                     }
                     if (0 != err) {
                         ShapeMakeEmpty(resultShape);
@@ -233,7 +233,7 @@ internal partial class Module {
     internal static int hz(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder, int wanted) {
         int err;
         SolriRo.SgShapeCombinationType combination = default(SolriRo.SgShapeCombinationType);
-        if ((0 == Module.ie(primaryShape)) || (0 == Module.ie(secondaryShape)) || (0 == Module.ie(primaryRemainder)) || (0 == Module.ie(secondaryRemainder))) {
+        if ((0 == Module.sg_IsShape(primaryShape)) || (0 == Module.sg_IsShape(secondaryShape)) || (0 == Module.sg_IsShape(primaryRemainder)) || (0 == Module.sg_IsShape(secondaryRemainder))) {
             return -2001;
         }
         if ((0 != Module.ja(primaryRemainder)) || (0 != Module.ja(secondaryRemainder))) {
@@ -245,7 +245,7 @@ internal partial class Module {
         if ((0 == primaryShape.entity) || (0 == secondaryShape.entity)) {
             return 0;
         }
-        if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+        if (0 == CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref)) {
             return -2020;
         }
         err = fu(primaryShape);
@@ -277,7 +277,7 @@ internal partial class Module {
 
         CoordRefTarget(primaryRemainder.coord_ref, primaryShape.coord_ref);
         // Both remainders take the primary shape's reference. The two references were already
-        // checked as compatible by LocalCoordRefIsEqualTo.
+        // checked as compatible by CoordRefIsEqual.
         CoordRefTarget(secondaryRemainder.coord_ref, primaryShape.coord_ref);
         // Any entity pair that mj cannot classify is reported as -2004 instead of mj's own code.
         err = mj(primaryShape.entity, secondaryShape.entity, ref combination);
@@ -318,15 +318,15 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg037_xDistance()</summary>
-    internal static int ic(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, ref double rDistance, int insideTest) {
+    internal static int ShapeCalculateDistance(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, ref double rDistance, int insideTest) {
         int err;
         double distance = 0.0;
 
-        if (0 == ie(primaryShape) || 0 == ie(secondaryShape)) {
+        if (0 == sg_IsShape(primaryShape) || 0 == sg_IsShape(secondaryShape)) {
             return -2001;
         }
 
-        if (0 == LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref)) {
+        if (0 == CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref)) {
             return -2020;
         }
 
@@ -357,10 +357,10 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_Geograph()</summary>
-    internal static int id(SolriRo.SgShapeRecord srcShape, SolriRo.SgCoordRefRecord coordRef, ESRI.ArcGIS.PE.PeGeogtran geogTran, SolriRo.SgShapeRecord tgtShape) {
+    internal static int ShapeChangeCoordRef(SolriRo.SgShapeRecord srcShape, SolriRo.SgCoordRefRecord coordRef, ESRI.ArcGIS.PE.PeGeogtran geogTran, SolriRo.SgShapeRecord tgtShape) {
         int err;
 
-        if ((0 == Module.ie(srcShape)) || (0 == Module.ie(tgtShape))) {
+        if ((0 == Module.sg_IsShape(srcShape)) || (0 == Module.sg_IsShape(tgtShape))) {
             return -2001;
         }
         if (0 == Module.LocalCoordRefIsValid(coordRef)) {
@@ -374,30 +374,30 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for SG_IS_SHAPE Macro. Replacement for sg035_IsShape()</summary>
-    internal static int ie(SolriRo.SgShapeRecord shape) {
-        // A shape counts as live only when active holds the marker 5678, which ih sets. A null
+    internal static int sg_IsShape(SolriRo.SgShapeRecord shape) {
+        // A shape counts as live only when active holds the marker 5678, which sg_MakeEmptyShape sets. A null
         // reference or any other value makes the shape invalid.
         if ((shape == null) || (shape.active != 5678))
             return 0;
         return 1;
     }
     /// <summary>Replacement for SG_IS_SHAPE_COORDREF Macro. Replacement for sg035_IsShapeCoordRef()</summary>
-    internal static int ig(SolriRo.SgShapeRecord shape) {
+    internal static int sg_IsShapeCoordRef(SolriRo.SgShapeRecord shape) {
         if ((shape == null) || (null == shape.coord_ref))
             return 0;
         return 1;
     }
     /// <summary>Replacement for sg035_MakeEmptyShape()</summary>
-    internal static int ih(SolriRo.SgCoordRefRecord coordRef, SolriRo.SgShapeRecord shape) {
+    internal static int sg_MakeEmptyShape(SolriRo.SgCoordRefRecord coordRef, SolriRo.SgShapeRecord shape) {
         shape.entity = 0;
         shape.numofpts = 0;
-        int sga54_Retval = LocalCoordRefInit(out shape.coord_ref);
+        int sga54_Retval = CoordRefCreate(out shape.coord_ref);
         if ((0 == sga54_Retval) && (null != coordRef)) {
-            sga54_Retval = LocalCoordRefRubberSheetTo(coordRef, shape.coord_ref);
+            sga54_Retval = CoordRefDuplicate(coordRef, shape.coord_ref);
         }
 
         // The marker is set only once the coordinate reference exists, so a failed setup leaves
-        // the shape invalid for ie.
+        // the shape invalid for sg_IsShape.
         if (0 == sga54_Retval) {
             shape.active = 5678;
         }
@@ -409,7 +409,7 @@ internal partial class Module {
         return sga54_Retval;
     }
     /// <summary>Replacement for sg035_SameShape()</summary>
-    internal static int ii(SolriRo.SgShapeRecord tgt_f, SolriRo.SgShapeRecord src_f) {
+    internal static int sg_SameShape(SolriRo.SgShapeRecord tgt_f, SolriRo.SgShapeRecord src_f) {
         if ((null == tgt_f) || (null == src_f))
             return -2002;
 
@@ -432,7 +432,7 @@ internal partial class Module {
         tgt_f.win = src_f.win;
         // Point data is copied for non-parametric shapes, and for parametric shapes when mb is
         // non-zero.
-        if (0 == Module.gy(src_f) || ((0 != Module.gy(src_f)) && (0 != Module.mb(src_f)))) {
+        if (0 == Module.ShapeIsParametric(src_f) || ((0 != Module.ShapeIsParametric(src_f)) && (0 != Module.mb(src_f)))) {
             // The target must already have storage; a null pt returns -2002. A null source pt is
             // accepted only for an empty shape (entity 0).
             if (tgt_f.pt == null) {
@@ -463,11 +463,11 @@ internal partial class Module {
             }
         }
 
-        // coord_ref is copied only when the references differ under LocalCoordRefIsEqualTo.
-        if (0 == LocalCoordRefIsEqualTo(tgt_f.coord_ref, src_f.coord_ref)) {
+        // coord_ref is copied only when the references differ under CoordRefIsEqual.
+        if (0 == CoordRefIsEqual(tgt_f.coord_ref, src_f.coord_ref)) {
             CoordRefTarget(tgt_f.coord_ref, src_f.coord_ref);
         }
-        if (0 != Module.gy(src_f)) {
+        if (0 != Module.ShapeIsParametric(src_f)) {
             if (tgt_f.param_shape == null) {
                 tgt_f.param_shape = new SolriRo.SgParametricShape();
             }
@@ -478,7 +478,7 @@ internal partial class Module {
         return 0;
     }
     /// <summary>Replacement for sga80_CopyShape()</summary>
-    internal static int ij(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord tgtShape) {
+    internal static int sg_CopyShape(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord tgtShape) {
         int err;
         int i, j;
 
@@ -511,7 +511,7 @@ internal partial class Module {
             return err;
         }
 
-        if (0 != Module.gy(srcShape)) {
+        if (0 != Module.ShapeIsParametric(srcShape)) {
             tgtShape.param_shape = new SolriRo.SgParametricShape();
             tgtShape.param_shape.flags = srcShape.param_shape.flags;
             tgtShape.param_shape.parameters = srcShape.param_shape.parameters;
@@ -519,12 +519,12 @@ internal partial class Module {
             tgtShape.param_shape = null;
         }
 
-        // The return value of ii is ignored, so this method reports only the lt status.
-        Module.ii(tgtShape, srcShape);
+        // The return value of sg_SameShape is ignored, so this method reports only the lt status.
+        Module.sg_SameShape(tgtShape, srcShape);
         return err;
     }
     /// <summary>Replacement for sg035_RawToShape()</summary>
-    internal static int ik(int numPoints, int numParts, int[] pPartOffsets, SolriRo.SgSimpleShapePoint[] pPoints, double[] pZeds, double[] pMeasures, short entityType, SolriRo.SgShapeRecord tgtShape) {
+    internal static int sg_RawToShape(int numPoints, int numParts, int[] pPartOffsets, SolriRo.SgSimpleShapePoint[] pPoints, double[] pZeds, double[] pMeasures, short entityType, SolriRo.SgShapeRecord tgtShape) {
         int err;
         err = jb(numPoints, numParts, pPartOffsets, pPoints, pZeds, pMeasures, entityType, tgtShape);
         if (0 != err) {
@@ -543,7 +543,7 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_ClipByEnvelope()</summary>
-    internal static int il(SolriRo.SgShapeRecord srcShape, ref SolriRo.ENVELOPE ClipEnvelope, SolriRo.SgShapeRecord tgtShape) {
+    internal static int sg_ClipByEnvelope(SolriRo.SgShapeRecord srcShape, ref SolriRo.ENVELOPE ClipEnvelope, SolriRo.SgShapeRecord tgtShape) {
         int err;
         int i;
         int zFlag = (null != srcShape.zpt) ? 1 : 0;
@@ -583,7 +583,7 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_ClipFeature()</summary>
-    internal static int im(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord envelopeShape, SolriRo.SgShapeRecord tgtShape) {
+    internal static int sg_ClipFeature(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord envelopeShape, SolriRo.SgShapeRecord tgtShape) {
         int err;
         SolriRo.SgShapeRecord pLine2;
 
@@ -626,14 +626,14 @@ internal partial class Module {
         return 0;
     }
     /// <summary>
-    /// Callback target used by im: it appends pFeature onto pArgument, the shape being built.
+    /// Callback target used by sg_ClipFeature: it appends pFeature onto pArgument, the shape being built.
     /// </summary>
     internal static void io(SolriRo.SgShapeRecord pArgument, SolriRo.SgShapeRecord pFeature) {
 
         mi(pFeature, pArgument);
     }
     /// <summary>Replacement for sg035_ClipCommonArea()</summary>
-    internal static int iq(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord envelopeShape, SolriRo.SgShapeRecord tgtShape) {
+    internal static int sg_ClipCommonArea(SolriRo.SgShapeRecord srcShape, SolriRo.SgShapeRecord envelopeShape, SolriRo.SgShapeRecord tgtShape) {
         int err;
         SolriRo.OVERLAYINFO info = new SolriRo.OVERLAYINFO();
         SolriRo.SgShapeRecord common_area;
@@ -669,7 +669,7 @@ internal partial class Module {
             }
             // common_area is copied after the target is sized to its point count. When em yields
             // no common area, the target is left as it was and err from em is returned.
-            ii(tgtShape, common_area);
+            sg_SameShape(tgtShape, common_area);
             // Status bit 4 requests a check with no. It is cleared afterward so the request is not
             // carried into later operations.
             if ((tgtShape.status_mask & 4) != 0) {

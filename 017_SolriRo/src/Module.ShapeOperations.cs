@@ -5,13 +5,13 @@ internal partial class Module {
     /// Buffers srcShape by distance into tgtShape, holding at most maxPoints points. Returns 0 on
     /// success or a negative status; tgtShape is left empty on most failures.
     /// </summary>
-    internal static int hi(SgShapeRecord srcShape, double distance, int maxPoints, SgShapeRecord tgtShape) {
+    internal static int ShapeGenerateBuffer(SgShapeRecord srcShape, double distance, int maxPoints, SgShapeRecord tgtShape) {
         long workFactor = 0;
         int e;
         SgShapeRecord circle = new SgShapeRecord();
         int r;
-        // Both shapes must pass ie before anything else is read; either failing yields -2001.
-        if (ie(srcShape) == 0 || ie(tgtShape) == 0) {
+        // Both shapes must pass sg_IsShape before anything else is read; either failing yields -2001.
+        if (sg_IsShape(srcShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
         } else if (maxPoints < 1) {
             r = -2003;
@@ -154,13 +154,13 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Clears shape to empty after the same checks the other routines use: -2001 if ie fails, -2036
+    /// Clears shape to empty after the same checks the other routines use: -2001 if sg_IsShape fails, -2036
     /// if ja is nonzero.
     /// </summary>
     internal static int hj(SgShapeRecord shape) {
         int e;
         int r = 0;
-        if (ie(shape) == 0) {
+        if (sg_IsShape(shape) == 0) {
             e = -2001;
         } else if (ja(shape) != 0) {
             e = -2036;
@@ -171,13 +171,13 @@ internal partial class Module {
         return e;
     }
     /// <summary>
-    /// Fills sectdims and rMask from mh once both shapes pass ie and fu. mh's status is returned
+    /// Fills sectdims and rMask from mh once both shapes pass sg_IsShape and fu. mh's status is returned
     /// unchanged.
     /// </summary>
     internal static int hk(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int[,] sectdims, ref int rMask) {
         int e;
         int r;
-        if (ie(primaryShape) == 0 || ie(secondaryShape) == 0) {
+        if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0) {
             r = -2001;
         } else {
             e = fu(primaryShape);
@@ -196,19 +196,19 @@ internal partial class Module {
     }
     /// <summary>
     /// Returns 1 when both shapes are equal and 0 otherwise, never an error code. Two shapes that
-    /// both fail ie, or that are both empty, count as equal.
+    /// both fail sg_IsShape, or that are both empty, count as equal.
     /// </summary>
-    internal static int hl(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsEqual(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int r;
-        if (ie(primaryShape) == 0 && ie(secondaryShape) == 0) {
+        if (sg_IsShape(primaryShape) == 0 && sg_IsShape(secondaryShape) == 0) {
             r = 1;
-        } else if (ie(primaryShape) == 0 || ie(secondaryShape) == 0) {
+        } else if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0) {
             r = 0;
         } else if (primaryShape.entity == 0 && secondaryShape.entity == 0) {
             r = 1;
         } else if (primaryShape.entity == 0 || secondaryShape.entity == 0) {
             r = 0;
-        } else if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
+        } else if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
             r = 0;
         } else {
             int b = fu(primaryShape);
@@ -310,13 +310,13 @@ internal partial class Module {
     /// Touch test. Both shapes must share a coordinate reference and be non-empty; if the entity
     /// codes of both have bit 1 set, the answer is 0 without any test.
     /// </summary>
-    internal static int hm(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsTouching(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity || (primaryShape.entity & 1) != 0 && (secondaryShape.entity & 1) != 0) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity || (primaryShape.entity & 1) != 0 && (secondaryShape.entity & 1) != 0) {
             // Any failed precondition, mh error or relation-parse error gives 0. Only an fu
             // failure returns its own nonzero code, which callers must not read as true.
             r = 0;
@@ -350,15 +350,15 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Within test, using the same steps and return rules as hm, with the relation "G1 IN G2".
+    /// Within test, using the same steps and return rules as ShapeIsTouching, with the relation "G1 IN G2".
     /// </summary>
-    internal static int hn(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsWithin(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -387,15 +387,15 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Contains test, the same as hn but with "G1 CONTAIN G2".
+    /// Contains test, the same as ShapeIsWithin but with "G1 CONTAIN G2".
     /// </summary>
-    internal static int ho(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsContaining(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -424,15 +424,15 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Crosses test, the same as hn but with "G1 CROSS G2".
+    /// Crosses test, the same as ShapeIsWithin but with "G1 CROSS G2".
     /// </summary>
-    internal static int hp(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsCrossing(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -461,15 +461,15 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Overlaps test, the same as hn but with "G1 OVERLAP G2".
+    /// Overlaps test, the same as ShapeIsWithin but with "G1 OVERLAP G2".
     /// </summary>
-    internal static int hq(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsOverlapping(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -498,15 +498,15 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Disjoint test, the same as hn. Two empty shapes give 0 here, not 1.
+    /// Disjoint test, the same as ShapeIsWithin. Two empty shapes give 0 here, not 1.
     /// </summary>
-    internal static int hr(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static int ShapeIsDisjoint(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         int e;
         int r;
         int[,] sectdims = new int[3, 3];
         byte[] work2d = null;
         int intsectMask = 0;
-        if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
+        if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0 || 0 == primaryShape.entity || 0 == secondaryShape.entity) {
             r = 0;
         } else {
             e = fu(primaryShape);
@@ -538,7 +538,7 @@ internal partial class Module {
     /// Tests a caller-supplied relation string. It returns a status code and puts the truth value
     /// in rbRelationResult, which is written only when bw or bx returns 0 or 1.
     /// </summary>
-    internal static int hs(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int bStrict2D, string relationString, ref int rbRelationResult) {
+    internal static int ShapeRelation(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int bStrict2D, string relationString, ref int rbRelationResult) {
         byte[] work2d = null;
         int intsectMask = 0;
         int r;
@@ -547,9 +547,9 @@ internal partial class Module {
         int v;
         SgsHybridRelation hybridSectdims = new SgsHybridRelation();
         sectdims = new int[3, 3];
-        if (ie(primaryShape) == 0 || ie(secondaryShape) == 0) {
+        if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0) {
             r = -2001;
-        } else if (LocalCoordRefIsEqualTo(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
+        } else if (CoordRefIsEqual(primaryShape.coord_ref, secondaryShape.coord_ref) == 0) {
             r = -2020;
         } else {
             e = fu(primaryShape);
@@ -596,10 +596,10 @@ internal partial class Module {
     /// Clips srcShape to the extent rectangle and writes the result into tgtShape. An inverted
     /// extent is rejected with -2022.
     /// </summary>
-    internal static int ht(SgShapeRecord srcShape, ref SgShapeEnvelope extent, SgShapeRecord tgtShape) {
+    internal static int ShapeClip(SgShapeRecord srcShape, ref SgShapeEnvelope extent, SgShapeRecord tgtShape) {
         int e;
         int r;
-        if (ie(srcShape) == 0 || ie(tgtShape) == 0) {
+        if (sg_IsShape(srcShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
         } else if (extent.minx > extent.maxx || extent.miny > extent.maxy) {
             r = -2022;
@@ -607,7 +607,7 @@ internal partial class Module {
             r = -2036;
         } else {
             // The target takes the source coordinate reference before being cleared. This is
-            // unlike hi, which copies it only on success.
+            // unlike ShapeGenerateBuffer, which copies it only on success.
             CoordRefTarget(tgtShape.coord_ref, srcShape.coord_ref);
             ShapeMakeEmpty(tgtShape);
             e = fu(srcShape);
@@ -630,9 +630,9 @@ internal partial class Module {
                 if (0 != e) {
                     r = e;
                 } else {
-                    // The extent is turned into a shape by hh so its envelope can be compared with
-                    // the source's. If hh fails, that shape is released with gi.
-                    e = hh(ref extent, shape);
+                    // The extent is turned into a shape by ShapeGenerateRectangle so its envelope can be compared with
+                    // the source's. If ShapeGenerateRectangle fails, that shape is released with gi.
+                    e = ShapeGenerateRectangle(ref extent, shape);
                     if (0 != e) {
                         gi(shape);
                         r = e;
@@ -644,17 +644,17 @@ internal partial class Module {
                         switch (srcShape.entity) {
                         case 1:
                         case 257:
-                            e = il(srcShape, ref shape.win, tgtShape);
+                            e = sg_ClipByEnvelope(srcShape, ref shape.win, tgtShape);
                             break;
                         case 2:
                         case 4:
                         case 258:
                         case 260:
-                            e = im(srcShape, shape, tgtShape);
+                            e = sg_ClipFeature(srcShape, shape, tgtShape);
                             break;
                         case 8:
                         case 264:
-                            e = iq(srcShape, shape, tgtShape);
+                            e = sg_ClipCommonArea(srcShape, shape, tgtShape);
                             break;
                         default:
                             return -2006;
@@ -681,12 +681,12 @@ internal partial class Module {
     /// Runs the hz overlay in mode 2 into two fresh shapes. The input shapes and pResultShapes are
     /// returned as hz leaves them; newgeom0 and newgeom1 stay local.
     /// </summary>
-    internal static int hu(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, out SgShapeRecord[] pResultShapes) {
+    internal static int ShapeIntersect(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, out SgShapeRecord[] pResultShapes) {
         int e;
         int r;
         pResultShapes = null;
-        // Only the primary shape is checked with ie here; the secondary goes straight to fu.
-        if (ie(primaryShape) == 0) {
+        // Only the primary shape is checked with sg_IsShape here; the secondary goes straight to fu.
+        if (sg_IsShape(primaryShape) == 0) {
             r = -2001;
         } else {
             e = fu(primaryShape);
@@ -719,15 +719,15 @@ internal partial class Module {
     }
     /// <summary>
     /// Overlay of the two shapes into tgtShape through hz in mode 1. An empty primary gives an
-    /// empty result, and an empty secondary copies the primary through ij.
+    /// empty result, and an empty secondary copies the primary through sg_CopyShape.
     /// </summary>
-    internal static int hv(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
+    internal static int ShapeDifference(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
         SgShapeRecord[] pResultShapes = null;
         int e;
         int r;
         int primaryShapeOriginallyClosedPath = 0;
         int secondaryShapeOriginallyClosedPath = 0;
-        if (ie(primaryShape) == 0 || ie(secondaryShape) == 0 || ie(tgtShape) == 0) {
+        if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
         } else if (ja(tgtShape) != 0) {
             r = -2036;
@@ -746,7 +746,7 @@ internal partial class Module {
                         e = hj(tgtShape);
                         r = e;
                     } else if (secondaryShape.entity == 0) {
-                        e = ij(primaryShape, tgtShape);
+                        e = sg_CopyShape(primaryShape, tgtShape);
                         r = e;
                     } else {
                         // Differing entity codes, compared on their low 8 bits, are allowed only
@@ -793,14 +793,14 @@ internal partial class Module {
     /// Overlay that runs hz in mode 2 and then merges both parts into tgtShape. If exactly one
     /// shape is empty, the other is copied unchanged.
     /// </summary>
-    internal static int hw(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
+    internal static int ShapeSymmetricalDifference(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
         SgShapeRecord[] pResultShapes = null;
         int e, r;
         SgShapeRecord newgeom0;
         int primaryShapeOriginallyClosedPath = 0;
         SgShapeRecord newgeom1;
         int secondaryShapeOriginallyClosedPath = 0;
-        if (ie(primaryShape) == 0 || ie(secondaryShape) == 0 || ie(tgtShape) == 0) {
+        if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
         } else if (ja(tgtShape) != 0) {
             r = -2036;
@@ -816,10 +816,10 @@ internal partial class Module {
                     CoordRefTarget(tgtShape.coord_ref, primaryShape.coord_ref);
                     ShapeMakeEmpty(tgtShape);
                     if (primaryShape.entity == 0 && secondaryShape.entity != 0) {
-                        e = ij(secondaryShape, tgtShape);
+                        e = sg_CopyShape(secondaryShape, tgtShape);
                         r = e;
                     } else if (primaryShape.entity != 0 && secondaryShape.entity == 0) {
-                        e = ij(primaryShape, tgtShape);
+                        e = sg_CopyShape(primaryShape, tgtShape);
                         r = e;
                     } else {
                         if ((primaryShape.entity & 255) != (secondaryShape.entity & 255)) {
@@ -854,12 +854,12 @@ internal partial class Module {
                                 if (0 != e) {
                                     r = e;
                                 } else {
-                                    // The non-empty part goes into the target through ij. When
+                                    // The non-empty part goes into the target through sg_CopyShape. When
                                     // both parts have points, newgeom0 is added with mi and the
                                     // merged shape is checked with no. On rejection the target is
                                     // cleared, and -2000 or -2008 become -2004.
                                     if (newgeom1.numofpts > 0) {
-                                        e = ij(newgeom1, tgtShape);
+                                        e = sg_CopyShape(newgeom1, tgtShape);
                                         if (0 != e) {
                                             return e;
                                         }
@@ -879,7 +879,7 @@ internal partial class Module {
                                             }
                                         }
                                     } else if (newgeom0.numofpts > 0) {
-                                        e = ij(newgeom0, tgtShape);
+                                        e = sg_CopyShape(newgeom0, tgtShape);
                                         if (0 != e) {
                                             return e;
                                         }

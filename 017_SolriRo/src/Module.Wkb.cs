@@ -35,7 +35,7 @@ internal static int GetWkbSize(SolriRo.SgShapeRecord shape, ref int size) {
     int has_z;
     int has_m;
 
-    if (0 == Module.ie(shape)) {
+    if (0 == Module.sg_IsShape(shape)) {
         return SgErrBadShape;
     } else {
 
@@ -49,7 +49,7 @@ internal static int GetWkbSize(SolriRo.SgShapeRecord shape, ref int size) {
         // check numpts
         Module.lo(shape, ref point_count, ref num_parts);
         // A nonzero result here ends the call with that code and leaves size unchanged.
-        return_code = Module.gn(shape, 0, 0, out num_points);
+        return_code = Module.ShapeGetNumPoints(shape, 0, 0, out num_points);
 
         if (0 == return_code) {
             // compute size of shape
