@@ -299,7 +299,7 @@ FINISH :
     {
       radius = 1e+12;
     }
-    retval = em(primaryShape,secondaryShape,overlayInfo,0.5,radius);
+    retval = PolygonOverlay(primaryShape,secondaryShape,overlayInfo,0.5,radius);
     if(retval != 0)
     {
       goto FINISH;

@@ -37,7 +37,7 @@ class Module
     SolriRo.SE_CIRCLE_TEMPLATE circle = new SolriRo.SE_CIRCLE_TEMPLATE();
     circle.rays = 96;
     circle.vect = new SolriRo.SE_TEMPLATE_VECTOR[96];
-    rc = Module.dt(circle);
+    rc = Module.BuildCircleTemplate(circle);
     if (rc != 0)
     {
       return -2000;
@@ -265,7 +265,7 @@ class Module
         // Points were removed, so the shape is re-prepared before use.
         if (work.numofpts < input_feature.numofpts)
         {
-          rc = Module.ej(work);
+          rc = Module.NormalizeFeature(work);
           if (rc != 0)
           {
             return rc;
@@ -493,9 +493,9 @@ class Module
     {
       for (int shellIndex = resultSpec.ifirstshell; shellIndex < resultSpec.ilastshell; shellIndex++)
       {
-        // For a negative buffer the kept rings are processed by dd and their area signs flipped,
+        // For a negative buffer the kept rings are processed by ReverseRingInterior and their area signs flipped,
         // so holes become outer rings and the reverse.
-        Module.dd(resultSpec.feat.pt, ref resultSpec._shells[shellIndex]);
+        Module.ReverseRingInterior(resultSpec.feat.pt, ref resultSpec._shells[shellIndex]);
         resultSpec._shells[shellIndex].area = -resultSpec._shells[shellIndex].area;
       }
     }
@@ -633,11 +633,11 @@ class Module
       for (int j = i + 1; j < fs.ilastshell; j++)
       {
         ref SolriRo.SE_SHELL other = ref fs._shells[j];
-        // A shell can only lie inside a later shell whose envelope strictly contains its own. dc
+        // A shell can only lie inside a later shell whose envelope strictly contains its own. PointInShellSpec
         // then confirms this from the shell's first point, and the first match wins.
         if (shell.win.minx > other.win.minx && shell.win.miny > other.win.miny && shell.win.maxx < other.win.maxx && shell.win.maxy < other.win.maxy)
         {
-          if (Module.dc(ref fs.feat.pt[shell.ifirst], ref other, fs, fs.feat.pt) != 0)
+          if (Module.PointInShellSpec(ref fs.feat.pt[shell.ifirst], ref other, fs, fs.feat.pt) != 0)
           {
             shell.shellno = (uint)(j - fs.ifirstshell);
             break;

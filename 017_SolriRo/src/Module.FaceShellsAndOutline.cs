@@ -97,7 +97,7 @@ internal partial class Module
                     break;
             }
 
-            len = dk(orig_base, null, mem.shellbase[i].ifirst, len);
+            len = CountMonotonePaths(orig_base, null, mem.shellbase[i].ifirst, len);
             ilastpt += len;
             // Allows one group per 30 points, rounded up by one. For example, 61 points gives
             // 61/30+1 = 3 groups.
@@ -194,7 +194,7 @@ internal partial class Module
             for (j = i + 1; j < mem.ishelltop; j++)
             {
                 // Bounding-box containment is a cheap pre-check before the exact point-in-shell
-                // test done by dc.
+                // test done by PointInShellSpec.
                 if (mem.shellbase[i].win.minx >= mem.shellbase[j].win.minx &&
                         mem.shellbase[i].win.miny >= mem.shellbase[j].win.miny &&
                         mem.shellbase[i].win.maxx <= mem.shellbase[j].win.maxx &&
@@ -216,14 +216,14 @@ internal partial class Module
                         dst_base = mem.stringbase;
                     }
 
-                    // The spec passed to dc must match where the shells' points currently live,
+                    // The spec passed to PointInShellSpec must match where the shells' points currently live,
                     // whether in the rebuilt work spec or the original.
                     if (bRebuiltFeaturespec)
                         ispec = mem.workspec;
                     else
                         ispec = mem.pf;
 
-                    if (dc(ref ipt, ref mem.shellbase[j], ispec, dst_base) != 0)
+                    if (PointInShellSpec(ref ipt, ref mem.shellbase[j], ispec, dst_base) != 0)
                     {
                         mem.shellbase[i].shellno = (uint)j;
                         break;
@@ -596,9 +596,9 @@ internal partial class Module
             {
                 // line closes on itself - change entity type to face
                 temp_feat.entity = (int)SolriRo.SGAPI.SG_ENTITY.sg_face_entity;
-                // dj's sign gives the ring's direction. A negative area is reversed so the offset
+                // ShapeArea's sign gives the ring's direction. A negative area is reversed so the offset
                 // pass always sees a positive-area ring.
-                temp_feat.area = dj(temp_feat);
+                temp_feat.area = ShapeArea(temp_feat);
                 if (temp_feat.area == 0.0)
                 {
                     return -2004;
@@ -697,7 +697,7 @@ internal partial class Module
         i = 0;
         while (i < iinside)
         {
-            dp(ref feat.pt[i], ref feat.pt[i + 1], buffer_distance, ref boffsets);
+            OffsetSegment(ref feat.pt[i], ref feat.pt[i + 1], buffer_distance, ref boffsets);
             offsetbase[j].pt = boffsets.p1;
             offsetbase[j].connection = (ushort)SolriRo.SgOffsetConnectionBitmask.sg_offset_end;
             offsetbase[j].edge_point = 0;
@@ -719,12 +719,12 @@ internal partial class Module
                 else
                 {
                     inext = 1;
-                    offsetbase[j].connection = (ushort)((dq(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
+                    offsetbase[j].connection = (ushort)((SideOfLine(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
                         ? (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_endpoint : (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_concave);
                 }
             }
             else
-                offsetbase[j].connection = (ushort)((dq(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
+                offsetbase[j].connection = (ushort)((SideOfLine(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
                     ? (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_endpoint : (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_concave);
 
             offsetbase[j].centerpoint = (uint)i;
@@ -749,7 +749,7 @@ internal partial class Module
         {
             while (i > 0)
             {
-                dp(ref feat.pt[i], ref feat.pt[i - 1], buffer_distance, ref boffsets);
+                OffsetSegment(ref feat.pt[i], ref feat.pt[i - 1], buffer_distance, ref boffsets);
                 offsetbase[j].pt = boffsets.p1;
                 offsetbase[j].connection = (ushort)SolriRo.SgOffsetConnectionBitmask.sg_offset_end;
                 offsetbase[j].edge_point = 0;
@@ -765,7 +765,7 @@ internal partial class Module
                 if (i <= 0)
                     offsetbase[j].connection = (ushort)SolriRo.SgOffsetConnectionBitmask.sg_offset_endpoint;
                 else
-                    offsetbase[j].connection = (ushort)((dq(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
+                    offsetbase[j].connection = (ushort)((SideOfLine(ref feat.pt[iprev], ref feat.pt[i], ref feat.pt[inext]) > 0.0)
                         ? (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_endpoint : (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_concave);
 
                 offsetbase[j].centerpoint = (uint)i;
@@ -841,7 +841,7 @@ internal partial class Module
                     {
                         // Only endpoint joins get a radius, measured from their center vertex, for
                         // drawing the arcs later.
-                        offsetbase[i].radius = dr(ref centerpoint[(int)offsetbase[i].centerpoint], ref offsetbase[i].pt);
+                        offsetbase[i].radius = PointDistance(ref centerpoint[(int)offsetbase[i].centerpoint], ref offsetbase[i].pt);
                     }
                 }
                 ret = noffsets;

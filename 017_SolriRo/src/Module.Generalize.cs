@@ -200,9 +200,9 @@ internal partial class Module {
             end = stack[kept];
             maxDist = 0d;
             for (index = stack[top] + 1; index < end; index++) {
-                // When dm returns 1, the distance is measured to the foot it fills in; otherwise
+                // When ProjectPointToLine returns 1, the distance is measured to the foot it fills in; otherwise
                 // it is measured to the nearer endpoint.
-                if (dm(ref line.p1, ref line.p2, ref inarray[i0 + index], ref foot) == 1) {
+                if (ProjectPointToLine(ref line.p1, ref line.p2, ref inarray[i0 + index], ref foot) == 1) {
                     dx = inarray[i0 + index].x - foot.x;
                     dy = inarray[i0 + index].y - foot.y;
                     dist = dx * dx + dy * dy;
@@ -248,7 +248,7 @@ internal partial class Module {
             line.p1 = inarray[i0 + stack[last - 1]];
             line.p2 = inarray[i0 + stack[kept + 1]];
             index = stack[kept];
-            if (dm(ref line.p1, ref line.p2, ref inarray[i0 + index], ref foot) == 1) {
+            if (ProjectPointToLine(ref line.p1, ref line.p2, ref inarray[i0 + index], ref foot) == 1) {
                 dx = inarray[i0 + index].x - foot.x;
                 dy = inarray[i0 + index].y - foot.y;
                 dist = dx * dx + dy * dy;
@@ -288,7 +288,7 @@ internal partial class Module {
         default:
             return -2000;
         }
-        result = dl(fs.feat, ref spec);
+        result = FillFeatureSpecCounts(fs.feat, ref spec);
         if (result != 0) {
             return result;
         }
@@ -320,7 +320,7 @@ internal partial class Module {
     }
     /// <summary>
     /// Splits each part into shells and records their point ranges and part numbers. A polygon's
-    /// first ring in a part must have positive area from di, and every later ring negative area;
+    /// first ring in a part must have positive area from RingSignedArea, and every later ring negative area;
     /// otherwise -2008 is returned.
     /// </summary>
     internal static int BuildShells(SolriRo.SE_FEATURESPEC fs) {
@@ -394,7 +394,7 @@ internal partial class Module {
                     if (start == shellEnd || shellEnd > partEnd) {
                         return -2008;
                     }
-                    fs._shells[shellIndex].area = di(pts, start, shellEnd);
+                    fs._shells[shellIndex].area = RingSignedArea(pts, start, shellEnd);
                     position += shellEnd - start + 1;
                     if (outer) {
                         if (fs._shells[shellIndex].area <= 0d) {
@@ -811,7 +811,7 @@ internal partial class Module {
         return result;
     }
     /// <summary>
-    /// Returns 1 when pt lies inside an odd number of shells whose box contains it and for which dc
+    /// Returns 1 when pt lies inside an odd number of shells whose box contains it and for which PointInShellSpec
     /// is nonzero. A hole therefore cancels the ring that holds it.
     /// </summary>
     internal static int PointInFeature(ref SolriRo.SgSimpleIntPoint pt, SolriRo.SE_FEATURESPEC fs) {
@@ -819,7 +819,7 @@ internal partial class Module {
         int lastShell = fs.ilastshell;
         for (int shellIndex = fs.ifirstshell; shellIndex < lastShell; shellIndex++) {
             ref SolriRo.SE_SHELL shell = ref fs._shells[shellIndex];
-            if (pt.x <= shell.win.maxx && pt.x >= shell.win.minx && pt.y <= shell.win.maxy && pt.y >= shell.win.miny && dc(ref pt, ref shell, fs, fs.feat.pt) != 0) {
+            if (pt.x <= shell.win.maxx && pt.x >= shell.win.minx && pt.y <= shell.win.maxy && pt.y >= shell.win.miny && PointInShellSpec(ref pt, ref shell, fs, fs.feat.pt) != 0) {
                 inside = 1 - inside;
             }
         }

@@ -8,7 +8,7 @@ internal partial class Module
     /// and 1. Groups and paths are skipped early by their windows, so only edges spanning pp.y and
     /// not wholly right of pp.x reach the cross-product test.
     /// </summary>
-    internal static int dc(ref SolriRo.SgSimpleIntPoint pp, ref SolriRo.SE_SHELL S, SolriRo.SE_FEATURESPEC fs, SolriRo.SgSimpleIntPoint[] pt)
+    internal static int PointInShellSpec(ref SolriRo.SgSimpleIntPoint pp, ref SolriRo.SE_SHELL S, SolriRo.SE_FEATURESPEC fs, SolriRo.SgSimpleIntPoint[] pt)
 	{
 	  	int i;
 		int inside=0; //0 = outside, 1 = inside
@@ -88,7 +88,7 @@ internal partial class Module
     /// Reverses the interior of a ring in place, leaving the first and last points fixed, so a
     /// closed ring stays closed with opposite winding.
     /// </summary>
-    internal static void dd(SolriRo.SgSimpleIntPoint[] pts, ref SolriRo.SE_SHELL ss)
+    internal static void ReverseRingInterior(SolriRo.SgSimpleIntPoint[] pts, ref SolriRo.SE_SHELL ss)
     {
         int i,j;
         SolriRo.SgSimpleIntPoint tmp_pt;
@@ -106,7 +106,7 @@ internal partial class Module
     /// proper crossing, or up to 2 end points where the segments overlap collinearly. ip must hold
     /// at least two points.
     /// </summary>
-    internal static int de(ref SolriRo.SgSimpleIntLine line1, ref SolriRo.SgSimpleIntLine line2, SolriRo.SgSimpleIntPoint[] ip)
+    internal static int IntersectSegments(ref SolriRo.SgSimpleIntLine line1, ref SolriRo.SgSimpleIntLine line2, SolriRo.SgSimpleIntPoint[] ip)
     {
         int iend_pols, num_pts;
         SolriRo.SgSimpleIntLine pol1, pol2;
@@ -132,20 +132,20 @@ internal partial class Module
             switch (iend_pols)
             {
                 case 0:	/* first end of pol1 */
-                    if (dn(ref pol1, ref pol2.p1) != 0)
+                    if (PointOnSegment(ref pol1, ref pol2.p1) != 0)
                         ip[num_pts++] = pol2.p1;
                     break;
                 case 1:	/* second end of pol1 */
-                    if (dn(ref pol1, ref pol2.p2) != 0)
+                    if (PointOnSegment(ref pol1, ref pol2.p2) != 0)
                         ip[num_pts++] = pol2.p2;
                     break;
                 case 2:	/* first end of pol2 */
-                    if (dn(ref pol2, ref pol1.p1) != 0 &&
+                    if (PointOnSegment(ref pol2, ref pol1.p1) != 0 &&
                         (num_pts == 0 || ip[0].x != pol1.p1.x || ip[0].y != pol1.p1.y))
                         ip[num_pts++] = pol1.p1;
                     break;
                 case 3:	/* second end of pol2 */
-                    if (dn(ref pol2, ref pol1.p2) != 0 &&
+                    if (PointOnSegment(ref pol2, ref pol1.p2) != 0 &&
                         (num_pts == 0 || ip[0].x != pol1.p2.x || ip[0].y != pol1.p2.y))
                         ip[num_pts++] = pol1.p2;
                     break;
@@ -157,7 +157,7 @@ internal partial class Module
     /// 3D length from point ipt to ilast_pt inclusive; zero-length steps are skipped so Sqrt is
     /// never called on zero.
     /// </summary>
-    internal static double df(SolriRo.SgShapeRecord feat, int ipt, int ilast_pt)
+    internal static double Length3D(SolriRo.SgShapeRecord feat, int ipt, int ilast_pt)
     {
         double leng = 0;
         double x;
@@ -184,7 +184,7 @@ internal partial class Module
     /// 2D length. Axis-aligned steps use the signed difference directly and sign is folded back
     /// below, avoiding a square root; e.g. a step of dx=0, dy=-5 adds 5.
     /// </summary>
-    internal static double dg(SolriRo.SgSimpleIntPoint[] pt, int ipt, int ilast_pt)
+    internal static double Length2D(SolriRo.SgSimpleIntPoint[] pt, int ipt, int ilast_pt)
     {
         double x, y, TotLength=0, Length;
 
@@ -212,7 +212,7 @@ internal partial class Module
     /// Total length of a shape. Parts are separated by a marker point (-1, 0); ipt is backed off
     /// onto the last real point of each part. Returns 0 when a ring cannot be closed.
     /// </summary>
-    internal static double dh(SolriRo.SgShapeRecord f)
+    internal static double ShapeLength(SolriRo.SgShapeRecord f)
     {
         int i, j, ipt;
         SolriRo.SgSimpleIntPoint[] pt;
@@ -261,7 +261,7 @@ internal partial class Module
             {
                 case 2:
                 case 4:
-                    len += dg(pt, i, ipt);
+                    len += Length2D(pt, i, ipt);
                     break;
                 case 8:
                     for (; i < ipt; i = j + 1)
@@ -302,7 +302,7 @@ internal partial class Module
                         // A ring that never closes (j == i) or runs past the part is rejected.
                         if (i == j || j > ipt)
                             return 0;
-                        len += dg(pt, i, j);
+                        len += Length2D(pt, i, j);
                         iPosition += j - i + 1;
                     }
                     iPosition++;
@@ -319,7 +319,7 @@ internal partial class Module
     /// back to ifirstpt+1. The sign follows the winding direction; e.g. the square
     /// (0,0),(1,0),(1,1),(0,1),(0,0) gives +1.
     /// </summary>
-    internal static double di(SolriRo.SgSimpleIntPoint[] pt, int ifirstpt, int ilastpt)
+    internal static double RingSignedArea(SolriRo.SgSimpleIntPoint[] pt, int ifirstpt, int ilastpt)
     {
         int i;
         double Length = 0;
@@ -337,7 +337,7 @@ internal partial class Module
     /// Sums signed ring areas across all parts and rings; for non-ring types the whole part is
     /// treated as one ring.
     /// </summary>
-    internal static double dj(SolriRo.SgShapeRecord f)
+    internal static double ShapeArea(SolriRo.SgShapeRecord f)
     {
         int i, j, k, n;
         double len, qlen;
@@ -371,7 +371,7 @@ internal partial class Module
                         if (j == k)
                             break;
                     }
-                    len += di(f.pt, j, k);
+                    len += RingSignedArea(f.pt, j, k);
 
                     j = k + 1;
                  }
@@ -389,7 +389,7 @@ internal partial class Module
     /// cases are assigned to one quadrant each so a run never splits on them. Each run adds one to
     /// the result.
     /// </summary>
-    internal static int dk(SolriRo.SgSimpleIntPoint[] pt, long[] zed, int ifirst_pt, int npoints)
+    internal static int CountMonotonePaths(SolriRo.SgSimpleIntPoint[] pt, long[] zed, int ifirst_pt, int npoints)
     {
         int i, j;
         long dx, dy, dz;
@@ -542,7 +542,7 @@ internal partial class Module
     /// 8) and monotone paths. Returns -2000 for an unclosed ring, or -2004 when bit 0x0080 finds a
     /// ring closing on the very next point.
     /// </summary>
-    internal static int dl(SolriRo.SgShapeRecord feat, ref SolriRo.SE_FSPEC spec)
+    internal static int FillFeatureSpecCounts(SolriRo.SgShapeRecord feat, ref SolriRo.SE_FSPEC spec)
     {
         int i, ipt, outer;
         SolriRo.SgSimpleIntPoint[] pt;
@@ -623,10 +623,10 @@ internal partial class Module
                     spec.shells = spec.shells + 1;
                     iPosition += i - outer + 1;
                 }
-                // The ring end is inclusive, so the count passed to dk covers it; the next ring
+                // The ring end is inclusive, so the count passed to CountMonotonePaths covers it; the next ring
                 // starts on that closing point's successor.
                 i++;
-                spec.paths = spec.paths + dk(pt, feat.zpt, outer, i - outer);
+                spec.paths = spec.paths + CountMonotonePaths(pt, feat.zpt, outer, i - outer);
             }
             iPosition++;
             outer = ipt + 2;
@@ -638,7 +638,7 @@ internal partial class Module
     /// Projects pt onto the infinite line, rounding to the nearest integer, and returns 1 only if
     /// the projection lies within the segment's bounding box. A zero-length line uses pt itself.
     /// </summary>
-    internal static int dm(ref SolriRo.ZLINE line, ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.SgSimpleIntPoint propoint)
+    internal static int ProjectPointToLine(ref SolriRo.ZLINE line, ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.SgSimpleIntPoint propoint)
     {
         double mag, dx, dy;
         double ptdx, ptdy;
@@ -705,7 +705,7 @@ internal partial class Module
 
         return(indic);
     }
-    internal static int dm(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2, ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.SgSimpleIntPoint propoint)
+    internal static int ProjectPointToLine(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2, ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.SgSimpleIntPoint propoint)
     {
         double mag, dx, dy;
         double ptdx, ptdy;
@@ -745,7 +745,7 @@ internal partial class Module
     /// Returns 1 when pt lies on the segment. The general case drops a perpendicular through pt and
     /// checks that the intersection rounds back exactly to pt.
     /// </summary>
-    internal static int dn(ref SolriRo.SgSimpleIntLine line, ref SolriRo.SgSimpleIntPoint pt)
+    internal static int PointOnSegment(ref SolriRo.SgSimpleIntLine line, ref SolriRo.SgSimpleIntPoint pt)
     {
         // 2^53, the largest range where double holds every long exactly.
         const long CS_CONSTANT = 9007199254740992L;
@@ -851,7 +851,7 @@ internal partial class Module
     /// Builds the segment offset perpendicular by dist, to the right looking from frompt to topt,
     /// with offsets rounded half away from zero. A zero-length segment leaves line unchanged.
     /// </summary>
-    internal static void dp(ref SolriRo.SgSimpleIntPoint frompt, ref SolriRo.SgSimpleIntPoint topt, double dist, ref SolriRo.SgSimpleIntLine line)
+    internal static void OffsetSegment(ref SolriRo.SgSimpleIntPoint frompt, ref SolriRo.SgSimpleIntPoint topt, double dist, ref SolriRo.SgSimpleIntLine line)
     {
         double dx, dy;
         long  perpx = 0;  /* perpendicular distance */
@@ -891,7 +891,7 @@ internal partial class Module
     /// Twice the signed area of triangle p1, p2, pt; the sign tells the side of pt against the line
     /// p2 to p1, and zero means collinear.
     /// </summary>
-    internal static double dq(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2, ref SolriRo.SgSimpleIntPoint pt)
+    internal static double SideOfLine(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2, ref SolriRo.SgSimpleIntPoint pt)
     {
         double subtend;
 
@@ -900,7 +900,7 @@ internal partial class Module
        return((double)subtend);
 
     }
-    internal static double dr(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2)
+    internal static double PointDistance(ref SolriRo.SgSimpleIntPoint p1, ref SolriRo.SgSimpleIntPoint p2)
     {
         double dx, dy, dr;
 
@@ -916,7 +916,7 @@ internal partial class Module
     /// Bounding envelope of a counter-clockwise arc: the end points' box, grown to center ± radius
     /// on each axis the arc sweeps through. The radius is rounded up by one to cover truncation.
     /// </summary>
-    internal static void ds(ref SolriRo.POSARC arc, ref SolriRo.ENVELOPE win)
+    internal static void ArcEnvelope(ref SolriRo.POSARC arc, ref SolriRo.ENVELOPE win)
     {
         long rad;
         long dx, dy;
@@ -1095,7 +1095,7 @@ internal partial class Module
     /// rayvalue is the angle in radians scaled by 6e8, running from -pi upward; e.g. with 8 rays,
     /// entry 0 is -pi.
     /// </summary>
-    internal static int dt(SolriRo.SE_CIRCLE_TEMPLATE ct)
+    internal static int BuildCircleTemplate(SolriRo.SE_CIRCLE_TEMPLATE ct)
     {
         int i, k;
         double ca, ssca, cca;

@@ -202,7 +202,7 @@ internal partial class Module
 
       ThisShell.sected = (byte)mem.ldexbase[major].sected;
       ThisShell.flag2 = (byte)mem.ldexbase[major].selfonly;
-      ThisShell.area = di(mem.stringbase,ThisShell.ifirst,ThisShell.ilast);
+      ThisShell.area = RingSignedArea(mem.stringbase,ThisShell.ifirst,ThisShell.ilast);
       old_area = Math.Abs(ThisShell.area);
 
       // Check to see if it is allowable to delete the small polygon:
@@ -432,9 +432,9 @@ internal partial class Module
       nextshell.sected = (byte)mem.ldexbase[iline].sected;
       nextshell.flag2 = (byte)mem.ldexbase[iline].selfonly;
       nextshell.flag1 = 0;
-      // The area comes from di() over the closed ring; its sign is used later to tell outer rings
+      // The area comes from RingSignedArea() over the closed ring; its sign is used later to tell outer rings
       // from holes.
-      nextshell.area = di(mem.stringbase, nextshell.ifirst, nextshell.ilast);  // set shell appearance
+      nextshell.area = RingSignedArea(mem.stringbase, nextshell.ifirst, nextshell.ilast);  // set shell appearance
     }
 
     return 0;
@@ -568,7 +568,7 @@ internal partial class Module
           sp = mem.stringbase;
           break;
       }
-      length = dk(sp,null,thisshell.ifirst,length);
+      length = CountMonotonePaths(sp,null,thisshell.ifirst,length);
       count += length;
       // One group is reserved for every 30 paths, plus one per shell. For example, 65 paths give 3
       // groups.
@@ -733,7 +733,7 @@ internal partial class Module
         {
           feat = bigger.a != 0 ? mem.sf : mem.pf;
         }
-        if (dc(ref cxy, ref bigger, feat, zp) != 0)
+        if (PointInShellSpec(ref cxy, ref bigger, feat, zp) != 0)
         {
           current.shellno = (uint)k;
           break;

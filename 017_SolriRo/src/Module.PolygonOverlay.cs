@@ -115,7 +115,7 @@ partial class Module
 				if(rfeat.numofpts > 0)
 				{
 					x = rfeat.numofpts;
-					// The point (-1, 0) is the shell separator, with z 0 and m -1 as filler. ej
+					// The point (-1, 0) is the shell separator, with z 0 and m -1 as filler. NormalizeFeature
 					// below treats it the same way.
 					rfeat.pt[x].x = -1;
 					rfeat.pt[x].y = 0;
@@ -356,7 +356,7 @@ partial class Module
 	/// example, with x from 0 to 10 and pt.x = 4, n = 0.4. It then requires every axis to reproduce
 	/// the point exactly after rounding half away from zero.
 	/// </summary>
-	internal static int ee(ref SolriRo.SgSimpleIntLine line, long lz0, long lz1, ref SolriRo.SgSimpleIntPoint pt, long pz)
+	internal static int PointOnSegment3D(ref SolriRo.SgSimpleIntLine line, long lz0, long lz1, ref SolriRo.SgSimpleIntPoint pt, long pz)
 	{
 		if(!(pt.x >= Math.Min(line.p1.x, line.p2.x) && pt.x <= Math.Max(line.p1.x, line.p2.x) &&
 				pt.y >= Math.Min(line.p1.y, line.p2.y) && pt.y <= Math.Max(line.p1.y, line.p2.y) &&
@@ -422,7 +422,7 @@ partial class Module
 	/// Sets both remainders to copies of the inputs, for the case where the shapes do not interact.
 	/// Always returns 0.
 	/// </summary>
-	internal static int ef(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata)
+	internal static int CopyDisjointRemainders(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata)
 	{
 	   gh(null, out ovdata.primary_remainder);
 	   gj(primary, ovdata.primary_remainder);
@@ -438,7 +438,7 @@ partial class Module
 	/// z and m are carried only when both inputs have them. Error codes: -2002 for a null argument,
 	/// -2006 for a non-point entity, -2008 when both are empty.
 	/// </summary>
-	internal static int eg(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.SgShapeRecord result)
+	internal static int MergePointFeatures(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.SgShapeRecord result)
 	{
 		int ret;
 
@@ -552,10 +552,10 @@ partial class Module
 		return ret;
 	}
 
-	internal static int eh(ref SolriRo.LINE3DL line1, ref SolriRo.LINE3DL line2, ref SolriRo.POINT3DL ip)
+	internal static int IntersectSegments3D(ref SolriRo.LINE3DL line1, ref SolriRo.LINE3DL line2, ref SolriRo.POINT3DL ip)
 	{
 		int saverecurse = 0;
-		return ei(ref line1, ref line2, ref ip, saverecurse);
+		return IntersectSegments3DCore(ref line1, ref line2, ref ip, saverecurse);
 	}
 
 	/// <summary>
@@ -564,7 +564,7 @@ partial class Module
 	/// parallel in xy. Collinear ones are tried again with y and z swapped, and the result is
 	/// swapped back.
 	/// </summary>
-	internal static int ei(ref SolriRo.LINE3DL line1, ref SolriRo.LINE3DL line2, ref SolriRo.POINT3DL ip, int recursecount)
+	internal static int IntersectSegments3DCore(ref SolriRo.LINE3DL line1, ref SolriRo.LINE3DL line2, ref SolriRo.POINT3DL ip, int recursecount)
 	{
 		// 2^53 is the largest value up to which a double holds every integer exactly.
 		const double maxcoord = 9007199254740992.0;
@@ -613,7 +613,7 @@ partial class Module
 			_secondline.p2.z = line2.p2.y;
 
 			recursecount++;
-			ret = ei(ref _firstline, ref _secondline, ref temp, recursecount);
+			ret = IntersectSegments3DCore(ref _firstline, ref _secondline, ref temp, recursecount);
 			recursecount--;
 
 			if(ret == 1)
@@ -703,7 +703,7 @@ partial class Module
 	/// entity types 2 and 4, 4 for type 8), and sets bit 256 for multipart shapes. Returns -2021
 	/// when the envelope has a negative minimum.
 	/// </summary>
-	internal static int ej(SolriRo.SgShapeRecord feat)
+	internal static int NormalizeFeature(SolriRo.SgShapeRecord feat)
 	{
 		int ret;
 
@@ -807,7 +807,7 @@ partial class Module
 		if (feat.entity !=  257)
 		{
 			// Compacts in place: f is the last point kept. A run of (-1, -1) points is skipped and
-			// the next real point is kept, and ek drops consecutive duplicates.
+			// the next real point is kept, and PointsEqual drops consecutive duplicates.
 			for (int pointOffset = f + 1; pointOffset < size; pointOffset++)
 			{
 				if(pt[pointOffset].x == -1 && pt[pointOffset].y == -1)
@@ -833,7 +833,7 @@ partial class Module
 						}
 					}
 				}
-				else if (ek(f, pointOffset, feat) == 0)
+				else if (PointsEqual(f, pointOffset, feat) == 0)
 				{
 					f++;
 					if (f < pointOffset)
@@ -972,7 +972,7 @@ partial class Module
 	/// Returns 1 when points a and b are equal in x and y and also in z when z exists. Two
 	/// separators count as equal whatever their z.
 	/// </summary>
-	internal static int ek(int a, int b, SolriRo.SgShapeRecord feat)
+	internal static int PointsEqual(int a, int b, SolriRo.SgShapeRecord feat)
 	{
 		int ret;
 		if (feat.pt[a].x != feat.pt[b].x || feat.pt[a].y != feat.pt[b].y)
@@ -989,17 +989,17 @@ partial class Module
 
 	/// <summary>
 	/// Returns 1 when pt lies in the angular sweep of the arc from p1 to p2 around the center,
-	/// judged by the signs from dq. When the two side tests disagree, the arc's own turn direction
+	/// judged by the signs from SideOfLine. When the two side tests disagree, the arc's own turn direction
 	/// decides.
 	/// </summary>
-	internal static int el(ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.POSARC inarc)
+	internal static int PointInArcSweep(ref SolriRo.SgSimpleIntPoint pt, ref SolriRo.POSARC inarc)
 	{
 		int ret;
 		SolriRo.POSARC arc = inarc;
-		int c1 = dq(ref arc.center, ref arc.p1, ref pt) >= 0 ? 1 : 0;
-		int c2 = dq(ref arc.center, ref arc.p2, ref pt) <= 0 ? 1 : 0;
+		int c1 = SideOfLine(ref arc.center, ref arc.p1, ref pt) >= 0 ? 1 : 0;
+		int c2 = SideOfLine(ref arc.center, ref arc.p2, ref pt) <= 0 ? 1 : 0;
 		if ((c1 ^ c2) == 1)
-			c1 =  dq(ref arc.center, ref arc.p1, ref arc.p2) <= 0 ? 1 : 0;
+			c1 =  SideOfLine(ref arc.center, ref arc.p1, ref arc.p2) <= 0 ? 1 : 0;
 
 		ret = c1;
 
@@ -1011,7 +1011,7 @@ partial class Module
 	/// intersections are built and the loop repeats while ew asks for another pass, failing with
 	/// -2013 when ildextop drops below 2.
 	/// </summary>
-	internal static int em(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata, double minpolysize, double sliverfactor)
+	internal static int PolygonOverlay(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata, double minpolysize, double sliverfactor)
 	{
 		int ret;
 		int status;

@@ -71,7 +71,7 @@ internal partial class Module {
                         ShapeMakeEmpty(resultShape);
                         return err;
                     }
-                    err = eg(primaryShape, secondaryShape, resultShape);
+                    err = MergePointFeatures(primaryShape, secondaryShape, resultShape);
                     if (0 != err) {
                         ShapeMakeEmpty(resultShape);
                         return err;
@@ -188,10 +188,10 @@ internal partial class Module {
                         ShapeMakeEmpty(resultShape);
                         return err;
                     }
-                    // Shapes not yet flagged by ly are passed through ej first and then flagged
-                    // with lu, so en only receives shapes that have been through ej.
+                    // Shapes not yet flagged by ly are passed through NormalizeFeature first and then flagged
+                    // with lu, so en only receives shapes that have been through NormalizeFeature.
                     if (0 == ly(primaryShape)) {
-                        err = ej(primaryShape);
+                        err = NormalizeFeature(primaryShape);
                         if (0 == err) {
                             lu(primaryShape, 1);
                         } else {
@@ -199,7 +199,7 @@ internal partial class Module {
                         }
                     }
                     if (0 == ly(secondaryShape)) {
-                        err = ej(secondaryShape);
+                        err = NormalizeFeature(secondaryShape);
                         if (0 == err) {
                             lu(secondaryShape, 1);
                         } else {
@@ -257,7 +257,7 @@ internal partial class Module {
             return err;
         }
         if (0 == ly(primaryShape)) {
-            err = ej(primaryShape);
+            err = NormalizeFeature(primaryShape);
             if (0 == err) {
                 lu(primaryShape, 1);
             } else {
@@ -265,9 +265,9 @@ internal partial class Module {
             }
         }
         if (0 == ly(secondaryShape)) {
-            err = ej(secondaryShape);
+            err = NormalizeFeature(secondaryShape);
             if (0 == err) {
-                // Both shapes are marked with lu(...,1) after a successful ej, so shapes already
+                // Both shapes are marked with lu(...,1) after a successful NormalizeFeature, so shapes already
                 // passing ly are not re-processed on later calls.
                 lu(secondaryShape, 1);
             } else {
@@ -644,7 +644,7 @@ internal partial class Module {
         if (null == srcShape.mval) {
             tgtShape.mval = null;
         }
-        // Bit 1 of status_mask selects the offset handed to em: 1e8 when set, 1e12 otherwise.
+        // Bit 1 of status_mask selects the offset handed to PolygonOverlay: 1e8 when set, 1e12 otherwise.
         int mode = (srcShape.status_mask & 1);
         double offset;
         if (mode != 0) {
@@ -653,7 +653,7 @@ internal partial class Module {
             offset = 1e12;
         }
 
-        err = em(srcShape, envelopeShape, info, 0.5, offset);
+        err = PolygonOverlay(srcShape, envelopeShape, info, 0.5, offset);
 
         if (0 != err) {
             return err;
@@ -667,8 +667,8 @@ internal partial class Module {
             if (0 != err) {
                 return err;
             }
-            // common_area is copied after the target is sized to its point count. When em yields
-            // no common area, the target is left as it was and err from em is returned.
+            // common_area is copied after the target is sized to its point count. When PolygonOverlay yields
+            // no common area, the target is left as it was and err from PolygonOverlay is returned.
             sg_SameShape(tgtShape, common_area);
             // Status bit 4 requests a check with no. It is cleared afterward so the request is not
             // carried into later operations.
@@ -841,12 +841,12 @@ internal partial class Module {
             elat = System.Math.Max(line.p1.y, line.p2.y);
             for (k = 0; k < pointShape.numofpts; ++k) {
                 // The segment's bounding box is a cheap pre-filter. Only points inside it,
-                // boundary included, go to the exact test in dn.
+                // boundary included, go to the exact test in PointOnSegment.
                 if ((sub[k] == 1) || (pointShape.pt[k].x < slon) || (pointShape.pt[k].x > elon) || (pointShape.pt[k].y < slat) || (pointShape.pt[k].y > elat)) {
                     continue;
                 }
 
-                if (0 != dn(ref line, ref pointShape.pt[k])) {
+                if (0 != PointOnSegment(ref line, ref pointShape.pt[k])) {
                     sub[k] = 1;
                 }
             }

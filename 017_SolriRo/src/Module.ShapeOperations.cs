@@ -37,7 +37,7 @@ internal partial class Module {
                     // The source envelope is computed once and flagged as valid through lu, so
                     // later envelope reads in this method rely on it.
                     if (ly(srcShape) == 0) {
-                        e = ej(srcShape);
+                        e = NormalizeFeature(srcShape);
                         if (0 == e) {
                             lu(srcShape, 1);
                         } else {
@@ -615,7 +615,7 @@ internal partial class Module {
                 r = e;
             } else {
                 if (ly(srcShape) == 0) {
-                    e = ej(srcShape);
+                    e = NormalizeFeature(srcShape);
                     if (0 == e) {
                         lu(srcShape, 1);
                     } else {

@@ -1192,7 +1192,7 @@ internal partial class Module
             vc.shells++;
 
             /* fill shell area & type */
-            outer_shell.area = di(vc.pbase, outer_shell.ifirst, outer_shell.ilast);
+            outer_shell.area = RingSignedArea(vc.pbase, outer_shell.ifirst, outer_shell.ilast);
 
             if (outer_shell.area > 0)
             {

@@ -313,13 +313,13 @@ ref VDATA vc)
     case (short) Entity.ARC:
     case (short) Entity.SEQUENT:
         vc.feat.area = 0d;
-        vc.feat.len = dh(vc.feat);
+        vc.feat.len = ShapeLength(vc.feat);
         break;
     case (short) Entity.POLY:
         if ((vc.feat.status_mask & (short)STATUS.REPAIRED) != 0)
             vc.feat.status_mask ^= (short)STATUS.REPAIRED;
-        vc.feat.area = dj(vc.feat);
-        vc.feat.len = dh(vc.feat);
+        vc.feat.area = ShapeArea(vc.feat);
+        vc.feat.len = ShapeLength(vc.feat);
         if ((vc.feat.status_mask & (short)STATUS.NODUPLICATES) != 0)
             vc.feat.status_mask ^= (short)STATUS.NODUPLICATES;
         break;
@@ -426,7 +426,7 @@ internal static int ok(SgShapeRecord feat)
         ps[ringnumber].iend = j;
         ps[ringnumber].inside = 0;
         ps[ringnumber].type = (short)SHTYPE.OUTER;
-        ps[ringnumber].area = di(pp, i, j);
+        ps[ringnumber].area = RingSignedArea(pp, i, j);
         if(ps[ringnumber].area < 0)ps[ringnumber].area = -ps[ringnumber].area;
     }
     // till this, the number of polyshell is "ringnumber".

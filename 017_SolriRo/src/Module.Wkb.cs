@@ -292,7 +292,7 @@ internal static int ReadWkbShape(int has_z, int has_m, int add_separators, Syste
         // check the sub-shape if not separating Sub-Shapes
         if (0 == add_separators) {
             points_count = new_shape.numofpts;
-            return_code = Module.ej(new_shape);
+            return_code = Module.NormalizeFeature(new_shape);
             // If the first check changed the point count, the sub-shape was altered and its points
             // have to be copied back even when the second check adds none.
             was_invalid = new_shape.numofpts != points_count;

@@ -371,7 +371,7 @@ namespace SolriRo
         // Disjoint envelopes cannot touch, so the intersection pass is skipped.
         if (primary.win.minx > secondary.win.maxx || primary.win.maxx < secondary.win.minx || primary.win.miny > secondary.win.maxy || primary.win.maxy < secondary.win.miny)
         {
-          returnValue = ef(primary, secondary, ovdata);
+          returnValue = CopyDisjointRemainders(primary, secondary, ovdata);
         }
         else
         {
@@ -382,7 +382,7 @@ namespace SolriRo
           }
           else if (mem1.touching == 0)
           {
-            returnValue = ef(primary, secondary, ovdata);
+            returnValue = CopyDisjointRemainders(primary, secondary, ovdata);
           }
           else
           {

@@ -334,7 +334,7 @@ namespace SolriRo {
 						}
 						// The shared length grows by the length of the primary segment between its
 						// two points.
-						m_psd.comlength = m_psd.comlength + Module.dg(m_pf.feat.pt, compline.iline1, (compline.iline1 + 1));
+						m_psd.comlength = m_psd.comlength + Module.Length2D(m_pf.feat.pt, compline.iline1, (compline.iline1 + 1));
 						break;
 				  // The segments match end to end in the same direction.
 				  case (MATCHED_POINT1 | MATCHED_POINT4):
@@ -346,7 +346,7 @@ namespace SolriRo {
 						{
 							 m_psd.dims[INTERIOR, INTERIOR] = 2;
 						}
-						m_psd.comlength = m_psd.comlength + Module.dg(m_pf.feat.pt, compline.iline1, (compline.iline1 + 1));
+						m_psd.comlength = m_psd.comlength + Module.Length2D(m_pf.feat.pt, compline.iline1, (compline.iline1 + 1));
 						break;
 				  }
 

@@ -82,7 +82,7 @@ internal class cliplinetestdata : linetestdatabase
         {
             ends |= 1;
         }
-        else if (Module.dn(ref pfLine, ref point) != 0)
+        else if (Module.PointOnSegment(ref pfLine, ref point) != 0)
         {
             ends |= 1;
             clip.flagbase[compLine.iline2] = (byte)(clip.flagbase[compLine.iline2] | 1);
@@ -92,7 +92,7 @@ internal class cliplinetestdata : linetestdatabase
         {
             ends |= 2;
         }
-        else if (Module.dn(ref pfLine, ref point) != 0)
+        else if (Module.PointOnSegment(ref pfLine, ref point) != 0)
         {
             ends |= 2;
             clip.flagbase[compLine.iline2 + 1] = (byte)(clip.flagbase[compLine.iline2 + 1] | 1);
@@ -106,7 +106,7 @@ internal class cliplinetestdata : linetestdatabase
         else
         {
             point = pfLine.p1;
-            if (((touch & 3) == 0) && (Module.dn(ref sfLine, ref point) != 0))
+            if (((touch & 3) == 0) && (Module.PointOnSegment(ref sfLine, ref point) != 0))
             {
                 // A pf endpoint that lies inside sf is recorded against sf, measured from sf's
                 // start.
@@ -130,7 +130,7 @@ internal class cliplinetestdata : linetestdatabase
                 hits |= 1;
             }
             point = pfLine.p2;
-            if (((touch & 12) == 0) && (Module.dn(ref sfLine, ref point) != 0))
+            if (((touch & 12) == 0) && (Module.PointOnSegment(ref sfLine, ref point) != 0))
             {
                 clip.ipbase[clip.iintersect_point].frompt = sfLine.p1;
                 clip.ipbase[clip.iintersect_point].ifrompt = compLine.iline2;

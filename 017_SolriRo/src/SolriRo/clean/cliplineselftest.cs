@@ -236,22 +236,22 @@ internal class ovselflinetestdata : linetestdatabase
         point = firstLine.p1;
         // Endpoints already matched by a touch bit are not tested again for lying on the other
         // segment.
-        if (((touch & 3) == 0) && (Module.dn(ref secondLine, ref point) != 0))
+        if (((touch & 3) == 0) && (Module.PointOnSegment(ref secondLine, ref point) != 0))
         {
             hit = Module.bj(ref point, compLine.iline1, ref secondLine, compLine.iline2, mode, data);
         }
         point = firstLine.p2;
-        if (((touch & 12) == 0) && (Module.dn(ref secondLine, ref point) != 0))
+        if (((touch & 12) == 0) && (Module.PointOnSegment(ref secondLine, ref point) != 0))
         {
             hit = Module.bj(ref point, compLine.iline1 + 1, ref secondLine, compLine.iline2, mode, data);
         }
         point = secondLine.p1;
-        if (((touch & 5) == 0) && (Module.dn(ref firstLine, ref point) != 0))
+        if (((touch & 5) == 0) && (Module.PointOnSegment(ref firstLine, ref point) != 0))
         {
             hit = Module.bj(ref point, compLine.iline2, ref firstLine, compLine.iline1, mode, data);
         }
         point = secondLine.p2;
-        if (((touch & 10) == 0) && (Module.dn(ref firstLine, ref point) != 0))
+        if (((touch & 10) == 0) && (Module.PointOnSegment(ref firstLine, ref point) != 0))
         {
             hit = Module.bj(ref point, compLine.iline2 + 1, ref firstLine, compLine.iline1, mode, data);
         }

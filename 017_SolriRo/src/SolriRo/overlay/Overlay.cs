@@ -169,7 +169,7 @@ namespace SolriRo.overlay
             // sf.p1 tested against pf.
             if ((i & 3) == 0)
             {
-                if (Module.dn(ref sf, ref minpt2) != 0)
+                if (Module.PointOnSegment(ref sf, ref minpt2) != 0)
                 {
                     ret = Module.er(ref minpt2, A_1.iline1, ref sf,
                         A_1.iline2, false, 1, a);
@@ -179,7 +179,7 @@ namespace SolriRo.overlay
             minpt2 = pf.p2;
             if ((i & 12) == 0)
             {
-                if (Module.dn(ref sf, ref minpt2) != 0)
+                if (Module.PointOnSegment(ref sf, ref minpt2) != 0)
                 {
                     ret = Module.er(ref minpt2, A_1.iline1 + 1, ref sf,
                         A_1.iline2, false, 1, a);
@@ -189,7 +189,7 @@ namespace SolriRo.overlay
             minpt2 = sf.p1;
             if ((i & 5) == 0)
             {
-                if (Module.dn(ref pf, ref minpt2) != 0)
+                if (Module.PointOnSegment(ref pf, ref minpt2) != 0)
                 {
                     ret = Module.er(ref minpt2, A_1.iline2, ref pf,
                         A_1.iline1, true, 2, a);
@@ -199,7 +199,7 @@ namespace SolriRo.overlay
             minpt2 = sf.p2;
             if ((i & 10) == 0)
             {
-                if (Module.dn(ref pf, ref minpt2) != 0)
+                if (Module.PointOnSegment(ref pf, ref minpt2) != 0)
                 {
                     ret = Module.er(ref minpt2, A_1.iline2 + 1, ref pf,
                         A_1.iline1, true, 2, a);
@@ -379,7 +379,7 @@ namespace SolriRo.loverlay
                     switch (chk - 1)
                     {
                         case 0:
-                            if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
+                            if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
                             {
                                 data.bPF = 1;
                                 data.ifrompt = A_1.iline1;
@@ -392,7 +392,7 @@ namespace SolriRo.loverlay
                                 /* 区切りタイプ */
                                 a.iintersect_point++;
                             }
-                            else if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
+                            else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
                             {
                                 data.bPF = 0;
                                 data.ifrompt = A_1.iline2;
@@ -418,7 +418,7 @@ namespace SolriRo.loverlay
                             a.common2[A_1.iline2]++;
                             return 0;
                         case 1:
-                            if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
+                            if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
                             {
                                 data.bPF = 1;
                                 data.ifrompt = A_1.iline1;
@@ -432,7 +432,7 @@ namespace SolriRo.loverlay
                                 a.iintersect_point++;
                                 a.markbase2[A_1.iline2] = 2; /* sf を再作成 */
                             }
-                            else if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
+                            else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
                             {
                                 data.bPF = 0;
                                 data.ifrompt = A_1.iline2;
@@ -457,7 +457,7 @@ namespace SolriRo.loverlay
                             a.common1[A_1.iline1]++;
                             return 0;
                         case 3:
-                            if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
+                            if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
                             {
                                 data.bPF = 1;
                                 data.ifrompt = A_1.iline1;
@@ -471,7 +471,7 @@ namespace SolriRo.loverlay
                                 data.common = 1;
                                 a.iintersect_point++;
                             }
-                            else if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
+                            else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
                             {
                                 data.bPF = 0;
                                 data.ifrompt = A_1.iline2;
@@ -496,7 +496,7 @@ namespace SolriRo.loverlay
                             a.common2[A_1.iline2]++;
                             return 0;
                         case 7:
-                            if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
+                            if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
                             {
                                 data.bPF = 1;
                                 data.ifrompt = A_1.iline1;
@@ -511,7 +511,7 @@ namespace SolriRo.loverlay
                                 a.iintersect_point++;
                                 a.markbase2[A_1.iline2] = 2;
                             }
-                            else if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
+                            else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
                             {
                                 data.bPF = 0;
                                 data.ifrompt = A_1.iline2;
@@ -540,25 +540,25 @@ namespace SolriRo.loverlay
                     // on sf. zp and zs keep the z of the last end found.
                     k = 0;
                     w = k;
-                    if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
+                    if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
                     {
                         onpf[w] = sf.p1;
                         w++;
                         zp = sfz[idx2];
                     }
-                    if (Module.ee(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
+                    if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
                     {
                         onpf[w] = sf.p2;
                         w++;
                         zp = sfz[idx2 + 1];
                     }
-                    if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
+                    if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
                     {
                         onsf[k] = pf.p1;
                         k++;
                         zs = pfz[idx1];
                     }
-                    if (Module.ee(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
+                    if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
                     {
                         onsf[k] = pf.p2;
                         k++;
@@ -740,13 +740,13 @@ namespace SolriRo.loverlay
                     else
                     {
                         // No endpoint relation was found, so this looks for a proper 3D crossing.
-                        // If eh does not return 1, the segments do not meet and nothing is
+                        // If IntersectSegments3D does not return 1, the segments do not meet and nothing is
                         // recorded.
                         zpf.p1.x = pf.p1.x; zpf.p1.y = pf.p1.y; zpf.p1.z = pfz[idx1 + 0];
                         zpf.p2.x = pf.p2.x; zpf.p2.y = pf.p2.y; zpf.p2.z = pfz[idx1 + 1];
                         zsf.p1.x = sf.p1.x; zsf.p1.y = sf.p1.y; zsf.p1.z = sfz[idx2 + 0];
                         zsf.p2.x = sf.p2.x; zsf.p2.y = sf.p2.y; zsf.p2.z = sfz[idx2 + 1];
-                        if (Module.eh(ref zpf, ref zsf, ref minpt3l) != 1)
+                        if (Module.IntersectSegments3D(ref zpf, ref zsf, ref minpt3l) != 1)
                         {
                             i = 0;
                             break;
