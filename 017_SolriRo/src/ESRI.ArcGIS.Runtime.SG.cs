@@ -742,17 +742,17 @@ internal partial class Module {
             }
 
             // A shape that is not touching skips the shell-splitting steps. Its shell base is
-            // reset before bt runs.
+            // reset before clean_loadshells runs.
             if (ovData.touching == 0) {
 
                 ovData.shellbase = null;
 
-                status = bt(ovData);
+                status = clean_loadshells(ovData);
                 if (status != 0) {
                     return status;
                 }
 
-                bu(ovData, false);
+                clean_findholes(ovData, false);
             } else 
             {
                 status = bk(ovData);
@@ -767,16 +767,16 @@ internal partial class Module {
                     return status;
                 }
 
-                status = bs(ovData);
+                status = clean_buildworkspec(ovData);
                 if (status != 0) {
                     return status;
                 }
 
-                bu(ovData, true);
+                clean_findholes(ovData, true);
             }
 
             // newf is filled from ovData only after one of the two paths above completes.
-            status = bv(newf, ovData);
+            status = clean_stitchshells(newf, ovData);
 
             return status;
         }

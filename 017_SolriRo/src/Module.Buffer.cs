@@ -1,6 +1,6 @@
 class Module
 {
-  internal static int ai(SolriRo.SgShapeRecord input_feature, double buffer_distance, SolriRo.SgShapeRecord outfeat, int max_points)
+  internal static int BufferFeature(SolriRo.SgShapeRecord input_feature, double buffer_distance, SolriRo.SgShapeRecord outfeat, int max_points)
   {
     int rc;
     SolriRo.SgShapeRecord work = new SolriRo.SgShapeRecord();
@@ -56,10 +56,10 @@ class Module
       {
         return -2006;
       }
-      rc = Module.an(input_feature, buffer_distance, outfeat, max_points, circle);
+      rc = Module.BufferWithRetry(input_feature, buffer_distance, outfeat, max_points, circle);
       if (rc == 0)
       {
-        Module.ak(outfeat);
+        Module.ResetBufferZM(outfeat);
       }
       return rc;
     }
@@ -100,7 +100,7 @@ class Module
       // emptied and success returned.
       if (isPositive == 0)
       {
-        Module.am(outfeat);
+        Module.ClearFeature(outfeat);
         return 0;
       }
       isSmall = 1;
@@ -130,7 +130,7 @@ class Module
         piece.win.minx = piece.win.maxx;
         piece.win.maxy = input_feature.pt[i].y;
         piece.win.miny = piece.win.maxy;
-        rc = Module.an(piece, distance, outfeat, max_points, circle);
+        rc = Module.BufferWithRetry(piece, distance, outfeat, max_points, circle);
         if (rc != 0)
         {
           return rc;
@@ -216,7 +216,7 @@ class Module
           piece.win.minx = piece.win.maxx;
           piece.win.maxy = work.pt[partStart].y;
           piece.win.miny = piece.win.maxy;
-          rc = Module.an(piece, distance, outfeat, max_points, circle);
+          rc = Module.BufferWithRetry(piece, distance, outfeat, max_points, circle);
           if (rc != 0)
           {
             return rc;
@@ -296,10 +296,10 @@ class Module
       // path by path.
       if (isSmall != 0 && isSimpleShape != 0 && ((work.entity == 8 && workSpec.parts == 1) || (work.entity == 4 && workSpec.shells == 1)))
       {
-        rc = Module.an(work, buffer_distance, outfeat, max_points, circle);
+        rc = Module.BufferWithRetry(work, buffer_distance, outfeat, max_points, circle);
         if (rc == 0)
         {
-          Module.ak(outfeat);
+          Module.ResetBufferZM(outfeat);
         }
         return rc;
       }
@@ -345,13 +345,13 @@ class Module
               quadMask[(ushort)((workSpec._paths[nextPath].quad + 2) % 4)] = 1;
               nextPath++;
             }
-            Module.aj(ref piece.win, pathIndex, nextPath, workSpec._paths, workSpec.feat.pt);
+            Module.PathEndsEnvelope(ref piece.win, pathIndex, nextPath, workSpec._paths, workSpec.feat.pt);
             // The run covers points from the first path's start to the last path's end, inclusive.
             piece.numofpts = workSpec._paths[nextPath - 1].ilast - workSpec._paths[pathIndex].ifirst + 1;
             piece.pt = new SolriRo.SgSimpleIntPoint[piece.numofpts];
             global::System.Array.Copy(workSpec.feat.pt, workSpec._paths[pathIndex].ifirst, piece.pt, 0, piece.numofpts);
             piece.entity = 4;
-            rc = Module.an(piece, distance, outfeat, max_points, circle);
+            rc = Module.BufferWithRetry(piece, distance, outfeat, max_points, circle);
             if (rc != 0)
             {
               return rc;
@@ -394,7 +394,7 @@ class Module
           global::System.Array.Copy(workSpec.feat.pt, shell.ifirst, piece.pt, 0, piece.numofpts);
           piece.entity = 4;
           piece.win = shell.win;
-          rc = Module.an(piece, distance, outfeat, max_points, circle);
+          rc = Module.BufferWithRetry(piece, distance, outfeat, max_points, circle);
           if (rc != 0)
           {
             return rc;
@@ -442,14 +442,14 @@ class Module
     }
     else if (pieceCount == 0)
     {
-      Module.am(outfeat);
+      Module.ClearFeature(outfeat);
       return 0;
     }
     // Areas whose merged buffer is a single closed ring with a positive distance need no shell
     // filtering; any non-area input also finishes here.
     if (isArea == 0 || (isPositive != 0 && outfeat.entity != 264 && Module.ga(ref outfeat.pt[0], ref outfeat.pt[outfeat.numofpts - 1]) == 0))
     {
-      Module.ak(outfeat);
+      Module.ResetBufferZM(outfeat);
       return 0;
     }
     resultSpec.feat = outfeat;
@@ -479,7 +479,7 @@ class Module
     // No shell matched, so the result is empty.
     if (kept == resultSpec.ifirstshell)
     {
-      Module.am(outfeat);
+      Module.ClearFeature(outfeat);
       return 0;
     }
     int allKept = (kept != resultSpec.ilastshell) ? 0 : 1;
@@ -487,7 +487,7 @@ class Module
     {
       // Only kept shells remain, so they are re-sorted and each is assigned its containing shell.
       resultSpec.ilastshell = kept;
-      Module.al(resultSpec);
+      Module.AssignContainingShells(resultSpec);
     }
     if (isPositive == 0)
     {
@@ -543,7 +543,7 @@ class Module
             outfeat.win.maxy = outer.win.maxy;
           }
           outfeat.area += outer.area;
-          // shellno values are offsets from ifirstshell, as set by al, so the outer ring's own
+          // shellno values are offsets from ifirstshell, as set by AssignContainingShells, so the outer ring's own
           // offset is used to find its holes.
           uint outerNumber = (uint)(shellIndex - resultSpec.ifirstshell);
           for (int holeIndex = shellIndex - 1; holeIndex >= resultSpec.ifirstshell; holeIndex--)
@@ -562,14 +562,14 @@ class Module
       outfeat.numofpts = pointCount;
       global::System.Array.Copy(accumA.pt, 0, outfeat.pt, 0, pointCount);
     }
-    Module.ak(outfeat);
+    Module.ResetBufferZM(outfeat);
     return 0;
   }
   /// <summary>
   /// Builds an envelope from only the first and last points of each path in ip1 up to ip2,
   /// exclusive.
   /// </summary>
-  internal static void aj(ref SolriRo.ENVELOPE win, int ip1, int ip2, SolriRo.SE_PATH[] paths, SolriRo.SgSimpleIntPoint[] pts)
+  internal static void PathEndsEnvelope(ref SolriRo.ENVELOPE win, int ip1, int ip2, SolriRo.SE_PATH[] paths, SolriRo.SgSimpleIntPoint[] pts)
   {
     SolriRo.SE_PATH first = paths[ip1];
     win.minx = global::System.Math.Min(pts[first.ifirst].x, pts[first.ilast].x);
@@ -605,7 +605,7 @@ class Module
   /// <summary>
   /// Resets z values to zero and m values to -1 after a buffer is built.
   /// </summary>
-  internal static void ak(SolriRo.SgShapeRecord feat)
+  internal static void ResetBufferZM(SolriRo.SgShapeRecord feat)
   {
     if (feat.zpt != null)
     {
@@ -614,10 +614,10 @@ class Module
     if (feat.mval != null)
     {
       long unset = -1L;
-      Module.ao(feat.mval, ref unset);
+      Module.FillLongArray(feat.mval, ref unset);
     }
   }
-  internal static void al(SolriRo.SE_FEATURESPEC fs)
+  internal static void AssignContainingShells(SolriRo.SE_FEATURESPEC fs)
   {
     int shellCount = fs.ilastshell - fs.ifirstshell;
     if (shellCount > 1)
@@ -646,7 +646,7 @@ class Module
       }
     }
   }
-  internal static void am(SolriRo.SgShapeRecord f)
+  internal static void ClearFeature(SolriRo.SgShapeRecord f)
   {
     f.numofpts = 0;
     Module.ah(ref f.win);
@@ -654,16 +654,16 @@ class Module
   }
   /// <summary>
   /// Buffering is retried up to 10 times, each time 50 units wider, until no reports success. Each
-  /// try builds the ring once with the last ca argument as 1, then again as 0 if that fails. A ca
+  /// try builds the ring once with the last BuildBufferOutline argument as 1, then again as 0 if that fails. A BuildBufferOutline
   /// result of zero or less is returned at once.
   /// </summary>
-  internal static int an(SolriRo.SgShapeRecord infeat, double bdist, SolriRo.SgShapeRecord outfeat, int max_points, SolriRo.SE_CIRCLE_TEMPLATE ct)
+  internal static int BufferWithRetry(SolriRo.SgShapeRecord infeat, double bdist, SolriRo.SgShapeRecord outfeat, int max_points, SolriRo.SE_CIRCLE_TEMPLATE ct)
   {
     int rc = -2000;
     double distance = bdist;
     for (int attempt = 0; attempt < 10 && rc != 0; attempt++, distance += 50.0)
     {
-      rc = Module.ca(infeat, distance, outfeat.pt, max_points, ct, 1);
+      rc = Module.BuildBufferOutline(infeat, distance, outfeat.pt, max_points, ct, 1);
       if (rc <= 0)
       {
         return rc;
@@ -675,7 +675,7 @@ class Module
       {
         break;
       }
-      rc = Module.ca(infeat, distance, outfeat.pt, max_points, ct, 0);
+      rc = Module.BuildBufferOutline(infeat, distance, outfeat.pt, max_points, ct, 0);
       if (rc <= 0)
       {
         return rc;
@@ -686,7 +686,7 @@ class Module
     }
     return rc;
   }
-  internal static void ao(long[] a, ref long v)
+  internal static void FillLongArray(long[] a, ref long v)
   {
     int i = 0;
     while (i < a.Length)

@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 internal partial class Module
 {
     // Resize memory to get rid of canned edges
-    internal static int bq(SolriRo.clean.OVDATA mem)
+    internal static int clean_dropcannededges(SolriRo.clean.OVDATA mem)
     {
         // Compacts ldexbase in place, keeping only entries with canned == 0 and keeping their
         // order. For example, flags 0,1,0 become a list of two entries. Returns -2000 when nothing
@@ -38,7 +38,7 @@ internal partial class Module
     }
 
     // Binary search for an edge in the structure
-    internal static int br(ref SolriRo.clean.OV_LDEX sld, SolriRo.clean.ovLfcomp cmp, SolriRo.clean.OVDATA mem)
+    internal static int clean_findedge(ref SolriRo.clean.OV_LDEX sld, SolriRo.clean.ovLfcomp cmp, SolriRo.clean.OVDATA mem)
     {
         // Standard binary search over ldexbase[0..ildextop-1]. It only works if the entries are
         // already sorted in the order that cmp defines. Returns the index of a match, or -2000
@@ -69,7 +69,7 @@ internal partial class Module
     }
 
     // Build the work feature spec from the loaded shells
-    internal static int bs(SolriRo.clean.OVDATA mem)
+    internal static int clean_buildworkspec(SolriRo.clean.OVDATA mem)
     {
         // Sizes the path and group arrays for the work feature spec from the loaded shells, then
         // fills them through cv. The return value is whatever cv returns.
@@ -124,7 +124,7 @@ internal partial class Module
     }
 
     // Load unflagged face shells into structure
-    internal static int bt(SolriRo.clean.OVDATA mem)
+    internal static int clean_loadshells(SolriRo.clean.OVDATA mem)
     {
         // Copies the shells in [ifirstshell, ilastshell) whose flag1 is 0 into a fresh shellbase.
         // The array is sized for every shell, so ishelltop can be smaller than its length. This
@@ -149,7 +149,7 @@ internal partial class Module
     }
 
     // Sort shells by size, and compute which shell each one is inside of
-    internal static void bu(SolriRo.clean.OVDATA mem, [MarshalAs(UnmanagedType.U1)] bool bRebuiltFeaturespec)
+    internal static void clean_findholes(SolriRo.clean.OVDATA mem, [MarshalAs(UnmanagedType.U1)] bool bRebuiltFeaturespec)
     {
         // Assigns each shell the index of the smallest shell that contains it. Each shell is only
         // tested against shells later in the sorted order, which are no smaller. A shellno of 0
@@ -235,7 +235,7 @@ internal partial class Module
     }
 
     // Stitch edges together for each face shell
-    internal static int bv(SolriRo.SgShapeRecord newf, SolriRo.clean.OVDATA mem)
+    internal static int clean_stitchshells(SolriRo.SgShapeRecord newf, SolriRo.clean.OVDATA mem)
     {
         // Writes every positive-area shell into newf, largest first. Each one is followed by the
         // negative-area shells whose shellno names it as their container. newf.pt must have room
@@ -337,7 +337,7 @@ internal partial class Module
         if (newf.mval != null)
         {
             long mlow = -1;
-            ao(newf.mval, ref mlow);
+            FillLongArray(newf.mval, ref mlow);
         }
 
         ilastdest = 0;
@@ -463,7 +463,7 @@ internal partial class Module
     }
 
     // Build a buffer outline around a point, line or face
-    internal static int ca(SolriRo.SgShapeRecord input_feature, double buffer_dist,
+    internal static int BuildBufferOutline(SolriRo.SgShapeRecord input_feature, double buffer_dist,
         SolriRo.SgSimpleIntPoint[] destination, int max_dest_pts, SolriRo.SE_CIRCLE_TEMPLATE ct, int close_concave_gaps)
     {
         // Builds the buffer outline into destination. It returns a point count, or a negative
@@ -612,7 +612,7 @@ internal partial class Module
             }
         }
 
-        noffsets = Module.cb(temp_feat, buffer_dist, temp, ref offsetbase, ref ilastoffset);
+        noffsets = Module.ComputeOffsetPoints(temp_feat, buffer_dist, temp, ref offsetbase, ref ilastoffset);
 
         if (noffsets < 0)
         {
@@ -657,7 +657,7 @@ internal partial class Module
     }
 
     // Compute the offset points around the feature
-    internal static int cb(SolriRo.SgShapeRecord feat, double buffer_distance, SolriRo.SgSimpleIntPoint[] centerpoint, ref SolriRo.OFFSETPT[] obase, ref int ilastoff)
+    internal static int ComputeOffsetPoints(SolriRo.SgShapeRecord feat, double buffer_distance, SolriRo.SgSimpleIntPoint[] centerpoint, ref SolriRo.OFFSETPT[] obase, ref int ilastoff)
     {
         // Fills obase with two offset points per segment, going forward and then, for lines,
         // backward. Each is tagged as an end, convex endpoint or concave join. max_offsets leaves
@@ -732,7 +732,7 @@ internal partial class Module
             if (offsetbase[j].connection == (int)SolriRo.SgOffsetConnectionBitmask.sg_offset_endpoint)
             {
                 // Convex joins that lie on the bounding box are marked as edge points. The
-                // rotation in cc uses these so the outline starts on its outer extent.
+                // rotation in RotateOffsets uses these so the outline starts on its outer extent.
                 if (feat.pt[i].x == minx || feat.pt[i].x == maxx || feat.pt[i].y == miny || feat.pt[i].y == maxy)
                     edge_point = 1;
                 else
@@ -792,8 +792,8 @@ internal partial class Module
             ret = noffsets;
         else
         {
-            // cc always returns 0, so this branch always goes on to close the ring of offsets.
-            max_offsets = Module.cc(offsetbase, j);
+            // RotateOffsets always returns 0, so this branch always goes on to close the ring of offsets.
+            max_offsets = Module.RotateOffsets(offsetbase, j);
             if (max_offsets != 0)
                 ret = max_offsets;
             else
@@ -852,7 +852,7 @@ internal partial class Module
     }
 
     // Rotate the offsets so that the first edge point comes first.
-    internal static int cc(SolriRo.OFFSETPT[] offsetbase, int ilastoffset)
+    internal static int RotateOffsets(SolriRo.OFFSETPT[] offsetbase, int ilastoffset)
     {
         // Rotates the first ilastoffset entries left so the first edge point sits at index 0,
         // keeping their cyclic order. If there is no edge point, i reaches ilastoffset and the

@@ -4,9 +4,9 @@ using SolriRo.overlay;
 
 internal partial class Module
 {
-  // ev() sorts the edge list and, at every node, reorders the links of the
+  // ov_orderedges() sorts the edge list and, at every node, reorders the links of the
   // edges that meet there by the angle of their segment leaving the node
-  internal static int ev(OVDATA mem)
+  internal static int ov_orderedges(OVDATA mem)
   {
     OV_LDEX[] edges = new OV_LDEX[100];
     OV_VECT[] vects = new OV_VECT[100];
@@ -122,7 +122,7 @@ internal partial class Module
       }
     } while (i < mem.ildextop);
 
-    // The list is sorted again with ovLfcomp because fb() binary-searches with that same comparer,
+    // The list is sorted again with ovLfcomp because ov_findedge() binary-searches with that same comparer,
     // and the index links must refer to this order.
     size = mem.ildextop;
     db = new ovLfcomp();
@@ -133,7 +133,7 @@ internal partial class Module
   }
 
 
-  // ew() is the small polygon annihilator.  Every shell that can be built
+  // ov_annihilatesmallpolys() is the small polygon annihilator.  Every shell that can be built
   // from the unused edges is checked against the minimum polygon size and
   // the sliver factor.  A shell that fails either test has the matching
   // edge pairs canned and the remaining edges switched on or off, and
@@ -142,7 +142,7 @@ internal partial class Module
   /// <param name="minpolysize">minpolysize is the minimum surviving area in any SR</param> 
   /// <param name="sliverfactor">sliverfactor determines how big an area has to be before it is not a sliver ratio</param> 
   /// <param name="mem">workspace used by the overlay process</param> 
-  internal static int ew(double minpolysize, double sliverfactor, OVDATA mem)
+  internal static int ov_annihilatesmallpolys(double minpolysize, double sliverfactor, OVDATA mem)
   {
     int originline, deleted, nshells, ret, i, j, ip;
     ovLfcomp comp;
@@ -208,7 +208,7 @@ internal partial class Module
       // Check to see if it is allowable to delete the small polygon:
       //       1. Min poly-size criteria (assume area big enough if so)
       //       2. Sliver criteria (assume area adequate if so)
-      if ((old_area >= minpolysize) && ((ez(mem.stringbase, ref ThisShell) / old_area) <= sliverfactor))
+      if ((old_area >= minpolysize) && ((ov_boundingsquarearea(mem.stringbase, ref ThisShell) / old_area) <= sliverfactor))
       {
         nshells++;
         continue;               // area assumed big enough
@@ -223,9 +223,9 @@ internal partial class Module
         lfcomp.ip1 = mem.ldexbase[j].ip2;
         lfcomp.ip2 = mem.ldexbase[j].ip1;
         lfcomp.imid = mem.ldexbase[j].imid;
-        // fb() returns -2000 when no reverse edge is found, and that value is then used as an
+        // ov_findedge() returns -2000 when no reverse edge is found, and that value is then used as an
         // index.
-        originline = fb(ref lfcomp, comp, mem);
+        originline = ov_findedge(ref lfcomp, comp, mem);
         if (((mem.ldexbase[j].@is & 2) == 0) && ((mem.ldexbase[originline].@is & 2) == 0))
         {
           mem.ldexbase[originline].canned = 1;
@@ -253,7 +253,7 @@ internal partial class Module
           lfcomp.ip1 = mem.ldexbase[j].ip2;
           lfcomp.ip2 = mem.ldexbase[j].ip1;
           lfcomp.imid = mem.ldexbase[j].imid;
-          originline = fb(ref lfcomp, comp, mem);
+          originline = ov_findedge(ref lfcomp, comp, mem);
           // A type 2 shell is removed by setting the "is" bit on its own edges; any other type is
           // removed by setting the "not" bit, and the reverse edge gets the opposite bit.
           if (ThisShell.type == 2)
@@ -278,10 +278,10 @@ internal partial class Module
     return ret;
   }
 
-  // ex() - go thru the shells of the unused edges and can the edge pairs
+  // ov_resolveshells() - go thru the shells of the unused edges and can the edge pairs
   // that have to go.  If any were canned, the edge list is compressed and
   // reordered.  Then the final shells are built.
-  internal static int ex(OVDATA mem)
+  internal static int ov_resolveshells(OVDATA mem)
   {
     int originline, iline, deleted, nshells, i;
     int itcan;
@@ -336,7 +336,7 @@ internal partial class Module
           tempedge.ip1 = mem.ldexbase[i].ip2;
           tempedge.ip2 = mem.ldexbase[i].ip1;
           tempedge.imid = mem.ldexbase[i].imid;
-          originline = fb(ref tempedge, comp, mem);
+          originline = ov_findedge(ref tempedge, comp, mem);
           mem.ldexbase[originline].canned = 1;
           mem.ldexbase[i].canned = 1;
           deleted = 1;
@@ -349,30 +349,30 @@ internal partial class Module
     // what is left.
     if (deleted != 0)
     {
-      // If fa() finds nothing canned it returns nonzero, and this pass reports 0 or -2000
+      // If ov_dropcannededges() finds nothing canned it returns nonzero, and this pass reports 0 or -2000
       // depending on whether any shells already exist.
-      iline = fa(mem);
+      iline = ov_dropcannededges(mem);
       if (iline != 0)
         return mem.ishelltop <= 0 ? -2000 : 0;
-      deleted = ev(mem);
+      deleted = ov_orderedges(mem);
       if (deleted != 0)
         return deleted != -2000 ? deleted : (mem.ishelltop <= 0 ? -2000 : 0);
     }
     else
     {
-      // When nothing was canned, the used marks are cleared so ey() can walk the same shells
+      // When nothing was canned, the used marks are cleared so ov_buildshells() can walk the same shells
       // again.
       for (i = 0; i < mem.ildextop; i++)
         mem.ldexbase[i].used = 0;
     }
 
-    return ey(mem);
+    return ov_buildshells(mem);
   }
 
-  // ey() - the final shells are built by this routine from the unused edges
+  // ov_buildshells() - the final shells are built by this routine from the unused edges
   // in the edge list.  The points of each shell are collected in the string
   // array.
-  internal static int ey(OVDATA mem)
+  internal static int ov_buildshells(OVDATA mem)
   {
     int deleted, nshells, i, ip;
 
@@ -440,9 +440,9 @@ internal partial class Module
     return 0;
   }
 
-  // ez() - find the bounding square around the input mini polygon, and
+  // ov_boundingsquarearea() - find the bounding square around the input mini polygon, and
   // return its area
-  internal static double ez(SgSimpleIntPoint[] pts, ref SE_SHELL S)
+  internal static double ov_boundingsquarearea(SgSimpleIntPoint[] pts, ref SE_SHELL S)
   {
     int i = S.ifirst;
     // Coordinates are widened to long so that differences of int coordinates cannot overflow.
@@ -480,9 +480,9 @@ internal partial class Module
   }
 
 
-  // fa() - drop the canned edges from the edge list.
+  // ov_dropcannededges() - drop the canned edges from the edge list.
   // Return value: 0 when edges were dropped, -2000 when none was canned.
-  internal static int fa(OVDATA mem)
+  internal static int ov_dropcannededges(OVDATA mem)
   {
     int i, j;
 
@@ -492,7 +492,7 @@ internal partial class Module
       if (mem.ldexbase[i].canned == 0)
       {
         // This is a stable compaction: the surviving edges keep their relative order, so the sort
-        // order fb() relies on is kept.
+        // order ov_findedge() relies on is kept.
         if (j < i)
           mem.ldexbase[j] = mem.ldexbase[i];
         j++;
@@ -508,8 +508,8 @@ internal partial class Module
   }
 
 
-  // fb -- find a particular line in the edge list (on a binary search basis)
-  internal static int fb(ref OV_LDEX sld,ovLfcomp cmp, OVDATA mem)
+  // ov_findedge -- find a particular line in the edge list (on a binary search basis)
+  internal static int ov_findedge(ref OV_LDEX sld,ovLfcomp cmp, OVDATA mem)
   {
     int j, i, k;
 
@@ -541,9 +541,9 @@ internal partial class Module
     return k;
   }
 
-  // fc() - point the work feature spec at the shell list and the string
+  // ov_buildworkspec() - point the work feature spec at the shell list and the string
   // points, then build its paths and groups.
-  internal static int fc(OVDATA mem)
+  internal static int ov_buildworkspec(OVDATA mem)
   {
     SgSimpleIntPoint[] sp = default;
     int length, remainder, i;
@@ -593,10 +593,10 @@ internal partial class Module
     return length;
   }
 
-  // fd() - allocate a new shell list and copy the shells of feature PF and
+  // ov_loadshells() - allocate a new shell list and copy the shells of feature PF and
   // feature SF into it.  Unless the operation is 0, shells with flag1 set
   // are skipped.  a tells whether the points of a shell are in pf or sf.
-  internal static int fd(OVDATA mem)
+  internal static int ov_loadshells(OVDATA mem)
   {
     int i;
     // The shell array is sized for every input shell; shells that are filtered out just leave
@@ -631,8 +631,8 @@ internal partial class Module
     return 0;
   }
 
-  // fe() - flag the shells whose first point lies inside the other feature
-  internal static void fe(OVDATA mem)
+  // ov_flaginsideshells() - flag the shells whose first point lies inside the other feature
+  internal static void ov_flaginsideshells(OVDATA mem)
   {
     int iSec, i;
     for (i = mem.pf.ifirstshell; i < mem.pf.ilastshell; i++)
@@ -659,9 +659,9 @@ internal partial class Module
     }
   }
 
-  // ff() - try to determine the holes.  For each shell, the first larger
+  // ov_findholes() - try to determine the holes.  For each shell, the first larger
   // shell that contains it is remembered in shellno.
-  internal static void ff(OVDATA mem, bool bRebuiltFeaturespec)
+  internal static void ov_findholes(OVDATA mem, bool bRebuiltFeaturespec)
   {
     SgSimpleIntPoint[] sp = default;
     int i, j, k;
@@ -742,10 +742,10 @@ internal partial class Module
     }
   }
 
-  // fg() - Collapse the combinations of union/intersect shells identified,
+  // ov_collectresults() - Collapse the combinations of union/intersect shells identified,
   // and copy them out as the common area and the primary and secondary
   // remainders of the OVERLAYINFO, each outer ring followed by its holes.
-  internal static int fg(OVERLAYINFO ovdata, OVDATA mem)
+  internal static int ov_collectresults(OVERLAYINFO ovdata, OVDATA mem)
   {
     SgShapeRecord feature;
     int i, j, k, size, px, type;
@@ -964,9 +964,9 @@ internal partial class Module
     return 0;
   }
 
-  // fh() - allocate the primary and secondary remainders and rebuild the
+  // ov_rebuildoutlines() - allocate the primary and secondary remainders and rebuild the
   // outline points of the primary and secondary features into them.
-  internal static int fh(SgShapeRecord primary, SgShapeRecord secondary, OVERLAYINFO ovdata)
+  internal static int ov_rebuildoutlines(SgShapeRecord primary, SgShapeRecord secondary, OVERLAYINFO ovdata)
   {
     int size;
 

@@ -1007,8 +1007,8 @@ partial class Module
 	}
 
 	/// <summary>
-	/// Polygon overlay entry. Shapes whose envelopes are disjoint go straight to fh. Otherwise the
-	/// intersections are built and the loop repeats while ew asks for another pass, failing with
+	/// Polygon overlay entry. Shapes whose envelopes are disjoint go straight to ov_rebuildoutlines. Otherwise the
+	/// intersections are built and the loop repeats while ov_annihilatesmallpolys asks for another pass, failing with
 	/// -2013 when ildextop drops below 2.
 	/// </summary>
 	internal static int PolygonOverlay(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata, double minpolysize, double sliverfactor)
@@ -1037,7 +1037,7 @@ partial class Module
 			ovdata.secondary_remainder = null;
 			if (primary.win.minx > secondary.win.maxx || primary.win.maxx < secondary.win.minx || primary.win.miny > secondary.win.maxy || primary.win.maxy < secondary.win.miny)
 			{
-				ret = fh(primary, secondary, ovdata);
+				ret = ov_rebuildoutlines(primary, secondary, ovdata);
 			}
 			else
 			{
@@ -1050,13 +1050,13 @@ partial class Module
 					if (ov.touching == 0)
 					{
 						ov.shellbase = null;
-						if ((status = fd(ov)) != 0)
+						if ((status = ov_loadshells(ov)) != 0)
 						{
 							ret = status;
 							return ret;
 						}
 
-						ff(ov, false);
+						ov_findholes(ov, false);
 					}
 					else
 					{
@@ -1068,10 +1068,10 @@ partial class Module
 
 						while(true)
 						{
-							if(ew(minpolysize, sliverfactor, ov) == 0)
+							if(ov_annihilatesmallpolys(minpolysize, sliverfactor, ov) == 0)
 								break;
 
-							status = fa(ov);
+							status = ov_dropcannededges(ov);
 							if (ov.ildextop < 2)
 							{
 								status = -2013;
@@ -1088,16 +1088,16 @@ partial class Module
 							ret = -2000;
 							return ret;
 						}
-						if ((status = fc(ov)) != 0)
+						if ((status = ov_buildworkspec(ov)) != 0)
 						{
 							ret = status;
 							return ret;
 						}
 
-						ff(ov, true);
+						ov_findholes(ov, true);
 					}
 
-					ret = fg(ovdata, ov);
+					ret = ov_collectresults(ovdata, ov);
 				}
 			}
 		}

@@ -76,7 +76,7 @@ internal partial class Module {
                             // 10, 60, 110 and 160.
                             int a = 0;
                             for (; a < 5; a++) {
-                                e = ai(srcShape, c, tgtShape, maxPoints);
+                                e = BufferFeature(srcShape, c, tgtShape, maxPoints);
                                 // The codes -666 and -777 skip the checks below and go straight to
                                 // the next attempt with the larger c.
                                 if (-666 != e && -777 != e) {
@@ -122,7 +122,7 @@ internal partial class Module {
                                 if (e == 0) {
                                     // This fallback buffers by the caller's distance as given, not
                                     // by the scaled value c.
-                                    e = ai(circle, distance, tgtShape, maxPoints);
+                                    e = BufferFeature(circle, distance, tgtShape, maxPoints);
                                     if (e == 0) {
                                         e = no(tgtShape);
                                     }
