@@ -368,7 +368,7 @@ FINISH :
 
 
 
-  internal static int ja(SolriRo.SgShapeRecord shape)
+  internal static int ShapeIsReadOnly(SolriRo.SgShapeRecord shape)
   {
     // Returns 1 when the read-only flag is set, otherwise 0. Every builder refuses to write a
     // read-only target.
@@ -384,7 +384,7 @@ FINISH :
 
 
 
-  internal static int jb(int numPoints,
+  internal static int ShapeBuildFromRaw(int numPoints,
                          int numParts,
                          int[] pPartOffsets,
                          SolriRo.SgSimpleShapePoint[] pPoints,
@@ -410,7 +410,7 @@ FINISH :
       retval = SolriRo.ErrorIndication.eSgSRCBADREF;
     }
     else
-    if(ja(tgtShape) != 0)
+    if(ShapeIsReadOnly(tgtShape) != 0)
     {
       retval = SolriRo.ErrorIndication.eSgBADREADONLYOBJECT;
     }
@@ -521,7 +521,7 @@ FINISH :
 
 
 
-  internal static int jc(int numPoints,
+  internal static int ShapeBuildPoints(int numPoints,
                          SolriRo.SgSimpleShapePoint[] pPoints,
                          double[] pZeds,
                          double[] pMeasures,
@@ -543,7 +543,7 @@ FINISH :
       retval = SolriRo.ErrorIndication.eSgSRCBADPARAM;
     }
     else
-    if(ja(tgtShape) != 0)
+    if(ShapeIsReadOnly(tgtShape) != 0)
     {
       retval = SolriRo.ErrorIndication.eSgBADREADONLYOBJECT;
     }
@@ -599,7 +599,7 @@ FINISH :
 
 
 
-  internal static int jd(ref SolriRo.SgShapeEnvelope Extent,
+  internal static int ShapeBuildRectangle(ref SolriRo.SgShapeEnvelope Extent,
                          SolriRo.SgShapeRecord tgtShape)
   {
     int retval;
@@ -610,7 +610,7 @@ FINISH :
       retval = SolriRo.ErrorIndication.eSgTGTBADSTATE;
     }
     else
-    if(ja(tgtShape) != 0)
+    if(ShapeIsReadOnly(tgtShape) != 0)
     {
       retval = SolriRo.ErrorIndication.eSgBADREADONLYOBJECT;
     }
@@ -674,9 +674,9 @@ FINISH :
     reader = new BinaryReader(stream);
     // shape_type is an out parameter, so it must be assigned before the call that takes it by ref.
     shape_type = default(SolriRo.SgESRIBinaryShapeType);
-    // jg reads little-endian data with invalid shapes rejected. jf differs only in letting the
+    // ShapeReadBinary reads little-endian data with invalid shapes rejected. ShapeFromBinaryEx differs only in letting the
     // caller choose tolerant mode.
-    retval = jg(reader,ref shape_type,shape,SgByteOrder.eSgLittleEndian,0);
+    retval = ShapeReadBinary(reader,ref shape_type,shape,SgByteOrder.eSgLittleEndian,0);
     return retval;
   }
 
@@ -685,14 +685,14 @@ FINISH :
 
 
 
-  internal static int jf(byte[] binary_shape, ref SolriRo.SgESRIBinaryShapeType sql_type, SolriRo.SgShapeRecord shape, int process_invalid)
+  internal static int ShapeFromBinaryEx(byte[] binary_shape, ref SolriRo.SgESRIBinaryShapeType sql_type, SolriRo.SgShapeRecord shape, int process_invalid)
   {
     int retval;
     MemoryStream stream;
     BinaryReader reader;
     stream = new MemoryStream(binary_shape);
     reader = new BinaryReader(stream);
-    retval = jg(reader,ref sql_type,shape,SgByteOrder.eSgLittleEndian,process_invalid);
+    retval = ShapeReadBinary(reader,ref sql_type,shape,SgByteOrder.eSgLittleEndian,process_invalid);
     return retval;
   }
 
@@ -701,7 +701,7 @@ FINISH :
 
 
 
-  internal static int jg(BinaryReader pShapeReader,ref SolriRo.SgESRIBinaryShapeType shape_type,SolriRo.SgShapeRecord shape,SgByteOrder byte_order, int read_invalid)
+  internal static int ShapeReadBinary(BinaryReader pShapeReader,ref SolriRo.SgESRIBinaryShapeType shape_type,SolriRo.SgShapeRecord shape,SgByteOrder byte_order, int read_invalid)
   {
     int retval = 0;
     uint readtype = 0;
@@ -870,7 +870,7 @@ FINISH :
           }
           // Polygons must pass ok before the no step. A failure in ok skips no and leaves retval
           // as the error.
-          retval = ok(shape);
+          retval = SplitRingsAndHoles(shape);
           if(SolriRo.ErrorIndication.eSgOK == retval)
           {
             retval = no(shape);
@@ -886,7 +886,7 @@ FINISH :
           {
             inv_helper = shape;
           }
-          retval = ok(shape);
+          retval = SplitRingsAndHoles(shape);
           if(SolriRo.ErrorIndication.eSgOK == retval)
           {
             retval = no(shape);
@@ -902,7 +902,7 @@ FINISH :
           {
             inv_helper = shape;
           }
-          retval = ok(shape);
+          retval = SplitRingsAndHoles(shape);
           if(SolriRo.ErrorIndication.eSgOK == retval)
           {
             retval = no(shape);
@@ -918,7 +918,7 @@ FINISH :
           {
             inv_helper = shape;
           }
-          retval = ok(shape);
+          retval = SplitRingsAndHoles(shape);
           if(SolriRo.ErrorIndication.eSgOK == retval)
           {
             retval = no(shape);
@@ -994,10 +994,10 @@ FINISH :
     MemoryStream stream;
     BinaryWriter writer;
     // The MemoryStream wraps the caller's array with a fixed size, so writing past it throws. The
-    // alloc_size check in jj is meant to catch this first and must match the array's real length.
+    // alloc_size check in ShapeWriteBinary is meant to catch this first and must match the array's real length.
     stream = new MemoryStream(binary_shape);
     writer = new BinaryWriter(stream);
-    retval = jj(shape,alloc_size,ref binary_size,writer,SgByteOrder.eSgLittleEndian);
+    retval = ShapeWriteBinary(shape,alloc_size,ref binary_size,writer,SgByteOrder.eSgLittleEndian);
     return retval;
   }
 
@@ -1013,7 +1013,7 @@ FINISH :
     BinaryWriter writer;
     stream = new MemoryStream(binary_shape);
     writer = new BinaryWriter(stream);
-    retval = jj(shape,alloc_size,ref binary_size,writer,SgByteOrder.eSgLittleEndian);
+    retval = ShapeWriteBinary(shape,alloc_size,ref binary_size,writer,SgByteOrder.eSgLittleEndian);
     return retval;
   }
 
@@ -1022,9 +1022,9 @@ FINISH :
 
 
 
-  internal static int jj(SolriRo.SgShapeRecord shape,int alloc_size,ref int binary_size,BinaryWriter binary_shape,SgByteOrder byte_order)
+  internal static int ShapeWriteBinary(SolriRo.SgShapeRecord shape,int alloc_size,ref int binary_size,BinaryWriter binary_shape,SgByteOrder byte_order)
   {
-    // jj serializes a shape into the compact binary layout. It first validates the shape, works
+    // ShapeWriteBinary serializes a shape into the compact binary layout. It first validates the shape, works
     // out its type, envelope and Z/M presence, checks the needed size against alloc_size, and only
     // then writes.
     int retval,out_size = 0,bNumParts,bNumPoints,bHasZ,bHasM,bNumZ = 0,bNumM = 0;

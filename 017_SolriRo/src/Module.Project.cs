@@ -11,7 +11,7 @@ internal partial class Module
     /// a negative status. Both systems must be set, or both must be null, otherwise -2020. A zero
     /// entity gives an empty target with only the coordinate reference set.
     /// </summary>
-    internal static int aq(SgShapeRecord srcShape, SgCoordRefRecord coordRef, PeGeogtran geogTran, SgShapeRecord tgtShape)
+    internal static int ProjectShape(SgShapeRecord srcShape, SgCoordRefRecord coordRef, PeGeogtran geogTran, SgShapeRecord tgtShape)
     {
         SgShapeRecord toGeogShape = default(SgShapeRecord);
         SgShapeRecord geogShape;
@@ -235,7 +235,7 @@ internal partial class Module
                     return result;
                 }
                 CoordRefTarget(fromGeogShape.coord_ref, coordRef);
-                result = ar(srcShape.coord_ref, fromGeogShape, geogTran, tranMode);
+                result = ApplyDatumShift(srcShape.coord_ref, fromGeogShape, geogTran, tranMode);
                 if (0 != result)
                 {
                     return result;
@@ -397,7 +397,7 @@ internal partial class Module
     /// forward, mode 4 runs it backward, and mode 0 keeps the clipped coordinates. First it clips
     /// to the valid longitude and latitude range of srcCoordRef.
     /// </summary>
-    internal static int ar(SgCoordRefRecord srcCoordRef, SgShapeRecord tgtShape, PeGeogtran geogTran, int tranMode)
+    internal static int ApplyDatumShift(SgCoordRefRecord srcCoordRef, SgShapeRecord tgtShape, PeGeogtran geogTran, int tranMode)
     {
         int result;
         int numParts;
@@ -547,7 +547,7 @@ internal partial class Module
     /// Moves one horizon a full turn east (replicate 1) or west (replicate 2), in the units of
     /// geogUnitFactor. In degrees the shift is ±360. Any other replicate value gives -2003.
     /// </summary>
-    internal static int at(ref SgHorizonList[] horizonList, int horizon, int replicate, double geogUnitFactor)
+    internal static int ShiftHorizon(ref SgHorizonList[] horizonList, int horizon, int replicate, double geogUnitFactor)
     {
         double shift;
         switch (replicate)
@@ -593,7 +593,7 @@ internal partial class Module
     /// Adds a shifted copy of one horizon at the end of the list. The end index grows only if the
     /// shift succeeds.
     /// </summary>
-    internal static int au(int horizon, int replicate, double geogUnitFactor, ref SgHorizonList[] horizonList, ref int endOfHorizonList)
+    internal static int AppendShiftedHorizon(int horizon, int replicate, double geogUnitFactor, ref SgHorizonList[] horizonList, ref int endOfHorizonList)
     {
         bf(ref horizonList, endOfHorizonList + 1);
         horizonList[endOfHorizonList].horizon = new PeHorizon();
@@ -603,7 +603,7 @@ internal partial class Module
         ref SgShapeEnvelope newEnvelope = ref horizonList[endOfHorizonList].envelope;
         newEnvelope = horizonList[horizon].envelope;
         int result;
-        int status = at(ref horizonList, endOfHorizonList, replicate, geogUnitFactor);
+        int status = ShiftHorizon(ref horizonList, endOfHorizonList, replicate, geogUnitFactor);
         if (0 != status)
         {
             result = status;
@@ -621,7 +621,7 @@ internal partial class Module
     /// through geogUnitFactor. Corners are always included, and the first point is repeated as the
     /// last.
     /// </summary>
-    internal static int av(ref SgShapeEnvelope envelope, double geogUnitFactor, ref SgSimpleShapePoint[] polyPoints, ref int pointCount)
+    internal static int DensifyEnvelopeRing(ref SgShapeEnvelope envelope, double geogUnitFactor, ref SgSimpleShapePoint[] polyPoints, ref int pointCount)
     {
         int pointIndex;
         int xSteps;
@@ -715,9 +715,9 @@ internal partial class Module
 
     /// <summary>
     /// Turns a horizon into a polygon shape in coordRef. When the box kind (0) is used with shape
-    /// type 8, the box is densified through av instead of being stored as a bare envelope.
+    /// type 8, the box is densified through DensifyEnvelopeRing instead of being stored as a bare envelope.
     /// </summary>
-    internal static int aw(ref SgHorizonList horizonEntry, SgCoordRefRecord coordRef, int shapeType, double geogUnitFactor, ref SgShapeRecord horizonShape)
+    internal static int HorizonToShape(ref SgHorizonList horizonEntry, SgCoordRefRecord coordRef, int shapeType, double geogUnitFactor, ref SgShapeRecord horizonShape)
     {
         SgSimpleShapePoint[] points = default(SgSimpleShapePoint[]);
         int numPoints = default(int);
@@ -760,7 +760,7 @@ internal partial class Module
             }
             case 1001:
             {
-                result = av(ref horizonEntry.envelope, geogUnitFactor, ref points, ref numPoints);
+                result = DensifyEnvelopeRing(ref horizonEntry.envelope, geogUnitFactor, ref points, ref numPoints);
                 if (0 != result)
                 {
                     return result;
@@ -777,7 +777,7 @@ internal partial class Module
     /// Copies srcShape and moves its false origin by the shifts, rounded up. Points and the window
     /// are then re-encoded so they keep the same real-world position.
     /// </summary>
-    internal static int ax(SgShapeRecord srcShape, SgShapeRecord shiftedShape, double xShift, double yShift)
+    internal static int ShiftFalseOrigin(SgShapeRecord srcShape, SgShapeRecord shiftedShape, double xShift, double yShift)
     {
         int result, partEnd, partStart;
         SgSimpleShapePoint[] srcPoints;

@@ -10,7 +10,7 @@ internal partial class Module {
         if (0 == sg_IsShape(primaryShape) || 0 == sg_IsShape(secondaryShape) || 0 == sg_IsShape(resultShape)) {
             return -2001;
         }
-        if (0 != ja(resultShape)) {
+        if (0 != ShapeIsReadOnly(resultShape)) {
             return -2036;
         }
         err = fu(primaryShape);
@@ -236,7 +236,7 @@ internal partial class Module {
         if ((0 == Module.sg_IsShape(primaryShape)) || (0 == Module.sg_IsShape(secondaryShape)) || (0 == Module.sg_IsShape(primaryRemainder)) || (0 == Module.sg_IsShape(secondaryRemainder))) {
             return -2001;
         }
-        if ((0 != Module.ja(primaryRemainder)) || (0 != Module.ja(secondaryRemainder))) {
+        if ((0 != Module.ShapeIsReadOnly(primaryRemainder)) || (0 != Module.ShapeIsReadOnly(secondaryRemainder))) {
             return -2036;
         }
         // commonShapes is cleared before the empty-shape early return, so callers never see a
@@ -366,10 +366,10 @@ internal partial class Module {
         if (0 == Module.LocalCoordRefIsValid(coordRef)) {
             return -2023;
         }
-        if (0 != Module.ja(tgtShape)) {
+        if (0 != Module.ShapeIsReadOnly(tgtShape)) {
             return -2036;
         }
-        err = aq(srcShape, coordRef, geogTran, tgtShape);
+        err = ProjectShape(srcShape, coordRef, geogTran, tgtShape);
 
         return err;
     }
@@ -526,7 +526,7 @@ internal partial class Module {
     /// <summary>Replacement for sg035_RawToShape()</summary>
     internal static int sg_RawToShape(int numPoints, int numParts, int[] pPartOffsets, SolriRo.SgSimpleShapePoint[] pPoints, double[] pZeds, double[] pMeasures, short entityType, SolriRo.SgShapeRecord tgtShape) {
         int err;
-        err = jb(numPoints, numParts, pPartOffsets, pPoints, pZeds, pMeasures, entityType, tgtShape);
+        err = ShapeBuildFromRaw(numPoints, numParts, pPartOffsets, pPoints, pZeds, pMeasures, entityType, tgtShape);
         if (0 != err) {
             return err;
         }

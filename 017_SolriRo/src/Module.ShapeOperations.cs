@@ -15,7 +15,7 @@ internal partial class Module {
             r = -2001;
         } else if (maxPoints < 1) {
             r = -2003;
-        } else if (ja(tgtShape) != 0) {
+        } else if (ShapeIsReadOnly(tgtShape) != 0) {
             r = -2036;
         } else {
             // The target is cleared before the source is checked, so a later failure still leaves
@@ -155,14 +155,14 @@ internal partial class Module {
     }
     /// <summary>
     /// Clears shape to empty after the same checks the other routines use: -2001 if sg_IsShape fails, -2036
-    /// if ja is nonzero.
+    /// if ShapeIsReadOnly is nonzero.
     /// </summary>
     internal static int hj(SgShapeRecord shape) {
         int e;
         int r = 0;
         if (sg_IsShape(shape) == 0) {
             e = -2001;
-        } else if (ja(shape) != 0) {
+        } else if (ShapeIsReadOnly(shape) != 0) {
             e = -2036;
         } else {
             ShapeMakeEmpty(shape);
@@ -603,7 +603,7 @@ internal partial class Module {
             r = -2001;
         } else if (extent.minx > extent.maxx || extent.miny > extent.maxy) {
             r = -2022;
-        } else if (ja(tgtShape) != 0) {
+        } else if (ShapeIsReadOnly(tgtShape) != 0) {
             r = -2036;
         } else {
             // The target takes the source coordinate reference before being cleared. This is
@@ -729,7 +729,7 @@ internal partial class Module {
         int secondaryShapeOriginallyClosedPath = 0;
         if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
-        } else if (ja(tgtShape) != 0) {
+        } else if (ShapeIsReadOnly(tgtShape) != 0) {
             r = -2036;
         } else {
             e = fu(primaryShape);
@@ -802,7 +802,7 @@ internal partial class Module {
         int secondaryShapeOriginallyClosedPath = 0;
         if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0 || sg_IsShape(tgtShape) == 0) {
             r = -2001;
-        } else if (ja(tgtShape) != 0) {
+        } else if (ShapeIsReadOnly(tgtShape) != 0) {
             r = -2036;
         } else {
             e = fu(primaryShape);

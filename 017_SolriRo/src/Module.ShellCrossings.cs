@@ -4,7 +4,7 @@ using SolriRo;
 internal partial class Module
 {
     /* groups the paths of every shell and computes the group and shell windows */
-    internal static int nt(ref VDATA vc)
+    internal static int vf_groupshells(ref VDATA vc)
     /* vc			in, out	ptr to common struct                   */
     /* outer		C(A)	loop variable of shells                */
     /* grp1			C(A)	loop variable of groups                */
@@ -144,7 +144,7 @@ internal partial class Module
     }
 
 
-    internal static int nu(ref VDATA vc)
+    internal static int vf_testshells(ref VDATA vc)
     /* vc				in	ptr to common struct          */
     /* inner, outer	C(A)	loop variables                */
     /* nsz			C(A)	number of shells to test      */
@@ -177,7 +177,7 @@ internal partial class Module
 
                 /* last parameter is 1 when a shell is checked against itself */
 
-                err = nv(ref outer_s, ref inner_s, ref vc, outer == inner ? 1 : 0);
+                err = vf_testshellpair(ref outer_s, ref inner_s, ref vc, outer == inner ? 1 : 0);
                 if (err != 0)
                 {
                     return err;
@@ -205,7 +205,7 @@ internal partial class Module
 
 
     /* returns !=0 on error and gives exact SHELL arc | polyline info */
-    internal static int nv(ref SHELL s1, ref SHELL s2, ref VDATA vc, int bEqualShells)
+    internal static int vf_testshellpair(ref SHELL s1, ref SHELL s2, ref VDATA vc, int bEqualShells)
     /* ia, ib, gr1, gr2	C(A)	loop variables			*/
     {
         int ia;
@@ -292,7 +292,7 @@ internal partial class Module
                             continue;
                         }
 
-                        int err = nw(ref outer_path, ref inner_path_, ref vc);
+                        int err = vf_testpathpair(ref outer_path, ref inner_path_, ref vc);
                         if (err != 0)
                         {
                             return err;
@@ -307,18 +307,18 @@ internal partial class Module
 
 
 
-    internal static int nw(ref DPATH p1, ref DPATH p2, ref VDATA vc)
+    internal static int vf_testpathpair(ref DPATH p1, ref DPATH p2, ref VDATA vc)
     /* ip1, ip2		C(A)	current and last coordinate of the first path   */
     /* jp1, jp2		C(A)	current and last coordinate of the second path  */
     /* s3, s4		C(A)	steps over the coordinates                      */
     {
         int err;
 
-        // quad 4 or more marks an arc path; only a pair of arcs goes to nx, any mix with a
+        // quad 4 or more marks an arc path; only a pair of arcs goes to vf_testarcpaths, any mix with a
         // polyline takes the coordinate sweep below.
         if (p1.quad > 3 && p2.quad > 3)  // if (p1->arc && p2->arc)
         {
-            err = nx(ref p1, ref p2, ref vc);
+            err = vf_testarcpaths(ref p1, ref p2, ref vc);
         }
         else
         {
@@ -460,7 +460,7 @@ internal partial class Module
 
 
     /* ARC | ARC intersection test, reports no error */
-    internal static int nx(ref DPATH p1, ref DPATH p2, ref VDATA vc)
+    internal static int vf_testarcpaths(ref DPATH p1, ref DPATH p2, ref VDATA vc)
     {
         return 0;
     }
@@ -468,7 +468,7 @@ internal partial class Module
 
     /* returns !=0 on error and properly change .state of SHELLs */
     /* simple intersection test for 2 lines */
-    internal static int ny(int ia, int ib, ref SgSimpleIntLine a, ref SgSimpleIntLine b,
+    internal static int vf_testlines(int ia, int ib, ref SgSimpleIntLine a, ref SgSimpleIntLine b,
         uint isa, uint isb, ref VDATA vc)
     {
         ZLINE za1, zb1;
@@ -499,7 +499,7 @@ internal partial class Module
         if (line_type == 2)
         {
             /* both ends coincide */
-            if (oa(ia, ib, ref vc) == 0 && oa(ia + 1, ib + 1, ref vc) == 0)
+            if (vf_comparevertices(ia, ib, ref vc) == 0 && vf_comparevertices(ia + 1, ib + 1, ref vc) == 0)
             {
                 /* we are looking for intersection of proper fragments */
                 if (s1.partno != s2.partno  /* not the same part */
@@ -525,7 +525,7 @@ internal partial class Module
             }
 
             /* ends coincide crosswise */
-            if (oa(ia, ib + 1, ref vc) == 0 && oa(ia + 1, ib, ref vc) == 0)
+            if (vf_comparevertices(ia, ib + 1, ref vc) == 0 && vf_comparevertices(ia + 1, ib, ref vc) == 0)
             {
                 vc.flag[ip1] = 4;
                 if (vc.flag[ip1 + 1] == 0)
@@ -551,7 +551,7 @@ internal partial class Module
         /* one of four shell vertices is "the strike" */
 
         bool shellIntersectionFound = false;
-        if (oa(ia, ib, ref vc) == 0)
+        if (vf_comparevertices(ia, ib, ref vc) == 0)
         {
             if (vc.flag[ip1] == 0)
             {
@@ -566,7 +566,7 @@ internal partial class Module
             shellIntersectionFound = true;
             pom = 10;
         }
-        else if (oa(ia, ib + 1, ref vc) == 0)
+        else if (vf_comparevertices(ia, ib + 1, ref vc) == 0)
         {
             // The closing point of the same shell equals its first point; that join is not counted
             // as a touch.
@@ -586,7 +586,7 @@ internal partial class Module
                 pom = 9;
             }
         }
-        else if (oa(ia + 1, ib, ref vc) == 0)
+        else if (vf_comparevertices(ia + 1, ib, ref vc) == 0)
         {
             if (a.p2.op_Inequality(ref b.p1))
             {
@@ -604,7 +604,7 @@ internal partial class Module
                 pom = 6;
             }
         }
-        else if (oa(ia + 1, ib + 1, ref vc) == 0)
+        else if (vf_comparevertices(ia + 1, ib + 1, ref vc) == 0)
         {
             if (vc.flag[ip1 + 1] == 0)
             {
@@ -695,7 +695,7 @@ internal partial class Module
 
 
     /* intersection test for 2 ARCS */
-    internal static int nz(int ia, int ib, ref SgSimpleIntLine a, ref SgSimpleIntLine b,
+    internal static int vf_testarcs(int ia, int ib, ref SgSimpleIntLine a, ref SgSimpleIntLine b,
                 uint sa, uint sb, ref VDATA vc)
     {
         return 0;
@@ -704,7 +704,7 @@ internal partial class Module
 
     /* compares two vertices by x, then y, then z: */
     /* -1 if the first is smaller, 1 if it is greater, 0 if they are equal */
-    internal static int oa(int ip1, int ip2, ref VDATA vc)
+    internal static int vf_comparevertices(int ip1, int ip2, ref VDATA vc)
     {
         int res;
 
@@ -724,7 +724,7 @@ internal partial class Module
     /* sorts the shells by area and tests which shell lies inside which; */
     /* closed shells that lie in no hole of their own part become virtual. */
     /* returns the number of such shells or -2034 on a misplaced hole */
-    internal static int ob(ref VDATA vc)
+    internal static int vf_nestshells(ref VDATA vc)
     /* vc			in, out	data struct ptr		      */
     /* j0, j1		C(A)		shell indices			      */
     /* ip0, upper	C(A)		point index and result	      */
@@ -788,7 +788,7 @@ internal partial class Module
 
                 // The first containing shell found is taken as the direct parent and the search
                 // stops there.
-                if (0 != oc(ref inner_shell, ref inside_point, ref vc))
+                if (0 != vf_pointinshell(ref inner_shell, ref inside_point, ref vc))
                 {
                     /* a hole */
                     if (outer_shell.type == 2)
@@ -829,7 +829,7 @@ internal partial class Module
 
 
     /* returns != 0 if got inside_point inside the shell */
-    internal static int oc(ref SHELL shell, ref SgSimpleIntPoint inside_point, ref VDATA vc)
+    internal static int vf_pointinshell(ref SHELL shell, ref SgSimpleIntPoint inside_point, ref VDATA vc)
     /* shell			in	tested shell				 */
     /* inside_point		in	tested point				 */
     /* vc					in	common struct ptr		 */
@@ -934,7 +934,7 @@ internal partial class Module
 
         /* count the link records first, then fill them in */
 
-        vc.rm.strings = oe(null, 0, ref vc);
+        vc.rm.strings = vf_buildlinkrecords(null, 0, ref vc);
 
         if (vc.rm.strings == 0)
         {
@@ -943,9 +943,9 @@ internal partial class Module
 
         vc.rm.lbase = new VF_LDEX[vc.rm.strings]; /* area for the link structures */
 
-        vc.rm.strings = oe(vc.rm.lbase, 1, ref vc);
+        vc.rm.strings = vf_buildlinkrecords(vc.rm.lbase, 1, ref vc);
 
-        err = og(ref vc);
+        err = ChainLinesByAngle(ref vc);
 
         if (err != 0)
         {
@@ -987,19 +987,19 @@ internal partial class Module
 
         /* fill 'em up */
 
-        err = of(ref vc);
+        err = vf_collectshells(ref vc);
         if (err != 0) return err;
 
         err = ns(ref vc);
         if (err != 0) return err;
 
-        err = nt(ref vc);
+        err = vf_groupshells(ref vc);
         if (err != 0) return err;  /* compute the group and shell windows */
 
-        err = oi(ref vc);
+        err = NestShells(ref vc);
         if (err != 0) return err;
 
-        err = oh(ref vc);
+        err = JoinShells(ref vc);
 
         return err;
     }
@@ -1007,7 +1007,7 @@ internal partial class Module
 
 
     /* returns number of link records */
-    internal static int oe(VF_LDEX[] ld, int not_dryrun, ref VDATA vc)
+    internal static int vf_buildlinkrecords(VF_LDEX[] ld, int not_dryrun, ref VDATA vc)
     /* vc			in	ptr to common struct          */
     /* ld			out	base of indirected table      */
     /* klr			C(A)	next free link record         */
@@ -1051,7 +1051,7 @@ internal partial class Module
                 }
 
                 // if the points coincide
-                if (0 == oa(ip0, j_ia_ib, ref vc))
+                if (0 == vf_comparevertices(ip0, j_ia_ib, ref vc))
                 {
                     if (not_dryrun != 0)
                     {
@@ -1093,7 +1093,7 @@ internal partial class Module
 
 
     /* collects the linked strings into closed shells, returns 0 or an error code */
-    internal static int of(ref VDATA vc)
+    internal static int vf_collectshells(ref VDATA vc)
     /* i, i1, sh1, err	C(A)	loop and temporary vars		*/
     /* l					C(C)		string path length		*/
     /* vc					in,out	ptr to common struct		*/

@@ -8,7 +8,7 @@ internal partial class Module
   /// angle, then swaps every line's endpoints and sorts again by start point. Returns 0, or -2030
   /// when a start point is shared by only one line.
   /// </summary>
-  internal static int og(
+  internal static int ChainLinesByAngle(
   ref VDATA vc)
 {
     int i, j, k, m, n, tsize, vnum;
@@ -113,7 +113,7 @@ internal partial class Module
 /// Builds vc.feat by joining the shells in order. Each part is one OUTER shell followed by INNER
 /// shells that share its partno; any other pattern, or no shells at all, gives -2008.
 /// </summary>
-internal static int oh(
+internal static int JoinShells(
 ref VDATA vc)
 {
     int sh = 0;
@@ -183,7 +183,7 @@ ref VDATA vc)
         } while (sh < nshl && vc.shellbase[sh].partno == pid);
     } while (sh < nshl);
     vc.feat.numofpts = offset;
-    // pid holds the partno of the last part. Because oi numbers parts 1, 2, ..., a value above 1
+    // pid holds the partno of the last part. Because NestShells numbers parts 1, 2, ..., a value above 1
     // marks several parts.
     if (pid > 1)
         vc.feat.entity |= (short)Entity.MULTIPOLY;
@@ -197,7 +197,7 @@ ref VDATA vc)
 /// sorted to the end and cut off. Returns -2034 for an OUTER shell found directly inside a
 /// non-INNER shell, and -2008 when no shell remains.
 /// </summary>
-internal static int oi(
+internal static int NestShells(
 ref VDATA vc)
 {
     int i, j;
@@ -250,7 +250,7 @@ ref VDATA vc)
                 shi.win.miny >= shj.win.miny &&
                 shi.win.maxx <= shj.win.maxx &&
                 shi.win.maxy <= shj.win.maxy &&
-                oc(ref shj, ref midp, ref vc) != 0)
+                vf_pointinshell(ref shj, ref midp, ref vc) != 0)
             {
                 switch (shi.type)
                 {
@@ -300,7 +300,7 @@ ref VDATA vc)
 /// Recomputes area and length to suit the entity type and clears the REPAIRED and NODUPLICATES
 /// flags on polygons. Always returns 0.
 /// </summary>
-internal static int oj(
+internal static int RecomputeAreaLength(
 ref VDATA vc)
 {
     switch(vc.feat.entity & ((short)Entity.MASK))
@@ -335,7 +335,7 @@ ref VDATA vc)
 /// split by (-1,0). Returns -2002 for missing input, -2016 for negative coordinates and -2030 for a
 /// ring that is not closed or has fewer than three points.
 /// </summary>
-internal static int ok(SgShapeRecord feat)
+internal static int SplitRingsAndHoles(SgShapeRecord feat)
 {
     SgSimpleIntPoint[] pp;
     long[] zp, mp;
@@ -556,23 +556,23 @@ internal static int ok(SgShapeRecord feat)
 
 internal static int ol(SgShapeRecord feat)
 {
-    int e = oo(feat, 0);
+    int e = SplitSelfTouchingRings(feat, 0);
     return e;
 }
     
 internal static int om(SgShapeRecord feat)
 {
-    int e = oo(feat, 1);
+    int e = SplitSelfTouchingRings(feat, 1);
     return e;
 }
     
 /// <summary>
 /// Finds the nodes where each ring touches itself, the coordinates that occur more than once, and
-/// rebuilds the feature with the rings split there. parse_only 1 takes the op path and reports zero
+/// rebuilds the feature with the rings split there. parse_only 1 takes the WriteRingPieces path and reports zero
 /// area. Returns -2030 when a ring has fewer than two nodes or its first and last points are not
 /// nodes.
 /// </summary>
-internal static int oo(SgShapeRecord feat, int parse_only)
+internal static int SplitSelfTouchingRings(SgShapeRecord feat, int parse_only)
 {
     int i, j, k, l, m, n;
     double area;
@@ -668,7 +668,7 @@ internal static int oo(SgShapeRecord feat, int parse_only)
             }
             return 0;
         }
-        int tparamater = parse_only == 0 ? oq(feat, ref wk) : op(feat, ref wk);
+        int tparamater = parse_only == 0 ? oq(feat, ref wk) : WriteRingPieces(feat, ref wk);
         if (tparamater != 0)
         {
             // Flating failed
@@ -720,7 +720,7 @@ internal static int oo(SgShapeRecord feat, int parse_only)
 /// otherwise, from each unused ACTIVE node, it copies up to the next OUT node at the same level and
 /// coordinates. Returns -2030 when no such node exists.
 /// </summary>
-internal static int op(
+internal static int WriteRingPieces(
 SgShapeRecord feat,
 ref VERROT_WORKSPACE wk)
 {
