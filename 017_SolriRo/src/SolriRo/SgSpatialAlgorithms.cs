@@ -450,14 +450,14 @@ namespace SolriRo
 	/// </summary>
 	internal class POINT_REF_Sorter : IComparer<PointReference>
 	{
-		public virtual int Compare(PointReference A_1, PointReference A_2)
+		public virtual int Compare(PointReference pr1, PointReference pr2)
 		{
-			if (A_1.Point.x < A_2.Point.x) return -1;
-			else if (A_1.Point.x > A_2.Point.x) return 1;
-			else if (A_1.Point.y < A_2.Point.y) return -1;
-			else if (A_1.Point.y > A_2.Point.y) return 1;
-			else if (A_1.PointPosition < A_2.PointPosition) return -1;
-			else if (A_1.PointPosition > A_2.PointPosition) return 1;
+			if (pr1.Point.x < pr2.Point.x) return -1;
+			else if (pr1.Point.x > pr2.Point.x) return 1;
+			else if (pr1.Point.y < pr2.Point.y) return -1;
+			else if (pr1.Point.y > pr2.Point.y) return 1;
+			else if (pr1.PointPosition < pr2.PointPosition) return -1;
+			else if (pr1.PointPosition > pr2.PointPosition) return 1;
 			else return 0;
 		}
 	};
@@ -582,7 +582,7 @@ namespace SolriRo
 
 	internal abstract class linetestdatabase
 	{
-		public abstract int linetest(ref SE_COMPLINE A_1);
+		public abstract int linetest(ref SE_COMPLINE compLine);
 	};
 
 	internal class SE_CIRCLE_TEMPLATE

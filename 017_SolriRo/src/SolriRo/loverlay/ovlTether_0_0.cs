@@ -204,7 +204,7 @@ namespace SolriRo.loverlay
     class ovlinetestdata2D : linetestdatabase
     {
         public LOVDATA m_ov;
-        public override int linetest(ref SE_COMPLINE A_1)
+        public override int linetest(ref SE_COMPLINE compLine)
         {
             SE_FEATURESPEC pf;
             SE_FEATURESPEC sf;
@@ -214,21 +214,21 @@ namespace SolriRo.loverlay
             int ret, pshell, sshell, flag, found = 0;
             long firstz = 0;
             long firstz2 = 0;
-            pshell = A_1.ishell1;
-            sshell = A_1.ishell2;
+            pshell = compLine.ishell1;
+            sshell = compLine.ishell2;
             SgSimpleIntLine plinea = default(SgSimpleIntLine);
             SgSimpleIntLine slinea = default(SgSimpleIntLine);
-            getLine(ref plinea, pf.feat.pt, A_1.iline1);
-            getLine(ref slinea, sf.feat.pt, A_1.iline2);
+            getLine(ref plinea, pf.feat.pt, compLine.iline1);
+            getLine(ref slinea, sf.feat.pt, compLine.iline2);
             // fromz takes the z of the segment's first vertex when the feature has z values.
             // Otherwise it stays 0. Every recorded ip.z is still set to 0 below.
             if (pf.feat.zpt != null)
             {
-                firstz = pf.feat.zpt[A_1.iline1];
+                firstz = pf.feat.zpt[compLine.iline1];
             }
             if (sf.feat.zpt != null)
             {
-                firstz2 = sf.feat.zpt[A_1.iline2];
+                firstz2 = sf.feat.zpt[compLine.iline2];
             }
             // Endpoint-equality bits: 1 = p1 on s1, 2 = p1 on s2, 4 = p2 on s1, 8 = p2 on s2. Only
             // x and y are compared.
@@ -263,9 +263,9 @@ namespace SolriRo.loverlay
 
                     // Only the collapsed primary segment is marked common, and its end vertex gets
                     // bit 2.
-                    ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                    ov.common1[A_1.iline1]++;
-                    ov.pcflag[A_1.iline1 + 1] |= 2;
+                    ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                    ov.common1[compLine.iline1]++;
+                    ov.pcflag[compLine.iline1 + 1] |= 2;
                     pf._shells[pshell].sected = (byte)1;
                     ret = 0;
                     break;
@@ -273,8 +273,8 @@ namespace SolriRo.loverlay
                 case 0:
                 case 9:
 
-                    ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                    ov.common2[A_1.iline2]++;
+                    ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                    ov.common2[compLine.iline2]++;
                     sf._shells[sshell].sected = (byte)1;
                     ret = 0;
                     break;
@@ -285,11 +285,11 @@ namespace SolriRo.loverlay
                 case 12:
                     // Both segments cover the same ground, so both are marked common and both
                     // shells count as intersected.
-                    ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                    ov.common1[A_1.iline1]++;
-                    ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                    ov.common2[A_1.iline2]++;
-                    ov.pcflag[A_1.iline1 + 1] |= 2;
+                    ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                    ov.common1[compLine.iline1]++;
+                    ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                    ov.common2[compLine.iline2]++;
+                    ov.pcflag[compLine.iline1 + 1] |= 2;
                     sf._shells[sshell].sected = (byte)1;
                     pf._shells[pshell].sected = (byte)1;
                     ret = 0;
@@ -311,8 +311,8 @@ namespace SolriRo.loverlay
                     {
                         if (getsense(ref slinea, ref plinea.p1) != 0)
                         {
-                            ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common1[A_1.iline1]++;
+                            ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common1[compLine.iline1]++;
                             pf._shells[pshell].sected = (byte)1;
                         }
                         ret = 0;
@@ -322,8 +322,8 @@ namespace SolriRo.loverlay
                     {
                         if (getsense(ref plinea, ref slinea.p1) != 0)
                         {
-                            ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common2[A_1.iline2]++;
+                            ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common2[compLine.iline2]++;
                             sf._shells[sshell].sected = (byte)1;
                         }
                         ret = 0;
@@ -347,7 +347,7 @@ namespace SolriRo.loverlay
                             if (getsense(ref plinea, ref slinea.p2) != 0)
                             {
                                 ip.bPF = 1;
-                                ip.ifrompt = A_1.iline1;
+                                ip.ifrompt = compLine.iline1;
                                 ip.fromz = firstz;
                                 ip.ip.x = slinea.p2.x;
                                 ip.ip.y = slinea.p2.y;
@@ -361,7 +361,7 @@ namespace SolriRo.loverlay
                                 if (getsense(ref slinea, ref plinea.p2) != 0)
                                 {
                                     ip.bPF = 0;
-                                    ip.ifrompt = A_1.iline2;
+                                    ip.ifrompt = compLine.iline2;
                                     ip.fromz = firstz2;
                                     ip.ip.x = plinea.p2.x;
                                     ip.ip.y = plinea.p2.y;
@@ -374,16 +374,16 @@ namespace SolriRo.loverlay
                                 {
                                     // Only the shared start vertex touches, so the vertex is
                                     // flagged and no intersection is recorded.
-                                    ov.pcflag[A_1.iline1] |= 1;
+                                    ov.pcflag[compLine.iline1] |= 1;
                                     return 0;
                                 }
                             }
-                            sf._shells[A_1.ishell2].sected = (byte)1;
-                            pf._shells[A_1.ishell1].sected = (byte)1;
-                            ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common1[A_1.iline1]++;
-                            ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common2[A_1.iline2]++;
+                            sf._shells[compLine.ishell2].sected = (byte)1;
+                            pf._shells[compLine.ishell1].sected = (byte)1;
+                            ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common1[compLine.iline1]++;
+                            ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common2[compLine.iline2]++;
                             return 0;
 
 
@@ -395,7 +395,7 @@ namespace SolriRo.loverlay
                             if (getsense(ref plinea, ref slinea.p1) != 0)
                             {
                                 ip.bPF = 1;
-                                ip.ifrompt = A_1.iline1;
+                                ip.ifrompt = compLine.iline1;
                                 ip.fromz = firstz;
                                 ip.ip.x = slinea.p1.x;
                                 ip.ip.y = slinea.p1.y;
@@ -403,14 +403,14 @@ namespace SolriRo.loverlay
                                 ip.ip.m = 0;
                                 ip.type = (int)IntersectType.IP_TOUCH;
                                 ov.iintersect_point++;
-                                ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
                             }
                             else
                             {
                                 if (getsense(ref slinea, ref plinea.p2) != 0)
                                 {
                                     ip.bPF = 0;
-                                    ip.ifrompt = A_1.iline2;
+                                    ip.ifrompt = compLine.iline2;
                                     ip.fromz = firstz2;
                                     ip.ip.x = plinea.p2.x;
                                     ip.ip.y = plinea.p2.y;
@@ -422,14 +422,14 @@ namespace SolriRo.loverlay
                                 }
                                 else
                                 {
-                                    ov.pcflag[A_1.iline1] |= 1;
+                                    ov.pcflag[compLine.iline1] |= 1;
                                     return 0;
                                 }
                             }
-                            sf._shells[A_1.ishell2].sected = (byte)1;
-                            pf._shells[A_1.ishell1].sected = (byte)1;
-                            ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common1[A_1.iline1]++;
+                            sf._shells[compLine.ishell2].sected = (byte)1;
+                            pf._shells[compLine.ishell1].sected = (byte)1;
+                            ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common1[compLine.iline1]++;
                             return 0;
 
 
@@ -440,7 +440,7 @@ namespace SolriRo.loverlay
                             if (getsense(ref plinea, ref slinea.p2) != 0)
                             {
                                 ip.bPF = 1;
-                                ip.ifrompt = A_1.iline1;
+                                ip.ifrompt = compLine.iline1;
                                 ip.fromz = firstz;
                                 ip.ip.x = slinea.p2.x;
                                 ip.ip.y = slinea.p2.y;
@@ -455,7 +455,7 @@ namespace SolriRo.loverlay
                                 if (getsense(ref slinea, ref plinea.p1) != 0)
                                 {
                                     ip.bPF = 0;
-                                    ip.ifrompt = A_1.iline2;
+                                    ip.ifrompt = compLine.iline2;
                                     ip.fromz = firstz2;
                                     ip.ip.x = plinea.p1.x;
                                     ip.ip.y = plinea.p1.y;
@@ -463,18 +463,18 @@ namespace SolriRo.loverlay
                                     ip.ip.m = 0;
                                     ip.type = (int)IntersectType.IP_TOUCH;
                                     ov.iintersect_point++;
-                                    ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                    ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
                                 }
                                 else
                                 {
-                                    ov.pcflag[A_1.iline1 + 1] |= 1;
+                                    ov.pcflag[compLine.iline1 + 1] |= 1;
                                     return 0;
                                 }
                             }
-                            sf._shells[A_1.ishell2].sected = (byte)1;
-                            pf._shells[A_1.ishell1].sected = (byte)1;
-                            ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common2[A_1.iline2]++;
+                            sf._shells[compLine.ishell2].sected = (byte)1;
+                            pf._shells[compLine.ishell1].sected = (byte)1;
+                            ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common2[compLine.iline2]++;
                             return 0;
 
 
@@ -485,7 +485,7 @@ namespace SolriRo.loverlay
                             if (getsense(ref plinea, ref slinea.p1) != 0)
                             {
                                 ip.bPF = 1;
-                                ip.ifrompt = A_1.iline1;
+                                ip.ifrompt = compLine.iline1;
                                 ip.fromz = firstz;
                                 ip.ip.x = slinea.p1.x;
                                 ip.ip.y = slinea.p1.y;
@@ -494,14 +494,14 @@ namespace SolriRo.loverlay
                                 ip.type = (int)IntersectType.IP_TOUCH_COMMON;
                                 ip.common = 1;
                                 ov.iintersect_point++;
-                                ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
                             }
                             else
                             {
                                 if (getsense(ref slinea, ref plinea.p1) != 0)
                                 {
                                     ip.bPF = 0;
-                                    ip.ifrompt = A_1.iline2;
+                                    ip.ifrompt = compLine.iline2;
                                     ip.fromz = firstz2;
                                     ip.ip.x = plinea.p1.x;
                                     ip.ip.y = plinea.p1.y;
@@ -510,16 +510,16 @@ namespace SolriRo.loverlay
                                     ip.type = (int)IntersectType.IP_TOUCH_COMMON;
                                     ip.common = 1;
                                     ov.iintersect_point++;
-                                    ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                    ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
                                 }
                                 else
                                 {
-                                    ov.pcflag[A_1.iline1 + 1] |= 1;
+                                    ov.pcflag[compLine.iline1 + 1] |= 1;
                                     return 0;
                                 }
                             }
-                            sf._shells[A_1.ishell2].sected = (byte)1;
-                            pf._shells[A_1.ishell1].sected = (byte)1;
+                            sf._shells[compLine.ishell2].sected = (byte)1;
+                            pf._shells[compLine.ishell1].sected = (byte)1;
                             return 0;
                     }
 
@@ -560,8 +560,8 @@ namespace SolriRo.loverlay
                     {
                         if (pklue == 2)
                         {
-                            ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common2[A_1.iline2]++;
+                            ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common2[compLine.iline2]++;
                             sf._shells[sshell].sected = (byte)1;
                             pf._shells[pshell].sected = (byte)1;
                             double d41, d42, tmp1, tmp2;
@@ -589,7 +589,7 @@ namespace SolriRo.loverlay
 
                             ref INTERSECTPOINT tip = ref ov.ipbase[ov.iintersect_point];
                             tip.bPF = (int)IntersectOption.IP_FIRST_P;
-                            tip.ifrompt = A_1.iline1;
+                            tip.ifrompt = compLine.iline1;
                             tip.fromz = firstz;
                             tip.ip.x = pklv[sa].x;
                             tip.ip.y = pklv[sa].y;
@@ -601,7 +601,7 @@ namespace SolriRo.loverlay
 
                             ref INTERSECTPOINT tip2 = ref ov.ipbase[ov.iintersect_point];
                             tip2.bPF = (int)IntersectOption.IP_FIRST_P;
-                            tip2.ifrompt = A_1.iline1;
+                            tip2.ifrompt = compLine.iline1;
                             tip2.fromz = firstz;
                             tip2.ip.x = pklv[pa].x;
                             tip2.ip.y = pklv[pa].y;
@@ -612,9 +612,9 @@ namespace SolriRo.loverlay
                         }
                         else if (sklue == 2)
                         {
-                            ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                            ov.common1[A_1.iline1]++;
-                            ov.pcflag[A_1.iline1 + 1] |= 2;
+                            ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                            ov.common1[compLine.iline1]++;
+                            ov.pcflag[compLine.iline1 + 1] |= 2;
                             sf._shells[sshell].sected = (byte)1;
                             pf._shells[pshell].sected = (byte)1;
                             double d41, d42, tmp1, tmp2;
@@ -638,7 +638,7 @@ namespace SolriRo.loverlay
 
                             ref INTERSECTPOINT tip = ref ov.ipbase[ov.iintersect_point];
                             tip.bPF = (int)IntersectOption.IP_FIRST_S;
-                            tip.ifrompt = A_1.iline2;
+                            tip.ifrompt = compLine.iline2;
                             tip.fromz = firstz2;
                             tip.ip.x = sklv[sa].x;
                             tip.ip.y = sklv[sa].y;
@@ -650,7 +650,7 @@ namespace SolriRo.loverlay
 
                             ref INTERSECTPOINT tip2 = ref ov.ipbase[ov.iintersect_point];
                             tip2.bPF = (int)IntersectOption.IP_FIRST_S;
-                            tip2.ifrompt = A_1.iline2;
+                            tip2.ifrompt = compLine.iline2;
                             tip2.fromz = firstz2;
                             tip2.ip.x = sklv[pa].x;
                             tip2.ip.y = sklv[pa].y;
@@ -671,18 +671,18 @@ namespace SolriRo.loverlay
                             if ((plinea.p1.x >= senv.minx) && (plinea.p1.x <= senv.maxx) &&
                                  (plinea.p1.y >= senv.miny) && (plinea.p1.y <= senv.maxy))
                             {
-                                ov.markbase1[A_1.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                                ov.common1[A_1.iline1]++;
+                                ov.markbase1[compLine.iline1] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                ov.common1[compLine.iline1]++;
                                 tip.type = (int)IntersectType.IP_TOUCH;
                             }
                             else
                             {
                                 tip.type = (int)IntersectType.IP_TOUCH_COMMON;
                                 tip.common = 1;
-                                ov.pcflag[A_1.iline1 + 1] |= 2;
+                                ov.pcflag[compLine.iline1 + 1] |= 2;
                             }
                             tip.bPF = (int)IntersectOption.IP_FIRST_P;
-                            tip.ifrompt = A_1.iline1;
+                            tip.ifrompt = compLine.iline1;
                             tip.fromz = firstz;
                             tip.ip.x = pklv[0].x;
                             tip.ip.y = pklv[0].y;
@@ -694,8 +694,8 @@ namespace SolriRo.loverlay
                             if ((slinea.p1.x >= penv.minx) && (slinea.p1.x <= penv.maxx) &&
                                  (slinea.p1.y >= penv.miny) && (slinea.p1.y <= penv.maxy))
                             {
-                                ov.markbase2[A_1.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
-                                ov.common2[A_1.iline2]++;
+                                ov.markbase2[compLine.iline2] = (byte)(int)PlaceCommonVal.PLC_COMMON;
+                                ov.common2[compLine.iline2]++;
                                 sip.type = (int)IntersectType.IP_TOUCH;
                             }
                             else
@@ -704,7 +704,7 @@ namespace SolriRo.loverlay
                                 sip.common = 1;
                             }
                             sip.bPF = (int)IntersectOption.IP_FIRST_S;
-                            sip.ifrompt = A_1.iline2;
+                            sip.ifrompt = compLine.iline2;
                             sip.fromz = firstz2;
                             sip.ip.x = sklv[0].x;
                             sip.ip.y = sklv[0].y;
@@ -732,11 +732,11 @@ namespace SolriRo.loverlay
                     // primary-side record.
                     if (crossp.x == plinea.p1.x && crossp.y == plinea.p1.y)
                     {
-                        ov.pcflag[A_1.iline1] |= 1;
+                        ov.pcflag[compLine.iline1] |= 1;
                     }
                     else if (crossp.x == plinea.p2.x && crossp.y == plinea.p2.y)
                     {
-                        ov.pcflag[A_1.iline1 + 1] |= 1;
+                        ov.pcflag[compLine.iline1 + 1] |= 1;
                     }
                     else
                     {
@@ -745,7 +745,7 @@ namespace SolriRo.loverlay
                         pf._shells[pshell].sected = (byte)1;
                         p.bPF = (int)IntersectOption.IP_FIRST_P;
                         p.type = (int)IntersectType.IP_CROSS;
-                        p.ifrompt = A_1.iline1;
+                        p.ifrompt = compLine.iline1;
                         p.fromz = firstz;
                         p.ip.x = crossp.x;
                         p.ip.y = crossp.y;
@@ -773,7 +773,7 @@ namespace SolriRo.loverlay
                         sf._shells[sshell].sected = (byte)1;
                         p.bPF = (int)IntersectOption.IP_FIRST_S;
                         p.type = (int)IntersectType.IP_CROSS;
-                        p.ifrompt = A_1.iline2;
+                        p.ifrompt = compLine.iline2;
                         p.fromz = firstz2;
                         p.ip.x = crossp.x;
                         p.ip.y = crossp.y;

@@ -87,20 +87,20 @@ namespace SolriRo.overlay
         /// are added to ipbase. The result is always 0; the findings are passed on only through the
         /// side effects on m_ov.
         /// </summary>
-        public override int linetest(ref SE_COMPLINE A_1)
+        public override int linetest(ref SE_COMPLINE compLine)
         {
             OVDATA a = m_ov;
             int s;
             int i;
             SgSimpleIntLine pf = new SgSimpleIntLine(), sf = new SgSimpleIntLine();
 
-            int shell1 = A_1.ishell1;
-            int shell2 = A_1.ishell2;
+            int shell1 = compLine.ishell1;
+            int shell2 = compLine.ishell2;
 
             SgSimpleIntPoint minpt = new SgSimpleIntPoint();
 
-            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, A_1.iline1);
-            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, A_1.iline2);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, compLine.iline1);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, compLine.iline2);
 
             /***************************************************/
             /*********** check for identical points ************/
@@ -128,33 +128,33 @@ namespace SolriRo.overlay
             switch (i)
             {
                 case 1:
-                    a.markbase1[A_1.iline1] |= 1;
-                    a.markbase2[A_1.iline2] |= 1;
+                    a.markbase1[compLine.iline1] |= 1;
+                    a.markbase2[compLine.iline2] |= 1;
                     break;
                 case 2:
-                    a.markbase1[A_1.iline1] |= 1;
-                    a.markbase2[A_1.iline2 + 1] |= 1;
+                    a.markbase1[compLine.iline1] |= 1;
+                    a.markbase2[compLine.iline2 + 1] |= 1;
                     break;
                 case 4:
-                    a.markbase1[A_1.iline1 + 1] |= 1;
-                    a.markbase2[A_1.iline2] |= 1;
+                    a.markbase1[compLine.iline1 + 1] |= 1;
+                    a.markbase2[compLine.iline2] |= 1;
                     break;
                 // Value 6 is pf.p1=sf.p2 together with pf.p2=sf.p1, meaning the same segment
                 // running in opposite directions. Both segments get mark bit 4 and no further
                 // tests are needed.
                 case 6:
-                    a.markbase1[A_1.iline1] |= 4;
-                    a.markbase2[A_1.iline2] |= 4;
+                    a.markbase1[compLine.iline1] |= 4;
+                    a.markbase2[compLine.iline2] |= 4;
                     return 0;
                 case 8:
-                    a.markbase1[A_1.iline1 + 1] |= 1;
-                    a.markbase2[A_1.iline2 + 1] |= 1;
+                    a.markbase1[compLine.iline1 + 1] |= 1;
+                    a.markbase2[compLine.iline2 + 1] |= 1;
                     break;
                 // Value 9 means both ends match in the same direction. Both segments get mark bit
                 // 2.
                 case 9:
-                    a.markbase1[A_1.iline1] |= 2;
-                    a.markbase2[A_1.iline2] |= 2;
+                    a.markbase1[compLine.iline1] |= 2;
+                    a.markbase2[compLine.iline2] |= 2;
                     return 0;
             }
 
@@ -171,8 +171,8 @@ namespace SolriRo.overlay
             {
                 if (Module.PointOnSegment(ref sf, ref minpt2) != 0)
                 {
-                    ret = Module.er(ref minpt2, A_1.iline1, ref sf,
-                        A_1.iline2, false, 1, a);
+                    ret = Module.er(ref minpt2, compLine.iline1, ref sf,
+                        compLine.iline2, false, 1, a);
                 }
             }
 
@@ -181,8 +181,8 @@ namespace SolriRo.overlay
             {
                 if (Module.PointOnSegment(ref sf, ref minpt2) != 0)
                 {
-                    ret = Module.er(ref minpt2, A_1.iline1 + 1, ref sf,
-                        A_1.iline2, false, 1, a);
+                    ret = Module.er(ref minpt2, compLine.iline1 + 1, ref sf,
+                        compLine.iline2, false, 1, a);
                 }
             }
 
@@ -191,8 +191,8 @@ namespace SolriRo.overlay
             {
                 if (Module.PointOnSegment(ref pf, ref minpt2) != 0)
                 {
-                    ret = Module.er(ref minpt2, A_1.iline2, ref pf,
-                        A_1.iline1, true, 2, a);
+                    ret = Module.er(ref minpt2, compLine.iline2, ref pf,
+                        compLine.iline1, true, 2, a);
                 }
             }
 
@@ -201,8 +201,8 @@ namespace SolriRo.overlay
             {
                 if (Module.PointOnSegment(ref pf, ref minpt2) != 0)
                 {
-                    ret = Module.er(ref minpt2, A_1.iline2 + 1, ref pf,
-                        A_1.iline1, true, 2, a);
+                    ret = Module.er(ref minpt2, compLine.iline2 + 1, ref pf,
+                        compLine.iline1, true, 2, a);
                 }
             }
 
@@ -226,12 +226,12 @@ namespace SolriRo.overlay
                         Array.Resize(ref a.ipbase, a.ipbase.Length * 2 + 2);
                     a.ipbase[a.iintersect_point].bPF = true;
                     a.ipbase[a.iintersect_point].frompt = pf.p1;
-                    a.ipbase[a.iintersect_point].ifrompt = A_1.iline1;
+                    a.ipbase[a.iintersect_point].ifrompt = compLine.iline1;
                     a.ipbase[a.iintersect_point].ip = minpt;
                     a.iintersect_point++;
                     a.ipbase[a.iintersect_point].bPF = false;
                     a.ipbase[a.iintersect_point].frompt = sf.p1;
-                    a.ipbase[a.iintersect_point].ifrompt = A_1.iline2;
+                    a.ipbase[a.iintersect_point].ifrompt = compLine.iline2;
                     a.ipbase[a.iintersect_point].ip = minpt;
                     a.iintersect_point++;
                 }
@@ -299,7 +299,7 @@ namespace SolriRo.loverlay
     {
         public LOVDATA m_ov;
 
-        public override int linetest(ref SE_COMPLINE A_1)
+        public override int linetest(ref SE_COMPLINE compLine)
         {
             long zp = 0, zs = 0;
             LOVDATA a = m_ov;
@@ -323,11 +323,11 @@ namespace SolriRo.loverlay
             /*********** check for identical points ************/
             /***************************************************/
 
-            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, A_1.iline1);
-            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, A_1.iline2);
-            idx1 = A_1.iline1;
+            Module.SgCreateSimpleIntLineFromIntPoints(ref pf, m_ov.pf.feat.pt, compLine.iline1);
+            Module.SgCreateSimpleIntLineFromIntPoints(ref sf, m_ov.sf.feat.pt, compLine.iline2);
+            idx1 = compLine.iline1;
             pfz = a.pf.feat.zpt;
-            idx2 = A_1.iline2;
+            idx2 = compLine.iline2;
             sfz = a.sf.feat.zpt;
             bool eq1 = pf.p1.x == sf.p1.x && pf.p1.y == sf.p1.y && pfz[idx1] == sfz[idx2];
             bool eq2 = pf.p1.x == sf.p2.x && pf.p1.y == sf.p2.y && pfz[idx1] == sfz[idx2 + 1];
@@ -360,13 +360,13 @@ namespace SolriRo.loverlay
                 // gets pcflag bit 2.
                 case 3:
                 case 6:
-                    a.markbase1[A_1.iline1] = 2;
-                    a.common1[A_1.iline1]++;
-                    a.markbase2[A_1.iline2] = 2;
-                    a.common2[A_1.iline2]++;
-                    a.pcflag[A_1.iline1 + 1] |= 2;
-                    a.sf._shells[A_1.ishell2].sected = 1;
-                    a.pf._shells[A_1.ishell1].sected = 1;
+                    a.markbase1[compLine.iline1] = 2;
+                    a.common1[compLine.iline1]++;
+                    a.markbase2[compLine.iline2] = 2;
+                    a.common2[compLine.iline2]++;
+                    a.pcflag[compLine.iline1 + 1] |= 2;
+                    a.sf._shells[compLine.ishell2].sected = 1;
+                    a.pf._shells[compLine.ishell1].sected = 1;
                     i = 0;
                     break;
                 default:
@@ -382,7 +382,7 @@ namespace SolriRo.loverlay
                             if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
                             {
                                 data.bPF = 1;
-                                data.ifrompt = A_1.iline1;
+                                data.ifrompt = compLine.iline1;
                                 data.fromz = pfz[idx1];
                                 data.ip.x = sf.p2.x;
                                 data.ip.y = sf.p2.y;
@@ -395,7 +395,7 @@ namespace SolriRo.loverlay
                             else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
                             {
                                 data.bPF = 0;
-                                data.ifrompt = A_1.iline2;
+                                data.ifrompt = compLine.iline2;
                                 data.fromz = sfz[idx2];
                                 data.ip.x = pf.p2.x;
                                 data.ip.y = pf.p2.y;
@@ -407,21 +407,21 @@ namespace SolriRo.loverlay
                             }
                             else
                             {
-                                a.pcflag[A_1.iline1] |= 1;
+                                a.pcflag[compLine.iline1] |= 1;
                                 return 0;
                             }
-                            a.sf._shells[A_1.ishell2].sected = 1;
-                            a.pf._shells[A_1.ishell1].sected = 1;
-                            a.markbase1[A_1.iline1] = 2;
-                            a.common1[A_1.iline1]++;
-                            a.markbase2[A_1.iline2] = 2;
-                            a.common2[A_1.iline2]++;
+                            a.sf._shells[compLine.ishell2].sected = 1;
+                            a.pf._shells[compLine.ishell1].sected = 1;
+                            a.markbase1[compLine.iline1] = 2;
+                            a.common1[compLine.iline1]++;
+                            a.markbase2[compLine.iline2] = 2;
+                            a.common2[compLine.iline2]++;
                             return 0;
                         case 1:
                             if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
                             {
                                 data.bPF = 1;
-                                data.ifrompt = A_1.iline1;
+                                data.ifrompt = compLine.iline1;
                                 data.fromz = pfz[idx1];
                                 data.ip.x = sf.p1.x;
                                 data.ip.y = sf.p1.y;
@@ -430,12 +430,12 @@ namespace SolriRo.loverlay
                                 data.type = 0;
                                 /* 区切りタイプ */
                                 a.iintersect_point++;
-                                a.markbase2[A_1.iline2] = 2; /* sf を再作成 */
+                                a.markbase2[compLine.iline2] = 2; /* sf を再作成 */
                             }
                             else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p2, pfz[idx1 + 1]) != 0)
                             {
                                 data.bPF = 0;
-                                data.ifrompt = A_1.iline2;
+                                data.ifrompt = compLine.iline2;
                                 data.fromz = sfz[idx2];
                                 data.ip.x = pf.p2.x;
                                 data.ip.y = pf.p2.y;
@@ -448,19 +448,19 @@ namespace SolriRo.loverlay
                             }
                             else
                             {
-                                a.pcflag[A_1.iline1] |= 1;
+                                a.pcflag[compLine.iline1] |= 1;
                                 return 0;
                             }
-                            a.sf._shells[A_1.ishell2].sected = 1;
-                            a.pf._shells[A_1.ishell1].sected = 1;
-                            a.markbase1[A_1.iline1] = 2;
-                            a.common1[A_1.iline1]++;
+                            a.sf._shells[compLine.ishell2].sected = 1;
+                            a.pf._shells[compLine.ishell1].sected = 1;
+                            a.markbase1[compLine.iline1] = 2;
+                            a.common1[compLine.iline1]++;
                             return 0;
                         case 3:
                             if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p2, sfz[idx2 + 1]) != 0)
                             {
                                 data.bPF = 1;
-                                data.ifrompt = A_1.iline1;
+                                data.ifrompt = compLine.iline1;
                                 data.fromz = pfz[idx1];
                                 data.ip.x = sf.p2.x;
                                 data.ip.y = sf.p2.y;
@@ -474,7 +474,7 @@ namespace SolriRo.loverlay
                             else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
                             {
                                 data.bPF = 0;
-                                data.ifrompt = A_1.iline2;
+                                data.ifrompt = compLine.iline2;
                                 data.fromz = sfz[idx2];
                                 data.ip.x = pf.p1.x;
                                 data.ip.y = pf.p1.y;
@@ -483,23 +483,23 @@ namespace SolriRo.loverlay
                                 data.type = 0;
                                 /* 区切りタイプ */
                                 a.iintersect_point++;
-                                a.markbase1[A_1.iline1] = 2;
+                                a.markbase1[compLine.iline1] = 2;
                             }
                             else
                             {
-                                a.pcflag[A_1.iline1 + 1] |= 1;
+                                a.pcflag[compLine.iline1 + 1] |= 1;
                                 return 0;
                             }
-                            a.sf._shells[A_1.ishell2].sected = 1;
-                            a.pf._shells[A_1.ishell1].sected = 1;
-                            a.markbase2[A_1.iline2] = 2;
-                            a.common2[A_1.iline2]++;
+                            a.sf._shells[compLine.ishell2].sected = 1;
+                            a.pf._shells[compLine.ishell1].sected = 1;
+                            a.markbase2[compLine.iline2] = 2;
+                            a.common2[compLine.iline2]++;
                             return 0;
                         case 7:
                             if (Module.PointOnSegment3D(ref pf, pfz[idx1], pfz[idx1 + 1], ref sf.p1, sfz[idx2]) != 0)
                             {
                                 data.bPF = 1;
-                                data.ifrompt = A_1.iline1;
+                                data.ifrompt = compLine.iline1;
                                 data.fromz = pfz[idx1];
                                 data.ip.x = sf.p1.x;
                                 data.ip.y = sf.p1.y;
@@ -509,12 +509,12 @@ namespace SolriRo.loverlay
                                 /* 並走する線を分割する */
                                 data.common = 1;
                                 a.iintersect_point++;
-                                a.markbase2[A_1.iline2] = 2;
+                                a.markbase2[compLine.iline2] = 2;
                             }
                             else if (Module.PointOnSegment3D(ref sf, sfz[idx2], sfz[idx2 + 1], ref pf.p1, pfz[idx1]) != 0)
                             {
                                 data.bPF = 0;
-                                data.ifrompt = A_1.iline2;
+                                data.ifrompt = compLine.iline2;
                                 data.fromz = sfz[idx2];
                                 data.ip.x = pf.p1.x;
                                 data.ip.y = pf.p1.y;
@@ -524,15 +524,15 @@ namespace SolriRo.loverlay
                                 /* 並走する線を分割する */
                                 data.common = 1;
                                 a.iintersect_point++;
-                                a.markbase1[A_1.iline1] = 2;
+                                a.markbase1[compLine.iline1] = 2;
                             }
                             else
                             {
-                                a.pcflag[A_1.iline1 + 1] |= 1;
+                                a.pcflag[compLine.iline1 + 1] |= 1;
                                 return 0;
                             }
-                            a.sf._shells[A_1.ishell2].sected = 1;
-                            a.pf._shells[A_1.ishell1].sected = 1;
+                            a.sf._shells[compLine.ishell2].sected = 1;
+                            a.pf._shells[compLine.ishell1].sected = 1;
                             return 0;
                     }
                     // This point is reached when no endpoints match, or when chk is 7, 11, 13 or
@@ -572,10 +572,10 @@ namespace SolriRo.loverlay
                     // first.
                     if (w == 2)
                     {
-                        a.markbase2[A_1.iline2] = 2;
-                        a.common2[A_1.iline2]++;
-                        a.sf._shells[A_1.ishell2].sected = 1;
-                        a.pf._shells[A_1.ishell1].sected = 1;
+                        a.markbase2[compLine.iline2] = 2;
+                        a.common2[compLine.iline2]++;
+                        a.sf._shells[compLine.ishell2].sected = 1;
+                        a.pf._shells[compLine.ishell1].sected = 1;
                         temp = onpf[0].x - pf.p1.x;
                         dy = onpf[0].y - pf.p1.y;
                         dz = sfz[idx2] - pfz[idx1];
@@ -596,7 +596,7 @@ namespace SolriRo.loverlay
                         }
 
                         data1.bPF = 1;
-                        data1.ifrompt = A_1.iline1;
+                        data1.ifrompt = compLine.iline1;
                         data1.fromz = pfz[idx1];
                         data1.ip.x = onpf[index].x;
                         data1.ip.y = onpf[index].y;
@@ -609,7 +609,7 @@ namespace SolriRo.loverlay
                         a.iintersect_point++;
                         ref INTERSECTPOINT data2 = ref a.ipbase[a.iintersect_point];
                         data2.bPF = 1;
-                        data2.ifrompt = A_1.iline1;
+                        data2.ifrompt = compLine.iline1;
                         data2.fromz = pfz[idx1];
                         data2.ip.x = onpf[index2].x;
                         data2.ip.y = onpf[index2].y;
@@ -621,11 +621,11 @@ namespace SolriRo.loverlay
                     }
                     else if (k == 2)
                     {
-                        a.markbase1[A_1.iline1] = 2;
-                        a.common1[A_1.iline1]++;
-                        a.pcflag[A_1.iline1 + 1] |= 2;
-                        a.sf._shells[A_1.ishell2].sected = 1;
-                        a.pf._shells[A_1.ishell1].sected = 1;
+                        a.markbase1[compLine.iline1] = 2;
+                        a.common1[compLine.iline1]++;
+                        a.pcflag[compLine.iline1 + 1] |= 2;
+                        a.sf._shells[compLine.ishell2].sected = 1;
+                        a.pf._shells[compLine.ishell1].sected = 1;
                         temp = onsf[0].x - sf.p1.x;
                         dy = onsf[0].y - sf.p1.y;
                         dz = pfz[idx1] - sfz[idx2];
@@ -647,7 +647,7 @@ namespace SolriRo.loverlay
 
                         ref INTERSECTPOINT data11 = ref a.ipbase[a.iintersect_point];
                         data11.bPF = 0;
-                        data11.ifrompt = A_1.iline2;
+                        data11.ifrompt = compLine.iline2;
                         data11.fromz = sfz[idx2];
                         data11.ip.x = onsf[index].x;
                         data11.ip.y = onsf[index].y;
@@ -658,7 +658,7 @@ namespace SolriRo.loverlay
                         a.iintersect_point++;
                         ref INTERSECTPOINT data22 = ref a.ipbase[a.iintersect_point];
                         data22.bPF = 0;
-                        data22.ifrompt = A_1.iline2;
+                        data22.ifrompt = compLine.iline2;
                         data22.fromz = sfz[idx2];
                         data22.ip.x = onsf[index2].x;
                         data22.ip.y = onsf[index2].y;
@@ -683,15 +683,15 @@ namespace SolriRo.loverlay
                         linebox2.maxy = Math.Max(sf.p1.y, sf.p2.y);
                         minz2 = Math.Min(sfz[idx2], sfz[idx2 + 1]);
                         maxz2 = Math.Max(sfz[idx2], sfz[idx2 + 1]);
-                        a.sf._shells[A_1.ishell2].sected = 1;
-                        a.pf._shells[A_1.ishell1].sected = 1;
+                        a.sf._shells[compLine.ishell2].sected = 1;
+                        a.pf._shells[compLine.ishell1].sected = 1;
                         /* pf check */
                         if (pf.p1.x >= linebox2.minx && pf.p1.x <= linebox2.maxx &&
                             pf.p1.y >= linebox2.miny && pf.p1.y <= linebox2.maxy &&
                             pfz[idx1] >= minz2 && pfz[idx1] <= maxz2)
                         {
-                            a.markbase1[A_1.iline1] = 2;
-                            a.common1[A_1.iline1]++;
+                            a.markbase1[compLine.iline1] = 2;
+                            a.common1[compLine.iline1]++;
                             pdata.type = 0;
                             /* 区切りタイプ */
                         }
@@ -700,10 +700,10 @@ namespace SolriRo.loverlay
                             pdata.type = 2;
                             /* 並走する線を分割する */
                             pdata.common = 1;
-                            a.pcflag[A_1.iline1 + 1] |= 2;
+                            a.pcflag[compLine.iline1 + 1] |= 2;
                         }
                         pdata.bPF = 1;
-                        pdata.ifrompt = A_1.iline1;
+                        pdata.ifrompt = compLine.iline1;
                         pdata.fromz = pfz[idx1];
                         pdata.ip.x = onpf[0].x;
                         pdata.ip.y = onpf[0].y;
@@ -716,8 +716,8 @@ namespace SolriRo.loverlay
                             sf.p1.y >= linebox.miny && sf.p1.y <= linebox.maxy &&
                             sfz[idx2] >= minz && sfz[idx2] <= maxz)
                         {
-                            a.markbase2[A_1.iline2] = 2;
-                            a.common2[A_1.iline2]++;
+                            a.markbase2[compLine.iline2] = 2;
+                            a.common2[compLine.iline2]++;
                             sdata.type = 0;
                             /* 区切りタイプ */
                         }
@@ -728,7 +728,7 @@ namespace SolriRo.loverlay
                             sdata.common = 1;
                         }
                         sdata.bPF = 0;
-                        sdata.ifrompt = A_1.iline2;
+                        sdata.ifrompt = compLine.iline2;
                         sdata.fromz = sfz[idx2];
                         sdata.ip.x = onsf[0].x;
                         sdata.ip.y = onsf[0].y;
@@ -756,19 +756,19 @@ namespace SolriRo.loverlay
                         // an sf vertex adds nothing.
                         if (minpt3l.x == pf.p1.x && minpt3l.y == pf.p1.y && minpt3l.z == pfz[idx1 + 0])
                         {
-                            a.pcflag[A_1.iline1] |= 1;
+                            a.pcflag[compLine.iline1] |= 1;
                         }
                         else if (minpt3l.x == pf.p2.x && minpt3l.y == pf.p2.y && minpt3l.z == pfz[idx1 + 1])
                         {
-                            a.pcflag[A_1.iline1 + 1] |= 1;
+                            a.pcflag[compLine.iline1 + 1] |= 1;
                         }
                         else
                         {
                             ref INTERSECTPOINT pdata = ref a.ipbase[a.iintersect_point];
-                            a.pf._shells[A_1.ishell1].sected = 1;
+                            a.pf._shells[compLine.ishell1].sected = 1;
                             pdata.bPF = 1;
                             pdata.type = 1;
-                            pdata.ifrompt = A_1.iline1;
+                            pdata.ifrompt = compLine.iline1;
                             pdata.fromz = pfz[idx1 + 0];
                             pdata.ip.x = minpt3l.x;
                             pdata.ip.y = minpt3l.y;
@@ -783,10 +783,10 @@ namespace SolriRo.loverlay
                         else
                         {
                             ref INTERSECTPOINT sdata = ref a.ipbase[a.iintersect_point];
-                            a.sf._shells[A_1.ishell2].sected = 1;
+                            a.sf._shells[compLine.ishell2].sected = 1;
                             sdata.bPF = 0;
                             sdata.type = 1;
-                            sdata.ifrompt = A_1.iline2;
+                            sdata.ifrompt = compLine.iline2;
                             sdata.fromz = sfz[idx2 + 0];
                             sdata.ip.x = minpt3l.x;
                             sdata.ip.y = minpt3l.y;
