@@ -2,7 +2,7 @@ using System.IO;
 
 internal partial class Module
 {
-  internal static int iw(SolriRo.SgShapeRecord pointShape,SolriRo.SgShapeRecord polyShape,
+  internal static int sg_CombinePointArea(SolriRo.SgShapeRecord pointShape,SolriRo.SgShapeRecord polyShape,
                          SolriRo.SgShapeRecord pointRemainder,
                          ref SolriRo.SgShapeRecord[] commonShapes,
                          SolriRo.SgShapeRecord polyRemainder)
@@ -19,13 +19,13 @@ internal partial class Module
     // helper is a single-point shape reused for every input point. Its point and envelope are
     // overwritten on each pass, so mh always sees one degenerate window.
     helper.pt = new SolriRo.SgSimpleIntPoint[1];
-    retval = ir(pointShape,polyShape,pointRemainder,
+    retval = sg_AllocCombinationOutputs(pointShape,polyShape,pointRemainder,
                 ref commonShapes,polyRemainder);
     if(retval != 0)
     {
       return retval;
     }
-    // ir must have allocated commonShapes with at least one element, or this index fails.
+    // sg_AllocCombinationOutputs must have allocated commonShapes with at least one element, or this index fails.
     commonPoints = commonShapes[0];
     int inPoly = 0;
     for(j = 0; j < pointShape.numofpts; j++)
@@ -58,7 +58,7 @@ internal partial class Module
       }
       if(inPoly == 1)
       {
-        // Points are appended at numofpts. This relies on the common shape from ir and on
+        // Points are appended at numofpts. This relies on the common shape from sg_AllocCombinationOutputs and on
         // pointRemainder already having room for every input point.
         commonPoints.pt[commonPoints.numofpts].x = pointShape.pt[j].x;
         commonPoints.pt[commonPoints.numofpts].y = pointShape.pt[j].y;
@@ -72,7 +72,7 @@ internal partial class Module
       }
     }
     // The entity follows the count: one point gives a point entity, two or more add the multipart
-    // flag. An empty remainder keeps whatever entity ir left.
+    // flag. An empty remainder keeps whatever entity sg_AllocCombinationOutputs left.
     if(pointRemainder.numofpts > 0)
     {
       if(pointRemainder.numofpts > 1)
@@ -93,7 +93,7 @@ internal partial class Module
         goto FINISH;
       }
     }
-    // With no common points, commonShapes[0] is left as ir produced it and retval stays zero.
+    // With no common points, commonShapes[0] is left as sg_AllocCombinationOutputs produced it and retval stays zero.
     if(commonPoints.numofpts < 1)
     {
       goto FINISH;
@@ -122,7 +122,7 @@ FINISH :
 
 
 
-  internal static int ix(SolriRo.SgShapeRecord primaryShape,
+  internal static int sg_CombineLineLine(SolriRo.SgShapeRecord primaryShape,
                          SolriRo.SgShapeRecord secondaryShape,
                          SolriRo.SgShapeRecord primaryRemainder,
                          ref SolriRo.SgShapeRecord[] commonShapes,
@@ -222,7 +222,7 @@ FINISH :
 
 
 
-  internal static int iy(SolriRo.SgShapeRecord lineShape,SolriRo.SgShapeRecord polyShape,
+  internal static int sg_CombineLineArea(SolriRo.SgShapeRecord lineShape,SolriRo.SgShapeRecord polyShape,
                          SolriRo.SgShapeRecord lineRemainder,
                          ref SolriRo.SgShapeRecord[] commonShapes,
                          SolriRo.SgShapeRecord polyRemainder)
@@ -274,7 +274,7 @@ FINISH :
 
 
 
-  internal static int iz(SolriRo.SgShapeRecord primaryShape,
+  internal static int sg_CombineAreaArea(SolriRo.SgShapeRecord primaryShape,
                          SolriRo.SgShapeRecord secondaryShape,
                          SolriRo.SgShapeRecord primaryRemainder,
                          ref SolriRo.SgShapeRecord[] commonShapes,

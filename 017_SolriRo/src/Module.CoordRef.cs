@@ -51,7 +51,7 @@ internal partial class Module
         return tokExposure;
     }
 
-    internal static void kh(ref Byte[] a, int newSize)
+    internal static void ResizeBytes(ref Byte[] a, int newSize)
     {
         // Copies by hand on WinCE and uses Array.Resize elsewhere. Both keep the first
         // min(newSize, length) bytes.
@@ -63,11 +63,11 @@ internal partial class Module
         }
         else 
         {
-            ki(ref a, newSize);
+            ArrayResizeBytes(ref a, newSize);
         }
     }
 
-    internal static void ki(ref Byte[] a, int newSize)
+    internal static void ArrayResizeBytes(ref Byte[] a, int newSize)
     {
         Array.Resize<Byte>(ref a, newSize);
     }

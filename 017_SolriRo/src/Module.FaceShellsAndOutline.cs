@@ -347,25 +347,25 @@ internal partial class Module
     }
 
     // Given two entities, test the given relationship
-    internal static int bw(int entity1, int entity2, SolriRo.SgsHybridRelation pHRel, byte[] code)
+    internal static int TestHybridRelation(int entity1, int entity2, SolriRo.SgsHybridRelation pHRel, byte[] code)
     {
         int ret;
-        // The 0x8000 bit makes bz run the rule code. A hybrid relation is passed with no
+        // The 0x8000 bit makes RunRelationCode run the rule code. A hybrid relation is passed with no
         // intersection-dimension matrix.
-        ret = Module.bz(entity1, entity2, 0x8000, null, code, pHRel);
+        ret = Module.RunRelationCode(entity1, entity2, 0x8000, null, code, pHRel);
         return ret;
     }
 
     // Given two entities, test the given relationship matrix
-    internal static int bx(int entity1, int entity2, int mask, int[,] sectdims, byte[] code)
+    internal static int TestRelationMatrix(int entity1, int entity2, int mask, int[,] sectdims, byte[] code)
     {
         int ret;
-        ret = Module.bz(entity1, entity2, mask, sectdims, code, null);
+        ret = Module.RunRelationCode(entity1, entity2, mask, sectdims, code, null);
         return ret;
     }
 
     // Given two entities, test the given relationship
-    internal static int bz(int entity1, int entity2, int mask, int[,] sectdims, byte[] code, SolriRo.SgsHybridRelation pHRel)
+    internal static int RunRelationCode(int entity1, int entity2, int mask, int[,] sectdims, byte[] code, SolriRo.SgsHybridRelation pHRel)
     {
         // Runs the rule program in code on the shared machine state. Returns 1 when there is no
         // code, 0 when the 0x8000 bit is clear, and -2006 for an entity type it does not support.

@@ -93,7 +93,7 @@ internal partial class Module {
                     if (0 != pointFlag) {
                         pointFlag = 0;
                         // The shape whose base kind is 4 is temporarily relabelled as 2 (or 258
-                        // with the high flag), so hy sees two shapes of the same kind. The high
+                        // with the high flag), so sg_CommonSplits sees two shapes of the same kind. The high
                         // flag is kept by choosing 258 when the original was 260.
                         if ((0xFF & primaryShape.entity) == 4) {
                             pointFlag = 1;
@@ -111,9 +111,9 @@ internal partial class Module {
                             }
                         }
                     }
-                    err = hy(primaryShape, secondaryShape, pFeature, ref ppRemainder, pResult);
-                    // The relabelling is undone right after hy and before err is checked, so
-                    // callers get their shapes back with the original entity values even when hy
+                    err = sg_CommonSplits(primaryShape, secondaryShape, pFeature, ref ppRemainder, pResult);
+                    // The relabelling is undone right after sg_CommonSplits and before err is checked, so
+                    // callers get their shapes back with the original entity values even when sg_CommonSplits
                     // fails.
                     if (0 != pointFlag) {
                         if (primaryShape.entity == 2) {
@@ -223,14 +223,14 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_xCommonSplits()</summary>
-    internal static int hy(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
-        // The mask value 7 is passed unchanged as the wanted argument of hz.
+    internal static int sg_CommonSplits(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
+        // The mask value 7 is passed unchanged as the wanted argument of sg_Combine.
         int mask = 7;
 
-        return Module.hz(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder, mask);
+        return Module.sg_Combine(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder, mask);
     }
     /// <summary>Replacement for sg035_Combo()</summary>
-    internal static int hz(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder, int wanted) {
+    internal static int sg_Combine(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder, int wanted) {
         int err;
         SolriRo.SgShapeCombinationType combination = default(SolriRo.SgShapeCombinationType);
         if ((0 == Module.sg_IsShape(primaryShape)) || (0 == Module.sg_IsShape(secondaryShape)) || (0 == Module.sg_IsShape(primaryRemainder)) || (0 == Module.sg_IsShape(secondaryRemainder))) {
@@ -286,33 +286,33 @@ internal partial class Module {
         }
         switch (combination) {
             case SolriRo.SgShapeCombinationType.eSgPointPoint:
-                err = iu(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombinePointPoint(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgPointLine:
-                err = iv(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombinePointLine(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgLinePoint:
                 // Mirrored combinations reuse the same routine with the arguments swapped, so each
                 // remainder still ends up with the shape it came from.
-                err = iv(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
+                err = sg_CombinePointLine(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgPointArea:
-                err = iw(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombinePointArea(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgAreaPoint:
-                err = iw(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
+                err = sg_CombinePointArea(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgLineLine:
-                err = ix(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombineLineLine(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgLineArea:
-                err = iy(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombineLineArea(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgAreaLine:
-                err = iy(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
+                err = sg_CombineLineArea(secondaryShape, primaryShape, secondaryRemainder, ref commonShapes, primaryRemainder);
                 break;
             case SolriRo.SgShapeCombinationType.eSgAreaArea:
-                err = iz(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+                err = sg_CombineAreaArea(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
                 break;
         }
         return err;
@@ -680,7 +680,7 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_DifferenceCommonArea()</summary>
-    internal static int ir(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
+    internal static int sg_AllocCombinationOutputs(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
         int err;
 
         // Every output is sized to the larger input count, e.g. 5 and 8 points reserve 8 each. No
@@ -717,11 +717,11 @@ internal partial class Module {
         }
     }
     /// <summary>Replacement for sg035_TPointPoint()</summary>
-    internal static int iu(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
+    internal static int sg_CombinePointPoint(SolriRo.SgShapeRecord primaryShape, SolriRo.SgShapeRecord secondaryShape, SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
         int i, j;
         int found;
         SolriRo.SgShapeRecord common;
-        int rtn = ir(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
+        int rtn = sg_AllocCombinationOutputs(primaryShape, secondaryShape, primaryRemainder, ref commonShapes, secondaryRemainder);
         if (0 != rtn) {
             return rtn;
         }
@@ -810,14 +810,14 @@ internal partial class Module {
         return rtn;
     }
     /// <summary>Replacement for sg035_TPointLine()</summary>
-    internal static int iv(SolriRo.SgShapeRecord pointShape, SolriRo.SgShapeRecord lineShape, SolriRo.SgShapeRecord pointRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord lineRemainder) {
+    internal static int sg_CombinePointLine(SolriRo.SgShapeRecord pointShape, SolriRo.SgShapeRecord lineShape, SolriRo.SgShapeRecord pointRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord lineRemainder) {
         int i, k = 0;
         int rtn;
         SolriRo.SgShapeRecord common_pts;
         int[] sub;
         long slon, elon, slat, elat;
         SolriRo.SgSimpleIntLine line = new SolriRo.SgSimpleIntLine();
-        rtn = ir(pointShape, lineShape, pointRemainder, ref commonShapes, lineRemainder);
+        rtn = sg_AllocCombinationOutputs(pointShape, lineShape, pointRemainder, ref commonShapes, lineRemainder);
         if (0 != rtn) {
             return rtn;
         }
@@ -890,7 +890,7 @@ internal partial class Module {
             }
         }
 
-        // The line remainder is never filled here and keeps the empty storage reserved by ir.
+        // The line remainder is never filled here and keeps the empty storage reserved by sg_AllocCombinationOutputs.
         return rtn;
     }
 }

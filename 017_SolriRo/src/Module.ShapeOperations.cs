@@ -157,7 +157,7 @@ internal partial class Module {
     /// Clears shape to empty after the same checks the other routines use: -2001 if sg_IsShape fails, -2036
     /// if ShapeIsReadOnly is nonzero.
     /// </summary>
-    internal static int hj(SgShapeRecord shape) {
+    internal static int ShapeSetEmpty(SgShapeRecord shape) {
         int e;
         int r = 0;
         if (sg_IsShape(shape) == 0) {
@@ -333,14 +333,14 @@ internal partial class Module {
                     if (0 != e) {
                         r = 0;
                     } else {
-                        // The relation string is parsed by jw into work2d. bx then tests it
-                        // against the intersection matrix and mask from mh; a bx result of 1 means
+                        // The relation string is parsed by jw into work2d. TestRelationMatrix then tests it
+                        // against the intersection matrix and mask from mh; a TestRelationMatrix result of 1 means
                         // the relation holds.
                         e = jw("G1 TOUCH G2", ref work2d);
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -377,7 +377,7 @@ internal partial class Module {
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -414,7 +414,7 @@ internal partial class Module {
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -451,7 +451,7 @@ internal partial class Module {
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -488,7 +488,7 @@ internal partial class Module {
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -525,7 +525,7 @@ internal partial class Module {
                         if (0 != e) {
                             r = 0;
                         } else {
-                            e = bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            e = TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
                             r = e != 1 ? 0 : 1;
                         }
                     }
@@ -536,7 +536,7 @@ internal partial class Module {
     }
     /// <summary>
     /// Tests a caller-supplied relation string. It returns a status code and puts the truth value
-    /// in rbRelationResult, which is written only when bw or bx returns 0 or 1.
+    /// in rbRelationResult, which is written only when TestHybridRelation or TestRelationMatrix returns 0 or 1.
     /// </summary>
     internal static int ShapeRelation(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int bStrict2D, string relationString, ref int rbRelationResult) {
         byte[] work2d = null;
@@ -560,7 +560,7 @@ internal partial class Module {
                 if (0 != e) {
                     r = e;
                 } else {
-                    // The hybrid path through mg and bw is used only when strict 2D is asked for,
+                    // The hybrid path through mg and TestHybridRelation is used only when strict 2D is asked for,
                     // a z array is present on either shape, and the combined entity codes have bit
                     // 2 or bit 4 set. Every other case uses the plain matrix from mh.
                     if (bStrict2D != 0 && ((primaryShape.entity | secondaryShape.entity) & 6) != 0 && (primaryShape.zpt != null || secondaryShape.zpt != null)) {
@@ -577,8 +577,8 @@ internal partial class Module {
                         if (0 != e) {
                             r = e;
                         } else {
-                            e = ignoreZm == 0 ? bw(primaryShape.entity, secondaryShape.entity, hybridSectdims, work2d) : bx(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
-                            // Any bx or bw result other than 0 or 1 is passed back as an error,
+                            e = ignoreZm == 0 ? TestHybridRelation(primaryShape.entity, secondaryShape.entity, hybridSectdims, work2d) : TestRelationMatrix(primaryShape.entity, secondaryShape.entity, intsectMask, sectdims, work2d);
+                            // Any TestRelationMatrix or TestHybridRelation result other than 0 or 1 is passed back as an error,
                             // and rbRelationResult is left untouched.
                             if (e == 1 || e == 0) {
                                 rbRelationResult = e;
@@ -678,8 +678,8 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Runs the hz overlay in mode 2 into two fresh shapes. The input shapes and pResultShapes are
-    /// returned as hz leaves them; newgeom0 and newgeom1 stay local.
+    /// Runs the sg_Combine overlay in mode 2 into two fresh shapes. The input shapes and pResultShapes are
+    /// returned as sg_Combine leaves them; newgeom0 and newgeom1 stay local.
     /// </summary>
     internal static int ShapeIntersect(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, out SgShapeRecord[] pResultShapes) {
         int e;
@@ -708,7 +708,7 @@ internal partial class Module {
                             gi(newgeom0);
                             r = e;
                         } else {
-                            e = hz(primaryShape, secondaryShape, newgeom0, ref pResultShapes, newgeom1, 2);
+                            e = sg_Combine(primaryShape, secondaryShape, newgeom0, ref pResultShapes, newgeom1, 2);
                             r = e;
                         }
                     }
@@ -718,7 +718,7 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Overlay of the two shapes into tgtShape through hz in mode 1. An empty primary gives an
+    /// Overlay of the two shapes into tgtShape through sg_Combine in mode 1. An empty primary gives an
     /// empty result, and an empty secondary copies the primary through sg_CopyShape.
     /// </summary>
     internal static int ShapeDifference(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
@@ -743,7 +743,7 @@ internal partial class Module {
                     CoordRefTarget(tgtShape.coord_ref, primaryShape.coord_ref);
                     ShapeMakeEmpty(tgtShape);
                     if (primaryShape.entity == 0) {
-                        e = hj(tgtShape);
+                        e = ShapeSetEmpty(tgtShape);
                         r = e;
                     } else if (secondaryShape.entity == 0) {
                         e = sg_CopyShape(primaryShape, tgtShape);
@@ -756,7 +756,7 @@ internal partial class Module {
                             if ((primaryShape.entity & 255 | secondaryShape.entity & 255) != 6) {
                                 return -2007;
                             }
-                            // The shape with bit 4 is switched to the other type by XOR 6, so hz
+                            // The shape with bit 4 is switched to the other type by XOR 6, so sg_Combine
                             // sees two shapes of the same kind. The flag records which one was
                             // changed so it can be restored.
                             if ((primaryShape.entity & 4) != 0) {
@@ -772,8 +772,8 @@ internal partial class Module {
                         if (0 != e) {
                             r = e;
                         } else {
-                            e = hz(primaryShape, secondaryShape, tgtShape, ref pResultShapes, hintShape, 1);
-                            // The caller's entity code is restored once hz returns, whatever hz's
+                            e = sg_Combine(primaryShape, secondaryShape, tgtShape, ref pResultShapes, hintShape, 1);
+                            // The caller's entity code is restored once sg_Combine returns, whatever sg_Combine's
                             // status. The early -2007 return above happens before any change is
                             // made.
                             if (primaryShapeOriginallyClosedPath != 0) {
@@ -790,7 +790,7 @@ internal partial class Module {
         return r;
     }
     /// <summary>
-    /// Overlay that runs hz in mode 2 and then merges both parts into tgtShape. If exactly one
+    /// Overlay that runs sg_Combine in mode 2 and then merges both parts into tgtShape. If exactly one
     /// shape is empty, the other is copied unchanged.
     /// </summary>
     internal static int ShapeSymmetricalDifference(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, SgShapeRecord tgtShape) {
@@ -843,9 +843,9 @@ internal partial class Module {
                                 gi(newgeom1);
                                 r = e;
                             } else {
-                                // After hz, newgeom1 and newgeom0 hold the two parts of the
+                                // After sg_Combine, newgeom1 and newgeom0 hold the two parts of the
                                 // result, and either may be empty.
-                                e = hz(primaryShape, secondaryShape, newgeom1, ref pResultShapes, newgeom0, 2);
+                                e = sg_Combine(primaryShape, secondaryShape, newgeom1, ref pResultShapes, newgeom0, 2);
                                 if (primaryShapeOriginallyClosedPath != 0) {
                                     primaryShape.entity = primaryShape.entity ^ 6;
                                 } else if (secondaryShapeOriginallyClosedPath != 0) {

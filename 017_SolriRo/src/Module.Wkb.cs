@@ -798,7 +798,7 @@ internal static int sgcompile(string expression, ref byte[] code) {
     // n is the length of the code that was emitted, including the terminator.
     n = info.iccp - info.icodebuffer;
 
-    Module.kh(ref code, n);
+    Module.ResizeBytes(ref code, n);
 
     return 0;
 }
