@@ -10,7 +10,7 @@ internal partial class Module {
 
     /// <summary> Project the shape </summary>
 
-    internal static Int32 bb(SgShapeRecord srcShape, SgCoordRefRecord coordRef, ESRI.ArcGIS.PE.PeGeogtran geogTran, Int32 tranMode, SgShapeRecord tgtShape) {
+    internal static Int32 ProjectGeographicShape(SgShapeRecord srcShape, SgCoordRefRecord coordRef, ESRI.ArcGIS.PE.PeGeogtran geogTran, Int32 tranMode, SgShapeRecord tgtShape) {
         PePointsBuffer tmpPtsBuf;
         Int32 duplicateShift;
         SgShapeRecord iShapeRec;
@@ -420,7 +420,7 @@ internal partial class Module {
 
     /// <summary> Project a shape to the planar coordinate system of the target shape </summary>
 
-    internal static Int32 bc(SgShapeRecord srcShape, SgCoordRefRecord coordRef, Int32 fromPCS, SgShapeRecord tgtShape) {
+    internal static Int32 ProjectShapeToPlanar(SgShapeRecord srcShape, SgCoordRefRecord coordRef, Int32 fromPCS, SgShapeRecord tgtShape) {
 
         PePointsBuffer tmpPtsBuf;
         SgShapeRecord newf;
@@ -610,7 +610,7 @@ internal partial class Module {
     /// <param name="secondaryShape"> Second shape to be compared </param>
     /// <returns> 1 if shapes have the same extent and same vertex count </returns>
 
-    internal static Int32 bd(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
+    internal static Int32 ShapesNearlyEqual(SgShapeRecord primaryShape, SgShapeRecord secondaryShape) {
         Int32 retVal;
 
         // Shapes count as equal only when entity, vertex count and all four envelope edges match
@@ -648,7 +648,7 @@ internal partial class Module {
 
     /// <summary> Create a shape record from a spatial reference horizon </summary>
 
-    internal static Int32 be(SgShapeRecord tgtShape) {
+    internal static Int32 ShapeFromHorizon(SgShapeRecord tgtShape) {
 
         PeHorizon[] tmp;
         Int32 status;
@@ -694,7 +694,7 @@ internal partial class Module {
         return 0;
     }
 
-    internal static void bf(ref SgHorizonList[] horizons, int newSize) {
+    internal static void ResizeHorizonList(ref SgHorizonList[] horizons, int newSize) {
 
         // On Windows CE the array is resized by a manual copy. Elsewhere Array.Resize is used. In
         // both cases entries past newSize are dropped and new slots are null.
@@ -706,11 +706,11 @@ internal partial class Module {
         }
         else
         {
-            bg(ref horizons, newSize);
+            ArrayResizeHorizons(ref horizons, newSize);
         }
     }
 
-    internal static void bg(ref SgHorizonList[] horizons, int newSize) {
+    internal static void ArrayResizeHorizons(ref SgHorizonList[] horizons, int newSize) {
         System.Array.Resize(ref horizons, newSize);
     }
 

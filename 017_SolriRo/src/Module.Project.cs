@@ -317,12 +317,12 @@ internal partial class Module
                 {
                     return result;
                 }
-                result = bb(geogShape, coordRef, geogTran, tranMode, fromGeogShape);
-                // Status -9999 from bb is passed to be(tgtShape) and its result is returned,
+                result = ProjectGeographicShape(geogShape, coordRef, geogTran, tranMode, fromGeogShape);
+                // Status -9999 from ProjectGeographicShape is passed to ShapeFromHorizon(tgtShape) and its result is returned,
                 // without the usual error cleanup.
                 if (-9999 == result)
                 {
-                    result = be(tgtShape);
+                    result = ShapeFromHorizon(tgtShape);
                     return result;
                 }
                 if (0 != result)
@@ -356,10 +356,10 @@ internal partial class Module
                 }
                 SgShapeRecord projSrcShape;
                 int projSrcProject;
-                // With no datum shift, and when bd on the two geographic shapes reports nonzero,
+                // With no datum shift, and when ShapesNearlyEqual on the two geographic shapes reports nonzero,
                 // the target is projected directly from the unprojected source, flagged by
                 // projSrcProject = 1.
-                if (tgtIsProj != 0 && srcIsProj != 0 && (0 == tranMode && bd(fromGeogShape, toGeogShape) != 0))
+                if (tgtIsProj != 0 && srcIsProj != 0 && (0 == tranMode && ShapesNearlyEqual(fromGeogShape, toGeogShape) != 0))
                 {
                     projSrcShape = geogShape;
                     projSrcProject = 1;
@@ -371,14 +371,14 @@ internal partial class Module
                 }
                 if (tgtIsProj != 0)
                 {
-                    result = bc(projSrcShape, coordRef, projSrcProject, tgtShape);
+                    result = ProjectShapeToPlanar(projSrcShape, coordRef, projSrcProject, tgtShape);
                     if (0 != result)
                     {
                         // If that direct projection fails with -2021, it is retried from the
                         // transformed geographic shape.
                         if (-2021 == result && 0 != projSrcProject)
                         {
-                            result = bc(toGeogShape, coordRef, 0, tgtShape);
+                            result = ProjectShapeToPlanar(toGeogShape, coordRef, 0, tgtShape);
                         }
                         if (0 != result)
                         {
@@ -595,7 +595,7 @@ internal partial class Module
     /// </summary>
     internal static int AppendShiftedHorizon(int horizon, int replicate, double geogUnitFactor, ref SgHorizonList[] horizonList, ref int endOfHorizonList)
     {
-        bf(ref horizonList, endOfHorizonList + 1);
+        ResizeHorizonList(ref horizonList, endOfHorizonList + 1);
         horizonList[endOfHorizonList].horizon = new PeHorizon();
         horizonList[horizon].horizon.copyTo(horizonList[endOfHorizonList].horizon);
         // The copy is marked as made here, not as taken from the projection engine.
