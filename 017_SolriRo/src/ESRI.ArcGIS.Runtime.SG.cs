@@ -49,7 +49,7 @@ internal partial class Module {
             fromGeog = 0;
         }
 
-        status = gh(srcShape.coord_ref, out shpRecPnt);
+        status = ShapeCreate(srcShape.coord_ref, out shpRecPnt);
         if (status != 0) {
             return status;
         }
@@ -200,7 +200,7 @@ internal partial class Module {
                 return status;
             }
 
-            status = gh(tgtShape.coord_ref, out iShapeRec);
+            status = ShapeCreate(tgtShape.coord_ref, out iShapeRec);
             if (status != 0) {
                 ShapeMakeEmpty(tgtShape);
                 return status;
@@ -390,9 +390,9 @@ internal partial class Module {
                 case -2034:
                 case -2035:
                 case -2027:
-                    status = gh(tgtShape.coord_ref, out iShapeRec);
+                    status = ShapeCreate(tgtShape.coord_ref, out iShapeRec);
                     if (status == 0) {
-                        status = gh(tgtShape.coord_ref, out shpRecPnt);
+                        status = ShapeCreate(tgtShape.coord_ref, out shpRecPnt);
                     } else {
                         iShapeRec = null;
                     }
@@ -472,7 +472,7 @@ internal partial class Module {
                 return status;
             }
 
-            status = gh(tgtShape.coord_ref, out newf);
+            status = ShapeCreate(tgtShape.coord_ref, out newf);
             if (status != 0) {
                 ShapeMakeEmpty(tgtShape);
                 return status;
@@ -572,9 +572,9 @@ internal partial class Module {
                 case -2034:
                 case -2035:
                 case -2027:
-                    status = gh(tgtShape.coord_ref, out newf);
+                    status = ShapeCreate(tgtShape.coord_ref, out newf);
                     if (status == 0) {
-                        status = gh(tgtShape.coord_ref, out shpRecPnt);
+                        status = ShapeCreate(tgtShape.coord_ref, out shpRecPnt);
                     } else {
                         newf = null;
                     }

@@ -167,9 +167,9 @@ FINISH :
     i = 0;
     if(overlayInfo.common_area != null)
     {
-      // gh failures become eSgAPINULLREF whatever gh returned. Only the primary remainder is
+      // ShapeCreate failures become eSgAPINULLREF whatever ShapeCreate returned. Only the primary remainder is
       // cleared on this path.
-      retval = gh(primaryShape.coord_ref,out commonShapes[i]);
+      retval = ShapeCreate(primaryShape.coord_ref,out commonShapes[i]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -186,7 +186,7 @@ FINISH :
     }
     if(identityPrimary != null)
     {
-      retval = gh(primaryShape.coord_ref,out commonShapes[i]);
+      retval = ShapeCreate(primaryShape.coord_ref,out commonShapes[i]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -251,7 +251,7 @@ FINISH :
     if(null != overlayInfo.common_area)
     {
       commonShapes = new SolriRo.SgShapeRecord[1];
-      retval = gh(lineShape.coord_ref,out commonShapes[0]);
+      retval = ShapeCreate(lineShape.coord_ref,out commonShapes[0]);
       if(retval != 0)
       {
         ShapeMakeEmpty(lineRemainder);
@@ -325,7 +325,7 @@ FINISH :
     if(null != overlayInfo.common_area)
     {
       commonShapes = new SolriRo.SgShapeRecord[1];
-      retval = gh(primaryShape.coord_ref,out commonShapes[0]);
+      retval = ShapeCreate(primaryShape.coord_ref,out commonShapes[0]);
       if(retval != 0)
       {
         ShapeMakeEmpty(primaryRemainder);
@@ -450,7 +450,7 @@ FINISH :
       }
       // Each part after the first needs one separator slot. For example, 3 parts over 10 points
       // need 10 + 3 - 1 = 12 slots.
-      retval = lt(tgtShape,numPoints + numParts - 1,bZeds,bMeasures);
+      retval = ShapeAllocate(tgtShape,numPoints + numParts - 1,bZeds,bMeasures);
       if(retval != 0)
       {
         goto FINISH;
@@ -569,7 +569,7 @@ FINISH :
         tgtShape.mval = null;
         bMeasures = 0;
       }
-      retval = lt(tgtShape,numPoints,bZeds,bMeasures);
+      retval = ShapeAllocate(tgtShape,numPoints,bZeds,bMeasures);
       if(retval != 0)
       {
         goto FINISH;
@@ -624,7 +624,7 @@ FINISH :
       ShapeMakeEmpty(tgtShape);
       tgtShape.zpt = null;
       tgtShape.mval = null;
-      retval = lt(tgtShape,5,0,0);
+      retval = ShapeAllocate(tgtShape,5,0,0);
       if(retval != 0)
       {
         goto FINISH;

@@ -839,7 +839,7 @@ internal partial class Module
     for (k = 0; k < np; )
     {
       ref SHELLREF thisone = ref na[k];
-      gh(null, out feature);
+      ShapeCreate(null, out feature);
       feature.coord_ref = null;
 
       switch (thisone.type)
@@ -970,10 +970,10 @@ internal partial class Module
   {
     int size;
 
-    gh(null, out ovdata.primary_remainder);
+    ShapeCreate(null, out ovdata.primary_remainder);
     ovdata.primary_remainder.coord_ref = null;
 
-    gh(null, out ovdata.secondary_remainder);
+    ShapeCreate(null, out ovdata.secondary_remainder);
     ovdata.secondary_remainder.coord_ref = null;
 
     // The secondary remainder is built only when the primary one succeeds; the first nonzero code

@@ -424,9 +424,9 @@ partial class Module
 	/// </summary>
 	internal static int CopyDisjointRemainders(SolriRo.SgShapeRecord primary, SolriRo.SgShapeRecord secondary, SolriRo.OVERLAYINFO ovdata)
 	{
-	   gh(null, out ovdata.primary_remainder);
+	   ShapeCreate(null, out ovdata.primary_remainder);
 	   gj(primary, ovdata.primary_remainder);
-	   gh(null, out ovdata.secondary_remainder);
+	   ShapeCreate(null, out ovdata.secondary_remainder);
 	   gj(secondary, ovdata.secondary_remainder);
 
 	   int ret = 0;

@@ -219,7 +219,7 @@ internal partial class Module
                 {
                     return -2020;
                 }
-                result = gh(srcShape.coord_ref, out fromGeogShape);
+                result = ShapeCreate(srcShape.coord_ref, out fromGeogShape);
                 if (0 != result)
                 {
                     return result;
@@ -283,7 +283,7 @@ internal partial class Module
                 {
                     return -2020;
                 }
-                result = gh(srcShape.coord_ref, out geogShape);
+                result = ShapeCreate(srcShape.coord_ref, out geogShape);
                 if (0 != result)
                 {
                     return result;
@@ -312,7 +312,7 @@ internal partial class Module
                         return result;
                     }
                 }
-                result = gh(null, out fromGeogShape);
+                result = ShapeCreate(null, out fromGeogShape);
                 if (0 != result)
                 {
                     return result;
@@ -332,7 +332,7 @@ internal partial class Module
                 }
                 if (tgtIsProj != 0)
                 {
-                    result = gh(fromGeogShape.coord_ref, out toGeogShape);
+                    result = ShapeCreate(fromGeogShape.coord_ref, out toGeogShape);
                     if (0 != result)
                     {
                         ShapeMakeEmpty(tgtShape);
@@ -414,7 +414,7 @@ internal partial class Module
         // Latitude is clipped to the full ±90°.
         double margin = 0.00001;
         SgShapeEnvelope extent = default(SgShapeEnvelope);
-        result = gh(srcCoordRef, out clipShape);
+        result = ShapeCreate(srcCoordRef, out clipShape);
         if (0 != result)
         {
             return result;
@@ -721,7 +721,7 @@ internal partial class Module
     {
         SgSimpleShapePoint[] points = default(SgSimpleShapePoint[]);
         int numPoints = default(int);
-        int result = gh(coordRef, out horizonShape);
+        int result = ShapeCreate(coordRef, out horizonShape);
         if (0 != result)
         {
             return result;
@@ -736,7 +736,7 @@ internal partial class Module
         {
             kind = horizonEntry.horizon.getKind();
         }
-        // For a kind that matches no case, the status from gh is returned and no polygon is built.
+        // For a kind that matches no case, the status from ShapeCreate is returned and no polygon is built.
         switch (kind)
         {
             case 0:

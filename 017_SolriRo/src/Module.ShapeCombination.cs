@@ -66,7 +66,7 @@ internal partial class Module {
                     }
                     // Capacity is the sum of both point counts, enough for a plain concatenation
                     // of every point.
-                    err = lt(resultShape, primaryShape.numofpts + secondaryShape.numofpts, i, j);
+                    err = ShapeAllocate(resultShape, primaryShape.numofpts + secondaryShape.numofpts, i, j);
                     if (0 != err) {
                         ShapeMakeEmpty(resultShape);
                         return err;
@@ -81,11 +81,11 @@ internal partial class Module {
                 case 4:
                 case 258:
                 case 260:
-                    err = gh(primaryShape.coord_ref, out pFeature);
+                    err = ShapeCreate(primaryShape.coord_ref, out pFeature);
                     if (0 != err) {
                         return err;
                     }
-                    err = gh(primaryShape.coord_ref, out pResult);
+                    err = ShapeCreate(primaryShape.coord_ref, out pResult);
                     if (0 != err) {
                         gi(pFeature);
                         return err;
@@ -130,7 +130,7 @@ internal partial class Module {
                     }
 
                     // On this failure path pFeature and pResult are returned without being passed
-                    // to gi, unlike the failure after the second gh call.
+                    // to gi, unlike the failure after the second ShapeCreate call.
                     if (0 != err) {
                         return err;
                     }
@@ -183,7 +183,7 @@ internal partial class Module {
                     }
                     // Capacity is doubled, e.g. 10 + 6 points reserve 32, to leave room for the
                     // extra vertices that combining areas can create.
-                    err = lt(resultShape, (primaryShape.numofpts + secondaryShape.numofpts) * 2, i, j);
+                    err = ShapeAllocate(resultShape, (primaryShape.numofpts + secondaryShape.numofpts) * 2, i, j);
                     if (0 != err) {
                         ShapeMakeEmpty(resultShape);
                         return err;
@@ -403,7 +403,7 @@ internal partial class Module {
         }
         if (0 == sga54_Retval) {
             // Storage is reserved for zero points with no Z and no M, giving a valid empty shape.
-            sga54_Retval = lt(shape, 0, 0, 0);
+            sga54_Retval = ShapeAllocate(shape, 0, 0, 0);
         }
 
         return sga54_Retval;
@@ -503,8 +503,8 @@ internal partial class Module {
             numPoints = numPoints * 4 / 3 + 1;
         }
 
-        // j is the Z flag and i is the M flag here, matching lt's order of count, Z, M.
-        err = lt(tgtShape, numPoints, j, i);
+        // j is the Z flag and i is the M flag here, matching ShapeAllocate's order of count, Z, M.
+        err = ShapeAllocate(tgtShape, numPoints, j, i);
 
         if (0 != err) {
             ShapeMakeEmpty(tgtShape);
@@ -519,7 +519,7 @@ internal partial class Module {
             tgtShape.param_shape = null;
         }
 
-        // The return value of sg_SameShape is ignored, so this method reports only the lt status.
+        // The return value of sg_SameShape is ignored, so this method reports only the ShapeAllocate status.
         Module.sg_SameShape(tgtShape, srcShape);
         return err;
     }
@@ -549,7 +549,7 @@ internal partial class Module {
         int zFlag = (null != srcShape.zpt) ? 1 : 0;
         int mFlag = (null != srcShape.mval) ? 1 : 0;
 
-        err = lt(tgtShape, srcShape.numofpts, zFlag, mFlag);
+        err = ShapeAllocate(tgtShape, srcShape.numofpts, zFlag, mFlag);
         if (0 != err) {
             return err;
         }
@@ -571,7 +571,7 @@ internal partial class Module {
         }
 
         // Two or more kept points become type 257 and a single point becomes type 1. With no point
-        // inside, the type set by lt is left unchanged.
+        // inside, the type set by ShapeAllocate is left unchanged.
         if (tgtShape.numofpts > 1) {
             tgtShape.entity = 257;
         } else {
@@ -587,7 +587,7 @@ internal partial class Module {
         int err;
         SolriRo.SgShapeRecord pLine2;
 
-        err = gh(tgtShape.coord_ref, out pLine2);
+        err = ShapeCreate(tgtShape.coord_ref, out pLine2);
         if (0 != err) {
             return err;
         }
@@ -602,7 +602,7 @@ internal partial class Module {
 
         // Twice the source point count is reserved, both in the target and in pLine2, for vertices
         // added where edges cross the clip boundary.
-        err = lt(tgtShape, srcShape.numofpts * 2, zFlag, mFlag);
+        err = ShapeAllocate(tgtShape, srcShape.numofpts * 2, zFlag, mFlag);
         if (0 != err) {
             return err;
         }
@@ -610,7 +610,7 @@ internal partial class Module {
         mFlag = (null != srcShape.mval) ? (1) : (0);
         zFlag = (null != srcShape.zpt) ? (1) : (0);
 
-        int nErr = lt(pLine2, srcShape.numofpts * 2, zFlag, mFlag);
+        int nErr = ShapeAllocate(pLine2, srcShape.numofpts * 2, zFlag, mFlag);
 
         if (0 != nErr) {
             return nErr;
@@ -663,7 +663,7 @@ internal partial class Module {
             int mFlag = (null == srcShape.mval) ? (0) : (1);
             int zFlag = (null == srcShape.zpt) ? (0) : (1);
 
-            err = lt(tgtShape, common_area.numofpts, zFlag, mFlag);
+            err = ShapeAllocate(tgtShape, common_area.numofpts, zFlag, mFlag);
             if (0 != err) {
                 return err;
             }
@@ -688,22 +688,22 @@ internal partial class Module {
         int nPoints = (primaryShape.numofpts <= secondaryShape.numofpts) ? (secondaryShape.numofpts) : (primaryShape.numofpts);
         ShapeMakeEmpty(primaryRemainder);
         ShapeMakeEmpty(secondaryRemainder);
-        err = lt(primaryRemainder, nPoints, 0, 0);
+        err = ShapeAllocate(primaryRemainder, nPoints, 0, 0);
         if (0 != err) {
             return err;
         }
-        err = lt(secondaryRemainder, nPoints, 0, 0);
+        err = ShapeAllocate(secondaryRemainder, nPoints, 0, 0);
         if (0 != err) {
             return err;
         }
         commonShapes = new SolriRo.SgShapeRecord[1];
-        err = gh(primaryShape.coord_ref, out commonShapes[0]);
+        err = ShapeCreate(primaryShape.coord_ref, out commonShapes[0]);
 
         if (0 != err) {
             return err;
         }
 
-        err = lt(commonShapes[0], nPoints, 0, 0);
+        err = ShapeAllocate(commonShapes[0], nPoints, 0, 0);
 
         return err;
     }

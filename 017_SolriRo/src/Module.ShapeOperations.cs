@@ -30,7 +30,7 @@ internal partial class Module {
                 tgtShape.mval = null;
                 // Room for maxPoints points is set up before any geometry is written, so a
                 // too-small limit fails here and not partway through.
-                e = lt(tgtShape, maxPoints, 0, 0);
+                e = ShapeAllocate(tgtShape, maxPoints, 0, 0);
                 if (0 != e) {
                     r = e;
                 } else {
@@ -626,7 +626,7 @@ internal partial class Module {
                     }
                 }
                 SgShapeRecord shape;
-                e = gh(srcShape.coord_ref, out shape);
+                e = ShapeCreate(srcShape.coord_ref, out shape);
                 if (0 != e) {
                     r = e;
                 } else {
@@ -698,12 +698,12 @@ internal partial class Module {
                     r = e;
                 } else {
                     SgShapeRecord newgeom0;
-                    e = gh(primaryShape.coord_ref, out newgeom0);
+                    e = ShapeCreate(primaryShape.coord_ref, out newgeom0);
                     if (0 != e) {
                         r = e;
                     } else {
                         SgShapeRecord newgeom1;
-                        e = gh(primaryShape.coord_ref, out newgeom1);
+                        e = ShapeCreate(primaryShape.coord_ref, out newgeom1);
                         if (0 != e) {
                             gi(newgeom0);
                             r = e;
@@ -768,7 +768,7 @@ internal partial class Module {
                             }
                         }
                         SgShapeRecord hintShape;
-                        e = gh(primaryShape.coord_ref, out hintShape);
+                        e = ShapeCreate(primaryShape.coord_ref, out hintShape);
                         if (0 != e) {
                             r = e;
                         } else {
@@ -834,11 +834,11 @@ internal partial class Module {
                                 secondaryShape.entity = secondaryShape.entity ^ 6;
                             }
                         }
-                        e = gh(primaryShape.coord_ref, out newgeom1);
+                        e = ShapeCreate(primaryShape.coord_ref, out newgeom1);
                         if (0 != e) {
                             r = e;
                         } else {
-                            e = gh(primaryShape.coord_ref, out newgeom0);
+                            e = ShapeCreate(primaryShape.coord_ref, out newgeom0);
                             if (0 != e) {
                                 gi(newgeom1);
                                 r = e;

@@ -191,7 +191,7 @@ internal static int ReadWkbShape(int has_z, int has_m, int add_separators, Syste
            min_xycount = min_pts;
         }
 
-        return_code = Module.lt(shape, min_xycount, has_z, has_m);
+        return_code = Module.ShapeAllocate(shape, min_xycount, has_z, has_m);
         if (0 != return_code) {
             return return_code;
         }
@@ -381,7 +381,7 @@ internal static int ReadWkbMultipoint(int has_z, int has_m, System.IO.BinaryRead
         if (0 == return_code) {
             // Multipoints have no part offsets or separators, so exactly the declared number of
             // points is allocated.
-            return_code = Module.lt(shape, (int)num_points_check, has_z, has_m);
+            return_code = Module.ShapeAllocate(shape, (int)num_points_check, has_z, has_m);
 
             if (0 == return_code) {
                 p0 = 0;
@@ -435,7 +435,7 @@ internal static int ReadWkbPoint(int has_z, int has_m, System.IO.BinaryReader cp
     }
     // Only one point needs to be allocated. No length check is made; a short input throws from the
     // reader.
-    return_code = Module.lt(shape, 1, has_z, has_m);
+    return_code = Module.ShapeAllocate(shape, 1, has_z, has_m);
 
     if (0 == return_code) {
         p0 = 0;

@@ -633,10 +633,10 @@ namespace SolriRo
       // Worst-case point count for each output, with each intersection point possibly repeated up
       // to three times.
       int capacity = mem.pf.feat.numofpts * 2 + mem.sf.feat.numofpts + mem.iintersect_point * 3;
-      gh(null, out ovdata.common_area);
-      gh(null, out ovdata.primary_remainder);
-      gh(null, out ovdata.secondary_remainder);
-      gh(null, out sgShapeRecord);
+      ShapeCreate(null, out ovdata.common_area);
+      ShapeCreate(null, out ovdata.primary_remainder);
+      ShapeCreate(null, out ovdata.secondary_remainder);
+      ShapeCreate(null, out sgShapeRecord);
       ovdata.common_area.coord_ref = null;
       ovdata.primary_remainder.coord_ref = null;
       ovdata.secondary_remainder.coord_ref = null;
