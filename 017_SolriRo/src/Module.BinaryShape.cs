@@ -44,7 +44,7 @@ internal partial class Module
         retval = mh(helper,polyShape,control_mask,ref status);
         if(retval != 0)
         {
-          it(pointRemainder,ref commonShapes,polyRemainder);
+          sg_ClearCombinationOutputs(pointRemainder,ref commonShapes,polyRemainder);
           goto FINISH;
         }
         // Any one of these three status bits counts the point as shared with the polygon. Other
@@ -88,7 +88,7 @@ internal partial class Module
       retval = no(pointRemainder);
       if(retval != 0)
       {
-        it(pointRemainder,ref commonShapes,polyRemainder);
+        sg_ClearCombinationOutputs(pointRemainder,ref commonShapes,polyRemainder);
         retval = SolriRo.ErrorIndication.eSgOUTOFMEMORY;
         goto FINISH;
       }
@@ -109,7 +109,7 @@ internal partial class Module
     retval = no(commonPoints);
     if(retval != 0)
     {
-      it(pointRemainder,ref commonShapes,polyRemainder);
+      sg_ClearCombinationOutputs(pointRemainder,ref commonShapes,polyRemainder);
       retval = SolriRo.ErrorIndication.eSgOUTOFMEMORY;
       goto FINISH;
     }

@@ -7,7 +7,7 @@ partial class Module
 	/// use the primary feature, 2 the secondary, and 3 keeps points whose state is 2 rather than 0.
 	/// Always returns 0.
 	/// </summary>
-	internal static int ed(SolriRo.loverlay.LOVDATA mem, SolriRo.SgShapeRecord rfeat, int t)
+	internal static int RebuildOverlayInput(SolriRo.loverlay.LOVDATA mem, SolriRo.SgShapeRecord rfeat, int t)
 	{
 		byte self = 0;
 		int f = 0;

@@ -615,9 +615,9 @@ internal partial class Module {
         if (0 != nErr) {
             return nErr;
         }
-        // Each piece produced by n is appended to tgtShape through io, which calls mi. Only a
+        // Each piece produced by n is appended to tgtShape through sg_AppendPiece, which calls mi. Only a
         // negative return from n counts as failure.
-        SolriRo.FeatureCallback pAdd2 = new SolriRo.FeatureCallback(Module.io);
+        SolriRo.FeatureCallback pAdd2 = new SolriRo.FeatureCallback(Module.sg_AppendPiece);
         int rtn = n(envelopeShape, srcShape, pLine2, pAdd2, tgtShape);
         if (rtn < 0) {
             ShapeMakeEmpty(tgtShape);
@@ -628,7 +628,7 @@ internal partial class Module {
     /// <summary>
     /// Callback target used by sg_ClipFeature: it appends pFeature onto pArgument, the shape being built.
     /// </summary>
-    internal static void io(SolriRo.SgShapeRecord pArgument, SolriRo.SgShapeRecord pFeature) {
+    internal static void sg_AppendPiece(SolriRo.SgShapeRecord pArgument, SolriRo.SgShapeRecord pFeature) {
 
         mi(pFeature, pArgument);
     }
@@ -708,7 +708,7 @@ internal partial class Module {
         return err;
     }
     /// <summary>Replacement for sg035_RemoveInterior()</summary>
-    internal static void it(SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
+    internal static void sg_ClearCombinationOutputs(SolriRo.SgShapeRecord primaryRemainder, ref SolriRo.SgShapeRecord[] commonShapes, SolriRo.SgShapeRecord secondaryRemainder) {
         if (null != primaryRemainder) {
             ShapeMakeEmpty(primaryRemainder);
         }
@@ -776,7 +776,7 @@ internal partial class Module {
             }
             rtn = no(primaryRemainder);
             if (0 != rtn) {
-                it(primaryRemainder, ref commonShapes, secondaryRemainder);
+                sg_ClearCombinationOutputs(primaryRemainder, ref commonShapes, secondaryRemainder);
                 return -2004;
             }
         }
@@ -789,7 +789,7 @@ internal partial class Module {
             }
             rtn = no(common);
             if (0 != rtn) {
-                it(primaryRemainder, ref commonShapes, secondaryRemainder);
+                sg_ClearCombinationOutputs(primaryRemainder, ref commonShapes, secondaryRemainder);
                 return -2004;
             }
         }
@@ -802,7 +802,7 @@ internal partial class Module {
             }
             rtn = no(secondaryRemainder);
             if (0 != rtn) {
-                it(primaryRemainder, ref commonShapes, secondaryRemainder);
+                sg_ClearCombinationOutputs(primaryRemainder, ref commonShapes, secondaryRemainder);
                 return -2004;
             }
         }
@@ -872,7 +872,7 @@ internal partial class Module {
             }
             rtn = no(pointRemainder);
             if (0 != rtn) {
-                it(pointRemainder, ref commonShapes, lineRemainder);
+                sg_ClearCombinationOutputs(pointRemainder, ref commonShapes, lineRemainder);
                 return -2004;
             }
         }
@@ -885,7 +885,7 @@ internal partial class Module {
             }
             rtn = no(common_pts);
             if (0 != rtn) {
-                it(pointRemainder, ref commonShapes, lineRemainder);
+                sg_ClearCombinationOutputs(pointRemainder, ref commonShapes, lineRemainder);
                 return -2004;
             }
         }

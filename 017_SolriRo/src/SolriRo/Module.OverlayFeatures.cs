@@ -644,9 +644,9 @@ namespace SolriRo
       gk(ovdata.common_area, capacity, mem.pf.feat.zpt != null ? 1 : 0, mem.pf.feat.mval != null ? 1 : 0);
       int status;
       int returnValue;
-      // Modes 3, 1 and 2 of ed build the common area, the primary remainder and the secondary
+      // Modes 3, 1 and 2 of RebuildOverlayInput build the common area, the primary remainder and the secondary
       // remainder. An empty result is returned as null.
-      if ((status = ed(mem, ovdata.common_area, 3)) != 0)
+      if ((status = RebuildOverlayInput(mem, ovdata.common_area, 3)) != 0)
       {
         returnValue = status;
       }
@@ -658,7 +658,7 @@ namespace SolriRo
         else
           ovdata.common_area = null;
         gk(ovdata.primary_remainder, capacity, mem.pf.feat.zpt != null ? 1 : 0, mem.pf.feat.mval != null ? 1 : 0);
-        if ((status = ed(mem, ovdata.primary_remainder, 1)) != 0)
+        if ((status = RebuildOverlayInput(mem, ovdata.primary_remainder, 1)) != 0)
         {
           returnValue = status;
         }
@@ -669,7 +669,7 @@ namespace SolriRo
           else
             ovdata.primary_remainder = null;
           gk(ovdata.secondary_remainder, capacity, mem.pf.feat.zpt != null ? 1 : 0, mem.pf.feat.mval != null ? 1 : 0);
-          if ((status = ed(mem, ovdata.secondary_remainder, 2)) != 0)
+          if ((status = RebuildOverlayInput(mem, ovdata.secondary_remainder, 2)) != 0)
           {
             returnValue = status;
           }
