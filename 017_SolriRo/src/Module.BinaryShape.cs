@@ -1086,7 +1086,7 @@ FINISH :
       {
         bHasZ = 1;
       }
-      lo(shape,ref bNumZ,ref bNumM);
+      ShapeCountPartsAndSubParts(shape,ref bNumZ,ref bNumM);
       retval = ShapeGetNumPoints(shape,0,0,out numParts);
       if(0 != retval)
       {
@@ -1109,8 +1109,8 @@ FINISH :
       retval = SolriRo.ErrorIndication.eSgSRCDATASPILLS;
       goto FINISH;
     }
-    // bNumM comes from lo and is used here as the part count, so parts has one slot per part.
-    // bNumZ is filled by lo but never read in this method.
+    // bNumM comes from ShapeCountPartsAndSubParts and is used here as the part count, so parts has one slot per part.
+    // bNumZ is filled by ShapeCountPartsAndSubParts but never read in this method.
     if(bNumM > 0)
     {
       parts = new int[bNumM];

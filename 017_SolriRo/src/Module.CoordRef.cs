@@ -7,7 +7,7 @@ internal partial class Module
     /// <summary>
     /// Maps a token code to a value from 4 to 11. Unlisted codes give 0.
     /// </summary>
-    internal static byte kg(byte tok)
+    internal static byte TokenToExposure(byte tok)
     {
         byte tokExposure;
         switch (tok)
@@ -1147,7 +1147,7 @@ internal partial class Module
      *	Core code for NumRingss()
      ****************************************************************************/
 
-    internal static void lo(SgShapeRecord shape, ref Int32 rNumParts, ref Int32 rNumSubParts)
+    internal static void ShapeCountPartsAndSubParts(SgShapeRecord shape, ref Int32 rNumParts, ref Int32 rNumSubParts)
     {
         Int32 partStart;
         Int32 numParts = (0);

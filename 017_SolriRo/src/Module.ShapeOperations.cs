@@ -174,7 +174,7 @@ internal partial class Module {
     /// Fills sectdims and rMask from mh once both shapes pass sg_IsShape and fu. mh's status is returned
     /// unchanged.
     /// </summary>
-    internal static int hk(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int[,] sectdims, ref int rMask) {
+    internal static int ShapeGetIntersectionMatrix(SgShapeRecord primaryShape, SgShapeRecord secondaryShape, int[,] sectdims, ref int rMask) {
         int e;
         int r;
         if (sg_IsShape(primaryShape) == 0 || sg_IsShape(secondaryShape) == 0) {

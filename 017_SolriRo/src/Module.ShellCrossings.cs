@@ -925,7 +925,7 @@ internal partial class Module
 
 
 
-    internal static int od(ref VDATA vc)
+    internal static int vf_rebuildfeature(ref VDATA vc)
     /* vc		in, out		data struct ptr			   */
     /* j		C(C)		point table size		   */
     /* [ 0, ]err	in, out   error codes			   */

@@ -47,7 +47,7 @@ internal static int GetWkbSize(SolriRo.SgShapeRecord shape, ref int size) {
         }
 
         // check numpts
-        Module.lo(shape, ref point_count, ref num_parts);
+        Module.ShapeCountPartsAndSubParts(shape, ref point_count, ref num_parts);
         // A nonzero result here ends the call with that code and leaves size unchanged.
         return_code = Module.ShapeGetNumPoints(shape, 0, 0, out num_points);
 

@@ -657,13 +657,13 @@ namespace SolriRo
 
             for (i = 0; i < 2; i++, spp = 4)
             {
-                opcode2[i] = kg(tb[ictok + spp]);
+                opcode2[i] = TokenToExposure(tb[ictok + spp]);
                 if (opcode2[i] == 0)
                 {
                     return -2000;
                 }
             } // for 0,1
-            // kg results carry the geometry in bits 4 and 8 (value 12 when both present); both G1
+            // TokenToExposure results carry the geometry in bits 4 and 8 (value 12 when both present); both G1
             // and G2 must appear between the two arguments.
             if (((opcode2[0] | opcode2[1]) & 12) != 12)
             {
@@ -753,7 +753,7 @@ namespace SolriRo
             // relation.
             for (i = 0; i < 2; spp = ofs + 1, i++)
             {
-                opcode2[i] = kg(tb[ictok + spp]);
+                opcode2[i] = TokenToExposure(tb[ictok + spp]);
                 if (opcode2[i] == 0)
                     return -2000;
             }
@@ -1058,7 +1058,7 @@ namespace SolriRo
             int i;
             for (i = 0; ; i++)
             {
-                orv[i] = kg(tb[ictok]);
+                orv[i] = TokenToExposure(tb[ictok]);
                 if (orv[i] == 0)
                 {
                     return -2000;
