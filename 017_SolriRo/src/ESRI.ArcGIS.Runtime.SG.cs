@@ -716,7 +716,7 @@ internal partial class Module {
 
     /// <summary> Build a new shape from the original shape </summary>
 
-    internal static Int32 bh(SgShapeRecord primary, SgShapeRecord newf) {
+    internal static Int32 CleanAreaShape(SgShapeRecord primary, SgShapeRecord newf) {
 
         Int32 status = 0;
         OVDATA ovData = new OVDATA();
