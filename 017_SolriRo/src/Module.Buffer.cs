@@ -10,7 +10,7 @@ class Module
     SolriRo.SE_FEATURESPEC workSpec = new SolriRo.SE_FEATURESPEC();
     SolriRo.SE_FEATURESPEC resultSpec = new SolriRo.SE_FEATURESPEC();
     int pieceCount = 0;
-    SolriRo.g quadMask = default(SolriRo.g);
+    SolriRo.FourUShorts quadMask = default(SolriRo.FourUShorts);
     double absDistance;
     if (buffer_distance > 0.0)
     {

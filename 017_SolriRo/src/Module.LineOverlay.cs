@@ -793,8 +793,8 @@ internal partial class Module
             // 0. A link that ends with no bits left is dropped.
             if (num > 1)
             {
-                h pft = new h();
-                h psf = new h();
+                ThreeInts pft = new ThreeInts();
+                ThreeInts psf = new ThreeInts();
                 pft[1] = 0;
                 pft[2] = 0;
                 psf[1] = 0;

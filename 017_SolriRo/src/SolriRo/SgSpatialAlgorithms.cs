@@ -397,14 +397,14 @@ namespace SolriRo
 		/// meaningful data.
 		/// </summary>
 		[StructLayout(LayoutKind.Explicit, Pack = 8)]
-		public struct u
+		public struct ShapeParameters
 		{
 			[FieldOffset(0)]
 			public SgEllipse ellipse;
 			[FieldOffset(0)]
 			public SgCircle circle;
 		}
-		public u parameters;
+		public ShapeParameters parameters;
 	}
 
 	/// <summary>

@@ -34,7 +34,7 @@ internal class bufArabscomp : IComparer<SE_SHELL>
 /// Four ushort values reached by index 0 to 3. An index outside that range reads as zero and a
 /// write to it is ignored.
 /// </summary>
-internal struct g
+internal struct FourUShorts
 {
     public ushort m_0;
     public ushort m_1;

@@ -4,7 +4,7 @@ namespace SolriRo;
 /// <summary>
 /// Three ints reached by index 0 to 2. Any other index reads zero and a write to it is ignored.
 /// </summary>
-internal struct h
+internal struct ThreeInts
 {
     public int m_0;
     public int m_1;

@@ -2,7 +2,7 @@ namespace SolriRo {
 	/// <summary>
 	/// Three ints addressed by index 0 to 2; any other index reads 0 and is ignored on write.
 	/// </summary>
-	internal struct k
+	internal struct IntTriple
 	{
 		public int m_0;
 		public int m_1;
