@@ -1,5 +1,5 @@
 // Stand-in for the desktop GIS host SDK's dialogs, worker thread, progressors and drag-and-drop:
-// the message box hands on to WPF's; QueuedTask runs work one item at a time on a worker (inline when
+// the message box hands on to WPF's; QueuedTask runs work one item at a time, in order, on a worker (inline when
 // already there); a drop handler receives what is dropped.
 using System;
 using System.Collections.Generic;
@@ -67,7 +67,8 @@ namespace ArcGIS.Desktop.Framework.Threading.Tasks
     /// <summary>The host's worker: one queued item runs at a time; a call made on the worker runs inline.</summary>
     public static class QueuedTask
     {
-        private static readonly SemaphoreSlim Gate = new SemaphoreSlim(1, 1);
+        private static readonly object Gate = new object();
+        private static Task _last = Task.CompletedTask;
         [ThreadStatic] private static bool _onWorker;
 
         public static bool OnWorker => _onWorker;
@@ -82,13 +83,18 @@ namespace ArcGIS.Desktop.Framework.Threading.Tasks
                 try { return Task.FromResult(function()); }
                 catch (Exception ex) { return Task.FromException<T>(ex); }
             }
-            return Task.Run(() =>
+            // Each item starts after the one queued before it, in the order they were queued.
+            lock (Gate)
             {
-                Gate.Wait();
-                _onWorker = true;
-                try { return function(); }
-                finally { _onWorker = false; Gate.Release(); }
-            });
+                var task = _last.ContinueWith(_ =>
+                {
+                    _onWorker = true;
+                    try { return function(); }
+                    finally { _onWorker = false; }
+                }, CancellationToken.None, TaskContinuationOptions.None, TaskScheduler.Default);
+                _last = task;
+                return task;
+            }
         }
 
         // A Visual Basic Sub lambda may bind to these two and return no task: that work is then done.
