@@ -61,11 +61,11 @@ namespace System.Data.SqlServerCe
             {
                 lockTimeout = 5000;
             }
-            _connection = new SQLiteConnection(OpenString(fileName, true));
+            // The busy timeout takes effect when the connection opens, so it is set before Open.
+            _connection = new SQLiteConnection(OpenString(fileName, true)) { BusyTimeout = lockTimeout };
             try
             {
                 _connection.Open();
-                _connection.BusyTimeout = lockTimeout;
                 // Reading the schema makes a file that is no database fail here, as SQL Server
                 // Compact fails on open.
                 Execute("SELECT COUNT(*) FROM sqlite_master;");
