@@ -119,9 +119,17 @@ Friend Class ComputeAttributesTask
         Dim updateResultsTask = Task.Factory.StartNew(Sub()
                                                           ' Only this task calls UpdateResult, so DataTable
                                                           ' rows are written from one thread.
-                                                          For Each filteredEntry In filteredEntries.GetConsumingEnumerable(_cancellationToken)
-                                                              UpdateResult(filteredEntry)
-                                                          Next
+                                                          Try
+                                                              For Each filteredEntry In filteredEntries.GetConsumingEnumerable(_cancellationToken)
+                                                                  UpdateResult(filteredEntry)
+                                                              Next
+                                                          Catch
+                                                              ' Keeps consuming so upstream stages can finish
+                                                              ' adding to their bounded queues.
+                                                              For Each discardedEntry In filteredEntries.GetConsumingEnumerable(_cancellationToken)
+                                                              Next
+                                                              Throw
+                                                          End Try
                                                       End Sub)
 
         'WAIT TASKS COMPLETION.
@@ -207,9 +215,10 @@ Friend Class ComputeAttributesTask
         Next
 
         'ADD ROW_INDEX COLUMN (PRIMARY KEY).
-        _dataTable.Columns.Add("ROW_INDEX", GetType(Integer))
-        ' ROW_INDEX is added unconditionally, and Columns.Add throws if the table already has that
-        ' column.
+        If _dataTable.Columns("ROW_INDEX") Is Nothing Then
+            _dataTable.Columns.Add("ROW_INDEX", GetType(Integer))
+        End If
+        ' ROW_INDEX is added only when missing; an existing column is reused.
         Dim rowIndex = 0
         ' Numbered in the time order Execute reads the rows in, so an entry's Index is its row's
         ' ROW_INDEX.
@@ -269,8 +278,7 @@ Friend Class ComputeAttributesTask
     ''' Sliding-window density. With 24 points per hour (a 150 s interval) the half window is 12:
     ''' the first entry becomes central when the 13th arrives. leftQueue then holds the next 12
     ''' entries and rightQueue up to 12 earlier ones. The central entry itself is never counted.
-    ''' Entries still in leftQueue when the loop ends never become central, so their Density keeps
-    ''' its default.
+    ''' Entries still in leftQueue when the loop ends become central in turn after the loop.
     ''' </summary>
     Private Sub CalculateDensities()
 
@@ -314,6 +322,36 @@ Friend Class ComputeAttributesTask
 
             End If
         Next
+
+        Do While leftQueue.Count > 0
+
+            If centralEntry IsNot Nothing Then
+
+                rightQueue.Enqueue(centralEntry)
+                If rightQueue.Count > (_densitySequentialCount / 2) Then
+                    rightQueue.Dequeue()
+                End If
+
+            End If
+
+            centralEntry = leftQueue.Dequeue
+
+            Dim remainingDensity = 0
+            For Each neighborEntry In leftQueue.Concat(rightQueue)
+
+                Dim dx As Double = (neighborEntry.XCoord - centralEntry.XCoord)
+                Dim dy As Double = (neighborEntry.YCoord - centralEntry.YCoord)
+                Dim d As Double = Math.Sqrt(dx * dx + dy * dy)
+                If d < DENSITY_DISTANCE Then
+
+                    remainingDensity += 1
+
+                End If
+            Next
+
+            centralEntry.Density = remainingDensity
+
+        Loop
 
     End Sub
 
@@ -510,7 +548,7 @@ Friend Class ComputeAttributesTask
         End If
         Dim shakes = shakeData.Split("|"c)
         ' Exactly 15 "|"-separated fields are required. GetShakeTotal reads the value after the
-        ' last ":" in fields 3 to 10.
+        ' last ":" in fields 3 to 11.
         Return (shakes.Count = Constants.SHAKE_COLUMN_COUNT)
     End Function
 
@@ -535,12 +573,12 @@ Friend Class ComputeAttributesTask
             Dim diX2 = Integer.Parse(shakes(3).Split(":"c).Last)
             Dim diY2 = Integer.Parse(shakes(4).Split(":"c).Last)
             Dim diZ2 = Integer.Parse(shakes(5).Split(":"c).Last)
-            Dim horOuverture = Integer.Parse(shakes(5).Split(":"c).Last)
-            Dim horFermeture = Integer.Parse(shakes(6).Split(":"c).Last)
-            Dim vitAtteinte10Tours = Integer.Parse(shakes(7).Split(":"c).Last)
-            Dim nbToursFaibleAmplitude = Integer.Parse(shakes(8).Split(":"c).Last)
-            Dim nbToursFaibleAmplitudeConsecutive = Integer.Parse(shakes(9).Split(":"c).Last)
-            Dim diXY2 = Integer.Parse(shakes(10).Split(":"c).Last)
+            Dim horOuverture = Integer.Parse(shakes(6).Split(":"c).Last)
+            Dim horFermeture = Integer.Parse(shakes(7).Split(":"c).Last)
+            Dim vitAtteinte10Tours = Integer.Parse(shakes(8).Split(":"c).Last)
+            Dim nbToursFaibleAmplitude = Integer.Parse(shakes(9).Split(":"c).Last)
+            Dim nbToursFaibleAmplitudeConsecutive = Integer.Parse(shakes(10).Split(":"c).Last)
+            Dim diXY2 = Integer.Parse(shakes(11).Split(":"c).Last)
             Return {diX2, diY2, diZ2, horOuverture, horFermeture, vitAtteinte10Tours, nbToursFaibleAmplitude, nbToursFaibleAmplitudeConsecutive, diXY2}.Sum
         Catch ex As Exception
             Return -1
@@ -576,6 +614,12 @@ Friend Class ComputeAttributesTask
         _filterTasks.Add(Task.Factory.StartNew(Sub()
                                                    Try
                                                        filterFunction.Invoke(inputEntries, outputEntries)
+                                                   Catch
+                                                       ' Keeps consuming the input so upstream stages
+                                                       ' can finish adding to their bounded queues.
+                                                       For Each discardedEntry In inputEntries.GetConsumingEnumerable(_cancellationToken)
+                                                       Next
+                                                       Throw
                                                    Finally
                                                        ' Completes the output in Finally so the next
                                                        ' stage's consuming loop ends even when this stage
