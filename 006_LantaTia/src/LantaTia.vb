@@ -91,10 +91,13 @@ Public Class LantaTia
         ' see the latest percentage by polling.
         AddHandler computeTask.ProgressChanged, Sub(sender As Object, e As ProgressChangedEventArgs) result.Progress = e.ProgressPercentage
         ' Execute runs on a thread-pool thread so this call returns at once, and IsCompleted
-        ' becomes True only after Execute returns.
+        ' becomes True only after Execute ends, whether it returns or throws.
         Dim taskMonitor = Task.Factory.StartNew(Sub()
-                                                    computeTask.Execute()
-                                                    result.IsCompleted = True
+                                                    Try
+                                                        computeTask.Execute()
+                                                    Finally
+                                                        result.IsCompleted = True
+                                                    End Try
                                                 End Sub)
         ' The result comes back while work may still be running; callers poll IsCompleted and
         ' Progress and may call Cancel.
