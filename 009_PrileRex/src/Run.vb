@@ -61,7 +61,7 @@ Public Class Run
             ' The map and its layers are loaded once, on the ArcGIS worker thread, into shared
             ' fields that all three export functions read.
             QueuedTask.Run(
-                Async Sub()
+                Async Function() As Task
 
                     ' First() throws when the project has no map. Only the first map is used; the
                     ' map name argument only names the output.
@@ -69,7 +69,7 @@ Public Class Run
 
                     ' We need to preload the layers because of the task not working in a queue task
                     _layers = Await MapLayerManager.GetMapFeatureLayersAsync(esriGeometryType.esriGeometryAny, _map)
-                End Sub).Wait()
+                End Function).Wait()
 
             ' Code-page encodings are not built into .NET 8. They are registered here, before any
             ' export starts, so the export code can request them.
