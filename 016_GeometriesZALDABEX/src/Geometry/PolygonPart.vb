@@ -18,7 +18,7 @@ Public Class PolygonPart
 
         ' Mod wraps the last point back to the first and closes the ring: A,B,C gives AB, BC, CA.
         ' Built only once, so later point edits do not change it.
-        Me._segments = points.Select(Function(p) New Segment(p, points((points.IndexOf(p) + 1) Mod points.Count))).ToList
+        Me._segments = points.Select(Function(p, i) New Segment(p, points((i + 1) Mod points.Count))).ToList
     End Sub
 
 End Class
