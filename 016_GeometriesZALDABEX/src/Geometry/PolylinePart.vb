@@ -8,8 +8,8 @@ Public Class PolylinePart
             ' with the one after it, and the last point yields Nothing, which is dropped:
             ' (0,0),(1,0),(1,1) gives two segments.
             Return Points _
-                    .[Select](Function(p)
-                                  Dim index = Points.IndexOf(p) + 1
+                    .[Select](Function(p, i)
+                                  Dim index = i + 1
                                   If index >= Points.Count Then Return Nothing
                                   Return New Segment(p, Points(index))
                               End Function) _
