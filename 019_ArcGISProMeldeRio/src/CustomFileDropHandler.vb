@@ -33,7 +33,7 @@ Public Class CustomFileDropHandler
             clipboardItems = TryCast(dropInfo.Data, List(Of ArcGIS.Desktop.Core.ClipboardItem))
             ' An empty list passes this All check and reaches the window as an empty path
             ' list.
-            If clipboardItems.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".img") Then
+            If clipboardItems.All(Function(s) String.Equals(System.IO.Path.GetExtension(s.CatalogPath), ".img", StringComparison.OrdinalIgnoreCase)) Then
                 For Each p In clipboardItems
                     Dim strFileType As String
                     strFileType = p.ItemInfoValue.typeID
@@ -49,7 +49,7 @@ Public Class CustomFileDropHandler
                 Next
 
             Else
-                If clipboardItems.All(Function(s) System.IO.Path.GetExtension(s.CatalogPath) = ".geogsf") Then
+                If clipboardItems.All(Function(s) String.Equals(System.IO.Path.GetExtension(s.CatalogPath), ".geogsf", StringComparison.OrdinalIgnoreCase)) Then
                     ' Only one .geogsf file may be dropped at a time. More than one shows a
                     ' message and stops before the window is called.
                     If clipboardItems.Count = 1 Then
@@ -66,9 +66,9 @@ Public Class CustomFileDropHandler
             End If
         Else
             ' Mixed drops are refused. The items must all be .geogsf or all be .img.
-            If dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".geogsf") OrElse dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".img") Then
+            If dropInfo.Items.All(Function(s) String.Equals(Path.GetExtension(s.Data.ToString()), ".geogsf", StringComparison.OrdinalIgnoreCase)) OrElse dropInfo.Items.All(Function(s) String.Equals(Path.GetExtension(s.Data.ToString()), ".img", StringComparison.OrdinalIgnoreCase)) Then
                 ' Several .img files are allowed, but several .geogsf files are not.
-                If dropInfo.Items.Count <> 1 AndAlso dropInfo.Items.All(Function(s) Path.GetExtension(s.Data.ToString()) = ".geogsf") Then
+                If dropInfo.Items.Count <> 1 AndAlso dropInfo.Items.All(Function(s) String.Equals(Path.GetExtension(s.Data.ToString()), ".geogsf", StringComparison.OrdinalIgnoreCase)) Then
                     MessageBox.Show("Vous ne pouvez ajouter qu'un seul fichier geogsf.")
                     Exit Sub
                 Else
