@@ -20,8 +20,8 @@ Public Class WndUnexpectedException
     Private Sub btnSendErrorReport_Click(sender As Object, e As RoutedEventArgs) Handles btnSendErrorReport.Click
 
 
-        ' CRLF becomes %0D%0A so line breaks survive in the mail body.
-        Dim processInfo = New ProcessStartInfo(String.Format("mailto:support@helpdesk.example?subject=MeldeRio_ArcGisPro : Rapport d'erreur&body={0}", ExceptionManager.GetExceptionDisplayString(_exception)).Replace(vbCrLf, "%0D%0A"))
+        ' The body is escaped, so '&', '#', '%' and line breaks (%0D%0A) survive in the mail body.
+        Dim processInfo = New ProcessStartInfo(String.Format("mailto:support@helpdesk.example?subject=MeldeRio_ArcGisPro : Rapport d'erreur&body={0}", Uri.EscapeDataString(ExceptionManager.GetExceptionDisplayString(_exception))))
 
         processInfo.WorkingDirectory = File.TempFolderPath
         ' On .NET 8 the default is False, and a mailto URI opens only through the shell's
