@@ -153,7 +153,7 @@ Public Class GpxManager
     End Function
 
     Public Shared Sub WriteListOfTracksToGpxFile(gpxPath As String, listOfGpxTracks As List(Of GpxTrack), layerExtent As ArcGIS.Core.Geometry.Envelope)
-        Using sWriter As New System.IO.StreamWriter(System.IO.File.OpenWrite(gpxPath))
+        Using sWriter As New System.IO.StreamWriter(System.IO.File.Create(gpxPath))
             ' The header opens the gpx element and the footer closes it, so the order of the
             ' writes must stay header, entries, footer.
             sWriter.Write(BuildGPXHeader(layerExtent:=layerExtent))
@@ -168,7 +168,7 @@ Public Class GpxManager
     End Sub
 
     Public Shared Sub WriteListOfWaypointsToGpxFile(gpxPath As String, listOfWaypoints As List(Of GpxWaypoint), layerExtent As ArcGIS.Core.Geometry.Envelope)
-        Using sWriter As New System.IO.StreamWriter(System.IO.File.OpenWrite(gpxPath))
+        Using sWriter As New System.IO.StreamWriter(System.IO.File.Create(gpxPath))
             sWriter.Write(BuildGPXHeader(layerExtent:=layerExtent))
 
             For Each gpxWaypoint As GpxWaypoint In listOfWaypoints
@@ -187,10 +187,10 @@ Public Class GpxManager
 
     Public Shared Function GetTimeGPXStringFromTime(datetime As DateTime) As String
         ' The T and Z are literal characters, and HH gives a 24-hour clock.
-        Return datetime.ToString("yyyy-MM-dd'T'HH:mm:ss'Z'")
+        Return datetime.ToString("yyyy-MM-dd'T'HH:mm:ss'Z'", System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Public Shared Function GetCurrentTimeGPXString() As String
-        Return GetTimeGPXStringFromTime(DateTime.Now)
+        Return GetTimeGPXStringFromTime(DateTime.UtcNow)
     End Function
 
     Private Shared Function BuildGPXTrackString(gpxTrack As GpxTrack) As String
@@ -208,14 +208,14 @@ Public Class GpxManager
     End Function
     Private Shared Function BuildGPXTrackHeader(layerName As String) As String
         ' Only track names go through this replacement.
-        Dim trackName As String = GetXMLSafeString(layerName)
+        Dim trackName As String = System.Security.SecurityElement.Escape(GetXMLSafeString(layerName))
         Return String.Format(System.Globalization.CultureInfo.InvariantCulture, TRACK_HEADER, trackName)
     End Function
 
     Private Shared Function BuildGPXWaypointString(gpxWaypoint As GpxWaypoint) As String
         ' Only position, elevation and name are written. Cmt, Sym and Time are dropped, and cmt
         ' and desc are always empty.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, GPX_WAYPOINT, gpxWaypoint.Latitude, gpxWaypoint.Longitude, gpxWaypoint.Elevation, gpxWaypoint.Name)
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, GPX_WAYPOINT, gpxWaypoint.Latitude, gpxWaypoint.Longitude, gpxWaypoint.Elevation, System.Security.SecurityElement.Escape(gpxWaypoint.Name))
     End Function
 
     Private Shared Function GetXMLSafeString(ByVal str As String) As String
