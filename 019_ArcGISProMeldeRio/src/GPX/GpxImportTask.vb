@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports ArcGIS.Core.Data
 Imports ArcGIS.Core.Geometry
@@ -121,7 +122,7 @@ Public Class GpxImportTask
         Dim timeResult As DateTime
         ' TryParse uses the current culture. Empty or unparseable text gives an empty Time value
         ' instead of an exception.
-        If DateTime.TryParse(time, timeResult) Then
+        If DateTime.TryParse(time, CultureInfo.CurrentCulture, DateTimeStyles.RoundtripKind, timeResult) Then
             If _convertToLocalTime Then
                 ' ToLocalTime treats a time of Unspecified kind as UTC.
                 timeResult = timeResult.ToLocalTime
@@ -138,7 +139,7 @@ Public Class GpxImportTask
 
             ' A stored value looks like "2021 06 14 08:30:05". It fits the 255-character Time text
             ' field.
-            Return timeResult.ToString("yyyy MM dd HH:mm:ss")
+            Return timeResult.ToString("yyyy MM dd HH:mm:ss", CultureInfo.InvariantCulture)
         Else
             Return ""
         End If
@@ -258,8 +259,9 @@ Public Class GpxImportTask
             Dim iFilePath = Await iFile.GetPath
             If iFilePath = "" Then Continue For
             Dim listOfWaypoints = GpxManager.GetListOfWaypointsFromGpxFile(iFilePath)
-            ' For line or polygon output, each file's waypoints become one feature, so the file
-            ' must hold at least one waypoint.
+            If Not listOfWaypoints.Any Then Continue For
+            ' For line or polygon output, each file's waypoints become one feature, and a file
+            ' without waypoints is skipped.
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(listOfWaypoints)
                 For Each keyValuePair In result
@@ -323,11 +325,12 @@ Public Class GpxImportTask
     Private Async Function ImportTracksAsync(listOfTracks As IEnumerable(Of GpxTrack), Optional identOverride As String = Nothing) As Threading.Tasks.Task(Of Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object)))
         Dim resultCollection As New Dictionary(Of ArcGIS.Core.Geometry.Geometry, Dictionary(Of String, Object))
 
+        ' The progress bar restarts for each list of tracks and takes one step per track.
+        TaskProgress.ResetStep()
+        TaskProgress.MaxNumberOfSteps = listOfTracks.Count
+
         For Each gpxTrack In listOfTracks
-            ' The progress bar restarts for each track and takes its step count from that track's
-            ' points.
-            TaskProgress.ResetStep()
-            TaskProgress.MaxNumberOfSteps = gpxTrack.GpxPoints.Count
+            If Not gpxTrack.GpxPoints.Any Then TaskProgress.PerformStep() : Continue For
 
             If GeometryType = ArcGIS.Core.Geometry.GeometryType.Point Then
                 Dim result = Await GetListOfPointFeaturesFromListOfGpxPointsAsync(gpxTrack.GpxPoints)
