@@ -13,19 +13,29 @@ Public Class UscInnerGpxEntries
 
 
         ' Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu.
-        AddHandler Me.DataContextChanged, Sub()
+        AddHandler Me.DataContextChanged, Sub(sender As Object, e As DependencyPropertyChangedEventArgs)
                                               ' Only items present when DataContext changes are
                                               ' subscribed. Any property change on them
                                               ' re-evaluates the header.
+                                              If e.OldValue IsNot Nothing AndAlso TypeOf e.OldValue Is IEnumerable(Of CheckedItem(Of IFile)) Then
+                                                  For Each oldItem As CheckedItem(Of IFile) In DirectCast(e.OldValue, IEnumerable(Of CheckedItem(Of IFile)))
+                                                      RemoveHandler oldItem.PropertyChanged, AddressOf CheckedItem_PropertyChanged
+                                                  Next
+                                              End If
                                               If Me.DataContext IsNot Nothing AndAlso TypeOf Me.DataContext Is IEnumerable(Of CheckedItem(Of IFile)) Then
                                                   For Each checkedItem As CheckedItem(Of IFile) In DirectCast(Me.DataContext, IEnumerable(Of CheckedItem(Of IFile)))
-                                                      AddHandler checkedItem.PropertyChanged, Sub() UpdateHeaderCheckBox()
+                                                      RemoveHandler checkedItem.PropertyChanged, AddressOf CheckedItem_PropertyChanged
+                                                      AddHandler checkedItem.PropertyChanged, AddressOf CheckedItem_PropertyChanged
                                                   Next
                                               End If
                                           End Sub
         ' Sets the header's initial state once the grid has loaded.
         AddHandler dataGrid.Loaded, Sub() UpdateHeaderCheckBox()
 
+    End Sub
+
+    Private Sub CheckedItem_PropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        UpdateHeaderCheckBox()
     End Sub
 
     Private Sub UpdateHeaderCheckBox()
