@@ -29,6 +29,7 @@ Public Class ExportGSFLOGTask
     Private ReadOnly _map As Map
     Private ReadOnly _localOnly As Boolean
     Public Property UseHighPrecision As Boolean = False
+    Private _tempFolder As String
 
 
     Protected Overrides ReadOnly Property TaskDisplayName As String
@@ -76,8 +77,8 @@ Public Class ExportGSFLOGTask
                 If Not Directory.Exists(_fieldBasemapSettings.LocalCopyPath) Then
                     Throw New ApplicationException(My.Resources.ImpossibleDeTrouverLEmplacementSpécifiéPourLesCopiesLocales & vbCrLf & _fieldBasemapSettings.LocalCopyPath)
                 End If
-                If File.Exists(Path.Combine(_fieldBasemapSettings.LocalCopyPath, _outputName & ".basemap")) Then
-                    Throw New ApplicationException(My.Resources.UnFondDeCarteDuMêmeNomExisteDéjàDansLEmplacementDesCopiesLocales & vbCrLf & Path.Combine(_fieldBasemapSettings.LocalCopyPath, _outputName & ".basemap"))
+                If File.Exists(Path.Combine(_fieldBasemapSettings.LocalCopyPath, Path.GetFileName(_outputPath))) Then
+                    Throw New ApplicationException(My.Resources.UnFondDeCarteDuMêmeNomExisteDéjàDansLEmplacementDesCopiesLocales & vbCrLf & Path.Combine(_fieldBasemapSettings.LocalCopyPath, Path.GetFileName(_outputPath)))
                 End If
             End If
         End If
@@ -87,11 +88,21 @@ Public Class ExportGSFLOGTask
 
 
     Protected Overrides Sub CleanUpAfterException()
+        DeleteTempFolder()
+    End Sub
 
+    Private Sub DeleteTempFolder()
+        If _tempFolder IsNot Nothing AndAlso Directory.Exists(_tempFolder) Then
+            Try
+                Directory.Delete(_tempFolder, True)
+            Catch ex As IOException
+            End Try
+        End If
     End Sub
 
     Protected Overrides Async Function ExecuteProcessAsync() As Task
         Dim tempFolder As String = FileHelper.File.CreateUniqueTempFolder()
+        _tempFolder = tempFolder
         Dim gpkgPath As String = IO.Path.Combine(tempFolder, "temp.gpkg")
         Dim token As String = Nothing
         Dim UserName As String = Nothing
@@ -174,6 +185,7 @@ Public Class ExportGSFLOGTask
 
         ' The union is built from each feature class's full extent, not the selection. It is
         ' projected so bounds and center are longitude/latitude.
+        If rectangle IsNot Nothing Then
         rectangle = GeometryEngine.Instance.Project(rectangle, SpatialReferences.WGS84)
 
         metadataValues.Add(New Dictionary(Of String, Object) From {
@@ -186,6 +198,7 @@ Public Class ExportGSFLOGTask
 {"@value", String.Join(",", {rectangle.Center.X, rectangle.Center.Y}.Select(Function(d) d.ToString(System.Globalization.CultureInfo.InvariantCulture)))
 }
 })
+        End If
 
         ' UPDATE only changes rows that already exist, so name, bounds and center must already be
         ' in metadata. Alerts and date are added with INSERT instead.
@@ -210,6 +223,7 @@ Public Class ExportGSFLOGTask
             ' ------------------ CALL API ------------------
             Await PortailVALVOBEXManager.StartBasemapProcessing(token, Path.GetFileName(_outputPath), _fieldBasemapSettings?.CategoryID, _fieldBasemapSettings?.SectorID)
         End If
+        DeleteTempFolder()
 
     End Function
 
