@@ -205,12 +205,13 @@ Public Class AndroidGeogsfManager
                 adapter.FillSchema(result, SchemaType.Source)
                 Dim selectColumns = New List(Of String)()
                 For Each column As DataColumn In result.Columns
+                    Dim quotedName = """" & column.ColumnName.Replace("""", """""") & """"
                     If (column.DataType Is GetType(DateTime)) Then
                         selectColumns.Add(String.Format(
                                       "CASE WHEN date({0}, 'unixepoch') IS NULL THEN {0} ELSE date({0}, 'unixepoch') END " &
-                                      " AS {0}", column.ColumnName))
+                                      " AS {0}", quotedName))
                     Else
-                        selectColumns.Add(column.ColumnName)
+                        selectColumns.Add(quotedName)
                     End If
                 Next
                 ' The query is rebuilt after FillSchema so that DateTime columns holding Unix
