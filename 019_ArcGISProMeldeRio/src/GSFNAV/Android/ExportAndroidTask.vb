@@ -13,6 +13,7 @@ Imports ArcGISPro_MeldeRio.FileHelper
 Imports ArcGISPro_MeldeRio.Processing
 Imports ArcGISPro_MeldeRio.Toolbox
 Imports System.IO.Compression
+Imports System.Globalization
 
 Namespace GSFNAV.Android
 Public Class ExportAndroidTask
@@ -226,6 +227,7 @@ Public Class ExportAndroidTask
             ' CIM alpha is a percentage, so a transparency of 30 gives alpha 70.
             color.Alpha = 100 - layer.FeatureLayer.Transparency
             renderer.Symbol.Symbol.SetColor(color)
+            layer.FeatureLayer.SetRenderer(renderer)
         Next
 
         ' Template layers are added after the removal pass so they are not stripped from the map.
@@ -244,7 +246,7 @@ Public Class ExportAndroidTask
         Dim currentMapExtent As Envelope = _map.CalculateFullExtent()
 
         'Envelope for the extent where the mobile map will work.
-        Dim extent As String = currentMapExtent.XMin.ToString & " " & currentMapExtent.YMin.ToString & " " & currentMapExtent.XMax.ToString & " " & currentMapExtent.YMax.ToString
+        Dim extent As String = currentMapExtent.XMin.ToString(CultureInfo.InvariantCulture) & " " & currentMapExtent.YMin.ToString(CultureInfo.InvariantCulture) & " " & currentMapExtent.XMax.ToString(CultureInfo.InvariantCulture) & " " & currentMapExtent.YMax.ToString(CultureInfo.InvariantCulture)
 
 
         ' Arguments are positional for CreateMobileMapPackage. "SELECT" keeps whole features that
