@@ -61,7 +61,8 @@ Public Class SplitRasterTask : Inherits ProcessingTask
         ' The tiles are written in _projection through the geoprocessing output coordinate system,
         ' not in the raster's own system.
         Dim environment = Geoprocessing.MakeEnvironmentArray(
-            outputCoordinateSystem:=_projection)
+            outputCoordinateSystem:=_projection,
+            extent:=_extent)
 
         ' The tiles are added to the active map and project items are refreshed once the tool
         ' finishes.
