@@ -55,7 +55,7 @@ Public Class WndSplitRaster
             Throw New ApplicationException(My.Resources.RasterNonSupportéSeulementLesRastersAvecBandes8BitEt16BitSontSupportés)
         End If
 
-        If Path.GetExtension(layer.GetPath().AbsolutePath) = ".ecw" Then
+        If String.Equals(Path.GetExtension(layer.GetPath().AbsolutePath), ".ecw", StringComparison.OrdinalIgnoreCase) Then
             Throw New ApplicationException(My.Resources.LesFichersECWNeSontPasSupportésEnCeMoment)
         End If
 
