@@ -115,8 +115,8 @@ Namespace GSFNAV.Raster
                                                              mapExtent.SpatialReference)
 
 
-            ' if the common extent is null the map view lies outside the Raster
-            If rasterIntersect Is Nothing Then
+            ' if the common extent is null or empty the map view lies outside the Raster
+            If rasterIntersect Is Nothing OrElse rasterIntersect_xLeft >= rasterIntersect_xRight OrElse rasterIntersect_xBottom >= rasterIntersect_xTop Then
                 'show the user there are no overlaps between the mapview an the layer extents
                 Return 0
             End If
@@ -176,9 +176,9 @@ Namespace GSFNAV.Raster
 
                                          left += TILE_SIZE * cellSize
 
-                                         ' Past the right edge, the scan wraps to the left side of
+                                         ' At or past the right edge, the scan wraps to the left side of
                                          ' the next row up.
-                                         If left > rasterIntersect.XMax Then
+                                         If left >= rasterIntersect.XMax Then
                                              left = rasterIntersect.XMin
                                              BOTTOM += TILE_SIZE * cellSize
 
@@ -276,9 +276,9 @@ Namespace GSFNAV.Raster
 
             Dim extension As String = IO.Path.GetExtension(tilesOutputPath)
             Dim tileFormatRASTER As String
-            ' Only ".jpg" and ".JPG" give JPEG tiles; any other extension, including ".jpeg" or
-            ' ".Jpg", gives PNG.
-            If extension = ".jpg" Or extension = ".JPG" Then
+            ' Only ".jpg" and ".jpeg", in any letter case, give JPEG tiles; any other extension
+            ' gives PNG.
+            If extension.Equals(".jpg", StringComparison.OrdinalIgnoreCase) OrElse extension.Equals(".jpeg", StringComparison.OrdinalIgnoreCase) Then
                 tileFormatRASTER = "JPEG"
             Else
                 tileFormatRASTER = "PNG"
@@ -291,7 +291,7 @@ Namespace GSFNAV.Raster
             Dim unitsoftileoverlap As String = "PIXELS"
             ' Tiling starts at the lower-left corner of the raster/view overlap, the same corner
             ' the preview grid starts from, so the written tiles match the outlined squares.
-            Dim ORIGIN As String = rasterIntersect.XMin & " " & rasterIntersect.YMin
+            Dim ORIGIN As String = rasterIntersect.XMin.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & rasterIntersect.YMin.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Dim extenttype As String = "EXTENT"
 
 
