@@ -55,6 +55,16 @@ Namespace GSFNAV.Windows
 
         End Sub
 
+        Private Shared Function ToFeatureList(cursor As RowCursor) As List(Of Feature)
+            Dim features As New List(Of Feature)
+            Using cursor
+                While cursor.MoveNext
+                    features.Add(DirectCast(cursor.Current, Feature))
+                End While
+            End Using
+            Return features
+        End Function
+
         Protected Overrides Async Function ExecuteProcessAsync() As Task
 
             TaskProgress.SetIndeterminate()
@@ -82,12 +92,13 @@ Namespace GSFNAV.Windows
                     ' Selection and table access go through QueuedTask.Run, the ArcGIS Pro worker
                     ' thread these layer calls are made on.
                     Await QueuedTask.Run(Sub()
-                                             featuresEnumerator = _featureLayer.GetSelection.GetObjectIDs
+                                             featuresEnumerator = ToFeatureList(_featureLayer.GetSelection.Search(Nothing, False))
                                              nbOfRows = _featureLayer.GetSelection.GetCount
                                          End Sub)
                 Else
                     Await QueuedTask.Run(Sub()
                                              _featureLayer.Select(New QueryFilter)
+                                             featuresEnumerator = ToFeatureList(_featureLayer.GetTable.Search(New QueryFilter, False))
                                              nbOfRows = _featureLayer.GetTable.GetCount
                                          End Sub)
                 End If
@@ -100,8 +111,18 @@ Namespace GSFNAV.Windows
                     TaskProgress.CancellationTokenSource.Token.ThrowIfCancellationRequested()
 
                     Dim dr As DataRow = dt.NewRow
+                    Dim wkid As Integer = 0
+                    Dim renderer As CIMRenderer = Nothing
+                    Dim geometryJson As String = Nothing
+                    Dim objectId As Long = 0
+                    Await QueuedTask.Run(Sub()
+                                             wkid = _featureLayer.GetSpatialReference.Wkid
+                                             renderer = _featureLayer.GetRenderer()
+                                             geometryJson = feature.GetShape.ToJson(False)
+                                             objectId = feature.GetObjectID
+                                         End Sub)
                     dr("layer") = _featureLayer.Name
-                    dr("valvobex_prj_wkid") = _featureLayer.GetSpatialReference.Wkid
+                    dr("valvobex_prj_wkid") = wkid
                     ' Any shape type other than point, polyline or polygon, such as multipoint, is
                     ' written as an empty string.
                     Dim valvobexGeometryType As String = ""
@@ -113,8 +134,8 @@ Namespace GSFNAV.Windows
                         valvobexGeometryType = "POLYGON"
                     End If
                     dr("valvobex_geometry_type") = valvobexGeometryType
-                    dr("valvobex_geometry_json") = feature.GetShape.ToJson(False)
-                    dr("valvobex_objectid") = feature.GetObjectID
+                    dr("valvobex_geometry_json") = geometryJson
+                    dr("valvobex_objectid") = objectId
                     ' Photos and audio are always written empty here.
                     dr("valvobex_photos") = ""
                     dr("valvobex_audio") = ""
@@ -122,11 +143,11 @@ Namespace GSFNAV.Windows
                     ' Only simple and unique-value renderers yield a colour label. For a
                     ' unique-value renderer the default symbol is used, so every feature gets the
                     ' same label whatever its value; other renderers leave COULEUR empty.
-                    If TypeOf _featureLayer.GetRenderer() Is CIMSimpleRenderer Then
-                        Dim sr As CIMSimpleRenderer = _featureLayer.GetRenderer()
+                    If TypeOf renderer Is CIMSimpleRenderer Then
+                        Dim sr As CIMSimpleRenderer = renderer
                         dr("COULEUR") = (Await GSFNAVWindows.GetBestSymbolFromRuntimeSymbol(sr.Symbol.Symbol, _featureLayer.ShapeType)).Label
-                    ElseIf TypeOf _featureLayer.GetRenderer() Is CIMUniqueValueRenderer Then
-                        Dim uvr As CIMUniqueValueRenderer = _featureLayer.GetRenderer()
+                    ElseIf TypeOf renderer Is CIMUniqueValueRenderer Then
+                        Dim uvr As CIMUniqueValueRenderer = renderer
                         dr("COULEUR") = (Await GSFNAVWindows.GetBestSymbolFromRuntimeSymbol(uvr.DefaultSymbol.Symbol, _featureLayer.ShapeType)).Label
                     Else
                         dr("COULEUR") = ""
