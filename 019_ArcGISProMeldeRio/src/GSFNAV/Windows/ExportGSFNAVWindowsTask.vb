@@ -159,6 +159,7 @@ Namespace GSFNAV.Windows
                         'Prepare with parameters to insert values
                         Dim labelAsString = If(TypeOf entry.LabelEntry Is FieldLabelEntry, CType(entry.LabelEntry, FieldLabelEntry).Label, "")
 
+                        Using searchCursor
                         While searchCursor.MoveNext()
                             Using command = New SQLiteCommand($"INSERT INTO {targetTable} (geometry, COULEUR, ident) VALUES (@geometry,@COULEUR,@ident)", transaction.Connection, transaction)
                                 'Add parameters
@@ -167,7 +168,7 @@ Namespace GSFNAV.Windows
                                 Dim identParam As SQLiteParameter = command.Parameters.Add("@ident", DbType.String)
 
                                 'Get the geometry and reproject it to the requested spatial reference
-                                Dim currentFeature As Feature = CType(searchCursor.Current, Feature)
+                                Using currentFeature As Feature = CType(searchCursor.Current, Feature)
                                 Dim featureGeometry As ArcGIS.Core.Geometry.Geometry = currentFeature.GetShape()
                                 ' Projection runs only when the WKIDs differ. Features already in
                                 ' the output WKID are written unchanged.
@@ -232,8 +233,10 @@ Namespace GSFNAV.Windows
 
                                 'Execute insert
                                 Await command.ExecuteNonQueryAsync()
+                                End Using
                             End Using
                         End While
+                        End Using
 
                         If invalidGeometryCount > 0 Then
                             _invalidGeometries.Add(New KeyValuePair(Of String, Integer)(entry.Name, invalidGeometryCount))
@@ -258,7 +261,7 @@ Namespace GSFNAV.Windows
                     .CreateNoWindow = True,
                     .WorkingDirectory = FileHelper.File.TempFolderPath
             }
-            Dim exportProcess As New Process
+            Using exportProcess As New Process
             exportProcess.StartInfo = startInfo
             exportProcess.EnableRaisingEvents = True
 
@@ -283,13 +286,15 @@ Namespace GSFNAV.Windows
             ' Standard output is drained asynchronously, so the child does not block on a full
             ' output pipe while this thread waits for it to exit.
             exportProcess.BeginOutputReadLine()
+            Dim errReadTask = exportProcess.StandardError.ReadToEndAsync()
             exportProcess.WaitForExit()
 
             ' Any text on standard error counts as a failure, even if the process exited normally.
-            Dim err = exportProcess.StandardError.ReadToEnd()
+            Dim err = Await errReadTask
             If err IsNot Nothing AndAlso err <> "" Then
                 Throw New Exception(err)
             End If
+            End Using
 
             ' After a kill, this stops the partial result from being copied to the destination.
             If TaskProgress.CancellationTokenSource?.IsCancellationRequested Then Throw New OperationCanceledException()
