@@ -76,8 +76,8 @@ Public Class GSFNAVWindowsLayerEntry
         ' in the list and is always available as the fallback.
         LabelEntries.Add(noneEntry)
         ' This task is not awaited, so the constructor returns before the field entries exist and
-        ' before LabelEntry is chosen. Until then LabelEntry is Nothing. The result is written to
-        ' the backing field, so no PropertyChanged is raised for LabelEntry.
+        ' before LabelEntry is chosen. Until then LabelEntry is Nothing. The result is set through
+        ' the LabelEntry property, so PropertyChanged is raised for LabelEntry.
         QueuedTask.Run(Sub()
 
                            fields = GetFieldsForLabel(Me.FeatureLayer, Nothing)
@@ -113,11 +113,11 @@ Public Class GSFNAVWindowsLayerEntry
                                ' An empty value, or a name that is not among the label fields,
                                ' leaves _labelEntry as Nothing, and the none entry is used below.
                                If Not labelValue = "" Then
-                                   Me._labelEntry = Me._labelEntries.OfType(Of FieldLabelEntry).FirstOrDefault(Function(entry) entry.Label = labelValue)
+                                   Me.LabelEntry = Me._labelEntries.OfType(Of FieldLabelEntry).FirstOrDefault(Function(entry) entry.Label = labelValue)
                                End If
                            End If
                            If Me._labelEntry Is Nothing Then
-                               Me._labelEntry = noneEntry
+                               Me.LabelEntry = noneEntry
                            End If
                        End Sub)
 
