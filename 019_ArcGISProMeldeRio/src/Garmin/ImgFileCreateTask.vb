@@ -61,7 +61,7 @@ Public Class ImgFileCreateTask
         startInfo.CreateNoWindow = True
         startInfo.WorkingDirectory = FileHelper.File.TempFolderPath
 
-        Dim procGFM = New Process 'We'll store a new process in PROCESS variable
+        Using procGFM = New Process 'We'll store a new process in PROCESS variable
         procGFM.StartInfo = startInfo 'The StartInfo used for that process is the one defined above
         procGFM.EnableRaisingEvents = True 'Enables raising events for this process
 
@@ -89,12 +89,13 @@ Public Class ImgFileCreateTask
 
 
         procGFM.BeginOutputReadLine()
+        Dim errorTask As Task(Of String) = procGFM.StandardError.ReadToEndAsync()
         procGFM.WaitForExit() 'The current task will wait (freeze) here while the process is running (and not exited) 
 
         ' Throwing here on cancel means a killed run is reported as a cancellation, not as an
         ' error from its stderr text.
         TaskProgress.CancellationTokenSource?.Token.ThrowIfCancellationRequested()
-        Dim consoleLines As String = procGFM.StandardError.ReadToEnd
+        Dim consoleLines As String = errorTask.Result
         ' Any text on stderr counts as failure, including warnings.
         If Not consoleLines Is Nothing AndAlso consoleLines <> "" Then
             Throw New Exception(consoleLines)
@@ -102,6 +103,7 @@ Public Class ImgFileCreateTask
         ' A new delegate to the same method compares equal, so this removes the handler added
         ' above.
         RemoveHandler procGFM.OutputDataReceived, New DataReceivedEventHandler(AddressOf DataReceived)
+        End Using
         Return Task.CompletedTask
     End Function
 
