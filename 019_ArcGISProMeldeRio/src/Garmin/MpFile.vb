@@ -114,7 +114,7 @@ Public Class MpFile
         If PolylineShapefilePath <> "" Then
             s &= "[SHP]" & vbCrLf
             ' The path goes in without its extension, so C:\data\roads.shp becomes C:\data\roads.
-            s &= "Name=" & PolylineShapefilePath.Replace(".shp", "") & vbCrLf
+            s &= "Name=" & If(PolylineShapefilePath.EndsWith(".shp", StringComparison.OrdinalIgnoreCase), PolylineShapefilePath.Substring(0, PolylineShapefilePath.Length - 4), PolylineShapefilePath) & vbCrLf
             s &= "Type=64" & vbCrLf
             s &= "LabelField=Label" & vbCrLf
             s &= "TypeField=Type" & vbCrLf
@@ -126,7 +126,7 @@ Public Class MpFile
         If PolygonShapefilePath <> "" Then
 
             s &= "[SHP]" & vbCrLf
-            s &= "Name=" & PolygonShapefilePath.Replace(".shp", "") & vbCrLf
+            s &= "Name=" & If(PolygonShapefilePath.EndsWith(".shp", StringComparison.OrdinalIgnoreCase), PolygonShapefilePath.Substring(0, PolygonShapefilePath.Length - 4), PolygonShapefilePath) & vbCrLf
             s &= "Type=128" & vbCrLf
             s &= "labelField=Label" & vbCrLf
             s &= "typeField=Type" & vbCrLf
@@ -136,7 +136,7 @@ Public Class MpFile
         End If
         If PointShapefilePath <> "" Then
             s &= "[SHP]" & vbCrLf
-            s &= "Name=" & PointShapefilePath.Replace(".shp", "") & vbCrLf
+            s &= "Name=" & If(PointShapefilePath.EndsWith(".shp", StringComparison.OrdinalIgnoreCase), PointShapefilePath.Substring(0, PointShapefilePath.Length - 4), PointShapefilePath) & vbCrLf
             s &= "Type=16" & vbCrLf
             s &= "labelField=Label" & vbCrLf
             s &= "typeField=Type" & vbCrLf
