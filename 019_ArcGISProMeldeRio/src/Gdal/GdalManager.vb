@@ -52,14 +52,15 @@ Public Class GdalManager
         asyncThread = New Thread(
             Sub()
                 Try
-                    Dim currentProcess As Process = System.Diagnostics.Process.GetProcessById(processId)
-                    While Not currentProcess.HasExited
-                        If cancellationToken.IsCancellationRequested Then
-                            currentProcess.Kill()
-                            Exit Sub
-                        End If
-                        Thread.Sleep(100)
-                    End While
+                    Using currentProcess As Process = System.Diagnostics.Process.GetProcessById(processId)
+                        While Not currentProcess.HasExited
+                            If cancellationToken.IsCancellationRequested Then
+                                currentProcess.Kill()
+                                Exit Sub
+                            End If
+                            Thread.Sleep(100)
+                        End While
+                    End Using
                 Catch ex As Exception
                     ' if an Exception is thrown tryng to find the process by ID, then the process has probably exited
                 End Try
@@ -70,8 +71,9 @@ Public Class GdalManager
         ' attached here, so those lines are discarded.
         wrapperProcess.BeginOutputReadLine()
 
-        wrapperProcess.WaitForExit()
         processDescription = wrapperProcess.StandardError.ReadToEnd().Trim()
+        wrapperProcess.WaitForExit()
+        wrapperProcess.Dispose()
 
         If processDescription IsNot Nothing AndAlso processDescription <> "" Then
             Dim response As String() = processDescription.Split(vbNewLine)
@@ -158,8 +160,9 @@ Public Class GdalManager
         asyncThread.Start()
         wrapperProcess.BeginOutputReadLine()
 
-        wrapperProcess.WaitForExit()
         processDescription = wrapperProcess.StandardError.ReadToEnd().Trim()
+        wrapperProcess.WaitForExit()
+        wrapperProcess.Dispose()
 
         If processDescription IsNot Nothing AndAlso processDescription <> "" Then
             Dim response As String() = processDescription.Split(vbNewLine)
