@@ -194,7 +194,7 @@ Public Class ChangeGeometryType
                 AddFeatureFromPoints(group, pointList, queue)
             Next
             '-------------------------------------Polyline points to Polygon Feature Class-------------------
-        ElseIf CType(InputFeatureLayer, BasicFeatureLayer).ShapeType = esriGeometryType.esriGeometryPolyline AndAlso _groupByField IsNot Nothing Then
+        ElseIf CType(InputFeatureLayer, BasicFeatureLayer).ShapeType = esriGeometryType.esriGeometryPolyline AndAlso _groupByField IsNot Nothing AndAlso OutputGeometry.CIMGeometry = esriGeometryType.esriGeometryPolygon Then
             '' Works if the attributes to aggregate by are the same for all ListOfPoints
             Dim uniqueGroups As IEnumerable(Of IGrouping(Of Object, Feature)) = features.GroupBy(Function(x) x(_groupByField))
 
