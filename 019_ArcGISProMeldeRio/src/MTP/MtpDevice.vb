@@ -34,7 +34,7 @@ Namespace MTP
 
                     Dim deviceRegistryPath = $"SYSTEM\CurrentControlSet\Enum\{vidPid}\{serialNumber}\{length}"
 
-                    Dim deviceKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(deviceRegistryPath)
+                    Using deviceKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(deviceRegistryPath)
                     If deviceKey IsNot Nothing Then
                         Dim friendlyName = deviceKey.GetValue("FriendlyName")
                         If friendlyName IsNot Nothing Then
@@ -46,6 +46,7 @@ Namespace MTP
                             Return deviceDesc.ToString()
                         End If
                     End If
+                    End Using
                 End If
 
                 ' With no registry key or no value, or on any exception, the name is empty rather
