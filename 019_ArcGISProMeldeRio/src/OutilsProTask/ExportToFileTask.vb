@@ -31,6 +31,7 @@ Public Class ExportToFileTask
         Me.outputFilename = outputFilename
 
         _useSelection = useSelection
+        _noUnderscore = noUnderscoreFirstChar
 
     End Sub
 
