@@ -155,8 +155,9 @@ Namespace Processing
         Public Sub ResetStep()
             CurrentProgress = 0
             ' Bypasses the change filter in ReportProgress and sends 0 directly; the remembered
-            ' percentage is left unchanged.
-            Progress.Report(New TaskInfo(0, Status, CInt(CurrentSubProgress), _subStatus))
+            ' percentage is set to 0 to match.
+            _lastPercentage = 0
+            Progress.Report(New TaskInfo(0, Status, CInt(CurrentSubProgress / If(MaxNumberOfSubSteps = 0, 100, MaxNumberOfSubSteps) * 100), _subStatus))
         End Sub
         Public Sub PerformSubStep()
             Interlocked.Increment(CurrentSubProgress)
@@ -195,8 +196,9 @@ Namespace Processing
             Me.ExistingProgress = progress
             Me.ExistingCancellationTokenSource = cancellationTokenSource
             If Status <> "" Then
-                ' Reassigning SubStatus reruns ReportProgress, now through the supplied sink; it
-                ' still sends only if something differs from the last report.
+                ' Reassigning SubStatus reruns ReportProgress, now through the supplied sink; the
+                ' remembered percentage is cleared first so that it sends.
+                _lastPercentage = -1
                 SubStatus = SubStatus
             End If
 
