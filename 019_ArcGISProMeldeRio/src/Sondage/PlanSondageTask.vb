@@ -152,7 +152,7 @@ Namespace Sondage
 				' The error graphics layer is created once and then reused for every stand flagged
 				' during this task.
 				If _currentPreviewGraphics Is Nothing Then
-					_currentPreviewGraphics = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(New GraphicsLayerCreationParams() With {.Name = "GraphicsErreur"}, MapView.Active.Map)
+					_currentPreviewGraphics = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(New GraphicsLayerCreationParams() With {.Name = "GraphicsErreur"}, Map)
 				End If
 
 				_errorMarkerSymbol = SymbolFactory.Instance.ConstructPointSymbol(ColorFactory.Instance.RedRGB, 12, SimpleMarkerStyle.X)
@@ -377,24 +377,31 @@ Namespace Sondage
 			End If
 
 			Dim peuplementRows As New List(Of Row)
-			Dim peuplementRowCursor = _planSondageTaskParameters.PeuplementLayer.GetTable.Search(peuplementQueryFilter)
-			While peuplementRowCursor.MoveNext
-				peuplementRows.Add(peuplementRowCursor.Current)
-			End While
+			Try
+				Using peuplementRowCursor = _planSondageTaskParameters.PeuplementLayer.GetTable.Search(peuplementQueryFilter, False)
+					While peuplementRowCursor.MoveNext
+						peuplementRows.Add(peuplementRowCursor.Current)
+					End While
+				End Using
 
-			If _planSondageTaskParameters.GroupByPeuplementFieldName <> "" Then
-				Dim indexOfGroupByField As Integer = peuplementRows.FirstOrDefault.FindField(_planSondageTaskParameters.GroupByPeuplementFieldName)
+				If _planSondageTaskParameters.GroupByPeuplementFieldName <> "" AndAlso peuplementRows.Count > 0 Then
+					Dim indexOfGroupByField As Integer = peuplementRows.FirstOrDefault.FindField(_planSondageTaskParameters.GroupByPeuplementFieldName)
 
-				' Rows that share a value in the grouping field are merged into one polygon, so
-				' each group gets one grid and one target.
-				For Each group In peuplementRows.GroupBy(Function(feature) DirectCast(feature, Feature)(indexOfGroupByField))
-					listOfPolygons.Add(GeometryEngine.Instance.Union(group.Select(Function(f) DirectCast(f, Feature).GetShape)))
+					' Rows that share a value in the grouping field are merged into one polygon, so
+					' each group gets one grid and one target.
+					For Each group In peuplementRows.GroupBy(Function(feature) DirectCast(feature, Feature)(indexOfGroupByField))
+						listOfPolygons.Add(GeometryEngine.Instance.Union(group.Select(Function(f) DirectCast(f, Feature).GetShape)))
+					Next
+				Else
+					For Each feature As Feature In peuplementRows.Cast(Of Feature)
+						listOfPolygons.Add(DirectCast(feature.GetShape(), Polygon))
+					Next
+				End If
+			Finally
+				For Each peuplementRow As Row In peuplementRows
+					peuplementRow.Dispose()
 				Next
-			Else
-				For Each feature As Feature In peuplementRows.Cast(Of Feature)
-					listOfPolygons.Add(DirectCast(feature.GetShape(), Polygon))
-				Next
-			End If
+			End Try
 
 			'Buffer
 			If _planSondageTaskParameters.BufferWidth <> 0 Then
