@@ -268,7 +268,7 @@ Public Class WndImportVALVOBEXMobile : Inherits CustomProWindow : Implements INo
 
                 Dim parameters As ImportAndroidTaskParameters
 
-                If radFichiers.IsChecked Then
+                If radFichiers.IsChecked OrElse radCloud.IsChecked Then
                     parameters = New ImportAndroidTaskFileParameters(p, "", "", "")
                 Else
                     parameters = New ImportAndroidTaskMtpParameters(p, SelectedMtpDrive, False, False, "")
