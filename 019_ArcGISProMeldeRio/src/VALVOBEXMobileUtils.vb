@@ -308,7 +308,8 @@ Public Class MobileFileEntry
         Try
             localPath = Await File.GetPath()
         Catch ex As Exception
-            FileError = ""
+            FileError = ex.Message
+            IsChecked = False
             Exit Sub
         End Try
 
