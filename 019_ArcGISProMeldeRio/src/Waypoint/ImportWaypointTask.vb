@@ -181,8 +181,8 @@ Public Class ImportWaypointTask
             _map.RemoveLayer(importedLayer)
         Next
 
-        Dim tempGeodatabase = New Geodatabase(New FileGeodatabaseConnectionPath(New Uri(tempGdb)))
-        Dim waypointTable = tempGeodatabase.OpenQueryTable(New QueryTableDescription(New QueryDef With {.Tables = destinationTableName}))
+        Using tempGeodatabase = New Geodatabase(New FileGeodatabaseConnectionPath(New Uri(tempGdb)))
+        Using waypointTable = tempGeodatabase.OpenQueryTable(New QueryTableDescription(New QueryDef With {.Tables = destinationTableName}))
 
         Dim geometryFieldName As String
         Using outputFeatureClassDefinition = OutputFeatureClass.GetDefinition()
@@ -238,7 +238,7 @@ Public Class ImportWaypointTask
                 'filter by date
                 If _lowerDate IsNot Nothing AndAlso _upperDate IsNot Nothing Then
                     Dim waypointSelected As DateTime
-                    Dim waypointDate = If(outputFeature("Time_"), "")
+                    Dim waypointDate = If(If(outputFeature.ContainsKey("Time_"), outputFeature("Time_"), Nothing), "")
                     ' TryParse uses the current culture, so the same time text can parse
                     ' differently on machines with other regional settings.
                     If Not DateTime.TryParse(waypointDate.ToString, waypointSelected) Then Continue While
@@ -251,6 +251,8 @@ Public Class ImportWaypointTask
                 outputFeature(geometryFieldName) = sampleFeature.GetShape
                 outputFeatures.Enqueue(outputFeature)
             End While
+        End Using
+        End Using
         End Using
     End Function
 End Class
