@@ -111,12 +111,14 @@ Public Class WndConfig
         My.Settings.FieldArea = txtAreaField.Text
         My.Settings.FieldPerimeter = txtPerimeter.Text
         My.Settings.FieldLength = txtLength.Text
-        My.Settings.FieldAreaLen = Convert.ToInt32(txtAreaLen.Text)
-        My.Settings.FieldPerimeterLen = Convert.ToInt32(txtPerimeterLen.Text)
-        My.Settings.FieldLengthLen = Convert.ToInt32(txtLengthLen.Text)
-        My.Settings.FieldAreaPreci = Convert.ToInt32(txtAreaPreci.Text)
-        My.Settings.FieldPerimeterPreci = Convert.ToInt32(txtPerimeterPreci.Text)
-        My.Settings.FieldLengthPreci = Convert.ToInt32(txtLengthPreci.Text)
+        ' A length or precision box emptied on lost focus (invalid value) keeps its saved value.
+        Dim value As Integer
+        If Integer.TryParse(txtAreaLen.Text, value) Then My.Settings.FieldAreaLen = value
+        If Integer.TryParse(txtPerimeterLen.Text, value) Then My.Settings.FieldPerimeterLen = value
+        If Integer.TryParse(txtLengthLen.Text, value) Then My.Settings.FieldLengthLen = value
+        If Integer.TryParse(txtAreaPreci.Text, value) Then My.Settings.FieldAreaPreci = value
+        If Integer.TryParse(txtPerimeterPreci.Text, value) Then My.Settings.FieldPerimeterPreci = value
+        If Integer.TryParse(txtLengthPreci.Text, value) Then My.Settings.FieldLengthPreci = value
     End Sub
     ''' <summary>
     ''' Permet de spécifier à l'utilisateur que l'activation de requête par définition affecte les performances
