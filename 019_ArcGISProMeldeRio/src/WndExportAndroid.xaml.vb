@@ -57,7 +57,7 @@ Public Class WndExportAndroid
         ' dispatcher until IsLoaded is true.
         If Not Me.IsLoaded Then
             ' Avoid because combo not initialised
-            Me.Dispatcher.BeginInvoke(
+            Me.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background,
                     Sub()
                         RadMTP_Checked(sender, e)
                     End Sub)
@@ -195,6 +195,7 @@ Public Class WndExportAndroid
         ' SaveAsAsync at the copy step makes the temp copy the current project, so the
         ' original path is kept here for the reopen in Finally.
         currentAprxProject = Project.Current.Path
+        Dim copySaved As Boolean = False
 
         ' The output path is saved to settings before validation, so it is kept even if
         ' validation fails.
@@ -221,6 +222,7 @@ Public Class WndExportAndroid
 
             ' Create a copy of the aprx in the temp folder
             Await SaveDocumentAsCopyAsync(tempPath)
+            copySaved = True
 
             ' Get the layers to export
             Dim visibleLayers As List(Of GSFNAV.Android.AndroidLayer) = _listOfLayers.Where(Function(l) l.IsExported).ToList()
@@ -281,10 +283,12 @@ Public Class WndExportAndroid
         Finally
             ' Clearing the dirty flag keeps the temp copy from prompting to save when the
             ' original project is reopened below.
-            Project.Current.SetDirty(False)
-            ' Project.Current is the temp copy at this point, so its path is dropped from the
-            ' recent project list.
-            Project.RemoveRecentProject(Project.Current.Path)
+            If copySaved Then
+                Project.Current.SetDirty(False)
+                ' Project.Current is the temp copy at this point, so its path is dropped from the
+                ' recent project list.
+                Project.RemoveRecentProject(Project.Current.Path)
+            End If
 
             ' Suppress the temp folder
             Try
@@ -295,7 +299,9 @@ Public Class WndExportAndroid
                 'Do nothing
             End Try
 
-            ArcGIS.Desktop.Core.Project.OpenAsync(currentAprxProject)
+            If copySaved Then
+                ArcGIS.Desktop.Core.Project.OpenAsync(currentAprxProject)
+            End If
 
             Me.IsEnabled = True
 
