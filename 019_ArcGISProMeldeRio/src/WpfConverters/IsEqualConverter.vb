@@ -19,8 +19,9 @@ Namespace WpfConverters
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements Windows.Data.IValueConverter.ConvertBack
-            ' Returns the parameter whatever the incoming value is.
-            Return parameter
+            ' Returns the parameter when the incoming value is true; otherwise the source is left as it is.
+            If TypeOf value Is Boolean AndAlso CBool(value) Then Return parameter
+            Return Windows.Data.Binding.DoNothing
         End Function
         Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As Globalization.CultureInfo) As Object() Implements Windows.Data.IMultiValueConverter.ConvertBack
             Throw New NotSupportedException()
