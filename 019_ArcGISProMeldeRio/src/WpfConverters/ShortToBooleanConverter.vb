@@ -28,7 +28,7 @@ Namespace WpfConverters
 
             ' Only a value equal to 1 maps to true. Any other value, such as 0 or 2, maps to
             ' false.
-            Return value.Equals(1)
+            Return value.Equals(1S)
         End Function
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) _
@@ -36,7 +36,7 @@ Namespace WpfConverters
             Implements IValueConverter.ConvertBack
 
             ' Writes back 1 for true and 0 for false.
-            Return If(CBool(value), 1, 0)
+            Return If(CBool(value), 1S, 0S)
         End Function
     End Class
 End Namespace
