@@ -117,6 +117,7 @@ Public Class ProximiteIntraGeometrieTask
         ' Duplicates are removed by exact X/Y equality, keeping the first point. Points that
         ' differ only slightly are all kept.
         points = points.GroupBy(Function(x) New With {Key x.X, Key x.Y}).Select(Function(x) x.First).ToList
+        TaskProgress.MaxNumberOfSteps = points.Count
         For Each location As MapPoint In points.Select(Function(p) p.ToMapPoint(currentSpatRef))
             If _showErrorsAsGraphics Then
                 Dim pointGraphic = New CIMPointGraphic With {.Symbol = ZALDABEXManager.GetPointSymbol.MakeSymbolReference, .Location = location}
