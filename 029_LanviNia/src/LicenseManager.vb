@@ -478,7 +478,7 @@ Public Class LicenseManager
 
         Dim allVersions As String() = Me.m_licenseManager.GetAllVersions(Me.m_licenseManager.CurrentLicense.Id())
 
-        For Each version As String In allVersions.OrderByDescending(Function(v) v)
+        For Each version As String In allVersions.OrderByDescending(Function(v) ParseVersionOrZero(v)).ThenByDescending(Function(v) v)
             ' If version is greater than the application Version then look for a new version of the application available
             If IsGreaterThanCurrentVersion(version) Then
                 Dim installationFile As LicenseSpring.InstallationFile = Me.m_licenseManager.GetInstallationFile(Me.m_licenseManager.CurrentLicense.Id(), New LicenseSpring.InstallationFileOptions(version, Nothing))
@@ -495,6 +495,14 @@ Public Class LicenseManager
             Return version > Me._applicationVersion
         End If
         Return (v > av)
+    End Function
+
+    Private Shared Function ParseVersionOrZero(version As String) As System.Version
+        Dim parsed As System.Version = Nothing
+        If System.Version.TryParse(version, parsed) Then
+            Return parsed
+        End If
+        Return New System.Version(0, 0)
     End Function
 End Class
 End Namespace
