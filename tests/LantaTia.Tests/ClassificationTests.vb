@@ -81,6 +81,66 @@ Public Class ClassificationTests
         Assert.Equal(19, rows(30)("DENSITE"))
     End Sub
 
+    ''' <summary>
+    ''' A table of fixes 150 s apart, in time order: moving 10 m a fix, then standing still.
+    ''' </summary>
+    Private Shared Function MakeTable(moving As Integer, still As Integer) As DataTable
+        Dim table As New DataTable()
+        table.Columns.Add("X_coord", GetType(Double))
+        table.Columns.Add("Y_coord", GetType(Double))
+        table.Columns.Add("Time_", GetType(String))
+        For i = 0 To moving + still - 1
+            table.Rows.Add(CDbl(Math.Min(i, moving) * 10), 0.0, Start.AddSeconds(i * 150).ToString("yyyy MM dd HH:mm:ss"))
+        Next
+        Return table
+    End Function
+
+    Private Shared Function Compute(table As DataTable, tempsPause As Double) As Global.LantaTia.LantaTia.TaskResult
+        Dim result = Global.LantaTia.LantaTia.CalculateAttributes(table, tempsPause, 1, 300)
+        Dim watch = Stopwatch.StartNew()
+        While Not result.IsCompleted AndAlso watch.Elapsed.TotalSeconds < 30
+            Thread.Sleep(20)
+        End While
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub DataTable_StopAtTheEndIsAPauseAndASecondRunUsesItsOwnSettings()
+        ' 40 moving fixes, then 20 standing still (3000 s) up to the end of the track: the last
+        ' half density window stands still too and is a pause like the rest of the stop.
+        Dim table = MakeTable(40, 20)
+        Assert.True(Compute(table, 5).IsCompleted)
+        Dim rows = table.Select("", "Time_ ASC")
+        Assert.All(rows.Skip(40), Sub(r) Assert.Equal("Pause", r("Fonction")))
+        Assert.Equal(12, rows(59)("DENSITE"))
+
+        ' Run again on the same table with a minimum pause of 60 min: the stop is too short now.
+        Assert.True(Compute(table, 60).IsCompleted)
+        Assert.All(table.Select("", "Time_ ASC").Skip(1), Sub(r) Assert.Equal("Production", r("Fonction")))
+    End Sub
+
+    <Fact>
+    Public Sub Errors_EndTheRunInsteadOfHanging()
+        ' An empty table is refused; the run still completes.
+        Assert.True(Compute(MakeTable(0, 0), 5).IsCompleted)
+
+        ' The host fails to write the first feature of a track longer than the queues between
+        ' the stages: the run ends with that error.
+        Dim gaveUp = False
+        Dim features = MakeFeatures(Enumerable.Range(0, 3000).Select(Function(i) New Object() {i * 10.0, 0.0, 150, Nothing}).ToArray)
+        Dim run = Task.Run(Sub() Global.LantaTia.LantaTia.CalculateAttributes(features.Cast(Of Object),
+                               Function(f)
+                                   Dim feature = DirectCast(f, Dictionary(Of String, Object))
+                                   Return New Global.LantaTia.PointEntry(feature("X"), feature("Y"), feature("T"), Nothing)
+                               End Function,
+                               Sub(entry, f) Throw New InvalidOperationException("Écriture refusée"),
+                               5, 1, 300, Function() gaveUp))
+        Dim finished = Task.WhenAny(run, Task.Delay(30000)).Result Is run
+        gaveUp = True
+        Assert.True(finished)
+        Assert.Equal("Écriture refusée", Assert.Throws(Of AggregateException)(Sub() run.Wait()).InnerException.Message)
+    End Sub
+
     <Fact>
     Public Sub Shake_DecidesPauseOrProductionAndGpsGapsJoinPauses()
         Dim high = Shake("10"), still = Shake("0"), unreadable = Shake("x")
@@ -98,6 +158,18 @@ Public Class ClassificationTests
                      features.Select(Function(f) If(f.ContainsKey("Fonction"), CStr(f("Fonction")), Nothing)))
         Assert.Null(features(5)("Frequence"))
         Assert.Contains("600>500", CStr(features(5)("Raison")))
+    End Sub
+
+    <Fact>
+    Public Sub Shake_EachFieldCountsOnce()
+        ' Only the sixth field (index 5) moves: 15 is under the limit of 20 at 150 s, so the
+        ' machine is paused.
+        Dim fields = Enumerable.Repeat("s:0", 15).ToArray
+        fields(5) = "s:15"
+        Dim shake = String.Join("|", fields)
+        Dim features = Classify_(Enumerable.Range(0, 8).Select(Function(i) New Object() {0.0, 0.0, If(i = 0, 0, 150), shake}).ToArray)
+        Assert.All(features.Skip(1), Sub(f) Assert.Equal("Pause", f("Fonction")))
+        Assert.Contains("(15>=20)", CStr(features(1)("Raison")))
     End Sub
 
     Private Shared Function Classify_(fixes As Object()()) As List(Of Dictionary(Of String, Object))
