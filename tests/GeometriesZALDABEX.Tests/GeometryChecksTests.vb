@@ -59,4 +59,15 @@ Public Class GeometryChecksTests
         Assert.ThrowsAny(Of OperationCanceledException)(Sub() ProximiteIntraGeometrie.GetErrorPoints(polygon, 0.5, Function(p) 1.0, cancelled.Token))
     End Sub
 
+    <Fact>
+    Public Sub ProximiteIntra_VertexVisitedTwiceKeepsTheSegmentAfterIt()
+        ' The line and the ring come back to (10,0) and go on to (0,10); the vertex (5.2,5.2) of
+        ' two later segments lies 0.28 from that segment.
+        Dim points = Pts(0, 0, 10, 0, 10, 10, 10, 0, 0, 10, 5.2, 5.2, 5.2, 20)
+        Dim line As Multipart = New Polyline(New List(Of List(Of Point)) From {points})
+        Assert.Equal({New Point(5.2, 5.2)}, ProximiteIntraGeometrie.GetErrorPoints(line, 0.5, Function(p) 1.0, CancellationToken.None))
+        Dim ring As Multipart = New Polygon(New List(Of List(Of Point)) From {points})
+        Assert.Equal({New Point(5.2, 5.2)}, ProximiteIntraGeometrie.GetErrorPoints(ring, 0.5, Function(p) 1.0, CancellationToken.None))
+    End Sub
+
 End Class
