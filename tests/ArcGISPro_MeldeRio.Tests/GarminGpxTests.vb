@@ -42,6 +42,60 @@ Public Class GarminGpxTests
     End Function
 
     <Fact>
+    Public Async Function GpxImport_WaypointsAsALine_AFileWithoutWaypointsIsSkipped() As Task
+        Dim map = NewMap()
+        Dim lines = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("reperes", GeometryType.Polyline, SpatialReferences.WGS84, New List(Of Field)), map)
+        Dim tracksOnly = IO.Path.Combine(IO.Path.GetTempPath(), "traces_seules.gpx")
+        File.WriteAllText(tracksOnly, Gpx.Replace("<wpt lat=""46.80"" lon=""-71.20""><name>Camp</name><cmt>base</cmt><sym>Flag</sym></wpt>", ""))
+        Dim waypoints = IO.Path.Combine(IO.Path.GetTempPath(), "reperes.gpx")
+        File.WriteAllText(waypoints, Gpx.Replace("</wpt>", "</wpt><wpt lat=""46.90"" lon=""-71.30""><name>Lac</name></wpt>"))
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of GPX.WndImportGpx)("ArcGISPro_MeldeRio_GarminGallery", 1)
+                       Element(Of ListBox)(wnd, "lstFiles").Items.Add(tracksOnly)
+                       Element(Of ListBox)(wnd, "lstFiles").Items.Add(waypoints)
+                       Element(Of RadioButton)(wnd, "radWaypoint").IsChecked = True
+                       Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = lines
+                       Await wnd.RunAsync()
+                   End Function)
+
+        Assert.Equal(New Object() {"Camp"}, Values(lines, "Ident"))
+        Assert.Equal(2, CType(Shapes(lines).Single(), Polyline).PointCount)
+    End Function
+
+    <Fact>
+    Public Async Function GpxImport_UtcTimesOutsideUtc_KeptAsWrittenOrConvertedToLocalTimeWhenAsked() As Task
+        Dim zone = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", "America/Toronto")
+        TimeZoneInfo.ClearCachedData()
+        Try
+            Dim map = NewMap()
+            Dim asWritten = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("utc", GeometryType.Polyline, SpatialReferences.WGS84, New List(Of Field)), map)
+            Dim local = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("locale", GeometryType.Polyline, SpatialReferences.WGS84, New List(Of Field)), map)
+            Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "sortie.gpx")
+            File.WriteAllText(path, Gpx)
+
+            Await OnUi(Async Function()
+                           For Each output In {asWritten, local}
+                               Dim wnd = Await ClickGalleryItem(Of GPX.WndImportGpx)("ArcGISPro_MeldeRio_GarminGallery", 1)
+                               Element(Of ListBox)(wnd, "lstFiles").Items.Add(path)
+                               Element(Of RadioButton)(wnd, "radTrack").IsChecked = True
+                               Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = output
+                               Element(Of CheckBox)(wnd, "chkLocalTime").IsChecked = output Is local
+                               Await wnd.RunAsync()
+                               wnd.Close()
+                           Next
+                       End Function)
+
+            Assert.Equal(New Object() {"2021 06 14 08:30:05"}, Values(asWritten, "Time"))
+            Assert.Equal(New Object() {"2021 06 14 04:30:05"}, Values(local, "Time"))
+        Finally
+            Environment.SetEnvironmentVariable("TZ", zone)
+            TimeZoneInfo.ClearCachedData()
+        End Try
+    End Function
+
+    <Fact>
     Public Async Function GarminImg_LayersWrittenAsShapefiles_CompiledIntoTheImgWithLabelsAndTypes() As Task
         Dim map = NewMap()
         Dim garminFields = {New Field("Label", FieldType.String, 50), New Field("Type", FieldType.String, 10)}

@@ -59,4 +59,34 @@ Public Class WaypointTests
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() refused.Execute())
     End Function
 
+    <Fact>
+    Public Async Function ImportWaypoints_FilteredByDate_OnlyTheWaypointsTimedInTheRange() As Task
+        Dim map = NewMap()
+        Dim waypoints = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("waypoints", GeometryType.Point, SpatialReferences.WGS84, New List(Of Field)), map)
+        Dim folder = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "waypoints_" & Guid.NewGuid().ToString("N"))).FullName
+        ' The Android file's waypoints have no time.
+        Dim android = IO.Path.Combine(folder, "abatteuse.geogsf")
+        Execute(android, "CREATE TABLE features (layer TEXT, valvobex_prj_wkid INTEGER, valvobex_geometry_type TEXT, valvobex_geometry_json TEXT, Ident TEXT, machine_name TEXT, machine_id TEXT);" &
+                         "INSERT INTO features VALUES ('waypoint', 0, 'POINT', '{""x"":-71.2,""y"":46.8,""spatialReference"":{""wkid"":4326}}', 'Pile 1', 'Abatteuse 7', 'A7')")
+        Dim windows = IO.Path.Combine(folder, "debardeur.geogsf")
+        Execute(windows, "CREATE TABLE Waypoint (Ident TEXT, CMT TEXT, X_coord REAL, Y_coord REAL, Time_ TEXT, valvobex_prj_wkid INTEGER);" &
+                         "INSERT INTO Waypoint VALUES ('Pile 2', 'sapin', -71.3, 46.9, '2024 05 02 10:00:00', 4326);" &
+                         "INSERT INTO Waypoint VALUES ('Pile 3', 'sapin', -71.4, 46.9, '2024 06 02 10:00:00', 4326)")
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndImportWaypoint)("ArcGISPro_MeldeRio_DALNORELGallery", 1)
+                       Element(Of RadioButton)(wnd, "radLocalFiles").IsChecked = True
+                       wnd.FilesToImport.Add(New CheckedItem(Of String)(android, True))
+                       wnd.FilesToImport.Add(New CheckedItem(Of String)(windows, True))
+                       Element(Of CheckBox)(wnd, "chkFilterByDate").IsChecked = True
+                       wnd.LowerDate = New DateTime(2024, 5, 1)
+                       wnd.UpperDate = New DateTime(2024, 5, 31)
+                       Dim outputs = CType(GetType(Geoprocess.UscGeoprocessingOutput).GetField("_outputs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Element(Of Geoprocess.UscGeoprocessingOutput)(wnd, "uscGeoprocessingOutput")), ComboBox)
+                       outputs.SelectedItem = outputs.Items.OfType(Of ProcessingOutputExistingLayer).Single(Function(o) o.FeatureLayer Is waypoints)
+                       Await RaiseMarkupHandler(wnd, "BtnOK_OnClick", Element(Of Button)(wnd, "btnOK"))
+                   End Function)
+
+        Assert.Equal(New Object() {"Pile 2"}, Values(waypoints, "Ident"))
+    End Function
+
 End Class
