@@ -97,4 +97,25 @@ Public Class AndroidTests
         Assert.Equal({"terrain.geo", "terrain.nav"}, Directory.GetFiles(IO.Path.Combine(storage, "ValvobexMaps")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
     End Function
 
+    <Fact>
+    Public Async Function ExportAndroidMap_NoLayerChecked_IsRefused_TheProjectKeepsItsUnsavedChanges() As Task
+        Dim map = NewMap()
+        AddLayer(map, "peuplements", GeometryType.Polygon, {New ArcGIS.Core.Data.Field("NOM", ArcGIS.Core.Data.FieldType.String, 20)}, Square(0, 0, 100))
+        Dim project = ArcGIS.Desktop.Core.Project.Current
+        project.SetDirty(True)
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndExportAndroid)("ArcGISPro_MeldeRio_GSFNAVAndroidGallery", 0)
+                       wnd.ListOfLayers.Single().IsExported = False
+                       Element(Of RadioButton)(wnd, "radFichiers").IsChecked = True
+                       Element(Of TextBox)(wnd, "TxtOutputPath").Text = IO.Path.Combine(NewFolder("android"), "carte.nav")
+                       Await Click(Element(Of Button)(wnd, "BtnOK"))
+                   End Function)
+
+        ' Refused before the project was copied: the open project is left as it was, changes unsaved.
+        Assert.Same(project, ArcGIS.Desktop.Core.Project.Current)
+        Assert.True(project.IsDirty)
+        Assert.Contains(project.Path, ArcGIS.Desktop.Core.Project.GetRecentProjects())
+    End Function
+
 End Class
