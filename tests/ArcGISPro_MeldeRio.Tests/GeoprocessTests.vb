@@ -61,6 +61,28 @@ Public Class GeoprocessTests
     End Function
 
     <Fact>
+    Public Async Function ChangeGeometryType_LinesIntoPoints_WithAGroupingField_APointForEachVertex() As Task
+        Dim map = NewMap()
+        Dim lines = AddLayer(map, "chemins", GeometryType.Polyline, {New Field("PARCELLE", FieldType.String, 10)},
+                             PolylineBuilderEx.CreatePolyline(Pts(0, 0, 10, 0, 10, 10), Projected), PolylineBuilderEx.CreatePolyline(Pts(50, 0, 60, 0), Projected))
+        SetValues(lines, "PARCELLE", "A", "A")
+        Dim points = AddLayer(map, "sommets", GeometryType.Point, New List(Of Field))
+
+        Await OnUi(Async Function()
+                       Dim wnd = Await ClickGalleryItem(Of WndChangeGeometryType)("ArcGISPro_MeldeRio_ConversionGallery", 1)
+                       Element(Of ComboBox)(wnd, "cboInput").SelectedItem = lines
+                       Element(Of ComboBox)(wnd, "cboOutput").SelectedItem = points
+                       Element(Of ComboBox)(wnd, "cboGroupBy").SelectedItem = "PARCELLE"
+                       Element(Of TextBox)(wnd, "txtMaxDistance").Text = "0"
+                       Await wnd.RunAsync()
+                   End Function)
+
+        ' Grouping joins points only: each line still gives its own vertices.
+        Assert.Equal({"A", "A", "A", "A", "A"}, Values(points, "PARCELLE"))
+        Assert.Equal({(0.0, 0.0), (10.0, 0.0), (10.0, 10.0), (50.0, 0.0), (60.0, 0.0)}, Shapes(points).Cast(Of MapPoint).Select(Function(p) (p.X, p.Y)))
+    End Function
+
+    <Fact>
     Public Async Function TransferFeatures_CopiesTheSelectedFeaturesWithTheirAttributes_IntoTheTargetLayer() As Task
         Dim map = NewMap()
         Dim source = AddLayer(map, "source", GeometryType.Polygon, {New Field("NOM", FieldType.String, 20)}, Square(0, 0, 10), Square(50, 0, 10))
