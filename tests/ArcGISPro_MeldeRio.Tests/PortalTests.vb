@@ -114,6 +114,25 @@ Public Class PortalTests
     End Function
 
     <Fact>
+    Public Async Function Tiles_ManyImagesWithoutGeoreference_TheUserIsAsked_NoStops() As Task
+        ' Enough images that their paths, which the wrapper lists on its error output, fill the pipe.
+        Dim folder = Directory.CreateDirectory(Path.Combine(NewFolder(), New String("i"c, 180))).FullName
+        Dim images = Enumerable.Range(0, 350).Select(Function(i) Path.Combine(folder, $"image_{i:0000}.asc")).ToList()
+        For Each image In images
+            File.WriteAllText(image, "ncols 2" & vbLf & "nrows 2" & vbLf & "xllcorner 0" & vbLf & "yllcorner 0" & vbLf & "cellsize 1" & vbLf & "1 2" & vbLf & "3 4" & vbLf)
+        Next
+        MessageBox.Answer = Function(text, buttons) System.Windows.MessageBoxResult.No
+        Try
+            Dim validation = Task.Run(Function() ArcGISPro_MeldeRio.Gdal.GdalManager.ValidateFilesGdalWrapper(String.Join("|", images)))
+
+            Assert.Same(validation, Await Task.WhenAny(validation, Task.Delay(TimeSpan.FromMinutes(1))))
+            Await Assert.ThrowsAsync(Of ApplicationException)(Function() validation)
+        Finally
+            MessageBox.Answer = Nothing
+        End Try
+    End Function
+
+    <Fact>
     Public Async Function CloudFiles_TheMachinesFilesListedByMachineAndGroup_Downloaded() As Task
         Servers.Portal()
         Dim folder = Directory.CreateDirectory(Path.Combine(Servers.FilesRoot, "foretsnord", "machines", "12_Abatteuse 3", "Waypoints")).FullName
