@@ -118,6 +118,7 @@ Public Class ProximiteInterGeometrieTask
         ' Points are merged only when X and Y are exactly equal, keeping the first one. Points
         ' that differ by any amount stay separate.
         listOfGeometriesZALDABEX = listOfGeometriesZALDABEX.GroupBy(Function(x) New With {Key x.X, Key x.Y}).Select(Function(x) x.First()).ToList()
+        Me.TaskProgress.MaxNumberOfSteps = listOfGeometriesZALDABEX.Count
 
         For Each geomZALDABEX In listOfGeometriesZALDABEX
             Me.TaskProgress.CancellationTokenSource?.Token.ThrowIfCancellationRequested()
