@@ -96,6 +96,7 @@ Namespace ZALDABEX
 
             Dim errorDetectedQueue As New ConcurrentQueue(Of ErrorPoint)
             Dim angleErrors As List(Of AngleInterne.AngleError) = Await GetFeatureAngleErrors(_featureLayer, _angleMin, If(TaskProgress.CancellationTokenSource?.Token, System.Threading.CancellationToken.None))
+            TaskProgress.MaxNumberOfSteps = angleErrors.Count
             If _showErrorsAsGraphics Then
                 _graphicsOverlay = LayerFactory.Instance.CreateLayer(Of GraphicsLayer)(_graphicLayerParam, MapView.Active.Map)
             End If
