@@ -44,4 +44,25 @@ Public Class ConfigTests
                    End Function)
     End Function
 
+    <Fact>
+    Public Async Function ALengthLeftEmpty_ByAnInvalidValue_KeepsItsSavedValue_TheOtherSettingsAreSaved() As Task
+        Await OnUi(Async Function()
+                       NewMap()
+                       Dim wnd = Await ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
+                       Dim length = Element(Of TextBox)(wnd, "txtAreaLen")
+                       length.Text = "douze"
+                       length.RaiseEvent(New RoutedEventArgs(System.Windows.UIElement.LostFocusEvent))
+                       Assert.Equal("", length.Text)
+                       Element(Of TextBox)(wnd, "txtAreaField").Text = "SUP_HA"
+                       Await Click(Element(Of Button)(wnd, "BtnOK"))
+                       Assert.Empty(Application.Current.Windows.OfType(Of WndConfig))
+                       Assert.Equal("SUP_HA", Await AreaFieldUsed())
+
+                       wnd = Await ClickGalleryItem(Of WndConfig)("ArcGISPro_MeldeRio_ConfigGallery", 0)
+                       Assert.Equal("12", Element(Of TextBox)(wnd, "txtAreaLen").Text)
+                       wnd.Close()
+                       Await SaveAreaField("SUPERFICIE")
+                   End Function)
+    End Function
+
 End Class
