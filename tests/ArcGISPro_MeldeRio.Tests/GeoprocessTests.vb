@@ -162,4 +162,33 @@ Public Class GeoprocessTests
         Await Assert.ThrowsAsync(Of ArgumentException)(Function() onPoints.Execute())
     End Function
 
+    <Fact>
+    Public Async Function SamplePlots_GroupedByAField_OnAnEmptyStandLayer_PlaceNoPlot() As Task
+        Dim map = NewMap()
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, {New Field("GROUPE", FieldType.String, 10)})
+        Dim plots = AddLayer(map, "placettes", GeometryType.Point, New List(Of Field))
+
+        Dim plan As New Sondage.PlanSondageTask(New Sondage.GridSizePlanSondageTaskParameters(stands, False, 30, 30) With {.GroupByPeuplementFieldName = "GROUPE"}, plots, Nothing, map)
+        Await plan.Execute()
+
+        Assert.Empty(plan.ListOfResults)
+        Assert.Empty(Values(plots, "NO_PE"))
+    End Function
+
+    <Fact>
+    Public Async Function SamplePlots_ATargetCountNotMet_IsMarkedOnTheTasksOwnMap_WhateverMapIsActive() As Task
+        Dim map = NewMap()
+        Dim stands = AddLayer(map, "peuplements", GeometryType.Polygon, New List(Of Field), Square(0, 0, 100))
+        Dim plots = AddLayer(map, "placettes", GeometryType.Point, New List(Of Field))
+        ' Plots at least 50 m apart: 50 of them can't fit in a 100 m square.
+        Dim parameters As New Sondage.NbPlacettePlanSondageTaskParameters(stands, False, 50) With {.MinimumGridSize = 50}
+        Dim other As New Map("Autre", Projected)
+        MapView.Open(other)
+
+        Await New Sondage.PlanSondageTask(parameters, plots, Nothing, map).Execute()
+
+        Assert.NotEmpty(map.GetLayersAsFlattenedList().OfType(Of GraphicsLayer).Single(Function(l) l.Name = "GraphicsErreur").GetElements())
+        Assert.Empty(other.GetLayersAsFlattenedList().OfType(Of GraphicsLayer))
+    End Function
+
 End Class
