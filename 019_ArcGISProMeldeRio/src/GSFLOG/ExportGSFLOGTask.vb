@@ -206,7 +206,7 @@ Public Class ExportGSFLOGTask
 
         Dim valuesdate As New Dictionary(Of String, Object) From {
             {"@name", "date"},
-            {"@value", DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss")}
+            {"@value", DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)}
         }
         Await SQLiteEditor.ExecuteCommandAsync("INSERT INTO metadata (name, value) VALUES (@name, @value)", valuesdate, mbTilePath)
 
