@@ -305,20 +305,7 @@ Friend Class ComputeAttributesTask
 
             If centralEntry IsNot Nothing Then
 
-                Dim pointEntryDensity = 0
-                For Each neighborEntry In leftQueue.Concat(rightQueue)
-
-                    Dim dx As Double = (neighborEntry.XCoord - centralEntry.XCoord)
-                    Dim dy As Double = (neighborEntry.YCoord - centralEntry.YCoord)
-                    Dim d As Double = Math.Sqrt(dx * dx + dy * dy)
-                    If d < DENSITY_DISTANCE Then
-
-                        pointEntryDensity += 1
-
-                    End If
-                Next
-
-                centralEntry.Density = pointEntryDensity
+                centralEntry.Density = CountNeighbors(centralEntry, leftQueue.Concat(rightQueue))
 
             End If
         Next
@@ -335,25 +322,32 @@ Friend Class ComputeAttributesTask
             End If
 
             centralEntry = leftQueue.Dequeue
-
-            Dim remainingDensity = 0
-            For Each neighborEntry In leftQueue.Concat(rightQueue)
-
-                Dim dx As Double = (neighborEntry.XCoord - centralEntry.XCoord)
-                Dim dy As Double = (neighborEntry.YCoord - centralEntry.YCoord)
-                Dim d As Double = Math.Sqrt(dx * dx + dy * dy)
-                If d < DENSITY_DISTANCE Then
-
-                    remainingDensity += 1
-
-                End If
-            Next
-
-            centralEntry.Density = remainingDensity
+            centralEntry.Density = CountNeighbors(centralEntry, leftQueue.Concat(rightQueue))
 
         Loop
 
     End Sub
+
+    ''' <summary>
+    ''' The number of neighbor entries closer than DENSITY_DISTANCE to the central entry.
+    ''' </summary>
+    Private Shared Function CountNeighbors(centralEntry As PointEntry, neighborEntries As IEnumerable(Of PointEntry)) As Integer
+
+        Dim pointEntryDensity = 0
+        For Each neighborEntry In neighborEntries
+
+            Dim dx As Double = (neighborEntry.XCoord - centralEntry.XCoord)
+            Dim dy As Double = (neighborEntry.YCoord - centralEntry.YCoord)
+            Dim d As Double = Math.Sqrt(dx * dx + dy * dy)
+            If d < DENSITY_DISTANCE Then
+
+                pointEntryDensity += 1
+
+            End If
+        Next
+        Return pointEntryDensity
+
+    End Function
 
     Private Sub DetermineDensitySequentialCount()
 
