@@ -144,14 +144,15 @@ Public Class GdalManager
         asyncThread = New Thread(
             Sub()
                 Try
-                    Dim currentProcess As Process = System.Diagnostics.Process.GetProcessById(processId)
-                    While Not currentProcess.HasExited
-                        If cancellationToken.IsCancellationRequested Then
-                            currentProcess.Kill()
-                            Exit Sub
-                        End If
-                        Thread.Sleep(100)
-                    End While
+                    Using currentProcess As Process = System.Diagnostics.Process.GetProcessById(processId)
+                        While Not currentProcess.HasExited
+                            If cancellationToken.IsCancellationRequested Then
+                                currentProcess.Kill()
+                                Exit Sub
+                            End If
+                            Thread.Sleep(100)
+                        End While
+                    End Using
                 Catch ex As Exception
                     ' if an Exception is thrown tryng to find the process by ID, then the process has probably exited
                 End Try
