@@ -20,15 +20,27 @@ Public Class WaypointTests
         End Using
     End Sub
 
+    ''' <summary>A machine's file of the Android program: one waypoint, without a time.</summary>
+    Private Shared Function AndroidFile(folder As String) As String
+        Dim android = IO.Path.Combine(folder, "abatteuse.geogsf")
+        Execute(android, "CREATE TABLE features (layer TEXT, valvobex_prj_wkid INTEGER, valvobex_geometry_type TEXT, valvobex_geometry_json TEXT, Ident TEXT, machine_name TEXT, machine_id TEXT);" &
+                         "INSERT INTO features VALUES ('waypoint', 0, 'POINT', '{""x"":-71.2,""y"":46.8,""spatialReference"":{""wkid"":4326}}', 'Pile 1', 'Abatteuse 7', 'A7')")
+        Return android
+    End Function
+
+    ''' <summary>Chooses the layer in the window's output list.</summary>
+    Private Shared Sub ChooseOutput(wnd As WndImportWaypoint, layer As FeatureLayer)
+        Dim outputs = CType(GetType(Geoprocess.UscGeoprocessingOutput).GetField("_outputs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Element(Of Geoprocess.UscGeoprocessingOutput)(wnd, "uscGeoprocessingOutput")), ComboBox)
+        outputs.SelectedItem = outputs.Items.OfType(Of ProcessingOutputExistingLayer).Single(Function(o) o.FeatureLayer Is layer)
+    End Sub
+
     <Fact>
     Public Async Function ImportWaypoints_OfTheAndroidAndWindowsFiles_IntoThePointLayer() As Task
         Dim map = NewMap()
         Dim waypoints = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("waypoints", GeometryType.Point, SpatialReferences.WGS84, New List(Of Field)), map)
         Dim folder = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "waypoints_" & Guid.NewGuid().ToString("N"))).FullName
         ' A machine's file of the Android program (its spatial reference is set to WGS 84 on import).
-        Dim android = IO.Path.Combine(folder, "abatteuse.geogsf")
-        Execute(android, "CREATE TABLE features (layer TEXT, valvobex_prj_wkid INTEGER, valvobex_geometry_type TEXT, valvobex_geometry_json TEXT, Ident TEXT, machine_name TEXT, machine_id TEXT);" &
-                         "INSERT INTO features VALUES ('waypoint', 0, 'POINT', '{""x"":-71.2,""y"":46.8,""spatialReference"":{""wkid"":4326}}', 'Pile 1', 'Abatteuse 7', 'A7')")
+        Dim android = AndroidFile(folder)
         ' A file of the Windows program: its Waypoint table.
         Dim windows = IO.Path.Combine(folder, "debardeur.geogsf")
         Execute(windows, "CREATE TABLE Waypoint (Ident TEXT, CMT TEXT, X_coord REAL, Y_coord REAL, Time_ TEXT, valvobex_prj_wkid INTEGER);" &
@@ -40,8 +52,7 @@ Public Class WaypointTests
                        wnd.FilesToImport.Add(New CheckedItem(Of String)(android, True))
                        wnd.FilesToImport.Add(New CheckedItem(Of String)(windows, True))
                        ' The layer chosen in the output list.
-                       Dim outputs = CType(GetType(Geoprocess.UscGeoprocessingOutput).GetField("_outputs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Element(Of Geoprocess.UscGeoprocessingOutput)(wnd, "uscGeoprocessingOutput")), ComboBox)
-                       outputs.SelectedItem = outputs.Items.OfType(Of ProcessingOutputExistingLayer).Single(Function(o) o.FeatureLayer Is waypoints)
+                       ChooseOutput(wnd, waypoints)
                        Await RaiseMarkupHandler(wnd, "BtnOK_OnClick", Element(Of Button)(wnd, "btnOK"))
                    End Function)
 
@@ -65,9 +76,7 @@ Public Class WaypointTests
         Dim waypoints = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("waypoints", GeometryType.Point, SpatialReferences.WGS84, New List(Of Field)), map)
         Dim folder = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "waypoints_" & Guid.NewGuid().ToString("N"))).FullName
         ' The Android file's waypoints have no time.
-        Dim android = IO.Path.Combine(folder, "abatteuse.geogsf")
-        Execute(android, "CREATE TABLE features (layer TEXT, valvobex_prj_wkid INTEGER, valvobex_geometry_type TEXT, valvobex_geometry_json TEXT, Ident TEXT, machine_name TEXT, machine_id TEXT);" &
-                         "INSERT INTO features VALUES ('waypoint', 0, 'POINT', '{""x"":-71.2,""y"":46.8,""spatialReference"":{""wkid"":4326}}', 'Pile 1', 'Abatteuse 7', 'A7')")
+        Dim android = AndroidFile(folder)
         Dim windows = IO.Path.Combine(folder, "debardeur.geogsf")
         Execute(windows, "CREATE TABLE Waypoint (Ident TEXT, CMT TEXT, X_coord REAL, Y_coord REAL, Time_ TEXT, valvobex_prj_wkid INTEGER);" &
                          "INSERT INTO Waypoint VALUES ('Pile 2', 'sapin', -71.3, 46.9, '2024 05 02 10:00:00', 4326);" &
@@ -81,8 +90,7 @@ Public Class WaypointTests
                        Element(Of CheckBox)(wnd, "chkFilterByDate").IsChecked = True
                        wnd.LowerDate = New DateTime(2024, 5, 1)
                        wnd.UpperDate = New DateTime(2024, 5, 31)
-                       Dim outputs = CType(GetType(Geoprocess.UscGeoprocessingOutput).GetField("_outputs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Element(Of Geoprocess.UscGeoprocessingOutput)(wnd, "uscGeoprocessingOutput")), ComboBox)
-                       outputs.SelectedItem = outputs.Items.OfType(Of ProcessingOutputExistingLayer).Single(Function(o) o.FeatureLayer Is waypoints)
+                       ChooseOutput(wnd, waypoints)
                        Await RaiseMarkupHandler(wnd, "BtnOK_OnClick", Element(Of Button)(wnd, "btnOK"))
                    End Function)
 
