@@ -209,12 +209,8 @@ namespace ESRI.ArcGIS.Mobile.CatalogServices
         /// </summary>
         ~ServiceItemInfo()
         {
-            // The Bitmap handed out by GetThumbnail is shared and is disposed here when this
-            // object is finalized.
-            if (_thumbnail != null)
-            {
-                _thumbnail.Dispose();
-            }
+            // The Bitmap handed out by GetThumbnail is shared with its callers, so it is only
+            // dropped here, not disposed; its own finalizer releases it once nobody holds it.
             _thumbnail = null;
         }
 
