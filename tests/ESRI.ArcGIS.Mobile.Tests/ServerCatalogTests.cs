@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Text;
 using System.Threading;
 using ArcGISServer;
@@ -117,6 +119,36 @@ namespace ESRI.ArcGIS.Mobile.Tests
             _server.ClearRequests();
             Assert.Same(basemap, catalog.GetServiceItemInfo(Find(root.Services, "Basemap", "MapServer")));
             Assert.Empty(_server.Requests.Where(r => r.Contains("/v10/")));
+        }
+
+        [Fact]
+        public void ThumbnailStaysUsableAfterItsItemInfoIsCollected()
+        {
+            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            string prefix = "http://localhost:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
+            probe.Stop();
+            System.Drawing.Bitmap thumbnail = null;
+            using (HttpListener listener = new HttpListener())
+            {
+                listener.Prefixes.Add(prefix);
+                listener.Start();
+                // The item info is made and dropped on a thread of its own, so only the thumbnail is kept.
+                Thread caller = new Thread(() => thumbnail = new ServiceItemInfo("Basemap", prefix + "Basemap/MapServer") { ThumbnailPath = "thumbnail.png" }.GetThumbnail());
+                caller.Start();
+                HttpListenerContext context = listener.GetContext();
+                byte[] png = LocalArcGISServer.TileImage(0, 0, 0);
+                context.Response.OutputStream.Write(png, 0, png.Length);
+                context.Response.Close();
+                caller.Join();
+            }
+            GC.Collect();
+            GC.WaitForPendingFinalizers();
+            using (System.Drawing.Bitmap target = new System.Drawing.Bitmap(8, 8))
+            using (System.Drawing.Graphics graphics = System.Drawing.Graphics.FromImage(target))
+            {
+                graphics.DrawImage(thumbnail, 0, 0);
+            }
         }
 
         [Fact]
