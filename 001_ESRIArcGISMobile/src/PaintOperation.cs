@@ -787,7 +787,9 @@ namespace ESRI.ArcGIS.Mobile
                 throw new ArgumentNullException("reader");
             }
             // Reads the stroke elements first, then FillColor, matching the order in WriteXml.
+            // As for the line, the written colour carries the fill alpha, so transparency is 0.
             base.ReadXml(reader);
+            FillTransparency = 0;
             FillColor = Color.FromArgb(reader.ReadElementContentAsInt());
         }
 
@@ -803,7 +805,7 @@ namespace ESRI.ArcGIS.Mobile
             }
             base.WriteXml(writer);
             writer.WriteStartElement("FillColor");
-            writer.WriteValue(FillColor.ToArgb());
+            writer.WriteValue(FromArgb(m_brushAlpha, FillColor).ToArgb());
             writer.WriteEndElement();
         }
         #endregion
