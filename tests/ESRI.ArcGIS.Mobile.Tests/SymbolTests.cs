@@ -40,5 +40,21 @@ namespace ESRI.ArcGIS.Mobile.Tests
             Assert.Equal(Color.Blue.ToArgb(), blue.LineColor.ToArgb());
             Assert.Equal("poles", read.Name);
         }
+
+        [Fact]
+        public void FillTransparencyRoundTrips()
+        {
+            StrokeFillPaintOperation fill = new StrokeFillPaintOperation(Color.Black, 1, 0, Color.Green, 50);
+            XmlSerializer serializer = new XmlSerializer(typeof(Style));
+            StringBuilder xml = new StringBuilder();
+            using (XmlWriter writer = XmlWriter.Create(xml))
+            {
+                serializer.Serialize(writer, new Style { Symbol = new Symbol(fill), Name = "parcels" });
+            }
+
+            Style read = (Style)serializer.Deserialize(new StringReader(xml.ToString()));
+            // The fill is drawn half transparent, as before saving.
+            Assert.Equal(fill.Brush.Color.ToArgb(), ((StrokeFillPaintOperation)read.Symbol[0]).Brush.Color.ToArgb());
+        }
     }
 }
