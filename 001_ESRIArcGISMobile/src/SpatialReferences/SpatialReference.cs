@@ -242,7 +242,7 @@ namespace ESRI.ArcGIS.Mobile.SpatialReferences
           throw new ArgumentNullException("value");
         }
 
-        if (ReferenceEquals(value, this))
+        if (ReferenceEquals(value.SpatialReference2, this))
         {
           _gpsConverter = value;
         }
