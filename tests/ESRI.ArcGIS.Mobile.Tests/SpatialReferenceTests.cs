@@ -83,6 +83,23 @@ namespace ESRI.ArcGIS.Mobile.Tests
         }
 
         [Fact]
+        public void GpsPositionsGoThroughTheConverterSetForThem()
+        {
+            using (SpatialReference utm = SpatialReference.Create(32632))
+            using (SpatialReference ed50 = SpatialReference.Create(4230))
+            {
+                // A receiver that reports positions in ED 1950.
+                SpatialReferenceConverter converter = new SpatialReferenceConverter(ed50, utm);
+                utm.GpsSpatialReferenceConverter = converter;
+                Coordinate expected = converter.FromSpatialReference1ToSpatialReference2(new Coordinate(9.0, 50.0));
+                Coordinate gps = utm.FromGps(9.0, 50.0);
+                Assert.Equal(expected.X, gps.X, 6);
+                Assert.Equal(expected.Y, gps.Y, 6);
+                Assert.NotEqual(utm.FromWgs84(9.0, 50.0).Y, gps.Y, 0);
+            }
+        }
+
+        [Fact]
         public void ExportShapesToWgs84()
         {
             using (SpatialReference utm = SpatialReference.Create(32632))
