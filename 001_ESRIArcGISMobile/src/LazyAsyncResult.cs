@@ -84,9 +84,9 @@ namespace ESRI.ArcGIS.Mobile
 
         // Set the internal completion wait queue.                           
         CompletedSynchronously = !asyncCompletion;
-        Interlocked.Exchange(ref _intCompleted, 1);
-
+        // The result is stored before the flag, so a waiter that sees the flag also sees it.
         Result = result;
+        Interlocked.Exchange(ref _intCompleted, 1);
 
         // Set the async completion wait handle.
         if (_event != null)
