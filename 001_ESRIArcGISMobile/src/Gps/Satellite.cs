@@ -24,11 +24,11 @@ namespace ESRI.ArcGIS.Mobile.Gps
         return;
       }
 
-      // Constellation is not copied by this constructor.
       Id = other.Id;
       Elevation = other.Elevation;
       Azimuth = other.Azimuth;
       SignalStrength = other.SignalStrength;
+      Constellation = other.Constellation;
     }
 
     /// <summary>
