@@ -566,7 +566,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                 {
                     // This is taken out of the layer extent before the entry is dropped, so
                     // FullExtent shrinks to match.
-                    RemoveFromExtent(geometry);
+                    RemoveFromExtent(geometry, _geometry.Values);
                     featureExtent = geometry.Extent;
                 }
 
@@ -610,7 +610,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
                     updatedExtent = currentGeometry.Extent;
                     // The old shape leaves the layer extent before the new one enters, so the
                     // extent never counts both shapes.
-                    RemoveFromExtent(currentGeometry);
+                    RemoveFromExtent(currentGeometry, _geometry.Values);
                 }
 
                 _geometry[partKey] = geometry;

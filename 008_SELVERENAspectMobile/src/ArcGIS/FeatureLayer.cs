@@ -219,7 +219,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 					Geometry geometry = this._partsGeometryMap[partKey];
 					if(geometry != null)
 					{
-						RemoveFromExtent(geometry);
+						RemoveFromExtent(geometry, this._partsGeometryMap.Values);
 						changedExtent = geometry.Extent;
 					}
 
@@ -389,7 +389,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 				Geometry oldGeometry = this._partsGeometryMap[partKey];
 				if(oldGeometry != null)
 				{
-					RemoveFromExtent(oldGeometry);
+					RemoveFromExtent(oldGeometry, this._partsGeometryMap.Values);
 					changedExtent = oldGeometry.Extent;
 				}
 

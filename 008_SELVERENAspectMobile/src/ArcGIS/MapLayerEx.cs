@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using ESRI.ArcGIS.Mobile;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.SpatialReferences;
@@ -178,7 +179,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 			}
 		}
 
-		protected void RemoveFromExtent(Geometry geometry)
+		protected void RemoveFromExtent(Geometry geometry, IEnumerable<Geometry> geometries)
 		{
 			if (geometry == null)
 				return;
@@ -186,9 +187,9 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS
 			if (_extent == null)
 				return;
             
-			// Subtraction can split the extent into several pieces. They are unioned back into one
-			// envelope, and _extent becomes null if nothing is left.
-			ICollection<Envelope> envelopes = _extent.Subtract(geometry.Extent);
+			// The extents of the layer's other geometries are unioned back into one envelope, as
+			// the removed one can overlap theirs, and _extent becomes null if nothing is left.
+			IEnumerable<Envelope> envelopes = geometries.Where(other => other != null && other != geometry).Select(other => other.Extent);
 
 			_extent = null;
 			foreach (Envelope envelope in envelopes)
