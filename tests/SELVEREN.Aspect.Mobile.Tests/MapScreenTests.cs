@@ -8,6 +8,8 @@ using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
 using Ninject;
 using Resco.Controls.DetailView;
+using SELVEREN.Aspect.DataStorage;
+using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
 using SELVEREN.Aspect.Projects;
@@ -87,6 +89,28 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 Assert.Equal(new[] { "Are you sure you want to delete \"Valve 1\"?" }, screen.Form.Prompts);
                 Assert.Empty(screen.Storage.GetFeatureList());
                 Assert.Null(screen.Storage.GetFeature(part.Key));
+            }
+        }
+
+        [Fact]
+        public void DeletingALineAcrossTheOthersLeavesTheLayerExtentOnThem()
+        {
+            using (var screen = new MapScreen())
+            {
+                var type = new SpatialFeatureType("Fences", GeometryType.Polyline, ReservedGuids.HandheldPartsCatalog) { IsNew = true };
+                Func<double, SpatialFeature> addLine = size =>
+                {
+                    var line = new SpatialFeature(type, Key.Empty, new Polyline(new CoordinateCollection { new Coordinate(X - size, Y - size), new Coordinate(X + size, Y + size) }));
+                    line.Save(screen.Storage);
+                    return line;
+                };
+                var longLine = addLine(100);
+                addLine(10);
+                screen.Reopen();
+
+                longLine.Delete(screen.Storage);
+                var extent = screen.Layers.Layers.Single(layer => layer.Name == "Fences").FullExtent;
+                Assert.Equal(new[] { X - 10, Y - 10, X + 10, Y + 10 }, new[] { extent.XMin, extent.YMin, extent.XMax, extent.YMax });
             }
         }
 
