@@ -85,7 +85,7 @@ namespace SELVEREN.Aspect.Mobile.ViewModels
         {
             // False before LoadPart. The query is lazy over _dataTags, so tags added later (such
             // as a new coverage) are counted.
-            get { return _additionalInfoTags != null && _additionalInfoTags.All(value => value != null); }
+            get { return _additionalInfoTags != null && _additionalInfoTags.All(value => value.GetValue() != null); }
         }
 
         public ICommand CaptureCoverageCommand
