@@ -93,6 +93,21 @@ namespace SELVEREN.Aspect.Mobile.Tests
         }
 
         [Fact]
+        public void RequiredAttributeWithoutAValueLeavesThePartsAttributesUnfilled()
+        {
+            using (var screen = new MapScreen())
+            {
+                var viewModel = new PartWorkflowViewModel(screen.Projects.CurrentProject, screen.Layers, new RecordingPrompter());
+                var type = new SpatialFeatureType("Points", GeometryType.Point, ReservedGuids.HandheldPartsCatalog) { IsNew = true };
+                var depth = new StringAttribute("Depth") { AttributeType = AttributeType.Required };
+                viewModel.LoadPart(new SpatialFeature(type, SELVEREN.Aspect.DataStorage.Key.Empty, new Point(10, 20)), new FeatureAttribute[] { depth });
+                Assert.False(viewModel.AllAttributesHaveValue);
+                depth.SetValue("2 ft", false);
+                Assert.True(viewModel.AllAttributesHaveValue);
+            }
+        }
+
+        [Fact]
         public void VertexToolsAddInsertMoveAndDeleteTheVerticesTappedOn()
         {
             using (var screen = new MapScreen())
