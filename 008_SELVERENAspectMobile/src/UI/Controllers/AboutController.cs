@@ -43,10 +43,10 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
 				// The view is filled as soon as it is assigned, so the labels never show unset
 				// values.
 				base.View = value;
-				base.View.Controller = this;
 
 				if ( base.View != null )
 				{
+					base.View.Controller = this;
 					View.SetExpiration(this.GetExpirationDate());
 					View.SetSerialNumber(this.GetSerialNumber());
 					View.SetVersion(this.GetVersionString());
