@@ -108,6 +108,17 @@ namespace SELVEREN.Aspect.Mobile.Tests
             }
         }
 
+        [Fact]
+        public void AboutScreenClosedFromItsControllerLeavesItWithNoView()
+        {
+            using (var form = new AboutForm())
+            {
+                var controller = new AboutController(Runner.NinjectKernel.Get<LicenseProvider<AspectLicense>>()) { View = form };
+                controller.View = null;
+                Assert.Null(controller.View);
+            }
+        }
+
         private static string AboutText(AboutForm form, string item)
         {
             return ((Item)typeof(AboutForm).GetField(item, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Text;
