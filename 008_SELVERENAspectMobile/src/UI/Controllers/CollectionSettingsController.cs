@@ -19,12 +19,10 @@ namespace SELVEREN.Aspect.Mobile.UI.Controllers
             set
             {
                 base.View = value;
-                // This dereferences the view before the null check below, so assigning null throws
-                // here.
-                base.View.Controller = this;
 
                 if (base.View != null)
                 {
+                    base.View.Controller = this;
                     var prefs = Runner.NinjectKernel.Get<Preferences>();
 
                     View.LoadSettings(prefs);
