@@ -119,6 +119,13 @@ namespace SELVEREN.Aspect.Mobile.Tests
             }
         }
 
+        [Fact]
+        public void CollectionSettingsControllerCanBeLeftWithNoView()
+        {
+            var controller = new CollectionSettingsController { View = null };
+            Assert.Null(controller.View);
+        }
+
         private static string AboutText(AboutForm form, string item)
         {
             return ((Item)typeof(AboutForm).GetField(item, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).Text;
