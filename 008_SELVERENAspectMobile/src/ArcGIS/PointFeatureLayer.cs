@@ -84,7 +84,7 @@ namespace SELVEREN.Aspect.Mobile.ArcGIS {
 					var pixelCoord = new System.Drawing.Point(clientPoint.X + _labelOffset.X, clientPoint.Y + _labelOffset.Y);
 					labelCoord = mapSurface.Map.ToMap(pixelCoord);
 				}
-				mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoord, TextAlignment.TopCenter);
+				mapSurface.DrawText(label, _labelFont, Color.Black, Color.Empty, labelCoord, TextAlignment.MiddleLeft);
 			}
 
 		}
