@@ -10,6 +10,7 @@ using Ninject;
 using Resco.Controls.DetailView;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features;
+using SELVEREN.Aspect.Mobile.ArcGIS;
 using SELVEREN.Aspect.Mobile.ViewModels;
 using SELVEREN.Aspect.Mobile.Views;
 using SELVEREN.Aspect.Projects;
@@ -111,6 +112,30 @@ namespace SELVEREN.Aspect.Mobile.Tests
                 longLine.Delete(screen.Storage);
                 var extent = screen.Layers.Layers.Single(layer => layer.Name == "Fences").FullExtent;
                 Assert.Equal(new[] { X - 10, Y - 10, X + 10, Y + 10 }, new[] { extent.XMin, extent.YMin, extent.XMax, extent.YMax });
+            }
+        }
+
+        [Fact]
+        public void PointLabelIsWrittenToTheRightOfItsMarker()
+        {
+            using (var screen = new MapScreen())
+            {
+                screen.AddPart("Points", "Valve 1", X, Y);
+                screen.Reopen();
+                screen.Layers.Layers.Single().Visible = false;
+                var layer = new PointFeatureLayer(new LayerKey("Points", ReservedGuids.HandheldPartsCatalog), screen.Storage, Color.Blue, 10, ESRI.ArcGIS.Mobile.FeatureCaching.SimpleMarkerStyle.Circle, new Font(FontFamily.GenericSansSerif, 10));
+                layer.ShowLabels = true;
+                screen.Form.Map.MapLayers.Add(layer);
+                Application.DoEvents();
+                using (var image = screen.Form.Map.ToBitmap())
+                {
+                    // Text is dark beside the blue marker: none on its left, some on its right.
+                    var at = screen.Form.Map.ToClient(new Coordinate(X, Y));
+                    var rows = Enumerable.Range(at.Y - 15, 30);
+                    Func<int, int, bool> dark = (x, y) => image.GetPixel(x, y).GetBrightness() < 0.3;
+                    Assert.DoesNotContain(rows, y => Enumerable.Range(0, at.X - 6).Any(x => dark(x, y)));
+                    Assert.Contains(rows, y => Enumerable.Range(at.X + 6, 60).Any(x => dark(x, y)));
+                }
             }
         }
 
