@@ -247,33 +247,30 @@ namespace ESRI.ArcGIS.PE
 					//Lookup by name
 					obj = findByName( dbid, (int)PeDefs.PE_TYPE_GEOGCS, key );
 
-					//Lookup by code as name
+					//Lookup by name
 					if ( obj == null )
 					{
-						// The second member is searched with findByCode using a name key;
-						// findByCode casts the key to a code key, so this branch throws
-						// InvalidCastException.
-						obj = findByCode( dbid, (int)PeDefs.PE_TYPE_PROJCS, key );
+						obj = findByName( dbid, (int)PeDefs.PE_TYPE_PROJCS, key );
 					}
 					break;
 				case (int)PeDefs.PE_TYPE_HVDATUM: //96
 					//Lookup by name
 					obj = findByName( dbid, (int)PeDefs.PE_TYPE_DATUM, key );
 
-					//Lookup by code as name
+					//Lookup by name
 					if ( obj == null )
 					{
-						obj = findByCode ( dbid, (int)PeDefs.PE_TYPE_VDATUM, key );
+						obj = findByName ( dbid, (int)PeDefs.PE_TYPE_VDATUM, key );
 					}
 					break;
 				case (int)PeDefs.PE_TYPE_UNIT://768
 					//Lookup by name
 					obj = findByName ( dbid, (int)PeDefs.PE_TYPE_ANGUNIT, key );
 
-					//Lookup by code as name
+					//Lookup by name
 					if ( obj == null )
 					{
-						obj = findByCode ( dbid, (int)PeDefs.PE_TYPE_LINUNIT, key );
+						obj = findByName ( dbid, (int)PeDefs.PE_TYPE_LINUNIT, key );
 					}
 					break;
 				case (int)PeDefs.PE_TYPE_METHOD://4096
