@@ -106,5 +106,14 @@ namespace ESRI.ArcGIS.PE.Tests
         {
             Assert.Null(PeCoordsys.fromString(text));
         }
+
+        [Fact]
+        public void NameSearchOverTwoKindsFindsTheSecondKind()
+        {
+            // None is found among the first kind (geographic systems, datums, angular units).
+            Assert.Equal(3857, PeFactory.fromName(PeType.PE_TYPE_COORDSYS, "WGS_1984_Web_Mercator_Auxiliary_Sphere").getCode());
+            Assert.Equal("North_American_Vertical_Datum_1988", PeFactory.fromName(PeType.PE_TYPE_HVDATUM, "North_American_Vertical_Datum_1988").getName());
+            Assert.Equal(9001, PeFactory.fromName(PeType.PE_TYPE_UNIT, "Meter").getCode());
+        }
     }
 }
