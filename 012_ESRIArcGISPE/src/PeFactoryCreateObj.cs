@@ -155,15 +155,18 @@ namespace ESRI.ArcGIS.PE
 					prs[i] = null;
                 }
 			}
-			// Unlike createGeogtran, setName is called without checking that the lookup produced a
-			// parameter.
+			// As in createGeogtran, getParameter may return null for an unknown dataset, so the
+			// name is set only when a parameter exists.
 			if (o.mDataset!=null)
 			{
 				if (prs[PeDefs.PE_PARM_MAX-1]==null)
                 {
 					prs[PeDefs.PE_PARM_MAX-1] = PeParmList.getParameter(o.mDataset);
                 }
-				prs[PeDefs.PE_PARM_MAX-1].setName(o.mDataset);
+				if (prs[PeDefs.PE_PARM_MAX-1]!=null)
+				{
+					prs[PeDefs.PE_PARM_MAX-1].setName(o.mDataset);
+				}
 			}
 
 			// A code of 0 means no coordinate system, and null is then passed to fromArgs.
