@@ -243,5 +243,25 @@ namespace ESRI.ArcGIS.PE.Tests
             PeGTlistEntry[] all = PeGTlist.getGTlist(nad27, wgs, 1, m);
             Assert.Contains(all, e => e.getGeogtran1().getCode() == 1173);
         }
+
+        [Fact]
+        public void VerticalTransformationNamingAnUnknownDatasetIsBuilt()
+        {
+            PeDatabase.init(null, 0);
+            string dir = Path.Combine(Path.GetTempPath(), "pe-db-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            // NGVD29 to NAVD88 by VERTCON, its grid named without the Dataset_ prefix.
+            File.WriteAllText(Path.Combine(dir, "verttran.txt"), "verttran, 210001, Test_VERTCON, 4267, 5702, 5703, 129658, 100047, vertcone.94\n");
+            int id = PeDatabase.Open(PeDatabaseDef.parseDefstring("pe_db_objedit@" + dir, 0, 0));
+            try
+            {
+                Assert.Equal("Test_VERTCON", PeFactory.verttran(210001).getName());
+            }
+            finally
+            {
+                PeDatabase.Close(id);
+                Directory.Delete(dir, true);
+            }
+        }
     }
 }
