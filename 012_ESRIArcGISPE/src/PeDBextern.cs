@@ -555,7 +555,7 @@ namespace ESRI.ArcGIS.PE
 				{
 				case PeDatabase.DB_REC_OBJ:
 					recordCount = peDBexternData.num_data;
-					cachedCount = peDBexternData.vec_data.Count;
+					cachedCount = (peDBexternData.vec_data == null) ? 0 : peDBexternData.vec_data.Count;
 					if (cachedCount > 0)
 					{
 						switch (keytype)
@@ -595,7 +595,7 @@ namespace ESRI.ArcGIS.PE
 				case PeDatabase.DB_REC_CHG:
 				{
 					recordCount = peDBexternData.num_chgs;
-					cachedCount = peDBexternData.vec_chgs.Count;
+					cachedCount = (peDBexternData.vec_chgs == null) ? 0 : peDBexternData.vec_chgs.Count;
 					if (cachedCount > 0)
 					{
 						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
@@ -619,7 +619,7 @@ namespace ESRI.ArcGIS.PE
 				case PeDatabase.DB_REC_DEP:
 				{
 					recordCount = peDBexternData.num_deps;
-					cachedCount = peDBexternData.vec_deps.Count;
+					cachedCount = (peDBexternData.vec_deps == null) ? 0 : peDBexternData.vec_deps.Count;
 					if (cachedCount > 0)
 					{
 						PeDatabaseKeyCode peDatabaseKeyCode = (PeDatabaseKeyCode)key;
@@ -635,7 +635,7 @@ namespace ESRI.ArcGIS.PE
 				case PeDatabase.DB_REC_SYN:
 				{
 					recordCount = peDBexternData.num_syns;
-					cachedCount = peDBexternData.vec_syns.Count;
+					cachedCount = (peDBexternData.vec_syns == null) ? 0 : peDBexternData.vec_syns.Count;
 					if (cachedCount > 0)
 					{
 						PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
