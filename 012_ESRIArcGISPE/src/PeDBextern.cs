@@ -49,14 +49,14 @@ namespace ESRI.ArcGIS.PE
 			}
 		}
 		/// <summary>
-		/// Despite its name this compares codes, not names, so a name key in Search is matched
-		/// against a list sorted by code.
+		/// Compares names, ignoring case. The data list is sorted by code, so Search matches a name
+		/// key with this comparer by a linear scan.
 		/// </summary>
 		private class PeDBexternCompareName : IComparer<PeFactoryObj>
 		{
 			public int Compare(PeFactoryObj p1, PeFactoryObj p2)
 			{
-				return p1.mHdr.getCode().CompareTo(p2.mHdr.getCode());
+				return string.Compare(p1.mHdr.getName(), p2.mHdr.getName(), StringComparison.OrdinalIgnoreCase);
 			}
 		}
 		/// <summary>
@@ -573,7 +573,8 @@ namespace ESRI.ArcGIS.PE
 							PeDatabaseKeyName peDatabaseKeyName = (PeDatabaseKeyName)key;
 							PeFactoryObj probe = new PeFactoryObj(objtype);
 							probe.mHdr.setName(peDatabaseKeyName.name);
-							position = peDBexternData.vec_data.BinarySearch(probe, new PeDBextern.PeDBexternCompareName());
+							PeDBextern.PeDBexternCompareName compareName = new PeDBextern.PeDBexternCompareName();
+							position = peDBexternData.vec_data.FindIndex(o => compareName.Compare(o, probe) == 0);
 							break;
 						}
 						case PeDatabase.DB_KEY_TYPECODE:
