@@ -1,3 +1,5 @@
+using System;
+using System.IO;
 using ESRI.ArcGIS.PE;
 using Xunit;
 
@@ -115,5 +117,34 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal("North_American_Vertical_Datum_1988", PeFactory.fromName(PeType.PE_TYPE_HVDATUM, "North_American_Vertical_Datum_1988").getName());
             Assert.Equal(9001, PeFactory.fromName(PeType.PE_TYPE_UNIT, "Meter").getCode());
         }
+
+        [Fact]
+        public void NameSearchInACachedOutsideDatabaseFindsTheRecord()
+        {
+            PeDatabase.init(null, 0);
+            string dir = Path.Combine(Path.GetTempPath(), "pe-db-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            File.WriteAllText(Path.Combine(dir, "datum.txt"), "datum, 206001, D_Cached, 7030\n");
+            // The module is this assembly (its PeDatabaseVector below); loaddata and loadlazy cache datums, loaded at once.
+            int id = PeDatabase.Open(PeDatabaseDef.parseDefstring("ESRI.ArcGIS.PE.Tests@" + dir + "(loaddata,loadlazy)", 0, 0));
+            try
+            {
+                Assert.Equal(206001, PeFactory.fromName(PeType.PE_TYPE_DATUM, "D_Cached").getCode());
+            }
+            finally
+            {
+                PeDatabase.Close(id);
+                Directory.Delete(dir, true);
+            }
+        }
+    }
+}
+
+/// <summary>An outside database module, found by its assembly name; it reads objedit files.</summary>
+public class PeDatabaseVector
+{
+    public PeDatabaseRoutineVector getVector()
+    {
+        return ESRI.ArcGIS.PE.DB.Objedit.PeDatabaseVector.getVector();
     }
 }
