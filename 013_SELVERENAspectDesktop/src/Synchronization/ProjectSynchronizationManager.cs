@@ -28,11 +28,11 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
         /// </summary>
         protected override void DeprovisionItem(string itemFile)
         {
-            using (var storage = new SqlCeCatalogStorage(itemFile))
+            using (var storage = new SqlCeProjectStorage(itemFile))
             {
                 storage.OpenConnectionPool();
-                var catalogSyncProvisioner = new SqlCePartCatalogFullSyncProvisioner();
-                catalogSyncProvisioner.Deprovision(storage);
+                var projectSyncProvisioner = new SqlCeProjectFullSyncProvisioner();
+                projectSyncProvisioner.Deprovision(storage);
             }
         }
 
