@@ -87,6 +87,20 @@ namespace SELVEREN.Aspect.Desktop.Tests
         }
 
         [Fact]
+        public void A_project_only_on_the_handheld_is_brought_back_to_the_desktop_and_synchronizes_again()
+        {
+            var project = NewProjectOnBothSides("Field M ", storage => { });
+            Directory.Delete(Path.GetDirectoryName(Directory.GetFiles(_program.Projects, project.ItemName + ".jam", SearchOption.AllDirectories).Single()), true);
+            _program.ReloadProjects(_list);
+            project = _list.Items.Single(item => item.ItemName == project.ItemName);
+            Assert.Equal(SynchableItemStorageLocation.Mobile, project.StorageLocation);
+
+            Sync(project);
+
+            Assert.Equal(SynchableItemStorageLocation.Both, project.StorageLocation);
+        }
+
+        [Fact]
         public void A_part_edited_on_both_sides_prompts_once_and_the_handhelds_value_is_kept_on_both()
         {
             Key oak = null;
