@@ -68,14 +68,14 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
 
     protected override void DeprovisionItem(string itemFile)
     {
-      using (var projectStorage = new SqlCeProjectStorage(itemFile))
+      using (var catalogStorage = new SqlCeCatalogStorage(itemFile))
       {
         // The connection pool must be open before the provisioner can remove sync metadata from
         // the file.
-        projectStorage.OpenConnectionPool();
+        catalogStorage.OpenConnectionPool();
 
-        var provisioner = new SqlCeProjectFullSyncProvisioner();
-        provisioner.Deprovision(projectStorage);
+        var provisioner = new SqlCePartCatalogFullSyncProvisioner();
+        provisioner.Deprovision(catalogStorage);
       }
     }
     /// <summary>
