@@ -14,6 +14,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 	/// </summary>
 	public class AttachedGeometryGraphic : FeatureOwnedGraphic
 	{
+		private SymbolSettings _symbolSettings;
+
 		/// <summary>
 		/// Initializes a new instance.
 		/// </summary>
@@ -80,9 +82,10 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 		/// <returns>Symbol settings.</returns>
 		public SymbolSettings GetSymbolSettings()
 		{
-			// The cast assumes the symbol is a SimpleFillSymbol; a graphic drawn with any other
-			// symbol type throws InvalidCastException here.
-			return LayerFactory.GetPolygonSymbolSettingsFromSymbol((SimpleFillSymbol)Symbol);
+			// A fill symbol is read back from the symbol; a point or line symbol cannot be, so the
+			// settings it was last loaded from are returned.
+			var fillSymbol = Symbol as SimpleFillSymbol;
+			return fillSymbol != null ? LayerFactory.GetPolygonSymbolSettingsFromSymbol(fillSymbol) : _symbolSettings;
 		}
 
 		/// <summary>
@@ -98,6 +101,7 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS
 				symbolSettings = LayerFactory.GetRandomSymbolSettings(GeometryType);
 			}
 
+			_symbolSettings = symbolSettings;
 			Symbol = LayerFactory.GetSymbolFromSymbolSettings(symbolSettings, GeometryType);
 		}
 
