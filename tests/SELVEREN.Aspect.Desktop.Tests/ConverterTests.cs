@@ -57,5 +57,22 @@ namespace SELVEREN.Aspect.Desktop.Tests
                 Assert.Equal(new System.Drawing.Size(8, 16), tallIcon.Size);
             }
         }
+
+        [Fact]
+        public void The_symbology_picker_of_an_attached_line_opens_on_the_colour_and_width_the_line_is_drawn_with()
+        {
+            var posts = new SELVEREN.Aspect.Features.SpatialFeatureType("Posts", ESRI.ArcGIS.Mobile.Geometries.GeometryType.Point, System.Guid.NewGuid());
+            var post = new SELVEREN.Aspect.Features.SpatialFeature(posts, SELVEREN.Aspect.DataStorage.Key.Empty, new ESRI.ArcGIS.Mobile.Geometries.Point(0, 0));
+            var fence = new SELVEREN.Aspect.Desktop.ArcGIS.AttachedGeometryGraphic(post, new ESRI.ArcGIS.Client.Geometry.Polyline(), ESRI.ArcGIS.Mobile.Geometries.GeometryType.Polyline, "Fence", "Posts");
+            var settings = SymbolSettings.New();
+            settings.BorderColor = ColorHelper.ToHexColorString(System.Windows.Media.Colors.CornflowerBlue);
+            settings.BorderThickness = 3;
+            fence.LoadSymbolSettings(settings);
+
+            var picker = new SELVEREN.Aspect.Desktop.ViewModels.SymbolSettingsViewModel(fence);
+
+            Assert.Equal(System.Windows.Media.Colors.CornflowerBlue, picker.LineColor);
+            Assert.Equal(3, picker.LineWidth);
+        }
     }
 }
