@@ -681,23 +681,25 @@ public class PeGTlistExtended
         if (gtEntry != null && coord != null && n > 0)
         {
             PeGTlistExtendedGTs[] entries = gtEntry.m_entries;
-            for (int i = 0; i < gtEntry.m_steps; i++)
+            for (int s = 0; s < gtEntry.m_steps; s++)
             {
+                // In reverse, the steps run last to first and each step's direction is flipped.
+                int i = transform_direction == PeDefs.PE_TRANSFORM_2_TO_1 ? gtEntry.m_steps - 1 - s : s;
+                int next = transform_direction == PeDefs.PE_TRANSFORM_2_TO_1 ? i - 1 : i + 1;
                 int dir = entries[i].m_direction;
-                // In reverse, each step's direction is flipped. The step order stays forward.
                 if (transform_direction == PeDefs.PE_TRANSFORM_2_TO_1)
                     dir = PeMacros.PE_TRANSFORM_REVERSE(dir);
                 ans = PeGTTransformations.geogToGeog(entries[i].m_geogtran, n, coord, h, dir);
                 // Between steps, the coordinates are rescaled from the angular unit of the geogcs
                 // where this step ends to that of the next step's start. For example, a factor
                 // ratio of 2 doubles both longitude and latitude.
-                if ((i + 1) < gtEntry.m_steps)
+                if ((s + 1) < gtEntry.m_steps)
                 {
                     PeGeogcs g1, g2;
                     PeAngunit unit1, unit2;
                     double f1, f2, factor;
                     int d1 = entries[i].m_direction;
-                    int d2 = entries[i + 1].m_direction;
+                    int d2 = entries[next].m_direction;
 
                     // This flip tests the already-flipped dir, not transform_direction.
                     if (dir == PeDefs.PE_TRANSFORM_2_TO_1)
@@ -711,9 +713,9 @@ public class PeGTlistExtended
                     else
                         g1 = entries[i].m_geogtran.getGeogcs2();
                     if (d2 == PeDefs.PE_TRANSFORM_1_TO_2)
-                        g2 = entries[i + 1].m_geogtran.getGeogcs1();
+                        g2 = entries[next].m_geogtran.getGeogcs1();
                     else
-                        g2 = entries[i + 1].m_geogtran.getGeogcs2();
+                        g2 = entries[next].m_geogtran.getGeogcs2();
 
                     unit1 = g1.getUnit();
                     unit2 = g2.getUnit();
