@@ -263,5 +263,19 @@ namespace ESRI.ArcGIS.PE.Tests
                 Directory.Delete(dir, true);
             }
         }
+
+        [Fact]
+        public void TwoStepEntryInReverseRunsLastStepFirst()
+        {
+            // ED 1950 to WGS 1984 to NAD 1927; in reverse, NAD 1927 goes to WGS 1984 first.
+            PeGeogtran ed50 = PeFactory.geogtran(1133), nad27 = PeFactory.geogtran(1173);
+            PeGTlistExtendedEntry e = PeGTlistExtended.construct(PeFactory.geogcs(4230), PeFactory.geogcs(4267), new[] { ed50, nad27 }, 2);
+            double[,] p = { { 10.0, 50.0 } }, q = { { 10.0, 50.0 } };
+            Assert.Equal(1, PeGTlistExtended.geogToGeog(e, 1, p, null, PeDefs.PE_TRANSFORM_2_TO_1));
+            PeGTTransformations.geog1ToGeog2(nad27, 1, q, null);
+            PeGTTransformations.geog2ToGeog1(ed50, 1, q, null);
+            Assert.Equal(q[0, 0], p[0, 0], 9);
+            Assert.Equal(q[0, 1], p[0, 1], 9);
+        }
     }
 }
