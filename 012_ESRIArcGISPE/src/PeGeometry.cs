@@ -479,10 +479,11 @@ namespace ESRI.ArcGIS.PE
       }
 
       // project the input point and the test point
-      if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P)
+      if (coord_type == PeDefs.PE_TRANSFORM_G_TO_P || (isNearPole && phi > 0.0))
       {
-        // Geographic input needs both points projected. For projected input, ux and uy already
-        // hold the input, so only the test point is projected below.
+        // Geographic input needs both points projected, and so does a north pole input whose
+        // latitude moved south above. For other projected input, ux and uy already hold the
+        // input, so only the test point is projected below.
         P[0, 0] = lam;
         P[0, 1] = phi;
         P[1, 0] = lam;
