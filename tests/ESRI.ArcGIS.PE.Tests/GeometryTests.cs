@@ -133,5 +133,18 @@ namespace ESRI.ArcGIS.PE.Tests
             PeLineType.normal_section_distance(A, E2, 10 * D2R, 50 * D2R, 12 * D2R, 51 * D2R, d, null, null);
             Assert.Equal(180292.395, d.val, 3);
         }
+
+        [Fact]
+        public void ConvergenceAtTheNorthPoleEdgeAlikeFromEitherInput()
+        {
+            // Eckert I draws the pole as a line; projected input there starts one step south too.
+            PeProjcs pcs = (PeProjcs)PeCoordsys.fromString("PROJCS[\"p\",GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]],"
+                + "PROJECTION[\"Eckert_I\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Central_Meridian\",0.0],UNIT[\"Meter\",1.0]]");
+            double[,] p = { { 60.0, 90.0 } };
+            PeCSTransformations.geogToProj(pcs, 1, p);
+            double g = PeGeometry.convergence_angle(pcs, PeDefs.PE_TRANSFORM_G_TO_P, 60.0, 90.0, 1, false, null);
+            Assert.NotEqual(0.0, g, 3);
+            Assert.Equal(g, PeGeometry.convergence_angle(pcs, PeDefs.PE_TRANSFORM_P_TO_G, p[0, 0], p[0, 1], 1, false, null), 6);
+        }
     }
 }
