@@ -50,7 +50,7 @@ namespace ESRI.ArcGIS.PE
 			// With a 75° cap, a pole lies within the cap only when the centre latitude is more
 			// than 15° from the equator. This limit decides whether each pole is outside, on the
 			// edge, or inside.
-			double low_limit = (1e7)*PeDefs.PE_EPS;
+			double low_limit = 15.0 * PeDefs.PE_PI180;
 			if(PeMacros.PE_ABS(lat0) < low_limit)
 			{
 				pcsinfo.north_pole_location = (int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS;
