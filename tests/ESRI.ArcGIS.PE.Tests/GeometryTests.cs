@@ -146,5 +146,14 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.NotEqual(0.0, g, 3);
             Assert.Equal(g, PeGeometry.convergence_angle(pcs, PeDefs.PE_TRANSFORM_P_TO_G, p[0, 0], p[0, 1], 1, false, null), 6);
         }
+
+        [Fact]
+        public void GnomonicTenDegreesNorthLeavesThePoleOutside()
+        {
+            // The valid cap reaches 75 degrees from the centre, so the pole, 80 degrees away, is outside it.
+            PeProjcs pcs = (PeProjcs)PeCoordsys.fromString("PROJCS[\"p\",GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]],"
+                + "PROJECTION[\"Gnomonic\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Longitude_Of_Origin\",0.0],PARAMETER[\"Latitude_Of_Origin\",10.0],UNIT[\"Meter\",1.0]]");
+            Assert.Equal((int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS, PePCSInfo.generate(pcs, 0).getNorthPoleLocation());
+        }
     }
 }
