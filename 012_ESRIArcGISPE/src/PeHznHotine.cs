@@ -146,13 +146,11 @@ namespace ESRI.ArcGIS.PE
                                 hznh[0].coord[k, 1] = pcs_hznh[0].coord[j, 1];
                                 j--;
                                 // When a copied vertex lies on a pole and the next source vertex
-                                // has the same latitude, k is not advanced, so the next vertex
-                                // overwrites this one. A run of points along a pole line collapses
-                                // to one, and j is decremented again to skip that duplicate.
+                                // has the same latitude, j is decremented again to skip that
+                                // duplicate, so a pole edge of two vertices keeps only the first.
                                 if (PeMacros.PE_EQ(PeMacros.PE_ABS(hznh[0].coord[k, 1]), PeDefs.PE_PI / 2.0) && PeMacros.PE_EQ(hznh[0].coord[k, 1], pcs_hznh[0].coord[j, 1]))
                                     j--;
-                                else
-                                    k++;
+                                k++;
                             }
                             hznh[0].coord[k, 0] = hznh[0].coord[0, 0];
                             hznh[0].coord[k, 1] = hznh[0].coord[0, 1];
