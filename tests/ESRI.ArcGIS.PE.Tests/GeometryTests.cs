@@ -155,5 +155,22 @@ namespace ESRI.ArcGIS.PE.Tests
                 + "PROJECTION[\"Gnomonic\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Longitude_Of_Origin\",0.0],PARAMETER[\"Latitude_Of_Origin\",10.0],UNIT[\"Meter\",1.0]]");
             Assert.Equal((int)PePCSInfo.POLE_LOCATION.OUTSIDE_PCS, PePCSInfo.generate(pcs, 0).getNorthPoleLocation());
         }
+
+        [Fact]
+        public void HotineHorizonKeepsThePoleVertex()
+        {
+            // A central line near the equator: the outline passes over both poles, each a pole edge of two vertices.
+            PeProjcs pcs = (PeProjcs)PeCoordsys.fromString("PROJCS[\"p\",GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]],"
+                + "PROJECTION[\"Hotine_Oblique_Mercator_Azimuth_Center\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Scale_Factor\",1.0],"
+                + "PARAMETER[\"Azimuth\",89.5],PARAMETER[\"Longitude_Of_Center\",10.0],PARAMETER[\"Latitude_Of_Center\",0.5],UNIT[\"Meter\",1.0]]");
+            double[,] pole = { { 0.0, 90.0 } };
+            PeCSTransformations.geogToProj(pcs, 1, pole);
+            PeHorizon[] h = pcs.horizonPcsGenerate();
+            double[,] ring = h[0].getCoord();
+            double nearest = double.MaxValue;
+            for (int i = 0; i < h[0].getSize(); i++)
+                nearest = Math.Min(nearest, Math.Abs(ring[i, 0] - pole[0, 0]) + Math.Abs(ring[i, 1] - pole[0, 1]));
+            Assert.True(nearest < 1.0, "nearest vertex " + nearest + " m from the pole");
+        }
     }
 }
