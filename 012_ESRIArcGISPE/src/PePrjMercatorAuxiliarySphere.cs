@@ -92,8 +92,9 @@ int[] iconst, double[] dconst)
 			break;
 		case 3: // Conformal
 			R = PeMath.auth_r(a,e);
-			// The converted latitude is written back into parm[3], so the caller's parameter array
-			// is changed by this call.
+			// The converted latitude goes into this call's own copy of the parameters, so the
+			// caller's array keeps the standard parallel it passed.
+			parm = (double[])parm.Clone();
 			parm[3] = PeMath3.phi_to_beta_wconst(e,parm[3],integr_const);
 			convert_lat = true;
 			break;
@@ -193,6 +194,7 @@ double[] dconst)
 			break;
 		case 3: // Conformal
 			R = PeMath.auth_r(a,e);
+			parm = (double[])parm.Clone();
 			parm[3] = PeMath3.phi_to_beta_wconst(e,parm[3],integr_const);
 			convert_lat = true;
 			break;
