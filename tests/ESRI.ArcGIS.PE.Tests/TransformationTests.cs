@@ -277,5 +277,22 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(q[0, 0], p[0, 0], 9);
             Assert.Equal(q[0, 1], p[0, 1], 9);
         }
+
+        [Fact]
+        public void MercatorAuxiliarySphereConformalLeavesTheCallersParametersAlone()
+        {
+            // Two calls without constants on one parameter array: standard parallel 30, conformal type 3.
+            var forward = typeof(PeProjcs).Assembly.GetType("ESRI.ArcGIS.PE.PePrjMercatorAuxiliarySphere")
+                .GetMethod("forward", System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.NonPublic);
+            double[] sph = { 6378137.0, 0.00669437999014 }, parm = new double[16];
+            parm[3] = 30 * Math.PI / 180;
+            parm[12] = 3;
+            double[,] first = { { 0.2, 0.8 } }, second = { { 0.2, 0.8 } };
+            forward.Invoke(null, new object[] { sph, parm, 1, first, null, null });
+            forward.Invoke(null, new object[] { sph, parm, 1, second, null, null });
+            Assert.Equal(30 * Math.PI / 180, parm[3], 12);
+            Assert.Equal(first[0, 0], second[0, 0], 6);
+            Assert.Equal(first[0, 1], second[0, 1], 6);
+        }
     }
 }
