@@ -701,17 +701,17 @@ public class PeGTlistExtended
                     int d1 = entries[i].m_direction;
                     int d2 = entries[next].m_direction;
 
-                    // This flip tests the already-flipped dir, not transform_direction.
-                    if (dir == PeDefs.PE_TRANSFORM_2_TO_1)
+                    // In reverse, both steps run flipped, as dir does above.
+                    if (transform_direction == PeDefs.PE_TRANSFORM_2_TO_1)
                     {
                         d1 = PeMacros.PE_TRANSFORM_REVERSE(d1);
                         d2 = PeMacros.PE_TRANSFORM_REVERSE(d2);
                     }
 
                     if (d1 == PeDefs.PE_TRANSFORM_1_TO_2)
-                        g1 = entries[i].m_geogtran.getGeogcs1();
-                    else
                         g1 = entries[i].m_geogtran.getGeogcs2();
+                    else
+                        g1 = entries[i].m_geogtran.getGeogcs1();
                     if (d2 == PeDefs.PE_TRANSFORM_1_TO_2)
                         g2 = entries[next].m_geogtran.getGeogcs1();
                     else
