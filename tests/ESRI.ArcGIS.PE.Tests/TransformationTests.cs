@@ -294,5 +294,23 @@ namespace ESRI.ArcGIS.PE.Tests
             Assert.Equal(first[0, 0], second[0, 0], 6);
             Assert.Equal(first[0, 1], second[0, 1], 6);
         }
+
+        [Fact]
+        public void TwoStepEntryFromGradsKeepsTheUnitOfEachStep()
+        {
+            // NTF (Paris) in grads to NTF in degrees, then NTF to WGS 1984.
+            PeGeogtran paris = PeGeogtran.fromArgs("NTF_Paris_To_NTF", PeFactory.geogcs(4807), PeFactory.geogcs(4275), PeFactory.method(PeMethodDefs.PE_MTH_LONGITUDE_ROTATION), new PeParameter[0]);
+            PeGeogtran ntf = PeFactory.geogtran(1193);
+            PeGTlistExtendedEntry e = PeGTlistExtended.construct(PeFactory.geogcs(4807), PeFactory.geogcs(4326), new[] { paris, ntf }, 2);
+            double[,] p = { { 0.5, 54.0 } }, q = { { 0.5, 54.0 } };
+            Assert.Equal(1, PeGTlistExtended.geogToGeog(e, 1, p, null, PeDefs.PE_TRANSFORM_1_TO_2));
+            PeGTTransformations.geog1ToGeog2(paris, 1, q, null);
+            PeGTTransformations.geog1ToGeog2(ntf, 1, q, null);
+            Assert.Equal(q[0, 0], p[0, 0], 9);
+            Assert.Equal(q[0, 1], p[0, 1], 9);
+            PeGTlistExtended.geogToGeog(e, 1, p, null, PeDefs.PE_TRANSFORM_2_TO_1);
+            Assert.Equal(0.5, p[0, 0], 7);
+            Assert.Equal(54.0, p[0, 1], 7);
+        }
     }
 }
