@@ -408,7 +408,8 @@ internal partial class Module
       {
         if( 0 != ShapeIsParametric(shape) )
         {
-          returnStatus = returnValue;
+          // A flagged shape is one circle or ellipse, so its single part spans the whole shape.
+          returnStatus = 1 == partNum ? ShapeGetExtent(shape, 0, ref Extent) : -2005;
           return returnStatus;
         }
         int startOfPart, numPoints, i, partEnd;
