@@ -444,12 +444,12 @@ namespace aldeVio
 
         private void _BuildEdgeList(Point2D[] convexPoly, Int32 count)
         {
+            _BuildEdgeListPrepare();
             if (count < 3)
             {
                 return;
             }
 
-            _BuildEdgeListPrepare();
             Point2D first = convexPoly[0];
             Point2D pt1 = first;
             Point2D pt2;
