@@ -123,7 +123,7 @@ namespace ESRI.ArcGIS.PE
 					  + "[\"" + getName () + "\""
 					  + "," + mNumValues;
 			for (int i = 0; i < mNumValues; i++) {
-				str += "," + mValues [i];
+				str += "," + PeConvert.dtoa (mValues [i]);
 			}
 			str += "]";
 			return str;
