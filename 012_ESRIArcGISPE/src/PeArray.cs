@@ -185,7 +185,7 @@ namespace ESRI.ArcGIS.PE
 				throw new PeProjectionException ("PeArray.parse()", 448);
 			numValues = PeConvert.atoi (tl.getString (start));
 			values = new double [numValues];
-			if (numValues + 2 != toc || numValues > PeDefs.PE_PARM_MAX)
+			if (numValues + 3 != toc || numValues > PeDefs.PE_PARM_MAX)
 				throw new PeProjectionException ("PeArray.parse()", 425);
 			start++;
 			for (int i = 0; i < numValues; i++) {
