@@ -99,7 +99,7 @@ namespace ESRI.ArcGIS.PE
             parms[10] = PE.PeParmList.getParameter(100012);
             parms[11] = PE.PeParmList.getParameter(100022);
             parms[15] = PE.PeParmList.getParameter(100005);
-            return (5);
+            return (6);
         }
 
         /*
