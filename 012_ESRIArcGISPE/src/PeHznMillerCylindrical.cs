@@ -68,7 +68,7 @@ namespace ESRI.ArcGIS.PE {
 													new PeHorizonFunction(horizonPCS),
 													null,
 													null,
-													null,
+													new PePCSDefaultsFunction(defaults),
 													new PePCSInfoFunction(pcsinfo)
 													);
 	
