@@ -39,8 +39,8 @@ namespace ESRI.ArcGIS.PE
 				{
 					hrzn[0] = new PeHorizon();
 					hrzn[0].nump = 1;
-					hrzn[0].kind = PeDefs.PE_HORIZON_POLY;
-					hrzn[0].inclusive = PeDefs.PE_HORIZON_EXCLUSIVE;
+					hrzn[0].kind = PeDefs.PE_HORIZON_RECT;
+					hrzn[0].inclusive = PeDefs.PE_HORIZON_INCLUSIVE;
 					hrzn[0].replicate = PeDefs.PE_HORIZON_REPLICATE_NONE;
 					hrzn[0].size = 2;
 					hrzn[0].coord = new double[hrzn[0].size, 2];
@@ -90,8 +90,8 @@ namespace ESRI.ArcGIS.PE
 				{
 					hrzn[0] = new PeHorizon();
 					hrzn[0].nump = 1;
-					hrzn[0].kind = PeDefs.PE_HORIZON_LINE;
-					hrzn[0].inclusive = PeDefs.PE_HORIZON_EXCLUSIVE;
+					hrzn[0].kind = PeDefs.PE_HORIZON_POLY;
+					hrzn[0].inclusive = PeDefs.PE_HORIZON_INCLUSIVE;
 					hrzn[0].replicate = PeDefs.PE_HORIZON_REPLICATE_NONE;
 					hrzn[0].size = n+1;
 					hrzn[0].coord = new double[hrzn[0].size , 2];
