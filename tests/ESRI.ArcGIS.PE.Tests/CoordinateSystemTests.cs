@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using ESRI.ArcGIS.PE;
 using Xunit;
@@ -83,6 +84,23 @@ namespace ESRI.ArcGIS.PE.Tests
         {
             Assert.Equal(1e25, PeConvert.atod(PeConvert.dtoa(1e25)));
             Assert.Equal(1.5e-70, PeConvert.atod(PeConvert.dtoa(1.5e-70)));
+        }
+
+        [Fact]
+        public void ArrayPrintsTextItReadsBackUnderACommaCulture()
+        {
+            CultureInfo before = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("fr-FR");
+            try
+            {
+                PeArray array = new PeArray("a", 2, new[] { 1.5, 2.25 });
+                Assert.Equal("ARRAY[\"a\",2,1.5,2.25]", array.toString());
+                Assert.True(array.isEqual(PeArray.fromString(array.toString())));
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = before;
+            }
         }
 
         [Theory]
