@@ -1,6 +1,7 @@
 using System;
 using System.Globalization;
 using System.IO;
+using System.Linq;
 using ESRI.ArcGIS.PE;
 using Xunit;
 
@@ -101,6 +102,17 @@ namespace ESRI.ArcGIS.PE.Tests
             {
                 CultureInfo.CurrentCulture = before;
             }
+        }
+
+        [Theory]
+        [InlineData(PeProjectionDefs.PE_PRJ_MILLER_CYLINDRICAL)]
+        [InlineData(PeProjectionDefs.PE_PRJ_IGAC_PLANO_CARTESIANO)]
+        public void ProjectionDefaultsCountTheParametersFilled(int code)
+        {
+            PeParameter[] parms = new PeParameter[16];
+            int n = PeFactory.projection(code).getDefaults(parms);
+            Assert.True(n > 0);
+            Assert.Equal(parms.Count(p => p != null), n);
         }
 
         [Theory]
