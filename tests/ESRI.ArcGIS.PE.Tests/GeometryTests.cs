@@ -157,6 +157,18 @@ namespace ESRI.ArcGIS.PE.Tests
         }
 
         [Fact]
+        public void PolarAzimuthalEquidistantHorizonBoundsTheValidRegion()
+        {
+            // Centred on the north pole: the whole world but the south pole, which lies about 20004 km away.
+            PeProjcs pcs = (PeProjcs)PeCoordsys.fromString("PROJCS[\"p\",GEOGCS[\"GCS_WGS_1984\",DATUM[\"D_WGS_1984\",SPHEROID[\"WGS_1984\",6378137.0,298.257223563]],PRIMEM[\"Greenwich\",0.0],UNIT[\"Degree\",0.0174532925199433]],"
+                + "PROJECTION[\"Azimuthal_Equidistant\"],PARAMETER[\"False_Easting\",0.0],PARAMETER[\"False_Northing\",0.0],PARAMETER[\"Central_Meridian\",0.0],PARAMETER[\"Latitude_Of_Origin\",90.0],UNIT[\"Meter\",1.0]]");
+            Assert.Equal(PeGeometry.PE_POINT_INSIDE, PeGeometry.point_to_horizon_relation(pcs, null, PeDefs.PE_TRANSFORM_P_TO_G, 1000.0, 2000.0));
+            Assert.Equal(PeGeometry.PE_POINT_OUTSIDE, PeGeometry.point_to_horizon_relation(pcs, null, PeDefs.PE_TRANSFORM_P_TO_G, 0.0, 21000000.0));
+            Assert.Equal(PeGeometry.PE_POINT_INSIDE, PeGeometry.point_to_horizon_relation(pcs, null, PeDefs.PE_TRANSFORM_G_TO_P, 10.0, -45.0));
+            Assert.Equal(PeGeometry.PE_POINT_OUTSIDE, PeGeometry.point_to_horizon_relation(pcs, null, PeDefs.PE_TRANSFORM_G_TO_P, 10.0, -90.0));
+        }
+
+        [Fact]
         public void HotineHorizonKeepsThePoleVertex()
         {
             // A central line near the equator: the outline passes over both poles, each a pole edge of two vertices.
