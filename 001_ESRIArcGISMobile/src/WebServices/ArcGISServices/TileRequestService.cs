@@ -206,130 +206,144 @@ namespace ESRI.ArcGIS.Mobile.WebServices.ArcGISServices
                     }
                     else
                     {
-
-                        WebResponse response = null;
-                        while (true)
+                        try
                         {
-                            if (_stopThread) break;
-
-                            HttpWebRequest request = (HttpWebRequest)HttpWebRequest.Create(_currentRequest.RequestUrl);
-
-                            // Timeout is in milliseconds: 60 * 1000 gives 60 seconds.
-                            request.Timeout = 60 * 1000;
-                            request.Credentials = NetworkCredential;
-                            request.UserAgent = "ArcGIS Mobile Client";
-                            request.KeepAlive = true;
-                            try
+                            WebResponse response = null;
+                            while (true)
                             {
-                                response = request.GetResponse();
-                                break;
-                            }
-                            catch (WebException ex)
-                            {
-                                var exWebResponse = ex.Response as HttpWebResponse;
-                                // No HTTP response means a connection-level failure such as a
-                                // timeout or DNS error. The error is reported and the tile is
-                                // dropped without a retry.
-                                if (exWebResponse == null)
+                                if (_stopThread) break;
+
+                                HttpWebRequest request = (HttpWebRequest)HttpWebRequest.Create(_currentRequest.RequestUrl);
+
+                                // Timeout is in milliseconds: 60 * 1000 gives 60 seconds.
+                                request.Timeout = 60 * 1000;
+                                request.Credentials = NetworkCredential;
+                                request.UserAgent = "ArcGIS Mobile Client";
+                                request.KeepAlive = true;
+                                try
                                 {
+                                    response = request.GetResponse();
+                                    break;
+                                }
+                                catch (WebException ex)
+                                {
+                                    var exWebResponse = ex.Response as HttpWebResponse;
+                                    // No HTTP response means a connection-level failure such as a
+                                    // timeout or DNS error. The error is reported and the tile is
+                                    // dropped without a retry.
+                                    if (exWebResponse == null)
+                                    {
+                                        _numberOfTileRequestErrors++;
+                                        RaiseException(_currentRequest.TileIndex, ex);
+                                        if (_numberOfTileRequestErrors > 3)
+                                        {
+                                            Pause();
+                                        }
+                                        break;
+                                    }
+                                    int statusCode = (int)exWebResponse.StatusCode;
+                                    exWebResponse.Close();
+                                    var handleEx = new TokenCredentialException(ex.Message, statusCode, ex.InnerException);
+                                    // When the handler returns true (for example after refreshing a
+                                    // token), the same URL is retried. numTries limits this to 3
+                                    // attempts, and the third failure adds one to the error count. The
+                                    // handler is called without a null check, so it must not be
+                                    // cleared while requests are running.
+                                    if (_exceptionHandlerCallBack(handleEx))
+                                    {
+                                        numTries++;
+                                        if (numTries > 2)
+                                        {
+                                            _numberOfTileRequestErrors++;
+                                            break;
+                                        }
+                                        continue;
+                                    }
+                                    // HTTP errors that the handler declines are reported only once the
+                                    // error limit is passed, then the service pauses.
                                     _numberOfTileRequestErrors++;
-                                    RaiseException(_currentRequest.TileIndex, ex);
                                     if (_numberOfTileRequestErrors > 3)
                                     {
+                                        RaiseException(_currentRequest.TileIndex, handleEx);
                                         Pause();
                                     }
                                     break;
                                 }
-                                int statusCode = (int)exWebResponse.StatusCode;
-                                exWebResponse.Close();
-                                var handleEx = new TokenCredentialException(ex.Message, statusCode, ex.InnerException);
-                                // When the handler returns true (for example after refreshing a
-                                // token), the same URL is retried. numTries limits this to 3
-                                // attempts, and the third failure adds one to the error count. The
-                                // handler is called without a null check, so it must not be
-                                // cleared while requests are running.
-                                if (_exceptionHandlerCallBack(handleEx))
-                                {
-                                    numTries++;
-                                    if (numTries > 2)
-                                    {
-                                        _numberOfTileRequestErrors++;
-                                        break;
-                                    }
-                                    continue;
-                                }
-                                // HTTP errors that the handler declines are reported only once the
-                                // error limit is passed, then the service pauses.
-                                _numberOfTileRequestErrors++;
-                                if (_numberOfTileRequestErrors > 3)
-                                {
-                                    RaiseException(_currentRequest.TileIndex, handleEx);
-                                    Pause();
-                                }
-                                break;
                             }
-                        }
 
-                        if (response != null)
-                        {
-                            try
+                            if (response != null)
                             {
-                                // An error arrives as a text/plain JSON body, not as an HTTP error
-                                // status. Any other content type is treated as image bytes.
-                                if (response.ContentType.IndexOf("text/plain;") >= 0)
+                                try
                                 {
-                                    using (StreamReader sr = new StreamReader(response.GetResponseStream()))
+                                    // An error arrives as a text/plain JSON body, not as an HTTP error
+                                    // status. Any other content type is treated as image bytes.
+                                    if (response.ContentType.IndexOf("text/plain;") >= 0)
                                     {
-                                        String readJSon = sr.ReadToEnd();
-                                        // Uses > 0 rather than >= 0, so a body that begins exactly
-                                        // with "error" is not treated as an error.
-                                        if (readJSon.IndexOf("error") > 0)
+                                        using (StreamReader sr = new StreamReader(response.GetResponseStream()))
                                         {
-                                            var serializer = new JavaScriptSerializer();
-                                            var jsonException = serializer.Deserialize<JsonException>(readJSon);
-                                            // A 400 error code is reported as a token-required
-                                            // error with code 499.
-                                            if (jsonException.Error.Code == 400)
+                                            String readJSon = sr.ReadToEnd();
+                                            // Uses > 0 rather than >= 0, so a body that begins exactly
+                                            // with "error" is not treated as an error.
+                                            if (readJSon.IndexOf("error") > 0)
                                             {
-                                                RaiseException(
-                                                    _currentRequest.TileIndex,
-                                                    new TokenCredentialException("Token Required", 499));
-                                            }
-                                            else if (jsonException.Error.Code == 498)
-                                            {
-                                                RaiseException(
-                                                    _currentRequest.TileIndex,
-                                                    new TokenCredentialException(jsonException.Error.Message, jsonException.Error.Code));
-                                            }
-                                            else
-                                            {
-                                                RaiseException(
-                                                    _currentRequest.TileIndex,
-                                                    new WebException(
-                                                        jsonException.Error.Message,
-                                                        null,
-                                                        WebExceptionStatus.ProtocolError,
-                                                        response));
+                                                var serializer = new JavaScriptSerializer();
+                                                var jsonException = serializer.Deserialize<JsonException>(readJSon);
+                                                // A 400 error code is reported as a token-required
+                                                // error with code 499.
+                                                if (jsonException.Error.Code == 400)
+                                                {
+                                                    RaiseException(
+                                                        _currentRequest.TileIndex,
+                                                        new TokenCredentialException("Token Required", 499));
+                                                }
+                                                else if (jsonException.Error.Code == 498)
+                                                {
+                                                    RaiseException(
+                                                        _currentRequest.TileIndex,
+                                                        new TokenCredentialException(jsonException.Error.Message, jsonException.Error.Code));
+                                                }
+                                                else
+                                                {
+                                                    RaiseException(
+                                                        _currentRequest.TileIndex,
+                                                        new WebException(
+                                                            jsonException.Error.Message,
+                                                            null,
+                                                            WebExceptionStatus.ProtocolError,
+                                                            response));
+                                                }
                                             }
                                         }
                                     }
-                                }
-                                else
-                                {
-                                    using (Stream stream = response.GetResponseStream())
+                                    else
                                     {
-                                        // Read data and post it as a callback
-                                        byte[] data = ReadData(stream);
-                                        // The callback runs on a thread pool thread, so a slow
-                                        // consumer does not hold up the download loop. Callbacks
-                                        // can therefore arrive out of order.
-                                        ThreadPool.QueueUserWorkItem(OnTileRetreived, new object[] { _currentRequest.TileIndex, data });
+                                        using (Stream stream = response.GetResponseStream())
+                                        {
+                                            // Read data and post it as a callback
+                                            byte[] data = ReadData(stream);
+                                            // The callback runs on a thread pool thread, so a slow
+                                            // consumer does not hold up the download loop. Callbacks
+                                            // can therefore arrive out of order.
+                                            ThreadPool.QueueUserWorkItem(OnTileRetreived, new object[] { _currentRequest.TileIndex, data });
+                                        }
                                     }
                                 }
+                                finally
+                                {
+                                    response.Close();
+                                }
                             }
-                            finally
+                        }
+                        catch (Exception ex)
+                        {
+                            // Any other failure, such as an error body that does not parse, drops
+                            // the tile like a connection-level failure, so the worker goes on
+                            // serving the queue.
+                            _numberOfTileRequestErrors++;
+                            RaiseException(_currentRequest.TileIndex, ex);
+                            if (_numberOfTileRequestErrors > 3)
                             {
-                                response.Close();
+                                Pause();
                             }
                         }
                     }
