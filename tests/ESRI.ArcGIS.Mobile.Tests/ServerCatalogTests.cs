@@ -6,11 +6,13 @@ using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
+using System.Threading.Tasks;
 using ArcGISServer;
 using ESRI.ArcGIS.Mobile.DataProducts.RasterData;
 using ESRI.ArcGIS.Mobile.CatalogServices;
 using ESRI.ArcGIS.Mobile.Exceptions;
 using ESRI.ArcGIS.Mobile.Geometries;
+using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices;
 using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.Locators;
 using ESRI.ArcGIS.Mobile.WebServices.ArcGISServices.MapServices;
 using Xunit;
@@ -205,6 +207,50 @@ namespace ESRI.ArcGIS.Mobile.Tests
                 engine.Close();
             }
             Assert.False(Directory.Exists(cache));
+        }
+
+        [Fact]
+        public void TileRequestsGoOnAfterAnErrorBodyThatDoesNotParse()
+        {
+            TcpListener probe = new TcpListener(IPAddress.Loopback, 0);
+            probe.Start();
+            string prefix = "http://localhost:" + ((IPEndPoint)probe.LocalEndpoint).Port + "/";
+            probe.Stop();
+            List<TileMapLayerErrorEventArgs> errors = new List<TileMapLayerErrorEventArgs>();
+            TileIndex arrived = null;
+            using (ManualResetEvent retrieved = new ManualResetEvent(false))
+            using (HttpListener listener = new HttpListener())
+            {
+                listener.Prefixes.Add(prefix);
+                listener.Start();
+                TileRequestService service = new TileRequestService(errors.Add, (index, data) => { arrived = index; retrieved.Set(); }, ex => false);
+                service.Start();
+                try
+                {
+                    service.SubmitRequest(new TileIndex(1, 0, 0), prefix + "tile/1/0/0");
+                    service.SubmitRequest(new TileIndex(1, 1, 0), prefix + "tile/1/0/1");
+                    // The first answer is an error body cut short, the second a tile.
+                    Answer(listener.GetContext(), "text/plain; charset=utf-8", Encoding.UTF8.GetBytes("{\"error\":{\"code\":500,"));
+                    Task<HttpListenerContext> second = listener.GetContextAsync();
+                    Assert.True(second.Wait(20000), "The second tile was never asked for.");
+                    Answer(second.Result, "image/png", LocalArcGISServer.TileImage(1, 0, 1));
+                    Assert.True(retrieved.WaitOne(20000));
+                }
+                finally
+                {
+                    service.Stop();
+                }
+            }
+            Assert.Equal(1, arrived.Column);
+            TileMapLayerErrorEventArgs error = Assert.Single(errors);
+            Assert.Equal(0, error.TileIndex.Column);
+        }
+
+        private static void Answer(HttpListenerContext context, string contentType, byte[] body)
+        {
+            context.Response.ContentType = contentType;
+            context.Response.OutputStream.Write(body, 0, body.Length);
+            context.Response.Close();
         }
 
         [Fact]
