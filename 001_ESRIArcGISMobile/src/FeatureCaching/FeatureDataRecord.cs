@@ -891,7 +891,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
             // The filter text is built as "<column> = <literal>". For example, a string value
             // O'Brien becomes Name = 'O''Brien', because single quotes are doubled inside string
-            // and date literals.
+            // literals, and a date is written as DATE'yyyy-MM-dd HH:mm:ss' whatever the locale.
             StringBuilder builder = new StringBuilder(Columns[index].ColumnName, 100);
             switch (fieldType)
             {
@@ -915,7 +915,7 @@ namespace ESRI.ArcGIS.Mobile.FeatureCaching
 
                case NativeFieldType.Date:
                   builder.Append(" = DATE'");
-                  builder.Append(value.ToString().Replace("'", "''"));
+                  builder.Append(((DateTime)value).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture));
                   builder.Append("'");
                   break;
 

@@ -951,7 +951,7 @@ namespace ESRI.ArcGIS.Mobile.MobileServices
                         break;
                     case NativeFieldType.Date:
                         query.Append(" = DATE'");
-                        query.Append(value.ToString());
+                        query.Append(((DateTime)value).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture));
                         query.Append("'");
                         break;
                     // Unique columns of any type not listed here cannot be set at all, because
