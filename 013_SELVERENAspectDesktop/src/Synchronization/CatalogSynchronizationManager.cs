@@ -124,7 +124,8 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
       }
       finally
       {
-        projectViewModel.LoadState = SynchableItemLoadState.Loaded;
+        if (projectViewModel.LoadState != SynchableItemLoadState.Error)
+          projectViewModel.LoadState = SynchableItemLoadState.Loaded;
       }
     }
 
@@ -168,7 +169,8 @@ namespace SELVEREN.Aspect.Desktop.Synchronization
       }
       finally
       {
-        itemViewModel.LoadState = SynchableItemLoadState.Loaded;
+        if (itemViewModel.LoadState != SynchableItemLoadState.Error)
+          itemViewModel.LoadState = SynchableItemLoadState.Loaded;
       }
     }
 
