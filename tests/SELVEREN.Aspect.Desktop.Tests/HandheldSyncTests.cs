@@ -6,12 +6,15 @@ using System.Linq;
 using System.Windows;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.DataStorage.SqlCe.Project;
+using Ninject;
+using SELVEREN.Aspect.Desktop.Synchronization;
 using SELVEREN.Aspect.Desktop.ViewModels;
 using SELVEREN.Aspect.Desktop.Views;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Projects;
 using SELVEREN.Common.Serialization;
+using SELVEREN.MobileBridge.MobileDevice;
 using Xunit;
 
 namespace SELVEREN.Aspect.Desktop.Tests
@@ -98,6 +101,38 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Sync(project);
 
             Assert.Equal(SynchableItemStorageLocation.Both, project.StorageLocation);
+        }
+
+        /// <summary>The catalog sync's two copies, as its sync calls them past the licence check.</summary>
+        private sealed class CatalogCopies : CatalogSynchronizationManager
+        {
+            public CatalogCopies(string desktop, IMobileDevice device) : base(desktop, Locations.MobileCatalogs, device, null, null)
+            {
+            }
+
+            public void FromHandheld(CatalogViewModel catalog) { SyncMobileToDesktop(catalog); }
+
+            public void ToHandheld(CatalogViewModel catalog) { SyncDesktopToMobile(catalog); }
+        }
+
+        [Fact]
+        public void A_catalog_copy_that_fails_either_way_is_left_in_error()
+        {
+            var device = App.Kernel.Get<IMobileDevice>();
+            _program.WaitFor(() => device.DeviceAvailable, "the handheld");
+            var copies = new CatalogCopies(Path.Combine(DesktopProgram.Root, "catalogs-" + Guid.NewGuid().ToString("N").Substring(0, 6)), device);
+            // A catalog whose file is on neither side.
+            Action<Action<CatalogViewModel>> copy = sync =>
+            {
+                var catalog = new CatalogViewModel(Guid.NewGuid()) { ItemName = "Gone", LoadState = SynchableItemLoadState.Synchronizing };
+                sync(catalog);
+                Assert.Equal(SynchableItemLoadState.Error, catalog.LoadState);
+                Assert.Equal("An error occurred while attempting to synchronize.", catalog.ErrorStatus);
+            };
+
+            copy(copies.FromHandheld);
+            copy(copies.ToHandheld);
+            device.Detach();
         }
 
         [Fact]
