@@ -368,10 +368,11 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 
             if (open.ShowDialog() == System.Windows.Forms.DialogResult.OK)
             {
-                ObjectTypeFileName = Path.GetFileName(open.FileName);
                 // Choosing a file also moves FolderPath, which triggers OnFolderPathChanged and
-                // clears FileName. Validation then chooses the objects file again.
+                // clears both names, so the chosen name is set after it. Validation then chooses
+                // the objects file again.
                 FolderPath = Path.GetDirectoryName(open.FileName);
+                ObjectTypeFileName = Path.GetFileName(open.FileName);
             }
         }
 
@@ -421,8 +422,8 @@ namespace SELVEREN.Aspect.Desktop.ViewModels
 
             if (open.ShowDialog() == System.Windows.Forms.DialogResult.OK)
             {
-                FileName = Path.GetFileName(open.FileName);
                 FolderPath = Path.GetDirectoryName(open.FileName);
+                FileName = Path.GetFileName(open.FileName);
             }
         }
 
