@@ -191,5 +191,59 @@ namespace SELVEREN.Aspect.Desktop.Tests
             Assert.DoesNotContain(catalog, _list.Items);
             Assert.False(Directory.Exists(Path.Combine(Locations.DesktopCatalogs, catalog.ItemId.ToString())));
         }
+
+        /// <summary>Runs the browse command, its file dialog (Mono's) answered with the file: name typed, Open clicked.</summary>
+        private void Browse(System.Windows.Input.ICommand browse, string file)
+        {
+            _program.Ui(() =>
+            {
+                var timer = new System.Windows.Forms.Timer { Interval = 100 };
+                timer.Tick += (sender, e) =>
+                {
+                    var form = System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().FirstOrDefault(f => f.GetType().Name == "DialogForm");
+                    if (form == null)
+                        return;
+                    timer.Stop();
+                    var flags = System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic;
+                    var dialog = form.GetType().GetField("owner", flags).GetValue(form);
+                    ((System.Windows.Forms.Control)typeof(System.Windows.Forms.FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog)).Text = file;
+                    ((System.Windows.Forms.Button)typeof(System.Windows.Forms.FileDialog).GetField("openSaveButton", flags).GetValue(dialog)).PerformClick();
+                };
+                timer.Start();
+                browse.Execute(null);
+            });
+        }
+
+        [Fact]
+        public void Files_browsed_to_in_another_folder_are_the_ones_imported()
+        {
+            var import = _program.Ui(() => _program.Locator.ImportCatalogViewModel);
+            var first = Path.Combine(DesktopProgram.Root, "import-" + Guid.NewGuid().ToString("N").Substring(0, 6));
+            var other = first + "-other";
+            Directory.CreateDirectory(first);
+            Directory.CreateDirectory(other);
+            foreach (var name in new[] { CatalogCsvExporter.ObjectTypeFilename, "pipes.csv" })
+                File.WriteAllText(Path.Combine(first, name), "");
+            foreach (var name in new[] { CatalogCsvExporter.ObjectTypeFilename, "types.csv", "a.csv", "b.csv" })
+                File.WriteAllText(Path.Combine(other, name), "");
+            _program.Ui(() =>
+            {
+                import.OnLightboxLoad(null);
+                import.FolderPath = first;
+            });
+
+            // An objects file other than the one the folder's own choice takes (its first CSV
+            // that is not the object types file).
+            var taken = Directory.GetFiles(other, "*.csv").Select(Path.GetFileName).First(name => name != CatalogCsvExporter.ObjectTypeFilename);
+            var objects = new[] { "a.csv", "b.csv" }.First(name => name != taken);
+            Browse(import.BrowseCsvFile, Path.Combine(other, objects));
+            Assert.Equal(other, import.FolderPath);
+            Assert.Equal(objects, import.FileName);
+
+            _program.Ui(() => import.FolderPath = first);
+            Browse(import.BrowseObjectTypeFileCmd, Path.Combine(other, "types.csv"));
+            Assert.Equal(other, import.FolderPath);
+            Assert.Equal("types.csv", import.ObjectTypeFileName);
+        }
     }
 }
