@@ -800,30 +800,33 @@ private void NotifyProjectPartImported(SpatialFeatureType partType, SpatialFeatu
 
         private void UpdateBounds(ESRI.ArcGIS.Mobile.Geometries.Coordinate coord)
         {
-            if (_bounds != null)
+            lock (_locker)
             {
-                if (coord.X < _bounds.XMin)
+                if (_bounds != null)
                 {
-                    _bounds.XMin = coord.X;
-                }
-                else if (coord.X > _bounds.XMax)
-                {
-                    _bounds.XMax = coord.X;
-                }
+                    if (coord.X < _bounds.XMin)
+                    {
+                        _bounds.XMin = coord.X;
+                    }
+                    else if (coord.X > _bounds.XMax)
+                    {
+                        _bounds.XMax = coord.X;
+                    }
 
-                if (coord.Y < _bounds.YMin)
-                {
-                    _bounds.YMin = coord.Y;
+                    if (coord.Y < _bounds.YMin)
+                    {
+                        _bounds.YMin = coord.Y;
+                    }
+                    else if (coord.Y > _bounds.YMax)
+                    {
+                        _bounds.YMax = coord.Y;
+                    }
                 }
-                else if (coord.Y > _bounds.YMax)
+                else
                 {
-                    _bounds.YMax = coord.Y;
+                    _bounds = new Envelope(coord.X, coord.Y, coord.X, coord.Y);
+                    _bounds.SpatialReference = new SpatialReference(102100);
                 }
-            }
-            else
-            {
-                _bounds = new Envelope(coord.X, coord.Y, coord.X, coord.Y);
-                _bounds.SpatialReference = new SpatialReference(102100);
             }
         }
 
