@@ -78,6 +78,11 @@ namespace SELVEREN.Aspect.GdbExporterApp
 
         private Envelope GetFinalizedBounds()
         {
+            if (_bounds == null)
+            {
+                return null;
+            }
+
             Envelope envelope = new Envelope(_bounds.XMin - _bounds.Width * 0.2d,
                                              _bounds.YMin - _bounds.Height * 0.2d,
                                              _bounds.XMax + _bounds.Width * 0.2d,
