@@ -132,6 +132,22 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         }
 
         [Fact]
+        public void KmlImport_OfADocumentWithoutPlacemarks_EndsWithoutErrorAndWithoutBounds()
+        {
+            using (var target = new TestProject(withContent: false))
+            {
+                File.WriteAllText(Path.Combine(target.Folder, "Empty.kml"), "<kml xmlns=\"http://www.opengis.net/kml/2.2\"><Document></Document></kml>");
+                var importer = new KmlImporter(target.Storage);
+                object result = null;
+                importer.WorkCompleted += (s, e) => result = e.Result;
+
+                var errors = Run(importer, target.Folder, "Empty.kml");
+                Assert.True(errors.Count == 0, Messages(errors));
+                Assert.Null(((Dictionary<string, object>)result)["Bounds"]);
+            }
+        }
+
+        [Fact]
         public void ImageExport_WritesEachPhotoUnderItsPartTypeNamedByLabel()
         {
             using (var test = new TestProject(withContent: true))
