@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using OSGeo.OGR;
 using SELVEREN.Aspect.BackgroundIo;
@@ -10,6 +11,7 @@ using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Projects.Csv;
 using Xunit;
+using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 using NtsShapefile = NetTopologySuite.IO.Esri.Shapefile;
 
 namespace SELVEREN.Aspect.GdbExporterApp.Tests
@@ -144,6 +146,38 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
                 var errors = Run(importer, target.Folder, "Empty.kml");
                 Assert.True(errors.Count == 0, Messages(errors));
                 Assert.Null(((Dictionary<string, object>)result)["Bounds"]);
+            }
+        }
+
+        [Fact]
+        public void KmlImport_BoundsWidenedFromPlacemarksOnManyThreads_HoldEveryCoordinate()
+        {
+            // The placemarks of a folder or document are converted side by side and each coordinate widens the
+            // bounds: here eight threads at once give each importer the coordinates 1..800 (and their negatives).
+            MethodInfo updateBounds = typeof(KmlImporter).GetMethod("UpdateBounds", BindingFlags.Instance | BindingFlags.NonPublic);
+            FieldInfo bounds = typeof(KmlImporter).GetField("_bounds", BindingFlags.Instance | BindingFlags.NonPublic);
+            var importers = Enumerable.Range(0, 2000).Select(n => new KmlImporter(null)).ToArray();
+            var counters = new int[importers.Length];
+            var barrier = new Barrier(8);
+            var threads = Enumerable.Range(0, 8).Select(t => new Thread(() =>
+            {
+                for (int n = 0; n < importers.Length; n++)
+                {
+                    var update = (Action<ESRI.ArcGIS.Mobile.Geometries.Coordinate>)Delegate.CreateDelegate(typeof(Action<ESRI.ArcGIS.Mobile.Geometries.Coordinate>), importers[n], updateBounds);
+                    barrier.SignalAndWait();
+                    for (int i = 0; i < 100; i++)
+                    {
+                        int v = Interlocked.Increment(ref counters[n]);
+                        update(new ESRI.ArcGIS.Mobile.Geometries.Coordinate(v, -v));
+                    }
+                }
+            })).ToList();
+            threads.ForEach(t => t.Start());
+            threads.ForEach(t => t.Join());
+
+            foreach (var envelope in importers.Select(importer => (Envelope)bounds.GetValue(importer)))
+            {
+                Assert.Equal(new[] { 1d, -800d, 800d, -1d }, new[] { envelope.XMin, envelope.YMin, envelope.XMax, envelope.YMax });
             }
         }
 
