@@ -44,9 +44,9 @@ namespace SELVEREN.Aspect.ArcGIS
 		/// These factors scale the measured result after projection; changing the projection or the
 		/// conversion path changes the numbers they were matched to.
 		/// </summary>
-		private const double SPATIAL_REFERENCE_AREA_COMPENSATION = 0.7749982215405395;
+		private const double SPATIAL_REFERENCE_AREA_COMPENSATION = SPATIAL_REFERENCE_LENGTH_COMPENSATION * SPATIAL_REFERENCE_LENGTH_COMPENSATION;
 		private const double SPATIAL_REFERENCE_LENGTH_COMPENSATION = 1.058787515;
-		private const double SPATIAL_REFERENCE_PERIMETER_COMPENSATION = 0.8144668589390037;
+		private const double SPATIAL_REFERENCE_PERIMETER_COMPENSATION = SPATIAL_REFERENCE_LENGTH_COMPENSATION;
 		private readonly static DistinctCoordinateComparer _coordinateComparer = new DistinctCoordinateComparer( );
 		/// <summary>
 		/// Returns the area of the specified polygon.
@@ -55,11 +55,12 @@ namespace SELVEREN.Aspect.ArcGIS
 		/// <param name="toUnit">Enumeration for Feet or Meters.</param>
 		public static double GetArea( this Polygon polygon, MeasureUnit toUnit )
 		{
-			// aspect stores geometries in WGS 84.
-			var clonedPolygon = new Polygon( polygon.Parts.Select( part => SpatialRef.ToWgs84( part ) ).ToList( ) );
-			// The area is measured on the WGS 84 copy in WGS 84 units, converted to square feet or
-			// meters, then multiplied by the area factor.
-			return GetArea( clonedPolygon, Wgs84Unit, toUnit ) * SPATIAL_REFERENCE_AREA_COMPENSATION;
+			// Same path as GetLength: the parts are converted to the second spatial reference first.
+			var csConverter = new SpatialReferenceConverter( SpatialRef, SpatialRef2 );
+			var clonedPolygon = new Polygon( polygon.Parts.Select( part => csConverter.FromSpatialReference1ToSpatialReference2( part ) ).ToList( ) );
+			// The area is taken in the square unit of the second spatial reference, converted to
+			// square feet or meters, then multiplied by the area factor (the length factor squared).
+			return GetArea( clonedPolygon, SpatialRef2.Unit, toUnit ) * SPATIAL_REFERENCE_AREA_COMPENSATION;
 		}
 
 		/// <summary>
@@ -69,8 +70,8 @@ namespace SELVEREN.Aspect.ArcGIS
 		/// <param name="toUnit">Enumeration for Feet or Meters.</param>
 		public static double GetLength( this Polyline polyline, MeasureUnit toUnit )
 		{
-			// Converts between the two spatial references created above before measuring, unlike
-			// area and perimeter which go through WGS 84.
+			// Converts between the two spatial references created above before measuring, as area
+			// and perimeter do.
 			var csConverter = new SpatialReferenceConverter( SpatialRef, SpatialRef2 );
 			// Every part is converted and measured, so each part of a multipart polyline adds to
 			// the length.
@@ -88,10 +89,10 @@ namespace SELVEREN.Aspect.ArcGIS
 		/// <param name="toUnit">Enumeration for Feet or Meters.</param>
 		public static double GetPerimeter( this Polygon polygon, MeasureUnit toUnit )
 		{
-			// aspect stores geometries in WGS 84.
-			var clonedPolygon = new Polygon( polygon.Parts.Select( part => SpatialRef.ToWgs84( part ) ).ToList( ) );
-			// Same path as GetArea: WGS 84 copy, unit conversion, then the perimeter factor.
-			return GetPerimeter( clonedPolygon, Wgs84Unit, toUnit ) * SPATIAL_REFERENCE_PERIMETER_COMPENSATION;
+			// Same path as GetLength: converted copy, unit conversion, then the perimeter factor.
+			var csConverter = new SpatialReferenceConverter( SpatialRef, SpatialRef2 );
+			var clonedPolygon = new Polygon( polygon.Parts.Select( part => csConverter.FromSpatialReference1ToSpatialReference2( part ) ).ToList( ) );
+			return GetPerimeter( clonedPolygon, SpatialRef2.Unit, toUnit ) * SPATIAL_REFERENCE_PERIMETER_COMPENSATION;
 		}
 
 		/// <summary>
