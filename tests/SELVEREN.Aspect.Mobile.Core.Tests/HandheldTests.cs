@@ -5,6 +5,8 @@ using System.IO;
 using System.Linq;
 using ESRI.ArcGIS.Mobile.Geometries;
 using ESRI.ArcGIS.Mobile.Gps;
+using ESRI.ArcGIS.Mobile.SpatialReferences;
+using SELVEREN.Aspect.ArcGIS;
 using SELVEREN.Aspect.DataStorage;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
@@ -61,6 +63,19 @@ namespace SELVEREN.Aspect.Mobile.Core.Tests
                     Directory.Delete(directory, true);
                 }
             }
+        }
+
+        [Fact]
+        public void AreaAndPerimeterOfAPartAwayFromTheFactorsLatitudeMatchTheGeodesicOnes()
+        {
+            // A square of 0.01 degree at 46.8 N, in the map's Web Mercator coordinates.
+            var web = SpatialReference.Create(102100);
+            var low = web.FromWgs84(new Coordinate(-71.2, 46.8));
+            var high = web.FromWgs84(new Coordinate(-71.19, 46.81));
+            var square = new Polygon(new CoordinateCollection { low, new Coordinate(low.X, high.Y), high, new Coordinate(high.X, low.Y), low });
+
+            Assert.InRange(square.GetArea(MeasureUnit.Meters) / web.GeodesicArea(square), 0.99, 1.01);
+            Assert.InRange(square.GetPerimeter(MeasureUnit.Meters) / web.GeodesicPerimeter(square), 0.99, 1.01);
         }
 
         [Fact]
