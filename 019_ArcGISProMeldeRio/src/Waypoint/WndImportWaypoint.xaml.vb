@@ -384,7 +384,7 @@ Public Class WndImportWaypoint
                 Await ftpTask.Execute
 
                 ' Failed downloads are recorded here and are not in OutputPaths, so they are
-                ' skipped.
+                ' skipped, and shown after the import.
                 For Each kvp In ftpTask.DownloadErrors
                     files.Add(kvp.Key, kvp.Value)
                 Next
@@ -410,6 +410,12 @@ Public Class WndImportWaypoint
 
             importJob = New ImportTask(Me, layer, processingTasks, taskValidations)
             Await importJob.ExecuteAsync
+
+            If files.Any Then
+                Dim wnd As New DALNOREL.GPS.WndImportErrors(files)
+                wnd.Owner = Me
+                wnd.ShowDialog()
+            End If
 
             ArcGIS.Desktop.Framework.Dialogs.MessageBox.Show(Me, My.Resources.OpérationTerminée, Me.Title, MessageBoxButton.OK, MessageBoxImage.Information)
             Me.Close()
