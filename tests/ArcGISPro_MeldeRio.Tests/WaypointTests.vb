@@ -1,5 +1,6 @@
 Imports System.Data.SQLite
 Imports System.IO
+Imports System.Windows
 Imports System.Windows.Controls
 Imports ArcGIS.Core.Data
 Imports ArcGIS.Core.Geometry
@@ -68,6 +69,42 @@ Public Class WaypointTests
         Execute(empty, "CREATE TABLE autre (x REAL)")
         Dim refused As New GSFNAV.Windows.ImportGSFNAVWindowsGeogsfTask(empty, "waypoint", folder, Nothing)
         Await Assert.ThrowsAsync(Of ApplicationException)(Function() refused.Execute())
+    End Function
+
+    <Fact>
+    Public Async Function ImportWaypoints_FromTheCloud_AFileThatFailsToDownloadIsShownAsAnError() As Task
+        Servers.Portal()
+        Dim machine = IO.Path.Combine(Servers.FilesRoot, "foretsnord", "machines", "15_Abatteuse 8")
+        Dim folder = Directory.CreateDirectory(IO.Path.Combine(machine, "Waypoints")).FullName
+        Dim absent = IO.Path.Combine(folder, "absent.geogsf")
+        File.Copy(AndroidFile(folder), absent)
+        Dim map = NewMap()
+        Dim waypoints = LayerFactory.Instance.CreateFeatureLayer(New FeatureClass("waypoints", GeometryType.Point, SpatialReferences.WGS84, New List(Of Field)), map)
+        Dim pwd = Await PortailVALVOBEX.PortailVALVOBEXManager.GetPWD(Await PortailVALVOBEX.PortailVALVOBEXManager.GetAccessToken())
+        Dim entries = (Await PortailVALVOBEX.FTPManager.GetFilesOnFTP(pwd)).Where(Function(e) e.MachineID = 15).ToList()
+        Dim shown As Window = Nothing
+        Try
+            Await OnUi(Async Function()
+                           Windows.OnShown = Sub(w) If TypeOf w Is DALNOREL.GPS.WndImportErrors Then shown = w
+                           Dim wnd = Await ClickGalleryItem(Of WndImportWaypoint)("ArcGISPro_MeldeRio_DALNORELGallery", 1)
+                           Element(Of RadioButton)(wnd, "radCloud").IsChecked = True
+                           ' The machine's two files in the cloud's list (the test-run WPF has no collection view to list them), ticked.
+                           GetType(WndImportWaypoint).GetField("_cloudEntries", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(wnd, entries)
+                           entries.ForEach(Sub(e) e.IsChecked = True)
+                           ' One leaves the server before the download.
+                           File.Delete(absent)
+                           ChooseOutput(wnd, waypoints)
+                           Await RaiseMarkupHandler(wnd, "BtnOK_OnClick", Element(Of Button)(wnd, "btnOK"))
+                       End Function)
+        Finally
+            Windows.OnShown = Nothing
+            Directory.Delete(machine, True)
+        End Try
+
+        Assert.Equal(New Object() {"Pile 1"}, Values(waypoints, "Ident"))
+        Assert.NotNull(shown)
+        Dim listed = Element(Of TreeView)(shown, "treeViewErrors").Items.Cast(Of TreeViewItem)().Select(Function(i) CStr(i.Header))
+        Assert.EndsWith("/absent.geogsf", Assert.Single(listed))
     End Function
 
     <Fact>
