@@ -38,8 +38,6 @@ namespace SELVEREN.Aspect.ArcGIS
 
 		private readonly static SpatialRef SpatialRef = SpatialRef.Create( 102100 );
 		private readonly static SpatialRef SpatialRef2 = SpatialRef.Create( 102009 );
-		private readonly static SpatialRef Wgs84Ref = SpatialRef.CreateWgs84SpatialReference();
-		private readonly static Unit Wgs84Unit = Wgs84Ref.Unit;
 		/// <summary>
 		/// These factors scale the measured result after projection; changing the projection or the
 		/// conversion path changes the numbers they were matched to.
