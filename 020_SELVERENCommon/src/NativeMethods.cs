@@ -74,7 +74,7 @@ namespace SELVEREN.Common
             int dwTimeout, ref uint pdwFlags);
 
         [DllImport("coredll.dll")]
-        internal static extern uint WaitForSingleObject(IntPtr handle, int wait);
+        internal static extern uint WaitForSingleObject(IntPtr handle, uint wait);
 
         #endregion
         
