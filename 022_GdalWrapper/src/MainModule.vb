@@ -81,12 +81,13 @@ Public Module MainModule
                 GdalConfiguration.ConfigureOgr()
                 Dim connectionString As String = Environment.GetCommandLineArgs()(2).Trim()
                 Dim outputFile As String = Environment.GetCommandLineArgs()(3).Trim()
-                Dim layerName As String = Environment.GetCommandLineArgs()(2).Trim()
+                ' The layer name is an optional seventh argument, after the options. Without it, cutover_by_machine is read.
+                Dim layerName As String = If(Environment.GetCommandLineArgs().Length >= 7, Environment.GetCommandLineArgs()(6).Trim(), "cutover_by_machine")
                 Dim openOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(4).Trim())
                 Dim translateOptions As String() = GetArgumentAsArray(Environment.GetCommandLineArgs()(5).Trim())
                 Using pgDataSource As DataSource = OSGeo.OGR.Ogr.Open(connectionString, 1)
                     Using outDataSource As DataSource = OSGeo.OGR.Ogr.GetDriverByName("ESRI Shapefile").CreateDataSource(outputFile, Nothing)
-                        Dim layer As Layer = pgDataSource.GetLayerByName("cutover_by_machine")
+                        Dim layer As Layer = pgDataSource.GetLayerByName(layerName)
                         outDataSource.CopyLayer(layer, layer.GetName(), Nothing)
                     End Using
                 End Using
