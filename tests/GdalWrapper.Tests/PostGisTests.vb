@@ -36,4 +36,19 @@ Public Class PostGisTests
         Assert.Equal({"a", "b", "c"}, features.Select(Function(f) CStr(f.Attributes("name"))).OrderBy(Function(n) n))
         Assert.Equal(-71.2, features.Single(Function(f) CStr(f.Attributes("name")) = "a").Geometry.Coordinate.X, 6)
     End Sub
+
+    <Fact>
+    Public Sub ExportLayerFromPostGIS_ReadsTheLayerNamedAfterTheOptions()
+        Dim package As String = _wrapper.GeoPackage("roads.gpkg")
+        Dim output As String = _wrapper.InFolder("roads.shp")
+
+        Dim toPostGis As RunResult = _wrapper.Run("exportLayerToPostGIS", package, "PG:" & _connection, "", "-nln roads_by_machine -overwrite roads")
+        Dim fromPostGis As RunResult = _wrapper.Run("exportLayerFromPostGIS", "PG:" & _connection, output, "", "", "roads_by_machine")
+
+        Assert.True(toPostGis.ExitCode = 0, toPostGis.Errors)
+        Assert.True(fromPostGis.ExitCode = 0, fromPostGis.Errors)
+        Dim feature As Feature = Shapefile.ReadAllFeatures(output).Single()
+        Assert.Equal("MultiLineString", feature.Geometry.GeometryType)
+        Assert.Equal(-71.3, feature.Geometry.Coordinates(1).X, 6)
+    End Sub
 End Class
