@@ -484,13 +484,9 @@ Finished:
                                         If reader.Read() Then
                                             Dim existingTileData As Byte() = reader("tile_data")
                                             Dim existingTileBitmap As Bitmap
-                                            Using m As New MemoryStream(existingTileData)
-                                                existingTileBitmap = New Bitmap(m)
-                                            End Using
+                                            existingTileBitmap = New Bitmap(New MemoryStream(existingTileData))
                                             Dim newTileBitmap As Bitmap
-                                            Using m As New MemoryStream(tileData)
-                                                newTileBitmap = New Bitmap(m)
-                                            End Using
+                                            newTileBitmap = New Bitmap(New MemoryStream(tileData))
                                             Using g As Graphics = Graphics.FromImage(existingTileBitmap)
                                                 g.DrawImage(newTileBitmap, New Rectangle(0, 0, newTileBitmap.Width, newTileBitmap.Height))
                                             End Using
@@ -544,9 +540,7 @@ Finished:
                         While reader.Read()
                             Dim tileData As Byte() = reader("tile_data")
                             Dim bitmap As Bitmap
-                            Using m As New MemoryStream(tileData)
-                                bitmap = New Bitmap(m)
-                            End Using
+                            bitmap = New Bitmap(New MemoryStream(tileData))
                             Dim row As Object = reader("tile_row")
                             Dim col As Object = reader("tile_column")
                             tiles.Add(New Tile(row, col, bitmap))
@@ -631,9 +625,7 @@ Finished:
                                 While reader.Read()
                                     Dim tileDatavalue As Byte() = reader("tile_data")
                                     Dim innerBitmap As Bitmap
-                                    Using m As New MemoryStream(tileDatavalue)
-                                        innerBitmap = New Bitmap(m)
-                                    End Using
+                                    innerBitmap = New Bitmap(New MemoryStream(tileDatavalue))
                                     Dim row As Object = reader("tile_row")
                                     Dim col As Object = reader("tile_column")
                                     Dim children(3) As ValueTuple(Of Integer, Integer)
