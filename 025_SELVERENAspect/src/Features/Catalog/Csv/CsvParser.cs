@@ -594,8 +594,14 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
 
         private void TryToFindPartTypeIcon(ref CatalogFeatureType currentFeatureType, string iconToFind)
         {
-            if (_lastIconSearchedFor == currentFeatureType.Name || string.IsNullOrEmpty(iconToFind))
+            if (_lastIconSearchedFor == currentFeatureType.Name)
             {
+                return;
+            }
+
+            if (string.IsNullOrEmpty(iconToFind))
+            {
+                TryToFindPartTypeIcon(ref currentFeatureType);
                 return;
             }
 
