@@ -640,6 +640,7 @@ namespace SELVEREN.Aspect.Features.Catalog.Csv
                 // check.
                 if (currentSymbol.IconIndex == 0)
                 {
+                    _lastIconSearchedFor = null;
                     TryToFindPartTypeIcon(ref currentFeatureType);
                     return;
                 }
