@@ -105,12 +105,10 @@ namespace SELVEREN.Aspect.Symbology
             try
             {
                 int iconIndex = 0;
-                // This path keeps the platform separator, unlike the other lookups, which convert
-                // it to '/'.
-                string filepath = ConvertIconInfoToDirectory(IconType.MapIcon, IconSize.Size10X10);
+                string filepath = ConvertIconInfoToDirectory(IconType.MapIcon, IconSize.Size10X10).Replace(Path.DirectorySeparatorChar, '/');
  
                 List<string> entryList = (from e in _zipFile
-                                          where e.FileName.Contains(searchString) && Path.HasExtension(e.FileName)
+                                          where e.FileName.StartsWith(filepath + "/") && e.FileName.Contains(searchString) && Path.HasExtension(e.FileName)
                                           select e.FileName).ToList();
 
                 foreach (string file in entryList)
