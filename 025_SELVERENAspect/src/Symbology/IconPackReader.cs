@@ -87,8 +87,8 @@ namespace SELVEREN.Aspect.Symbology
                 var returnVal = 0;
                 // The search always uses the MapIcons 10x10 directory whatever icon type the
                 // caller has in mind, and never throws; every failure is logged and returns 0.
-                var directory = ConvertIconInfoToDirectory(IconType.MapIcon, IconSize.Size10X10);
-                var filterPaths = _zipFile.Where(e => e.FileName.Contains(searchString) && Path.HasExtension(e.FileName)).Select(e => e.FileName).ToList();
+                var directory = ConvertIconInfoToDirectory(IconType.MapIcon, IconSize.Size10X10).Replace(Path.DirectorySeparatorChar, '/');
+                var filterPaths = _zipFile.Where(e => e.FileName.StartsWith(directory + "/") && e.FileName.Contains(searchString) && Path.HasExtension(e.FileName)).Select(e => e.FileName).ToList();
                 foreach (var iconFilePath in filterPaths)
                 {
                     var iconName = string.Empty;
