@@ -12,6 +12,7 @@ using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Features.Catalog;
 using SELVEREN.Aspect.Projects;
+using SELVEREN.Aspect.Symbology;
 using SELVEREN.Common.Serialization;
 using Xunit;
 
@@ -251,6 +252,30 @@ namespace SELVEREN.Aspect.Mobile.Core.Tests
                 Assert.Equal(GpsBaudRate.BaudRate9600, loaded.GpsConnectionSettings.BaudRate);
                 Assert.Equal(GeometryCollectionStyle.Distance, loaded.GeometryCollectionSettings.Style);
                 Assert.Equal(7, loaded.GeometryCollectionSettings.NumberOfPointsToAverage);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        [Fact]
+        public void IconSearchGivesTheIndexOfThe10x10MapIconAndNotOfAnotherFolder()
+        {
+            var file = Path.GetTempFileName();
+            try
+            {
+                using (var zip = new Ionic.Zip.ZipFile())
+                {
+                    zip.AddEntry("MapIcons/10x10/12-valve.jpg", new byte[1]);
+                    zip.AddEntry("PartBrowserIcons/48x48/147-valve.jpg", new byte[1]);
+                    zip.Save(file);
+                }
+
+                using (var reader = new IconPackReader(file))
+                {
+                    Assert.Equal(12, reader.TryGetIconIndex("valve"));
+                }
             }
             finally
             {
