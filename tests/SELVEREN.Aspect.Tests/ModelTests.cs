@@ -145,5 +145,29 @@ namespace SELVEREN.Aspect.Tests
 
             Assert.False(SymbolSettings.New().Equals(new SymbolSettings()));
         }
+
+        [Fact]
+        public void IconSearchGivesTheIndexOfThe10x10MapIconAndNotOfAnotherFolder()
+        {
+            var file = Path.GetTempFileName();
+            try
+            {
+                using (var zip = new Ionic.Zip.ZipFile())
+                {
+                    zip.AddEntry("MapIcons/10x10/12-valve.jpg", new byte[1]);
+                    zip.AddEntry("PartBrowserIcons/48x48/147-valve.jpg", new byte[1]);
+                    zip.Save(file);
+                }
+
+                using (var reader = new IconPackReader(file))
+                {
+                    Assert.Equal(12, reader.TryGetIconIndex("valve"));
+                }
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
     }
 }
