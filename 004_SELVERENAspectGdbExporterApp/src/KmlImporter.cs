@@ -349,7 +349,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             {
                 string decomposedName;
                 Guid catalogId;
-                DecomposeStyleId(style.Id, out decomposedName, out catalogId);
+                DecomposeStyleId(style != null ? style.Id : feature.StyleUrl.ToString().TrimStart('#'), out decomposedName, out catalogId);
                 partType = new SpatialFeatureType(decomposedName, geometryType, catalogId);
             }
             else
