@@ -4,6 +4,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Reflection;
+using System.Text;
 using System.Threading;
 using OSGeo.OGR;
 using SELVEREN.Aspect.BackgroundIo;
@@ -146,6 +147,28 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
                 var errors = Run(importer, target.Folder, "Empty.kml");
                 Assert.True(errors.Count == 0, Messages(errors));
                 Assert.Null(((Dictionary<string, object>)result)["Bounds"]);
+            }
+        }
+
+        [Fact]
+        public void KmlImport_OfAnAspectPlacemarkWhoseStyleIsOnlyReferencedByUrl_GivesThePartTypeOfTheStyleId()
+        {
+            using (var target = new TestProject(withContent: false))
+            {
+                // Ids as the KML exporter packs them: name length, name and catalog id; feature id and client id.
+                string Packed(IEnumerable<byte> bytes) => "_" + Convert.ToBase64String(bytes.ToArray()).Replace('+', '-').Replace('/', '.').Replace('=', '_');
+                string styleId = Packed(BitConverter.GetBytes(5).Concat(Encoding.UTF8.GetBytes("Poles")).Concat(Guid.NewGuid().ToByteArray()));
+                string identifier = Packed(BitConverter.GetBytes(1).Concat(Guid.NewGuid().ToByteArray()));
+                File.WriteAllText(Path.Combine(target.Folder, "Poles.kml"), "<kml xmlns=\"http://www.opengis.net/kml/2.2\" hint=\"EvvaBexKmlExporterV1.0\"><Document>" +
+                    "<Style id=\"" + styleId + "\"/><Placemark><name>P0</name><styleUrl>#" + styleId + "</styleUrl>" +
+                    "<ExtendedData><Data name=\"PackedIdentifier\"><value>" + identifier + "</value></Data></ExtendedData>" +
+                    "<Point><coordinates>-81,42</coordinates></Point></Placemark></Document></kml>");
+
+                var errors = Run(new KmlImporter(target.Storage), target.Folder, "Poles.kml");
+                Assert.True(errors.Count == 0, Messages(errors));
+                var poles = target.Storage.GetFeatureLayerList().Single();
+                Assert.Equal("Poles", poles.Name);
+                Assert.Equal("P0", target.Storage.GetFeatureLabel(target.Storage.GetFeatureListByType(poles.LayerKey).Single().Key).Text);
             }
         }
 
