@@ -115,7 +115,7 @@ namespace SELVEREN.Aspect.GdbExporterApp
             }
             _filepath = Path.GetFullPath(filepath);
 
-            using (FileStream fileStream = File.Open(filepath,FileMode.Open))
+            using (FileStream fileStream = File.OpenRead(filepath))
             {
                 string fileExtension = Path.GetExtension(filepath);
                 if (string.Compare(fileExtension, ".kmz", StringComparison.OrdinalIgnoreCase) == 0)
