@@ -151,6 +151,22 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         }
 
         [Fact]
+        public void KmlImport_OfAFileAnotherReaderHoldsOpen_ImportsItsPlacemark()
+        {
+            using (var target = new TestProject(withContent: false))
+            {
+                string path = Path.Combine(target.Folder, "Pole.kml");
+                File.WriteAllText(path, "<kml xmlns=\"http://www.opengis.net/kml/2.2\"><Placemark><name>P0</name><Point><coordinates>-81,42</coordinates></Point></Placemark></kml>");
+
+                List<BackgroundIoErrorArgs> errors;
+                using (File.OpenRead(path))
+                    errors = Run(new KmlImporter(target.Storage), target.Folder, "Pole.kml");
+                Assert.True(errors.Count == 0, Messages(errors));
+                Assert.Equal("P0", target.Storage.GetFeatureLayerList().Single().Name);
+            }
+        }
+
+        [Fact]
         public void KmlImport_OfAnAspectPlacemarkWhoseStyleIsOnlyReferencedByUrl_GivesThePartTypeOfTheStyleId()
         {
             using (var target = new TestProject(withContent: false))
