@@ -474,8 +474,14 @@ namespace SELVEREN.Aspect.GdbExporterApp
             else if (imageUri.Scheme.Contains("http")) // Quick check
             {
                 var httpRequest = System.Net.WebRequest.Create(imageUri);
-                var httpResponse = httpRequest.GetResponse();
-                image = System.Drawing.Image.FromStream(httpResponse.GetResponseStream());
+                using (var httpResponse = httpRequest.GetResponse())
+                using (var responseStream = httpResponse.GetResponseStream())
+                {
+                    // The image needs its stream for its whole life: it reads a copy, as a kmz icon does.
+                    var ms = new MemoryStream();
+                    responseStream.CopyTo(ms);
+                    image = System.Drawing.Image.FromStream(ms);
+                }
             }
             else
             {
