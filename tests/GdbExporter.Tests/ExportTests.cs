@@ -1,8 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
+using System.Drawing.Imaging;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
+using System.Net;
+using System.Net.Sockets;
 using System.Reflection;
 using System.Text;
 using System.Threading;
@@ -11,6 +15,7 @@ using SELVEREN.Aspect.BackgroundIo;
 using SELVEREN.Aspect.Features;
 using SELVEREN.Aspect.Features.Attributes;
 using SELVEREN.Aspect.Projects.Csv;
+using SELVEREN.Aspect.Symbology;
 using Xunit;
 using Envelope = ESRI.ArcGIS.Client.Geometry.Envelope;
 using NtsShapefile = NetTopologySuite.IO.Esri.Shapefile;
@@ -185,6 +190,50 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
                 var poles = target.Storage.GetFeatureLayerList().Single();
                 Assert.Equal("Poles", poles.Name);
                 Assert.Equal("P0", target.Storage.GetFeatureLabel(target.Storage.GetFeatureListByType(poles.LayerKey).Single().Key).Text);
+            }
+        }
+
+        [Fact]
+        public void KmlImport_OfPlacemarksWithIconsOnAWebServer_GivesEachPartTypeItsIcon()
+        {
+            // A local server gives the icon; more placemarks than the client's two connections to a host.
+            var port = new TcpListener(IPAddress.Loopback, 0);
+            port.Start();
+            string address = "http://localhost:" + ((IPEndPoint)port.LocalEndpoint).Port + "/";
+            port.Stop();
+            byte[] icon;
+            using (var bitmap = new Bitmap(4, 4))
+            using (var png = new MemoryStream())
+            {
+                bitmap.Save(png, ImageFormat.Png);
+                icon = png.ToArray();
+            }
+            using (var server = new HttpListener { Prefixes = { address } })
+            using (var target = new TestProject(withContent: false))
+            {
+                server.Start();
+                new Thread(() =>
+                {
+                    try
+                    {
+                        while (true)
+                        {
+                            HttpListenerContext context = server.GetContext();
+                            context.Response.ContentType = "image/png";
+                            context.Response.Close(icon, false);
+                        }
+                    }
+                    catch (Exception) { /* the server stopped */ }
+                }) { IsBackground = true }.Start();
+                string placemarks = string.Concat(Enumerable.Range(0, 3).Select(i => "<Placemark><name>P" + i + "</name><Style><IconStyle><Icon><href>" + address + "icon.png</href></Icon></IconStyle></Style>" +
+                    "<Point><coordinates>-81," + (42 + i) + "</coordinates></Point></Placemark>"));
+                File.WriteAllText(Path.Combine(target.Folder, "Poles.kml"), "<kml xmlns=\"http://www.opengis.net/kml/2.2\"><Folder>" + placemarks + "</Folder></kml>");
+
+                var errors = Run(new KmlImporter(target.Storage), target.Folder, "Poles.kml");
+                Assert.True(errors.Count == 0, Messages(errors));
+                var types = target.Storage.GetFeatureLayerList();
+                Assert.Equal(3, types.Count);
+                Assert.All(types, type => Assert.Equal(SymbolType.UserDefined, target.Storage.GetSymbolSettings(type.SymbolSettingsKey).SymbolType));
             }
         }
 
