@@ -262,7 +262,9 @@ namespace SELVEREN.Aspect.GdbExporterApp
                 if (feature is Placemark)
                 {
                     Style design = null;
-                    if (feature.StyleUrl != null && document.Styles != null)
+                    // In an Aspect export the document's first style is its part type's; a placemark's own style
+                    // only adds a label colour and its id names no part type.
+                    if (!_aspectExport && feature.StyleUrl != null && document.Styles != null)
                     {
                         foreach (StyleSelector style in document.Styles)
                         {
