@@ -140,6 +140,25 @@ namespace SELVEREN.Aspect.GdbExporterApp.Tests
         }
 
         [Fact]
+        public void KmzExport_OfAPoleWithALabelColour_ImportedIntoAnotherProject_GivesThePolesBack()
+        {
+            using (var source = new TestProject(withContent: true))
+            using (var target = new TestProject(withContent: false))
+            {
+                var label = source.Storage.GetFeatureList().Select(p => source.Storage.GetFeatureLabel(p.Key)).First(l => l != null);
+                label.Color = "#FFFF0000";
+                source.Storage.Modify(label);
+                var errors = Run(new KmlExporter(source.Storage) { ExportAsKmz = true }, source.Folder, "Site.kmz");
+                Assert.True(errors.Count == 0, Messages(errors));
+
+                errors = Run(new KmlImporter(target.Storage), source.Folder, "Site.kmz");
+                Assert.True(errors.Count == 0, Messages(errors));
+                var poles = target.Storage.GetFeatureLayerList().Single(t => t.Name == "Poles");
+                Assert.Equal(2, target.Storage.GetFeatureListByType(poles.LayerKey).Count);
+            }
+        }
+
+        [Fact]
         public void KmlImport_OfADocumentWithoutPlacemarks_EndsWithoutErrorAndWithoutBounds()
         {
             using (var target = new TestProject(withContent: false))
