@@ -247,9 +247,8 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
             try
             {
                 string confXmlPath = Path.Combine(outputFolder, ConfXmlName);
-                // CreateNew throws an IOException if conf.xml already exists; that is logged and
-                // turns the whole download into a failure.
-                using (var fileStream = new FileStream(confXmlPath, FileMode.CreateNew))
+                // Create rewrites a conf.xml left by an earlier run, as the tiles are rewritten.
+                using (var fileStream = new FileStream(confXmlPath, FileMode.Create))
                 {
                     using (var stream = new StreamWriter(fileStream))
                     {
@@ -271,10 +270,9 @@ namespace SELVEREN.Aspect.Desktop.ArcGIS.Basemap
             try
             {
                 string path = Path.Combine(outputFolder, ConfCdiName);
-                // CreateNew here too: an existing conf.cdi makes SaveExtent return false. The
-                // template is written out first, then loaded back and its EnvelopeN values
-                // replaced.
-                using (var fileStream = new FileStream(path, FileMode.CreateNew))
+                // Create here too: an existing conf.cdi is rewritten. The template is written out
+                // first, then loaded back and its EnvelopeN values replaced.
+                using (var fileStream = new FileStream(path, FileMode.Create))
                 {
                     using (var streamWriter = new StreamWriter(fileStream))
                     {
