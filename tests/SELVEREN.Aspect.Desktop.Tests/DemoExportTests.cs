@@ -284,6 +284,22 @@ namespace SELVEREN.Aspect.Desktop.Tests
         }
 
         [Fact]
+        public void A_basemap_downloaded_again_into_the_folder_of_an_earlier_download_succeeds()
+        {
+            var folder = Path.Combine(DesktopProgram.Root, "basemap-" + Guid.NewGuid().ToString("N"));
+            var extent = new ESRI.ArcGIS.Client.Geometry.Envelope(-13047000, 4035000, -13045000, 4037000);
+            using (new LocalArcGISServer())
+            {
+                var downloader = new SELVEREN.Aspect.Desktop.ArcGIS.Basemap.LocalTileCacheDownloader(
+                    new SELVEREN.Aspect.Desktop.ArcGIS.Basemap.ArcGISOnlineTileCacheServiceProxy(BasemapUrl.WorldImagery),
+                    new SELVEREN.Common.Storage.FileEx(), new SELVEREN.Common.Storage.DirectoryEx());
+                Assert.True(downloader.DownloadCache(folder, extent));
+                // The second run finds the tiles, conf.xml and conf.cdi of the first.
+                Assert.True(downloader.DownloadCache(folder, extent));
+            }
+        }
+
+        [Fact]
         public void The_basemap_lightbox_of_the_project_map_binds_only_commands_its_view_model_can_answer()
         {
             var commands = XDocument.Load(Path.Combine(DesktopProgram.SourceFolder, "Views", "Controls", "BasemapDownloadLightBox.xaml"))
