@@ -32,7 +32,7 @@ Public Class FeatureClassFieldPairing
         Me.InputFieldName = fieldName
         Me.FieldLength = fieldLength
         Me.FieldPrecision = fieldPrecision
-        Me.FieldScale = fieldLength
+        Me.FieldScale = 0
 
     End Sub
 
